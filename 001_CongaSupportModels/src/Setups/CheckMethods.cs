@@ -1,0 +1,13 @@
+namespace CongaSupportModels.Setups
+{
+  /// <summary>
+  /// The numbers are stored; Undefined at 0 means no check is set.
+  /// </summary>
+  public enum CheckMethods
+  {
+    Undefined = 00,
+    File = 01,
+    Ini = 10,
+    Registry = 20
+  }
+}

@@ -1,0 +1,24 @@
+Namespace Cashbook.Matchings
+
+    Public Enum AccountOperators
+        None = 0
+        Equals = 1
+        EqualsNot = 2
+        GreaterThan = 3
+        GreaterThanOrEquals = 4
+        SmallerThan = 5
+        SmallerThanOrEquals = 6
+        Between = 7
+    End Enum
+
+    ''' <summary>
+    ''' None, Equals and EqualsNot carry the same numbers as in AccountOperators, so these three
+    ''' convert by value.
+    ''' </summary>
+    Public Enum LinkFieldOperators
+        None = 0
+        Equals = 1
+        EqualsNot = 2
+    End Enum
+
+End Namespace

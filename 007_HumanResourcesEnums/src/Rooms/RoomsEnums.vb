@@ -1,0 +1,15 @@
+Namespace Rooms
+    ''' <summary>
+    ''' Day is 0, so an unset interval means pricing per day.
+    ''' </summary>
+    Public Enum PriceIntervals
+        Day
+        Hour
+        ThreeQuarterHour
+    End Enum
+
+    Public Enum SeatingPlanTypes
+        Template
+        SpecialRequest
+    End Enum
+End Namespace

@@ -1,0 +1,29 @@
+Imports HumanResourcesEnums
+Namespace EmployeePortal
+Public Class Wish
+    Property EmploymentUID As Guid
+    Property Day As Date
+    Property Note As String
+    Property TypeUID As Guid
+    Property TypeColor As Integer
+    Property TypeKind As WunschartEnum
+    Property TypeShortname As String
+
+    ''' <summary>
+    ''' Equal when Day and EmploymentUID match; Date.Compare uses full ticks, so differing times of
+    ''' day differ, and subclass instances never equal.
+    ''' </summary>
+    Public Overrides Function Equals(obj As Object) As Boolean
+        Dim [RETURN] As Boolean
+        If obj Is Nothing Then
+            [RETURN] = False
+        ElseIf obj.[GetType]() IsNot GetType(Wish) Then
+            [RETURN] = False
+        Else
+            Dim other As Wish = DirectCast(obj, Wish)
+            [RETURN] = Date.Compare(Day, other.Day) = 0 AndAlso EmploymentUID = other.EmploymentUID
+        End If
+        Return [RETURN]
+    End Function
+End Class
+End Namespace

@@ -1,0 +1,9 @@
+Namespace Employees
+Public Enum RestStates As Integer
+    ''' <summary>
+    ''' Zero value, so an unset rest state reads as RestOk.
+    ''' </summary>
+    RestOk = 0
+    RestToShort = 1
+End Enum
+End Namespace

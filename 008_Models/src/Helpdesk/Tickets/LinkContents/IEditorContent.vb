@@ -1,0 +1,13 @@
+Namespace Helpdesk.Tickets.LinkContents
+    ''' <summary>
+    ''' Represents informations that are needed for an editor.
+    ''' </summary>
+    Public Interface IEditorContent
+
+        ''' <summary>
+        ''' The shortname of the editor.
+        ''' </summary>
+        Property EditorShortname() As String
+
+    End Interface
+End Namespace

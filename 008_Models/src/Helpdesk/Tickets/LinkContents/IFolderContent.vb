@@ -1,0 +1,13 @@
+Namespace Helpdesk.Tickets.LinkContents
+    ''' <summary>
+    ''' Represents informations that are needed for a folder.
+    ''' </summary>
+    Public Interface IFolderContent
+
+        ''' <summary>
+        ''' The shortname of the folder.
+        ''' </summary>
+        Property FolderShortname() As String
+
+    End Interface
+End Namespace

@@ -1,0 +1,15 @@
+Imports HumanResourcesEnums
+Imports ExtensionMethods
+
+Namespace Messages
+    ''' <summary>
+    ''' Das Repository für Anstellungs-Nachrichten.
+    ''' </summary>
+    Public Interface IQuickMessagesRepository
+        ''' <summary>
+        ''' Only adding is declared. There is no save, delete or lookup here.
+        ''' </summary>
+        Sub Add(ByVal message As QuickMessage)
+        Sub ClearChanges()
+    End Interface
+End Namespace

@@ -1,0 +1,3 @@
+Namespace Negotiations
+
+End Namespace

@@ -1,0 +1,2 @@
+Namespace Negotiations
+End Namespace

@@ -1,0 +1,22 @@
+Namespace Plans.Validation
+    ''' <summary>
+    ''' Specifies the type of overlaping
+    ''' </summary>
+    <Flags()>
+    Public Enum OverlappingTypes
+        ''' <summary>
+        ''' No overlapping
+        ''' </summary>
+        None = 0
+
+        ''' <summary>
+        ''' Overlapping starttime
+        ''' </summary>
+        StartTime = 1
+
+        ''' <summary>
+        ''' Overlapping endtime
+        ''' </summary>
+        EndTime = 2
+    End Enum
+End Namespace

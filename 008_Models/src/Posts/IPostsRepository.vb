@@ -1,0 +1,30 @@
+Namespace Posts
+    Public Interface IPostsDataComponent
+        ReadOnly Property Posts As IPostsRepository
+    End Interface
+
+    Public Interface IPostsRepository
+        Inherits IRepository(Of Post)
+
+        Function GetPosts(linkType As PostLinkType, linkId As Guid) As IList(Of Post)
+        Function GetPosts(links As IEnumerable(Of KeyValuePair(Of PostLinkType, Guid))) As IList(Of Post)
+
+        ''' <summary>
+        ''' Returns the new post's Guid, not the post itself.
+        ''' </summary>
+        Function CreateRootPost(linkType As PostLinkType, linkId As Guid, creatorId As Guid) As Guid
+        Function AddPostReceiver(post As Post, employmentId As Guid) As ReceiverEmployment
+    End Interface
+
+    ''' <summary>
+    ''' The values are explicit, so reordering the members does not change them.
+    ''' </summary>
+    Public Enum PostLinkType
+        None = 0
+        Times = 1
+        Plans = 2
+        Correction = 3
+        Task = 4
+        Meeting = 5
+    End Enum
+End Namespace

@@ -1,0 +1,17 @@
+Namespace TaskManagement
+
+    Public Enum TaskGroupings
+        CustomerProject
+        Editor
+        Sprint
+        State
+        Type
+        ''' <summary>
+        ''' Explicit values; the first five are 0 to 4, and Chapter follows Goal at 21.
+        ''' </summary>
+        Bucket = 10
+        Goal = 20
+        Chapter = 21
+    End Enum
+
+End Namespace

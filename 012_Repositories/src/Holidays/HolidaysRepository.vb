@@ -1,0 +1,105 @@
+Imports Lorvator.DataModels.HumanResources
+Imports HumanResourcesEnums
+Imports Models
+
+
+Namespace Holidays
+Public Class HolidaysRepository
+    Implements Models.HolidaysRepository.IHolidaysRepository
+
+    Private _contextFactory As Func(Of Entities)
+
+    Public Sub New(ContextFactory As Func(Of Entities))
+        If ContextFactory Is Nothing Then Throw New NullReferenceException
+
+        _contextFactory = ContextFactory
+    End Sub
+
+    ''' <summary>
+    ''' Liefert je Betrieb die Feiertage im Zeitraum, getrennt nach übrigen Feiertagen (Holidays1)
+    ''' und besonderen Feiertagen (Holidays2).
+    ''' </summary>
+    Public Function GetHolidaysByFactory(factories As IEnumerable(Of Guid), startDate As DateTime, endDate As DateTime) As Models.Holidays.HolidaysResult Implements Models.HolidaysRepository.IHolidaysRepository.GetHolidaysByFactory
+        Using context = _contextFactory.Invoke
+            context.SetAsReadOnly
+            'Verbindung sofort öffnen / kein Lazy loading
+            CType(context, System.Data.Entity.DbContext).Database.Connection.Open()
+
+            Dim factoriesLocal As IEnumerable(Of Guid) = factories
+            If factoriesLocal Is Nothing Then factoriesLocal = New Guid() {}
+
+            ' Rows tied to Guid.Empty apply to every business and are always read, whatever the
+            ' factories list holds. With an empty list, only those rows come back.
+            Dim result = (From holidayAssociation In context.FST_FeiertageZuordnungenSet
+                          Join holiday In context.FST_FeiertageSet On holidayAssociation.FeiertagUID Equals holiday.FeiertagUID
+                          Where (holidayAssociation.BetriebUID = Guid.Empty _
+                                OrElse factoriesLocal.Contains(holidayAssociation.BetriebUID)) _
+                           AndAlso holidayAssociation.Aktiv _
+                           AndAlso holiday.Datum >= startDate AndAlso holiday.Datum <= endDate
+                          Select New With {holidayAssociation.BetriebUID, holiday.Datum}).ToList
+            'Für alle Unternehmen
+            Dim orig = New Dictionary(Of Guid, HashSet(Of DateTime))
+            Dim last = New Dictionary(Of Guid, HashSet(Of DateTime))
+
+            ' Each HashSet removes duplicate dates, e.g. when the same date is assigned twice to
+            ' one business.
+            For i = 0 To result.Count - 1
+                ' Sorting goes by day and month only, ignoring the year: any 24 December goes to
+                ' Holidays2 and any 1 January to Holidays1.
+                If IsSpecialHoliday(result(i).Datum) Then
+                    If Not last.ContainsKey(result(i).BetriebUID) Then
+                        last.Add(result(i).BetriebUID, New HashSet(Of Date))
+                    End If
+                    last(result(i).BetriebUID).Add(result(i).Datum)
+                Else
+                    If Not orig.ContainsKey(result(i).BetriebUID) Then
+                        orig.Add(result(i).BetriebUID, New HashSet(Of Date))
+                    End If
+                    orig(result(i).BetriebUID).Add(result(i).Datum)
+                End If
+            Next
+
+            'Feiertage aller Unternehmen einem Unternehmensfeiertag zuordnen
+            If orig.ContainsKey(Guid.Empty) Then
+                Dim holidaysAll = orig(Guid.Empty)
+                ' The keys are copied with ToList because assigning orig(key) changes the
+                ' dictionary while it is being looped over.
+                For Each key In orig.Keys.ToList
+                    If key = Guid.Empty Then Continue For
+                    orig(key) = New HashSet(Of Date)(orig(key).Union(holidaysAll))
+                Next
+                ' Guid.Empty is removed, so the result only has real business keys.
+                orig.Remove(Guid.Empty)
+            End If
+            If last.ContainsKey(Guid.Empty) Then
+                Dim holidaysAll = last(Guid.Empty)
+                For Each key In last.Keys.ToList
+                    If key = Guid.Empty Then Continue For
+                    last(key) = New HashSet(Of Date)(last(key).Union(holidaysAll))
+                Next
+                last.Remove(Guid.Empty)
+            End If
+
+            Return New Models.Holidays.HolidaysResult With {
+               .Holidays1 = orig,
+               .Holidays2 = last
+            }
+        End Using
+    End Function
+
+
+    Private Shared Function IsSpecialHoliday(day As Date) As Boolean
+        'Heilig Abend und Weihnachtsfeiertage
+        If day.Month = 12 AndAlso
+           (day.Day = 24 OrElse day.Day = 25 OrElse day.Day = 26) Then
+            Return True
+            'Tag der Arbeit
+        ElseIf day.Month = 5 AndAlso day.Day = 1 Then
+            Return True
+        Else
+            Return False
+        End If
+    End Function
+
+End Class
+End Namespace

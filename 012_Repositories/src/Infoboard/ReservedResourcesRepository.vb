@@ -1,0 +1,37 @@
+Imports Lorvator.DataModels.HumanResources
+Imports Models.Infoboard
+Imports Models.Repositories
+
+Namespace Infoboard
+Partial Public Class ReservedResourcesRepository
+    Implements IGenericReadOnlyRepository(Of ReservedResources, Guid)
+
+    ''' <summary>
+    ''' Each call creates its own context from this factory and disposes it before returning.
+    ''' </summary>
+    Private _contextFactory As Func(Of Entities)
+
+    Public Sub New(contextFactory As Func(Of Entities))
+        If contextFactory Is Nothing Then Throw New ArgumentNullException(NameOf(contextFactory))
+        _contextFactory = contextFactory
+    End Sub
+
+    Public Function GetItem(id As Guid) As ReservedResources Implements IGenericReadOnlyRepository(Of ReservedResources, Guid).GetItem
+        Using entities = _contextFactory.Invoke
+            ' Returns Nothing when no reservation has this UID.
+            Return GetReservations(entities).FirstOrDefault(Function(x) x.ReservedResourceUID = id)
+        End Using
+    End Function
+
+    Public Function GetItems(query As IQuery(Of ReservedResources)) As IEnumerable(Of ReservedResources) Implements IGenericReadOnlyRepository(Of ReservedResources, Guid).GetItems
+        If query Is Nothing Then Throw New ArgumentNullException(NameOf(query))
+
+        Using entities = _contextFactory.Invoke
+            ' ToList runs the query while the context is still open; a deferred query would fail
+            ' after disposal.
+            Return GetReservations(entities).Where(query.AsExpression).ToList
+        End Using
+    End Function
+End Class
+
+End Namespace

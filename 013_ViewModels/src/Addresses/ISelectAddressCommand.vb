@@ -1,0 +1,12 @@
+Imports Models.Addresses
+
+Namespace Addresses
+    Public Interface ISelectAddressCommand
+
+        ''' <summary>
+        ''' Filter is optional and defaults to Nothing, so callers may omit it.
+        ''' </summary>
+        Function GetAddress(Optional Filter As AddressFilter = Nothing) As Address
+
+    End Interface
+End Namespace

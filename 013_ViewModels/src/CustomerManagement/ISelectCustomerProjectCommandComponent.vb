@@ -1,0 +1,10 @@
+Namespace CustomerManagement
+    Public Interface ISelectCustomerProjectCommandComponent
+
+        ''' <summary>
+        ''' Supplies the customer project selection command.
+        ''' </summary>
+        Function GetSelectCustomerProjectCommand() As ISelectCustomerProjectCommand
+
+    End Interface
+End Namespace

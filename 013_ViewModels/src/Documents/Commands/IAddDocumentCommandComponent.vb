@@ -1,0 +1,10 @@
+Namespace Documents.Commands
+    Public Interface IAddDocumentCommandComponent
+
+        ''' <summary>
+        ''' Supplies the add-documents command.
+        ''' </summary>
+        Function GetAddDocumentCommand() As IAddDocumentsCommand
+
+    End Interface
+End Namespace

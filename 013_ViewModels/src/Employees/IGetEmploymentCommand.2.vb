@@ -1,0 +1,10 @@
+Imports ViewModels.Command.Interface
+
+Namespace Employees
+    ''' <summary>
+    ''' Declares no members of its own; everything comes from the inherited ICommand.
+    ''' </summary>
+    Public Interface IGetEmploymentCommand
+        Inherits ICommand
+    End Interface
+End Namespace

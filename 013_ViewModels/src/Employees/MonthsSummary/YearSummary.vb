@@ -1,0 +1,12 @@
+Namespace Employees.MonthsSummary
+    ''' <summary>
+    ''' Plain yearly totals; nothing here is computed.
+    ''' </summary>
+    Public Class YearSummary
+        Public Property AbsenceHours As Double
+        Public Property ContractHours As Double
+        Public Property MaximumHours As Double
+        Public Property RequiredHours As Double
+        Public Property WorkedHours As Double
+    End Class
+End Namespace

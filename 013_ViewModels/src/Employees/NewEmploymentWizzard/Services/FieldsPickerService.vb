@@ -1,0 +1,3 @@
+Namespace Employees.NewEmploymentWizzard.Services
+
+End Namespace

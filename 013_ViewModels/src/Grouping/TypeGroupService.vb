@@ -1,0 +1,34 @@
+Namespace Grouping
+    Public Class TypeGroupService
+        Inherits GroupServiceBase
+        Implements IGroupService(Of Models.Grouping.ITypeGroupable)
+
+        Public Sub New()
+            MyBase.New(Nothing)
+        End Sub
+
+        Public Sub SetGroupings(items As IEnumerable(Of Models.Grouping.ITypeGroupable)) Implements IGroupService(Of Models.Grouping.ITypeGroupable).SetGroupings
+            ClearGroupings(items)
+
+            For Each item As Models.Grouping.ITypeGroupable In items
+                CType(item, Models.Grouping.IGroupable).Groupable_Id = item.Groupable_TypeId
+                CType(item, Models.Grouping.IGroupable).Groupable_Name = item.Groupable_TypeName
+                CType(item, Models.Grouping.IGroupable).Groupable_Sort = item.Groupable_TypeSort
+                CType(item, Models.Grouping.IGroupable).Groupable_Color = item.Groupable_TypeColor
+                CType(item, Models.Grouping.IGroupable).Groupable_Icon = item.Groupable_TypeIcon
+            Next
+        End Sub
+
+        Public Function GetGroupings(items As IEnumerable(Of Models.Grouping.ITypeGroupable)) As IEnumerable(Of Models.Grouping.IGroupable) Implements IGroupService(Of Models.Grouping.ITypeGroupable).GetGroupings
+            ' The items are copied into a list so SetGroupings and Distinct work on the same
+            ' instances, even if items is a lazily built sequence.
+            Dim typesAsList = New List(Of Models.Grouping.ITypeGroupable)(items)
+            SetGroupings(typesAsList)
+
+            ' This returns the items themselves, keeping the first item of each group as
+            ' GroupableComparer judges it.
+            Return typesAsList.Distinct(New GroupableComparer).ToList
+        End Function
+
+    End Class
+End Namespace

@@ -1,0 +1,12 @@
+Namespace Remindings
+
+Public Interface ICreateRemindingCommandComponent
+
+    ''' <summary>
+    ''' Returns the command that creates linked remindings.
+    ''' </summary>
+    Function GetCreateRemindingCommand() As ICreateRemindingCommand
+
+End Interface
+
+End Namespace

@@ -1,0 +1,10 @@
+Namespace Repositories
+Public Interface ILateSavingCommandComponent
+
+    ''' <summary>
+    ''' The returned command is what IEditPinsCommand.EditPin accepts as lateSaver.
+    ''' </summary>
+    Function GetLateSavingCommand() As ILateSavingCommand
+
+End Interface
+End Namespace

@@ -1,0 +1,220 @@
+Option Explicit On
+Option Infer Off
+Option Strict On
+
+Imports Models.Enums
+Imports Models.Roadmaps
+Imports Models.Tracking
+Imports ViewModels.Roadmaps.Goals.CustomPropertyValues
+Imports ViewModels.Roadmaps.Lists
+Imports ViewModels.Roadmaps.Scores
+Imports ViewModels.Roadmaps.Scheduler
+Imports ViewModels.Roadmaps.Chapters.Edit
+Imports ViewModels.Roadmaps.Goals.Edit
+Imports ViewModels.TaskManagement
+Imports ViewModels.TaskManagement.UserStories
+
+Namespace Roadmaps
+    Public Class RoadmapsViewModel : Inherits AutoSaveViewModelBase
+
+#Region "Services"
+
+        Private ReadOnly _dataComponents As IRoadmapsDataComponentSystem
+        Private ReadOnly _commands As CommandComponentSystem
+
+#End Region
+
+
+        ''' <summary>
+        ''' Erzeugt einen neuen ViewModel für die Verwaltung von Roadmap Inhalten.
+        ''' </summary>
+        Public Sub New(ds As IRoadmapsDataComponentSystem)
+            ' Both checks run before anything is stored, so a half-built view model is never
+            ' created; the settings manager must be present too.
+            If ds Is Nothing Then Throw New ArgumentNullException(NameOf(ds))
+            If ds.AppSettingsManager Is Nothing Then Throw New ArgumentNullException($"{NameOf(ds)}.{NameOf(ds.AppSettingsManager)}")
+            _dataComponents = ds
+
+            _commands = New CommandComponentSystem()
+
+            ' VB runs field initializers before this body, so these four child view models already
+            ' exist here. Scores is not registered with the data component system.
+            _dataComponents.AddSubRepositories(New ViewModel() {
+                _List,
+                Contents,
+                Tasks,
+                Scheduler
+            })
+
+            ' Steuerungen für Inhalte
+            _EditGoals = New EditGoalViewModel() With {
+                .ContentList = Contents
+                }
+            _EditChapter = New EditChapterViewModel() With {
+                .ContentList = Contents
+                }
+            _EditStory = New EditUserStoryViewModel()
+            _EditTask = New FlatTaskViewModel()
+
+            ' Assigned once at construction; nothing in this class assigns it again.
+            Contents.CurrentlyOpenRoadmap = _List.CurrentlyOpenRoadmap
+            Contents.EditTask = _EditTask
+            Contents.EditStory = _EditStory
+            ' Wired only after all four editors exist, so the handler never finds an editor field
+            ' that is Nothing.
+            Contents.SelectedContentChangedHandler =
+                Sub(sender, item) OnSelectedContentItemChanged(sender, item)
+
+        End Sub
+
+#Region "Commands"
+
+
+#End Region
+
+
+#Region "Statemanagement"
+
+
+        Public Overrides Sub SaveChanges()
+            MyBase.SaveChanges()
+
+            ' The base save runs first. The data component system must also implement
+            ' Models.IRepository: the ?. only covers Nothing, and any other type makes CType
+            ' throw.
+            CType(_dataComponents, Models.IRepository)?.SaveChanges()
+        End Sub
+
+#End Region
+
+
+#Region "List"
+
+        Private ReadOnly _List As New Lists.RoadmapListViewModel()
+        Public ReadOnly Property List As RoadmapListViewModel
+            Get
+                Return _List
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Async Sub lets this serve as the selection handler; whoever raises the selection does
+        ''' not wait for the editor to finish. A Nothing item matches no Case and does nothing. Type
+        ''' decides the cast, so an item whose Type disagrees with its runtime class throws
+        ''' InvalidCastException.
+        ''' </summary>
+        Private Async Sub OnSelectedContentItemChanged(sender As Object, item As ContentItem)
+            Select Case item?.Type
+                Case Lists.ContentTyp.Chapter
+                    Dim vm As ChapterContentItem = CType(item, ChapterContentItem)
+                    Await EditChapter.SelectedChapterChangedAsync(vm?.Chapter, Contents)
+
+                Case Lists.ContentTyp.Goal
+                    Dim vm As GoalContentItem = CType(item, GoalContentItem)
+                    Await EditGoals.SelectedGoalChangedAsync(vm?.Goal, Contents)
+
+                Case Lists.ContentTyp.Task
+                    Dim vm As TaskContentItem = CType(item, TaskContentItem)
+                    ' Only the task editor is updated synchronously; the other three are awaited.
+                    EditTask.HandleSelectedTaskChanged(vm?.Task, Contents)
+
+                Case Lists.ContentTyp.UserStory
+                    Dim vm As UserStoryContentItem = CType(item, UserStoryContentItem)
+                    Await EditStory.SelectedUserStoryChangedAsync(vm?.UserStory, Contents)
+
+            End Select
+
+        End Sub
+
+        Private ReadOnly _Contents As New Lists.RoadmapContentListViewModel()
+        Public ReadOnly Property Contents As RoadmapContentListViewModel
+            Get
+                Return _Contents
+            End Get
+        End Property
+
+        Private ReadOnly _Tasks As New Lists.RoadmapTasksListViewModel
+        Public ReadOnly Property Tasks As RoadmapTasksListViewModel
+            Get
+                Return _Tasks
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Reads _Contents while being initialised, so this field must stay declared after
+        ''' _Contents, or it receives Nothing.
+        ''' </summary>
+        Private ReadOnly _Scheduler As New Scheduler.RoadmapSchedulerViewModel(_Contents)
+        Public ReadOnly Property Scheduler As RoadmapSchedulerViewModel
+            Get
+                Return _Scheduler
+            End Get
+        End Property
+
+        Private ReadOnly _Scores As New Scores.RoadmapScoresViewModel()
+        Public ReadOnly Property Scores As RoadmapScoresViewModel
+            Get
+                Return _Scores
+            End Get
+        End Property
+
+
+        Private ReadOnly _EditGoals As Goals.Edit.EditGoalViewModel
+        Private ReadOnly _EditChapter As Chapters.Edit.EditChapterViewModel
+        Private ReadOnly _EditStory As UserStories.EditUserStoryViewModel
+        Private ReadOnly _EditTask As TaskManagement.FlatTaskViewModel
+
+        Public ReadOnly Property EditGoals As Goals.Edit.EditGoalViewModel
+            Get
+                Return _EditGoals
+            End Get
+        End Property
+
+        Public ReadOnly Property EditChapter As EditChapterViewModel
+            Get
+                Return _EditChapter
+            End Get
+        End Property
+
+        Public ReadOnly Property EditStory As EditUserStoryViewModel
+            Get
+                Return _EditStory
+            End Get
+        End Property
+
+
+        Public ReadOnly Property EditTask As FlatTaskViewModel
+            Get
+                Return _EditTask
+            End Get
+        End Property
+
+#End Region
+
+        ''' <summary>
+        ''' The three loads run one after another, each starting only when the previous one has
+        ''' completed.
+        ''' </summary>
+        Public Async Function LoadDataAsync() As Task
+
+            ' Kompetenzbereiche laden
+            Await Contents.Scores.LoadDataAsync()
+
+            ' Alle Roadmaps laden (ohne Details)
+            Await List.LoadRoadmapsAsync()
+
+            ' Kompetenzbereiche
+            Await Scores.LoadDataAsync()
+
+        End Function
+
+#Region "Command System"
+
+        Private Class CommandComponentSystem
+
+        End Class
+
+#End Region
+
+    End Class
+End Namespace
