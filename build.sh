@@ -1,0 +1,41 @@
+#!/usr/bin/env bash
+# Builds the whole suite; "./build.sh test" also starts the services and runs every test,
+# "./build.sh start" starts the product assistant under Mono (under xvfb-run without a display).
+set -euo pipefail
+cd "$(dirname "$0")"
+export MONO_IOMAP=all
+ROOT="$PWD"
+RUNNER="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+
+build() { dotnet build Enterprise.sln -nologo -v:q -clp:ErrorsOnly "$@"; }
+
+services() {
+  # Each service's start script lives beside it and returns once the service answers.
+  for s in stubs/*/start.sh; do [ -e "$s" ] && bash "$s"; done
+  true
+}
+
+run_tests() {
+  local out=.build/test-results; mkdir -p "$out"; local rc=0
+  for dll in tests/VbTests/bin/Debug/net48/VbTests.dll tests/CsTests/bin/Debug/net48/CsTests.dll; do
+    xvfb-run -a mono "$RUNNER" "$dll" -noappdomain -nologo -xml "$out/$(basename "$dll" .dll).xml" || rc=1
+  done
+  python3 - "$out" <<'PY'
+import sys, glob, xml.etree.ElementTree as ET
+p = f = 0
+for x in glob.glob(sys.argv[1] + '/*.xml'):
+    for a in ET.parse(x).getroot().iter('assembly'):
+        p += int(a.get('passed', 0)); f += int(a.get('failed', 0))
+print(f'{p} passed, {f} failed')
+PY
+  return $rc
+}
+
+case "${1:-build}" in
+  build) build ;;
+  test) build; services; run_tests ;;
+  start) build; services
+         exe=011_Produktassistent/src/bin/Debug/net48/Produktassistent.exe
+         if [ -n "${DISPLAY:-}" ]; then mono "$exe"; else xvfb-run -a mono "$exe"; fi ;;
+  *) echo "usage: $0 [build|test|start]"; exit 2 ;;
+esac
