@@ -11,7 +11,7 @@ build() { dotnet build Enterprise.sln -nologo -v:q -clp:ErrorsOnly "$@"; }
 
 services() {
   # Each service's start script lives beside it and returns once the service answers.
-  for s in stubs/*/start.sh; do [ -e "$s" ] && bash "$s"; done
+  for s in services/*.sh stubs/*/start.sh; do [ -e "$s" ] && bash "$s"; done
   true
 }
 
