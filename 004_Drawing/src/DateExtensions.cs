@@ -16,8 +16,13 @@ public static class DateExtensions
     {
         // Week 1 is the first week with at least four days in the new year, weeks start on Monday.
         // Only the calendar comes from the current culture, so late December can be week 1 and
-        // early January week 52 or 53.
-        return CultureInfo.CurrentCulture.Calendar.GetWeekOfYear(
+        // early January week 52 or 53. GetWeekOfYear alone counts a Monday to Wednesday at the
+        // end of December into the old year, so those days are moved to the Thursday of their week.
+        var calendar = CultureInfo.CurrentCulture.Calendar;
+        var weekday = calendar.GetDayOfWeek(day);
+        if (weekday >= DayOfWeek.Monday && weekday <= DayOfWeek.Wednesday)
+            day = day.AddDays(3);
+        return calendar.GetWeekOfYear(
             day,
             CalendarWeekRule.FirstFourDayWeek,
             DayOfWeek.Monday);
