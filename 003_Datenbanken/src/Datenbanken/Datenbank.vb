@@ -46,26 +46,10 @@ Namespace Datenbanken
         ''' Lieferung des Wertes aus dem angegebenen Feld; der Default bei fehlendem Feld, DBNull
         ''' oder einem Wert, der sich nicht umwandeln lässt.
         ''' </summary>
-        Public Shared Function Value(ByVal Row As DataRow, ByVal FieldName As String, ByVal [Default] As String) As String
+        Public Shared Function Value(Of T)(ByVal Row As DataRow, ByVal FieldName As String, ByVal [Default] As T) As T
             Value = [Default]
             Try
-                If Not Row.IsNull(FieldName) Then Value = CStr(Row(FieldName))
-            Catch
-            End Try
-        End Function
-
-        Public Shared Function Value(ByVal Row As DataRow, ByVal FieldName As String, ByVal [Default] As Integer) As Integer
-            Value = [Default]
-            Try
-                If Not Row.IsNull(FieldName) Then Value = CInt(Row(FieldName))
-            Catch
-            End Try
-        End Function
-
-        Public Shared Function Value(ByVal Row As DataRow, ByVal FieldName As String, ByVal [Default] As Boolean) As Boolean
-            Value = [Default]
-            Try
-                If Not Row.IsNull(FieldName) Then Value = CBool(Row(FieldName))
+                If Not Row.IsNull(FieldName) Then Value = CType(Row(FieldName), T)
             Catch
             End Try
         End Function

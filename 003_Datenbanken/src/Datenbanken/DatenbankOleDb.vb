@@ -81,18 +81,14 @@ Namespace Datenbanken
             Return table
         End Function
 
-        Public Overloads Shared Function Value(ByVal DataReader As OleDbDataReader, ByVal FieldName As String, ByVal [Default] As String) As String
+        ''' <summary>
+        ''' Lieferung des Wertes aus dem angegebenen Feld; der Default bei fehlendem Feld, DBNull
+        ''' oder einem Wert, der sich nicht umwandeln lässt.
+        ''' </summary>
+        Public Overloads Shared Function Value(Of T)(ByVal DataReader As OleDbDataReader, ByVal FieldName As String, ByVal [Default] As T) As T
             Value = [Default]
             Try
-                Value = DataReader.GetString(DataReader.GetOrdinal(FieldName))
-            Catch
-            End Try
-        End Function
-
-        Public Overloads Shared Function Value(ByVal DataReader As OleDbDataReader, ByVal FieldName As String, ByVal [Default] As Integer) As Integer
-            Value = [Default]
-            Try
-                Value = CType(DataReader.GetValue(DataReader.GetOrdinal(FieldName)), Integer)
+                Value = CType(DataReader.GetValue(DataReader.GetOrdinal(FieldName)), T)
             Catch
             End Try
         End Function
