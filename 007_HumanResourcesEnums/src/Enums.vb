@@ -404,6 +404,7 @@ End Enum
 Public Enum PropertyScope As Integer
 	Employee = 0
 	Employment = 1
+	Mitarbeiter = Employee
 End Enum
 
 Public Enum PropertyTyp As Integer
@@ -1337,6 +1338,7 @@ End Enum
 Public Enum TerminLocations
 	ImHaus = 0
 	AusserHaus = 1
+	Haus = ImHaus
 End Enum
 
 
@@ -1507,6 +1509,7 @@ Public Enum TypTypen
 	''' </summary>
 	Ressourcen = 0
 	Termine = 1
+	Aufgaben = 2
 	Fragebögen = 3
 	Fragen = 4
 	Projekte = 5
@@ -1864,6 +1867,7 @@ Public Enum VorgangspositionAusgabetypen
 	'''Eine Position, die nicht ausgegeben wird (Titel)
 	''' </summary>
 	KeineAusgabe = 0
+	Kein = KeineAusgabe
 	''' <summary>
 	''' Eine Position, die ausgegeben wird
 	''' </summary>

@@ -1,0 +1,847 @@
+' Enums that EnumNames.vb and the other parts name and no file defined. Members come from every
+' use in the tree; numbers follow the casts and stored values the callers rely on, else the order.
+' A second name of the same value (Name = Other) keeps each caller's spelling.
+
+Public Enum AbrechnungsmodellDatenquellen
+    Arbeitszeiten
+    Fehlzeiten
+    Mehrarbeit
+    Buchungen
+    Ausgleiche
+    Leistungen
+    Lohnbestandteile
+    Nachtrag
+    Settlement
+    FolgeLandAuszahlung
+    Abwesenheiten
+    AnwesenheitsZeit
+    Zeitkonten
+    Zuschläge
+    Verdienst
+    Kosten
+    Frei
+    Arbeitszeit = Arbeitszeiten
+    Fehlzeit = Fehlzeiten
+    Überstunden = Mehrarbeit
+    Buchung = Buchungen
+    Zeitbuchungen = Buchungen
+    ADRAusgleich = Ausgleiche
+    Kompensationen = Ausgleiche
+    Leistungslohn = Leistungen
+    Leistungsdaten = Leistungen
+    Lohnartenzuweisungen = Lohnbestandteile
+End Enum
+
+Public Enum AbrechnungsmodellFaktorquellen
+    Fix
+    Stundenlohn
+    BetragNachBerechnung
+    Periodenfaktoren
+    Funktionalerwert
+    MitarbeiterWert
+    Konstant = Fix
+    Festwert = Fix
+    Endkalkulation = BetragNachBerechnung
+End Enum
+
+Public Enum AnredeEnum
+    Keine
+    Herr
+    Frau
+    nicht_definiert = Keine
+End Enum
+
+Public Enum AnsprechpartnerKontaktStatusInternals
+    InZukunft
+    Aktuell
+    NichtAktuell
+    Archiv
+End Enum
+
+Public Enum AnsprechpartnerStatus
+    Aktiv
+    NichtAktiv
+End Enum
+
+Public Enum AnsprechpartnerStatusInternals
+    InZukunft
+    Aktuell
+    Ruhend
+    Archiv
+End Enum
+
+Public Enum AufgabenStatusInternals
+    InVorbereitung
+    Wartend
+    InArbeit
+    FertigFuerTest
+    Fertig
+    Archiv
+    Einhängen
+    Neu
+    Aktiv
+    Planed
+    Standby
+    Geparkt
+    Gestoppt
+    OffeneAufgabe
+    Informative
+    Erledigt
+    Abgeschlossen
+    Done
+    Completed
+    Abgebrochen
+    Aborted
+    Cancelled
+    Verworfen
+    Archiviert = Archiv
+End Enum
+
+Public Enum AusschreibungenStatusInternals
+    InVorbereitung
+    Wartend
+    Aktuell
+    Besetzt
+    Archiv
+End Enum
+
+Public Enum Auswertungsberücksichtigungen
+    Berücksichtigen
+    NichtBerücksichtigen
+End Enum
+
+''' <summary>
+''' AfterIntervalAndAfterTime is the combination of the two single methods.
+''' </summary>
+<Flags>
+Public Enum AutoLogoutMethods
+    AfterInterval = 1
+    AfterTime = 2
+    AfterIntervalAndAfterTime = 3
+End Enum
+
+Public Enum BackgroundTypes
+    Color
+    Gradient
+    Image
+End Enum
+
+Public Enum Beschäftigungsstatus
+    Alle
+    Keine
+    OhneBeschäftigung
+    MitBeschäftigung
+    ZurProbe
+    Ruhend
+    InBewerbung
+    Archiv
+    Inaktiv
+    Aktiv = MitBeschäftigung
+    Probezeit = ZurProbe
+    NichtSpezifiziert = Keine
+End Enum
+
+Public Enum BesondereTageStatusInternals
+    InVorbereitung
+    Aktuell
+    Archiv
+End Enum
+
+Public Enum Betriebssysteme
+    WindowsXP
+    Windows7
+    Windows8
+    Windows81
+    Windows10
+    WindowsServer2008
+    WindowsServer2008R2
+    WindowsServer2012
+End Enum
+
+Public Enum BewerbungenStatusInternals
+    Eingang
+    InErfassung
+    InBewerbung
+    InBewerbungEingeladen
+    InBewerbungEinstellungsgesprächDurchgeführt
+    InBewerbungAblehnen
+    BeendetWiedervorlage
+    BeendetAbgelehnt
+    BeendetAngenommen
+    BeendetHatAbgesagt
+    Archiv
+End Enum
+
+Public Enum BewerbungsterminStatusInternals
+    Unbestätigt
+    Bestätigt
+    Abgesagt
+    Fertig
+End Enum
+
+Public Enum BuchungsTypen
+    Einnahme
+    Ausgabe
+    Fiktiv
+End Enum
+
+Public Enum BundeslandEnum
+    Kein
+    BB
+    BE
+    BW
+    BY
+    HB
+    HE
+    HH
+    MV
+    ND
+    NW
+    RP
+    SH
+    SL
+    SN
+    ST
+    TH
+End Enum
+
+Public Enum CalendarSizes
+    Small
+    Middle
+    Big
+End Enum
+
+Public Enum ClosedDayLevel
+    Leiter
+    Alle
+End Enum
+
+Public Enum Confession
+    Keine
+    EV
+    RK
+    AK
+    LT
+    FR
+    FA
+    FB
+    FM
+    FG
+    FS
+    IB
+    IL
+    [IS]
+    IW
+    JD
+    RF
+    UN
+    JH
+    IH
+    Kammerbeitrag
+    NoConfession = Keine
+End Enum
+
+Public Enum DienstplanMitarbeiter
+    AktuelleEinsaetze
+    Einsetzbarkeiten
+    Stammzuordnung
+End Enum
+
+Public Enum DokumentartWichtigFür
+    Allgemein
+    Bewerbung
+    Eintritt
+    Planung
+    Einsatz
+    Erfassung
+    Abrechnung
+    Austritt
+End Enum
+
+Public Enum DokumentartWichtigkeit
+    Keine
+    Niedrig
+    Normal
+    Mittel
+    Hoch
+End Enum
+
+Public Enum EArbeitsplatzTätigkeitsbestimmung
+    AusPlandaten
+    WieDP4
+    WieDP4inklWochentagsfilter
+    WieDP5
+    AusStamm
+End Enum
+
+''' <summary>
+''' 2 rounds to the planned end (FST_Stempelmodelle).
+''' </summary>
+Public Enum EBisZeitenRunden
+    Keine
+    Runden
+    BisAufPlanWennLänger
+    EnumBisZeitenRundenNie = Keine
+    EnumBisZeitenRundenAufIntervall = Runden
+    EnumBisZeitenRundenAufgeplanteZeiten = BisAufPlanWennLänger
+    Abgestempelt = Keine
+    MitAufrundung = Runden
+    MitAufrundungOrPlanbeginn = BisAufPlanWennLänger
+End Enum
+
+Public Enum EPausenRunden
+    Keine
+    Runden
+    EnumPausenRundenNie = Keine
+    EnumPausenRundenAufIntervall = Runden
+End Enum
+
+''' <summary>
+''' The stored number picks the break source: 009's FST_Stempelmodelle and 013's StampmodelsCalculator
+''' read the same values under their own names. Alle to Übersteuerpausen are the break sources of a
+''' single worktime.
+''' </summary>
+Public Enum EPausenberücksichtigung
+    Keine
+    PlanPausen
+    StempelPausenGerundet
+    StempelPausenWennGrößerPlanpausen
+    Arbeitsabhängig
+    StempelpausenWennGrößerArbeitsabhängig
+    Manuell
+    StempelPausen
+    Alle
+    Pausen
+    Zeiten
+    Übersteuern
+    Übersteuerpausen
+    EnumPausenberücksichtigungUngültig = Keine
+    EnumPausenberücksichtigungPlanPause = PlanPausen
+    EnumPausenberücksichtigungGestempelt = StempelPausenGerundet
+    EnumPausenberücksichtigungGestempeltOderPlan = StempelPausenWennGrößerPlanpausen
+    EnumPausenberücksichtigungArbeitsabhängigePausenstaffel = Arbeitsabhängig
+    EnumPausenberücksichtigungGestempeltOderArbeitsabhängigePausenstaffel = StempelpausenWennGrößerArbeitsabhängig
+    EnumPausenberücksichtigungManuell = Manuell
+    EnumPausenberücksichtigungGestempelteZeiten = StempelPausen
+    Gerundet = PlanPausen
+    Abgestempelt = StempelPausenGerundet
+    MaxVonGerundetZuAbgestempelt = StempelPausenWennGrößerPlanpausen
+    Arbeitszeitabhängig = Arbeitsabhängig
+    MaxVonAbgestempeltZuArbeitszeitabhängig = StempelpausenWennGrößerArbeitsabhängig
+    AbgestempelteArbeitszeit = StempelPausen
+End Enum
+
+''' <summary>
+''' 2 rounds to the planned start (FST_Stempelmodelle).
+''' </summary>
+Public Enum EVonZeitenRunden
+    Keine
+    Runden
+    VonAufPlanWennVorher
+    EnumVonZeitenRundenNie = Keine
+    EnumVonZeitenRundenAufIntervall = Runden
+    EnumVonZeitenRundenAufgeplanteZeiten = VonAufPlanWennVorher
+    Abgestempelt = Keine
+    MitAbrundung = Runden
+    MitAbrundungOrPlanbeginn = VonAufPlanWennVorher
+End Enum
+
+''' <summary>
+''' A bit combination: EnumNames lists one label per contained member.
+''' </summary>
+<Flags>
+Public Enum EinsetzbarkeitTyp
+    Unterbeschäftigung = 1
+    AzubiAbteilungsplan = 2
+    EinarbeitungProbe = 4
+    Planzeile = 8
+    EinsetzbarkeitFähigkeit = 16
+End Enum
+
+Public Enum EventStatus
+    Angefragt
+    InVorbereitung
+    Bestaetigt
+    Vorlaeufig
+    OK
+    OKVeroeffentlicht
+    Beendet
+End Enum
+
+Public Enum EventStatusInternals
+    Angefragt
+    InVorbereitung
+    Vorbereitet
+    Beendet
+    Gestoppt
+End Enum
+
+Public Enum FamilienBenachrichtigungslevel
+    Keine
+    Unfall
+    Verletzung
+End Enum
+
+Public Enum FamilienmitgliedStatusInternals
+    Erfasst
+    InPruefung
+    Aktuell
+    NichtAktuell
+    Archiv
+End Enum
+
+Public Enum FeedStatusInternals
+    InVorbereitung
+    Aktuell
+    Alt
+End Enum
+
+Public Enum FehlgrundTyp
+    Urlaub
+    Krank
+    Feiertagsausgleich
+    Fortbildung
+    Schule
+    Sonstiges
+    unbezahlterUrlaub
+    Arztbesuch
+    Anwesenheit
+    Arbeitslosigkeit
+    ArbeitsunfAenderung
+    Krankheit = Krank
+    Krankenstand = Krank
+    Sonstige = Sonstiges
+    sonstigeAbsenz = Sonstiges
+End Enum
+
+Public Enum Fernzugriffstypen
+    TeamViewer
+    RDP
+End Enum
+
+Public Enum FragenStatusInternals
+    Offen
+    Beantwortet
+End Enum
+
+Public Enum GeldkontoAbschlussTypen
+    Keiner
+End Enum
+
+Public Enum GeldkontoEndbestandTypen
+    Keiner
+End Enum
+
+Public Enum GeldkontoKassensturzTypen
+    Keiner
+End Enum
+
+''' <summary>
+''' Männlich is 1, the default that the employee screens fall back to.
+''' </summary>
+Public Enum Geschlecht
+    Männlich = 1
+    Weiblich = 2
+    m = Männlich
+    f = Weiblich
+End Enum
+
+''' <summary>
+''' Same numbers as TypTypen where the names agree; the others follow from 100.
+''' </summary>
+Public Enum GruppeTypen
+    Ressourcen = 0
+    Termine = 1
+    Aufgaben = 2
+    Fragebögen = 3
+    Fragen = 4
+    Projekte = 5
+    Tasks = 6
+    Berufe = 7
+    Stellen = 8
+    TaskAction = 9
+    TaskTag = 10
+    Beschreibungen = 11
+    Ausschreibungen = 12
+    Lebensläufe = 13
+    Anhang = 14
+    Tagesberichte = 100
+    Buchungskonten
+    GeldkontoMetadaten
+    Konto
+    FoodAdnLeistungsarten
+    Klienten
+    Absenzart
+    Stellenbeschreibung
+    Bewerbungsart
+    FoodWochenplanung
+    GeforderteBewerbungsunterlagen
+    FoodKostenträger
+    Beschwerden
+    BewerberKapazitäten
+    BewerberFührerausweisen
+    InfoCenterKategorien
+    PendenzenTypen
+    PendenzenGruppen
+    Währungen
+    Bankstammdaten
+    BankAuszahlungsarten
+    Kostenstellen
+    NationalitätC
+    DatenGrundlagenTemplates
+    FoodEssensposition
+    Aufenthaltsart
+    DokumentenmanagementBereiche
+    DokumentenmanagementArten
+    ÜbersetzungsassistentFremdwörter
+    Arbeitsplätze
+    Arbeitsbereiche
+    AllgemeineStrukturen
+    Abteilungen
+    Sektoren
+    DOSSEXPORT_KategorienKundenart
+    EigeneFirmen
+    Deckungsarten
+    Korrespondenzarten
+    BenutzerAktionen
+    GültigkeitsTypen
+    ÖsterreicherischeBundesländer
+    Telefonnummerarten
+    E_MailAdressenarten
+    SteuerArten
+    SVArten
+    Konfessionen
+    BeitragsgruppeAHV
+    Personalnummernkreise
+    Dokumente
+    Events
+    Mail
+    Meeting
+    Kundenbetrieb
+    Chapters
+    Project
+    Activity
+    Issue
+    Knowledge
+    Sales
+    Presales
+    Sprint
+End Enum
+
+''' <summary>
+''' Same numbers as TypTypen where the names agree; the others follow from 100.
+''' </summary>
+Public Enum KategorieTypen
+    Ressourcen = 0
+    Termine = 1
+    Aufgaben = 2
+    Fragebögen = 3
+    Fragen = 4
+    Projekte = 5
+    Tasks = 6
+    Berufe = 7
+    Stellen = 8
+    TaskAction = 9
+    TaskTag = 10
+    Beschreibungen = 11
+    Ausschreibungen = 12
+    Lebensläufe = 13
+    Anhang = 14
+    Geldkonten = 17
+    Treelisten = 50
+    Taets = 100
+    Konto
+    FoodLeistungsarten
+    Klienten
+    AbsenzArt
+    Stellenbeschreibung
+    Bewerbungsart
+    FoodWochenplanung
+    GeforderteBewerbungsunterlagen
+    FoodKostenträger
+    Beschwerden
+    BewerberKapazitäten
+    BewerberFührerausweisen
+    InfoCenterKategorien
+    PendenzenTypen
+    PendenzenGruppen
+    Währungen
+    Bankstammdaten
+    BankAuszahlungsarten
+    Kostenstellen
+    NationalitätC
+    Templates
+    FoodEssensposition
+    Aufenthaltsart
+    Dokumentenbereiche
+    Dokumentenarten
+    Fremdwörter
+    Arbeitsplatz
+    Arbeitsbereich
+    AllgemeineStrukturen
+    Abteilungen
+    Sektoren
+    Kundenart
+    Eigenfirmen
+    Deckungsart
+    Korrespondenzart
+    BenutzerAktionen
+    GültigkeitsTypen
+    ÖsterreicherischeBundesländer
+    Telefonnummerarten
+    E_MailAdressenarten
+    SteuerArten
+    SVArten
+    Konfessionen
+    BeitragsgruppeAHV
+    Personalnummernkreise
+    Dokumente
+    Events
+    Mail
+    Meeting
+    Kundenbetrieb
+    Chapters
+    Treelisteneinträge
+    TasksVersionInfoCategories
+    EventFunktionen
+    Teilnehmernummer
+    Project
+    Activity
+    Issue
+    Sales
+    Campaign
+    Presales
+    Sprint
+End Enum
+
+Public Enum KontaktTypen
+    FestPrivat
+    FestGeschäftlich
+    MobilPrivat
+    MobilGeschäftlich
+    Mobil
+    Fax
+    Mail
+    SMSPlan
+    MailPlan
+    FacebookPosten
+    GooglePosten
+    Telefon
+    Sonstige
+End Enum
+
+Public Enum KontaktwegeEnum
+    Telefon
+    Email
+    Schriftlich
+End Enum
+
+Public Enum KontoTageslosungen
+    NichtInLosung
+    InLosung
+End Enum
+
+Public Enum KundenStatusInternals
+    ErfasstInteressent
+    VerkaufPruefung
+    Aktuell
+    NichtAktuell
+    Archiv
+End Enum
+
+Public Enum KundenVIPLevel
+    Niedrig
+    Normal
+    Hoch
+    Premium
+End Enum
+
+Public Enum KundenpartnerStatusInternals
+    Erfasst
+    Verkauf
+    Aktuell
+    NichtAktuell
+    Archiv
+End Enum
+
+''' <summary>
+''' Same numbers as TaskPrioritäten.
+''' </summary>
+Public Enum KundenprojektPrioritäten
+    Keine = -1
+    Niedrig
+    Mittel
+    Hoch
+    SehrHoch
+    Akut
+End Enum
+
+Public Enum KundenprojektStatusInternals
+    InVorbereitung
+    Wartend
+    Aktuell
+    Erledigt
+    Archiv
+End Enum
+
+Public Enum Kundentypen
+    Kunde
+    Lieferant
+    Partner
+End Enum
+
+Public Enum LebenslaufMarkierung
+    Markierung1
+End Enum
+
+Public Enum LebenslaufOrganisationstyp
+    Schule
+    AusbildungLehre
+    Beruf
+    Hochschule
+End Enum
+
+Public Enum LebenslaufStationstyp
+    Haupt
+    Neben
+End Enum
+
+Public Enum LebenslaufStatusEnum
+    Erfaßt
+    Klären
+    Geprüft
+End Enum
+
+Public Enum LoginCodeArt
+    Manuell
+    AutoKommtGeht
+    AutoPausenAnfangEnde
+End Enum
+
+Public Enum LoginCodeDienstgang
+    Aus
+    AnfangEnde
+End Enum
+
+Public Enum LoginCodeGültigkeitsbereiche
+    Stempeluhr
+    Webseite
+    Zeiten
+    Team
+End Enum
+
+Public Enum LoginCodeTauschen
+    Aus
+    NurFreigeben
+    NurAnnehemenMitKlären
+    FreigebenAnnehemenMitKlären
+    EinsätzeÜbernehmen
+    EinsätzeAndererTauschen
+End Enum
+
+''' <summary>
+''' Empty (-1) means that no country is given.
+''' </summary>
+Public Enum Ländercodes
+    Empty = -1
+    Germany
+    Austria
+    Belgium
+    Bulgaria
+    Cyprus
+    CzechRepublic
+    Denmark
+    Estonia
+    Finland
+    France
+    GreatBritain
+    Greece
+    Hungary
+    Iceland
+    Ireland
+    Italy
+    Latvia
+    Liechtenstein
+    Lithuania
+    Luxembourg
+    Malta
+    Netherlands
+    Norway
+    Poland
+    Portugal
+    Romania
+    Slovakia
+    Slovenia
+    Spain
+    Sweden
+    AAA
+    Zzz
+    Keines_Angegeben = Empty
+End Enum
+
+Public Enum MitarbeiterKategorie
+    OhneBeschäftigung
+    FestTeilzeit
+    Aushilfe
+    Kurzfristiger
+    Azubi
+    Praktikant
+    Student
+    Schüler
+    Leiter
+    Manager
+    Freelancer
+    Leiharbeiter
+End Enum
+
+Public Enum MitarbeiterSollzeitenAusnahmeEnum
+    TageStundenInSollzeitenErsetzen
+    TageStundenVonSollzeitenVermindern
+End Enum
+
+Public Enum MitarbeiterTyp
+    Intern
+    ExternFreelancer
+    ExternLeiharbeiter
+    ExternFreelanzerKeinePrüfung
+    ExternLeiharbeiterKeinePrüfung
+    Freelancer = ExternFreelancer
+    Leiharbeiter = ExternLeiharbeiter
+    Freelancer_keinePrüfung = ExternFreelanzerKeinePrüfung
+    Leiharbeiter_keinePrüfung = ExternLeiharbeiterKeinePrüfung
+End Enum
+
+Public Enum NachrichtenLinkTyp
+    kein
+    FileLink
+End Enum
+
+Public Enum NachrichtenNotify
+    NormaleAnzeige
+    nichtHinweisen
+    AnzeigeAuchAutoStamp
+End Enum
+
+Public Enum NachrichtenWichtigkeit
+    Normal
+    Niedrig
+    Hoch
+End Enum
+
+Public Enum NotificationLevel
+    NoNotification
+    Low
+    Normal
+    High
+    VeryHigh
+    Erinnerung
+    [Private]
+    [Public]
+    None = NoNotification
+    Hoch = High
+End Enum
+
+Public Enum NotizBearbeitbarDurch
+    Jeder
+    NurIch
+End Enum
