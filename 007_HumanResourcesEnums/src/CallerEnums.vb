@@ -845,3 +845,10 @@ Public Enum NotizBearbeitbarDurch
     Jeder
     NurIch
 End Enum
+''' <summary>
+''' AufgabenStatus carries the number of StatuswerteTypen.Task, the status type of tasks.
+''' </summary>
+Public Enum SystemStatusTypen
+    AufgabenStatus = StatuswerteTypen.Task
+End Enum
+

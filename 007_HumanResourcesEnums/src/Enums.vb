@@ -474,6 +474,9 @@ Public Enum RepeatIntervallTypen
 	Tage = 1
 	Wochen = 7
 	Monate = 30
+	tglich = Tage
+	wchentlich = Wochen
+	monatlich = Monate
 End Enum
 
 ''' <summary>
@@ -933,6 +936,38 @@ Public Enum StatuswerteTypen
 	Goal = 92
 	Chapter = 93
 	Feeds = 94
+	TasksStatus = Task
+	TerminStatus = Termin
+	ProjektStatus = Projekt
+	StellenStatus = Stellen
+	AusschreibungenStatus = Ausschreibungen
+	BewerbungenStatus = Bewerbungen
+	BesondereTageStatus = BesondereTage
+	KundenStatus = Kunde
+	AnsprechpartnerStatus = Ansprechpartner
+	SysteminfoStatus = SystemInfo
+	VertraegeStatus = Vertrag
+	KundenpartnerStatus = Kundenpartner
+	AnsprechpartnerKontaktStatus = AnsprechpartnerKontakt
+	FamilienmitgliedStatus = Familienmitglied
+	FragenUndAntwortenStatus = FragenUndAntworten
+	KundenprojektStatus = Kundenprojekt
+	EventState = Events
+	PinFeedStatus = Feeds
+	Aufgaben = Task
+	Customer = Kunde
+	Meeting = Termin
+	Ansprechpartner_Kontakt = AnsprechpartnerKontakt
+	Besondere_Tage = BesondereTage
+	Fragen_und_Antworten = FragenUndAntworten
+	Chapters = Chapter
+	KategorieFamilienangehörige = 95
+	Sales = 96
+	Request = 97
+	Terminated = 98
+	BPForYou = 99
+	Lohnabrechnung_Kommentar_Importfehler_Typ = 100
+	Kategorie = 101
 End Enum
 
 Public Enum StellenStatusEnum
@@ -1129,6 +1164,12 @@ Public Enum Tageswechseltypen
 	''' Der nächste Tag
 	''' </summary>
 	NaechsterTag = 1
+	Nachlauf = Vortag
+	j24von4bis4 = Vortag
+	EntsprechendVortag = Vortag
+	Vorlauf = NaechsterTag
+	j24von8bis8 = NaechsterTag
+	EntspechendTag = NaechsterTag
 End Enum
 
 ''' <summary>
@@ -1626,6 +1667,14 @@ Public Enum UmsatzMatchingOperatoren
 	KleinerGleich = 5
 	ZwischenExklusiv = 6
 	ZwischenInklusiv = 7
+	Equals = Gleich
+	NotEquals = Ungleich
+	GreaterThan = Groesser
+	GreaterThanOrEqual = GroesserGleich
+	LessThan = Kleiner
+	LessThanOrEqual = KleinerGleich
+	Inside = ZwischenExklusiv
+	InsideInclusive = ZwischenInklusiv
 End Enum
 
 ''' <summary>
