@@ -852,3 +852,322 @@ Public Enum SystemStatusTypen
     AufgabenStatus = StatuswerteTypen.Task
 End Enum
 
+Public Enum ADREinsatztyp
+    Undefiniert
+    AdministrativeBuchung
+    UrlaubsAbgeltungBuchung
+End Enum
+
+Public Enum AbrechnungslaufStatuswerte
+    InArbeit
+    Berechnen
+    Abgeschlossen
+    Exportiert
+End Enum
+
+Public Enum AbrechnungsmodellWerteTypen
+    Zeiten
+    Stunden
+    Tage
+    Geld
+    Ueberstunden
+    Urlaub
+    UnbezahlterUrlaub
+    Maandau
+    Anzahl
+    Häufigkeit
+    Spesen
+    Fehlzeiten
+    SollStunden
+    Saldo
+    Wegzeiten
+    VermittlerProvision
+    Vorschuss
+    Fixum
+    EinfacherWert
+    Summe
+    Durchschnitt
+    Funktion
+    Zähler
+    UTageAbwesenheit
+    Fahrtwege_Summe
+    Beträge_Summe
+    Fehltage_Abrechnungszeitraum
+    Leistungswerte_Summe
+    Provisionen_Summe
+    Stunden_Summe
+    Vorschüsse_Summe
+    Zuschüsse_Summe
+End Enum
+
+Public Enum AdressLinkTypen
+    Keiner
+    Person
+    Mitarbeiter
+    Privatadresse
+    MitarbeiterTagesAdresse
+    Kunde
+    KundenAdresse
+    Termin
+    Location_
+    Zugewiesen
+End Enum
+
+Public Enum AnhangLinkTypen
+    Beschäftigungen
+    KundeProjekt
+    Organisationseinheit
+    Kundendatenblatt
+    [Event]
+    Termin
+    Meeting
+    Mitarbeiter = Beschäftigungen
+End Enum
+
+Public Enum AutoPräsenzTyp
+    Erreichbar
+    NichtErreichbar
+End Enum
+
+Public Enum BasisordnerFunktionen
+    defaultBasisordner
+    Vorlagen
+    Word_Excel_Vorlagen
+    SmartDocx
+    Bewerber
+    Kunden
+    Personalakte
+End Enum
+
+Public Enum BuchungLinkTypen
+    [Event]
+    Project
+    Team
+    Veranstaltung = [Event]
+End Enum
+
+Public Enum DienstfahrtInKalenderAnzeigen
+    NichtAnzeigen
+    Anzeigen
+End Enum
+
+Public Enum DienstfahrtLinkTypen
+    Meeting
+End Enum
+
+Public Enum DienstfahrtTeilnehmerStatus
+    Keiner
+End Enum
+
+Public Enum DienstfahrtenAbrechnungstypen
+    Keiner
+End Enum
+
+Public Enum Dokumenttypen
+    None
+End Enum
+
+Public Enum EinsatzAngebotPostTypen
+    Request
+    Info
+    Ok
+    Zusage
+    Angenommen
+    Abgelehnt
+End Enum
+
+Public Enum EinsatzübernahmeStatus
+    Anfrage
+End Enum
+
+Public Enum EinstellungenLinkTypen
+    Benutzer
+End Enum
+
+Public Enum EmpfängerLinkTypen
+    Feed
+End Enum
+
+Public Enum EmpfängerTypen
+    Employee
+    Team
+    Collegentreffen
+    Mitarbeiter = Employee
+End Enum
+
+Public Enum ErinnerungenLinkTypen
+    Aufgabe
+End Enum
+
+Public Enum EventTeilnehmerTyp
+    Mitarbeiter
+    Kunde
+    BrancheKontakt
+    Fremdanteil
+    FamilyMember
+    Fremd = Fremdanteil
+    Familie = FamilyMember
+End Enum
+
+Public Enum FeedAntwortenSichtbarkeiten
+    Alle
+End Enum
+
+Public Enum FehlzeitenStatus
+    Angefragt
+    InBearbeitung
+    Genehmigt
+    Abgelehnt
+    Storniert
+    Alle
+    Requested = Angefragt
+    Approved = Genehmigt
+    Declined = Abgelehnt
+End Enum
+
+''' <summary>
+''' The members of the FilterTimeSpans nested in 010's TimeRangeBoundViewModelBase, with the same numbers.
+''' </summary>
+Public Enum FilterTimeSpans
+    Week
+    Month
+    Year
+    None
+End Enum
+
+''' <summary>
+''' The members of the FilterTimeSpanActualities nested in 010's TimeRangeBoundViewModelBase, with the same numbers.
+''' </summary>
+Public Enum FilterTimeSpanActualities
+    PreviousToLast
+    Last
+    Current
+    [Next]
+    Selected
+    None
+    LastYet
+    PreLast = PreviousToLast
+    PreviousPrevious = PreviousToLast
+    Previous = Last
+    Actual = Current
+End Enum
+
+Public Enum KontaktLinkTypen
+    Mitarbeiter
+    Person
+    Mitarbeiterkontakt = Mitarbeiter
+End Enum
+
+Public Enum Kostenstellenquellen
+    Keine
+    Mitarbeiterstamm
+    Einsatz
+    Zuordnungen
+    Zeitdatensatz
+End Enum
+
+Public Enum Kostenträgerquellen
+    Keine
+    Stammfirma
+    Stammbetrieb
+    Einsatzfirma
+    Einsatzbetrieb
+    Firma
+    Sparte
+    Zeitdatensatz
+    ZeitdatensatzGeschäftsfall
+    Einsatz
+    Einsatzgeschäftsfall
+End Enum
+
+Public Enum Kundenprojektfunktionen
+    Verantwortlicher
+    Bearbeiter
+    Assistent
+    Beobachter
+End Enum
+
+Public Enum LinkTypes
+    Aufgabe
+End Enum
+
+Public Enum MailLinkTypen
+    NotSet
+    Employee
+    Customer
+    CustomerProject
+    Contact
+    Meeting
+    Kundenpartner
+    None = NotSet
+    Mitarbeiter = Employee
+    Kunde = Customer
+    KundenProjekt = CustomerProject
+    Ansprechpartner = Contact
+End Enum
+
+Public Enum MehrarbeitsVergleiche
+    Monatsstunden
+End Enum
+
+Public Enum Mitarbeiterrechte
+    Arbeitszeiten_einsehen
+    Arbeitszeiten_stempeln
+    Aufgaben_einsehen
+    Aufgaben_bearbeiten
+    Fehlzeiten_einsehen
+    Fehlzeiten_beantragen
+    Meetings_einsehen
+    Meetings_zuAbsagen
+    Mitarbeiterdaten_einsehen
+    Mitarbeiterdaten_bearbeiten
+    Nachrichten_einsehen
+    Pläne_einsehen
+    Tagesplan_einsehen
+    Wünsche_eintragen
+    Wünsche_einsehen
+    Zeitkonto_einsehen
+End Enum
+
+Public Enum MitarbeiterrechteTypen
+    TeamOnline
+    Teamdesk
+    myConga
+    TeamdeskRechte
+End Enum
+
+Public Enum NotificationLinkTyp
+    Task
+    Meeting
+    Feed
+    ReservationBook
+End Enum
+
+Public Enum NotizAnzeigenIn
+    Normal
+    MyDay
+End Enum
+
+Public Enum NotizStatus
+    Aktuell
+    Archiviert
+    NichtErledigt = Aktuell
+End Enum
+
+Public Enum SimpleListTyp
+    TaskChecklists
+End Enum
+
+''' <summary>
+''' List carries the number of TreeListTyp.SimpleList.
+''' </summary>
+Public Enum TreeTyp
+    List = TreeListTyp.SimpleList
+End Enum
+
+''' <summary>
+''' Aufgabe carries the number of TaskArten.Task.
+''' </summary>
+Public Enum TaskTypes
+    Aufgabe = TaskArten.Task
+End Enum
