@@ -41,6 +41,12 @@ Public Enum NotizenLinkTypen As Integer
 	''' </summary>
 	Keine = -1
 	Beschäftigung = 63
+	None = Keine
+	Customer = Kunde
+	CustomerProject = Kundenprojekt
+	Employment = Beschäftigung
+	Aufgaben = Task
+	Meeting = Termin
 End Enum
 
 Public Enum NotwendigeUnterlageStatus As Integer
@@ -57,6 +63,8 @@ Public Enum ObjectScoreLinkTyp As Integer
 	Chapter = 1
 	UserStory = 2
 	Task = 3
+	Ziel = Goal
+	Kapitel = Chapter
 End Enum
 
 ''' <summary>
@@ -90,6 +98,11 @@ Public Enum ParticipantRole
 	Editor = 3
 	Leader = 4
 	Owner = 5
+	Beobachter = Spectator
+	Teilnehmer = Participant
+	Bearbeiter = Editor
+	Leiter = Leader
+	Besitzer = Owner
 End Enum
 
 Public Enum ParticipantType
@@ -131,6 +144,7 @@ Public Enum PinToTyp As Integer
 	Abteilung = 3
 	Betrieb = 4
 	Eventteilnehmer = 5
+	Eigenschaft = 6
 End Enum
 
 ''' <summary>
@@ -205,6 +219,8 @@ Public Enum PlanStatus
 	''' </summary>
 	VeröffentlichtBrauchtMitarbeiterbestätigung = 29
 	Veröffentlicht = 30
+	Genehmigt = 31
+	Available = 32
 End Enum
 
 Public Enum PlanTauschstatus
@@ -358,6 +374,19 @@ Public Enum ProgrammIds As Integer
 	''' HelpDesk-Programm
 	''' </summary>
 	Helpdesk = 9000
+	Aushang_Manager = Aushang
+	Bewbw_Assistent = BewerberAssistent
+	Dienstplan_Manager = Dienstplan
+	Nachrichten_Manager = Nachrichten
+	Protel_Importdienst = ProtelImport
+	Zeiten_Manager = ZeitenManager
+	MatrixImportService = MatrixImport
+	Rechnen = RechnungsManager
+	Reservierungs_Manager = ReservierungsManager
+	Solrotro = 9001
+	TeamWork = 9002
+	Support = 9003
+	SupportService = 9004
 End Enum
 
 ''' <summary>
@@ -366,6 +395,8 @@ End Enum
 Public Enum ProjektRechteLesen
 	Eigene = 0
 	Alle = 1
+	Ganzes_Projekt = Alle
+	Nur_zugeteilte_Aufträge = Eigene
 End Enum
 
 ''' <summary>
@@ -376,6 +407,10 @@ Public Enum ProjektRechteLöschen
 	SelbstErstellte = 1
 	Eigene = 2
 	Alle = 3
+	Nichts = Keine
+	Alles = Alle
+	Nur_eigene = Eigene
+	Nur_vom_Ersteller = SelbstErstellte
 End Enum
 
 ''' <summary>
@@ -390,6 +425,8 @@ Public Enum ProjektRechteSchreiben
 	AufgabenErstellen = 1
 	EigeneBearbeiten = 2
 	AndereBearbeiten = 4
+	NeueAufträgeErstellen = AufgabenErstellen
+	FremdeBearbeiten = AndereBearbeiten
 End Enum
 
 
@@ -446,6 +483,16 @@ Public Enum ProtokollLinkTypen
 	''' <summary>Meeting</summary>
 	''' <remarks>Das Meeting ist ein Termin, bei dem das Attribut Termin-Art auf 1 steht</remarks>
 	Meeting = 1
+	Agendapunkt = TerminAgendaPunkt
+	Top = TerminAgendaPunkt
+	TerminTop = TerminAgendaPunkt
+	ENTRY_TOP = TerminAgendaPunkt
+	ENTRY_Meeting = Meeting
+	MeetingProtocol = Meeting
+	Termin = 2
+	Terminal = 3
+	ServiceTask = 4
+	Failed = 5
 End Enum
 
 ''' <summary>
@@ -462,6 +509,13 @@ Public Enum ProtokollVerfasserTypen
 	Beschäftigung = 0
 	FremdTeilnehmer = 1
 	Ansprechpartner = 2
+	Mitarbeiter = Beschäftigung
+	Kontakt = Ansprechpartner
+	nA = Keine
+	Bediensteter = 100
+	Bearbeiter = 101
+	Erstellt = 102
+	Genelmigt = 103
 End Enum
 
 ''' <summary>
@@ -497,6 +551,9 @@ Public Enum ReportCategorys
 	Reservierungen = 8
 	Events = 9
 	Meetings = 10
+	Abrechnungen = Abrechungen
+	Berichte___Auswertungen = BerichteAuswertung
+	Raumreservierungen = Reservierungen
 End Enum
 
 ''' <summary>
@@ -541,6 +598,16 @@ Public Enum ReportGroups
 	RaumReservierungen = 81
 	EventsCommon = 91
 	MeetingsCommon = 101
+	Abrechnung = AbrechungsAblaufBezogen
+	Arbeitszeiten_Mitarbeiter = ArbeitszeitenMitarbeiter
+	Pers__Einsatzplan = PersEinsatzplan
+	Stammdaten__Mitarbeiter = StammdatenMitarbeiter
+	Reservierung = RaumReservierungen
+	Events = EventsCommon
+	Meetings = MeetingsCommon
+	Stammdaten = 102
+	Stammdaten_Datev = 103
+	Fehlzeiten_Datev = 104
 End Enum
 
 ''' <summary>
@@ -660,6 +727,8 @@ Public Enum SchwellenTypen
 	MitarbeiterUmsatz = 210
 	MitarbeiterStundenumsatz = 220
 
+	UmsatzProZeit = UmsatzStunde
+	UmsatzProTag = 221
 End Enum
 
 Public Enum ScoreDiagramValueTyp
@@ -667,11 +736,13 @@ Public Enum ScoreDiagramValueTyp
 	X = 1
 	Y = 2
 	Z = 3
+	Size = 4
 End Enum
 
 Public Enum ScoreSummaryTyp
 	None = 0
 	Sum = 1
+	Summ = Sum
 End Enum
 
 ''' <summary>
@@ -692,6 +763,10 @@ Public Enum SerialNetVersionValues As Integer
 	NetzDongle = 8
 	CPUDongle = 5
 	HarddiskDongle = 6
+	Lokal = LokalesDongle
+	Netzwerk = NetzDongle
+	CPU = CPUDongle
+	Festplatte = HarddiskDongle
 End Enum
 
 Public Enum SichtbarkeitLinkTypen
@@ -707,6 +782,12 @@ Public Enum Sichtbarkeitslevel
 	Jeder = 0
 	Leiter = 10
 	Manager = 20
+	Privat = 21
+	Eigenen = 22
+	Anfänger = 23
+	Nur_Clerk = 24
+	sichtbar = 25
+	ohne = 26
 End Enum
 
 ''' <summary>
@@ -725,6 +806,10 @@ Public Enum SimpleListItemLinkTypen
 	Keine = 0
 	Aufgaben = 1
 	Projekt = 2
+	None = Keine
+	Projekte = Projekt
+	ExplizitKeinLink = 3
+	Projektfragment = 4
 End Enum
 
 Public Enum SimpleListItemStatus
@@ -737,6 +822,8 @@ Public Enum SimpleListItemStatus
 	''' comparisons on this enum do not follow progress.
 	''' </summary>
 	InBearbeitung = 4
+	Offen = Vorbereitung
+	Completed = Erledigt
 End Enum
 
 ''' <summary>
@@ -748,12 +835,15 @@ Public Enum SimpleListLinkTypen
 	''' </summary>
 	Aufgabe = 0
 	Projekt = 1
+	Projekte = Projekt
+	Projektfragment = 2
 End Enum
 
 Public Enum SimpleListStatus
 	Vorbereitung = 0
 	Wartend = 1
 	Fertig = 2
+	Aktiv = 3
 End Enum
 
 Public Enum SmartDocxDataSourceTyp
@@ -761,6 +851,8 @@ Public Enum SmartDocxDataSourceTyp
 	Kunde = 1
 	Bewerbung = 2
 	[Event] = 3
+	Organisationseinheit = 4
+	Kundendatenblatt = 5
 End Enum
 
 ''' <summary>
@@ -844,6 +936,12 @@ Public Enum SprintStatuswerte
 	Aktiv = 20
 	FertigMitRestaufgaben = 30
 	Fertig = 40
+	Entwurf = Vorbereitung
+	Geplant = Wartend
+	Gestartet = Aktiv
+	Geschlossen = Fertig
+	Angehalten = 41
+	Storniert = 42
 End Enum
 
 
@@ -854,6 +952,7 @@ Public Enum SprintTeilnehmerTypen
 	Arbeiter = 0
 	Leiter = 1
 	Beobachter = 2
+	Mitarbeiter = Arbeiter
 End Enum
 
 <Flags()>
@@ -1056,6 +1155,7 @@ End Enum
 Public Enum Stickertypen
 	Gut = 0
 	Schlecht = 1
+	Eintrag = 2
 End Enum
 
 Public Enum Subreport As Integer
@@ -1077,6 +1177,16 @@ Public Enum Subreport As Integer
 	EmploymentWebAccessInfoCover = 7
 	EmploymentWebAccessInfoPage = 8
 	EmploymentWebAccessInfoTutorial = 9
+	Detail = MeetingDetail
+	Agenda = MeetingAgenda
+	Tasks = MeetingTasks
+	TeilnehmerListe = MeetingParticipantList
+	Notizen = MeetingNotes
+	NotizenKomplett = MeetingCompleteNotes
+	OhneTasks = MeetingNoneElements
+	Titelblatt = EmploymentWebAccessInfoCover
+	Logindaten = EmploymentWebAccessInfoPage
+	AnmeldeTutorial = EmploymentWebAccessInfoTutorial
 End Enum
 
 Public Enum Syncmethoden As Integer
@@ -1086,6 +1196,9 @@ Public Enum Syncmethoden As Integer
 	SyncAgent = 1
 	SyncDienst = 2
 	SqlServerAgent = 3
+	Agent__Programm = SyncAgent
+	Agent__Dienst = SyncDienst
+	Sql = SqlServerAgent
 End Enum
 
 ''' <summary>
@@ -1102,6 +1215,7 @@ Public Enum Systemarten
 	Terminal = 2
 	Notebook = 3
 	Tablet = 4
+	TerminalS = Terminal
 End Enum
 
 Public Enum SysteminfoStatusInternals
@@ -1198,6 +1312,7 @@ Public Enum TaskActionErinnerungstypen
 	Email = 2
 	''' <summary>Nicht implementiert</summary>
 	SMS = 3
+	Termintermine = 4
 End Enum
 
 Public Enum TaskActionStatus
@@ -1208,6 +1323,7 @@ Public Enum TaskActionStatus
 	''' </summary>
 	InArbeit = 20
 	Erledigt = 99
+	Task = 100
 End Enum
 
 ''' <summary>
@@ -1216,6 +1332,7 @@ End Enum
 Public Enum TaskAnzeigeStatus
 	NichtStorniert = 0
 	Storniert = 1
+	Ausgeblendet = Storniert
 End Enum
 
 ''' <summary>
@@ -1239,6 +1356,15 @@ Public Enum TaskArten
 	WikiEintrag = 20
 	Feed = 30
 	Periodenabschluss = 40
+	Aufgabe = Task
+	Kundensupport = Support
+	Supportfall = Support
+	Normal = 41
+	Planended = 42
+	JustForMe = 43
+	Arbeitsstunden = 44
+	UserStory = 45
+	MeetingNotiz = 46
 End Enum
 
 
@@ -1269,11 +1395,32 @@ Public Enum TaskHistorieAktionen
 	AufgabenStatusGewechseltInArchiv = 140
 	AufgabenStatusGewechseltInKeinenStatus = 199
 
+	Erledigt = 200
+	Aktiviert = 201
+	Abgeschlossen = 202
+	Gestoppt = 203
+	Geparkt = 204
+	Verworfen = 205
+	Zugewiesen = 206
+	ProjekteWaehlen = 207
+	TeilnehmerWaehlen = 208
+	ProjektVerantwortlichkeiten = 209
+	DocumentsSelectEntity = 210
+	PhasenAendern = 211
+	Zuordnung = 212
+	NeuerEintrag = 213
+	TAACH_UI_MARKED_DONE = 214
+	TAACK_RAUS_AUS_LISTE_ERLEDIGT = 215
+	TAACK_TASK_MARKED_DONE = 216
+	TAACX_MANUAL_DELETE_STAR_PRO_BESCHRIFTUNG = 217
+	TAACH_UI_MARKED_IN_PROGRESS = 218
+	TAACS_TASK_NOT_DONE_ONCE = 219
 End Enum
 
 Public Enum TaskInMyDayAnzeigen
 	NichtAnzeigen = 0
 	Anzeigen = 1
+	Nicht_anzeigen = NichtAnzeigen
 End Enum
 
 Public Enum TaskMarkierungen
@@ -1291,6 +1438,10 @@ Public Enum TaskMarkierungen
 	Info
 	Alarm
 	Internet
+	Keiner = Keine
+	[Nothing] = Keine
+	GruneFahne = GrueneFahne
+	Alm = Alarm
 End Enum
 
 Public Enum TaskPrioritäten
@@ -1318,6 +1469,9 @@ Public Enum TaxClass
 	VI = 6
 	NoCard = 7
 	Flat = 9
+	Unknown0 = NoInformation
+	Unknown7 = NoCard
+	P = Flat
 End Enum
 
 
@@ -1334,6 +1488,15 @@ Public Enum TeilnehmerTypen
 	AssistentHintergrund = 20
 	SichtbarerReportEmpfaenger = 30
 	UnsichtbarerReportEmpfaenger = 40
+	NotSet = 41
+	Ersteller = 42
+	Verantwortlich = 43
+	Client = 44
+	External = 45
+	Partner = 46
+	MeetingPartner = 47
+	Receiver = 48
+	CopyReceiver = 49
 End Enum
 
 Public Enum TerminAgendaStatus
@@ -1345,6 +1508,7 @@ Public Enum TerminAgendaStatus
 	''' matches waiting items.
 	''' </summary>
 	Wartend = 3
+	Normal = 4
 End Enum
 
 ''' <summary>
@@ -1354,6 +1518,7 @@ Public Enum TerminAlternativeVoting
 	Vielleicht = 0
 	Ok = 1
 	NichtOk = 2
+	Keine_Angabe = 3
 End Enum
 
 ''' <summary>
@@ -1363,29 +1528,37 @@ Public Enum TerminAlternativenStatus
 	Offen = 0
 	Abgelehnt = 1
 	Ausgewählt = 2
+	NotSet = 3
 End Enum
 
 Public Enum TerminArten
 	Termin = 0
 	Meeting = 1
 	Bewerbung = 2
+	Normal = Termin
+	Besprechung = Meeting
+	Anwesenheitstermin = 3
 End Enum
 
 Public Enum TerminIstVorlage
 	KeineVorlage = 0
 	IstVorlage = 1
+	IstKeineVorlage = KeineVorlage
+	Nein = KeineVorlage
 End Enum
 
 Public Enum TerminLocations
 	ImHaus = 0
 	AusserHaus = 1
 	Haus = ImHaus
+	OnSite = ImHaus
 End Enum
 
 
 Public Enum TerminPrivatStati
 	Öffentlich = 0
 	Privat = 1
+	Offen = Öffentlich
 End Enum
 
 Public Enum TerminStatusInternals
@@ -1409,6 +1582,9 @@ Public Enum TerminTeilnahmeStatus
 	Abgesagt = 1
 	Zugesagt = 2
 	Eingeladen = 3
+	NotSet = 4
+	Participant = 5
+	[Nothing] = 6
 End Enum
 
 ''' <summary>
@@ -1418,6 +1594,12 @@ Public Enum TerminTeilnehmerarten
 	Beschäftigung = 0
 	Fremdteilnehmer = 1
 	Ansprechpartner = 2
+	Mitarbeiter = Beschäftigung
+	Kunde = 3
+	Fremdtermin = 4
+	Bearbeiter = 5
+	Genehmigt = 6
+	ErstelltBearbeitet = 7
 End Enum
 
 ''' <summary>
@@ -1432,6 +1614,8 @@ Public Enum Terminabstimmungsmethoden
 	''' Beteiligte sehen das Abstimmmungsergebnis nicht
 	''' </summary>
 	Anonym = 1
+	Umfrage = 2
+	SingleChoice = 3
 End Enum
 
 Public Enum TerminalServerTypen As Integer
@@ -1485,6 +1669,9 @@ Public Enum TreeListItemState
 	zurückgestellt = 3
 	OK = 4
 	Cancel = 5
+	Checked = OK
+	Open = Wait
+	Zurück = zurückgestellt
 End Enum
 
 ''' <summary>
@@ -1500,6 +1687,7 @@ Public Enum TreeListLinkTyp
 	[Event] = 20
 	Beschäftigung = 21
 	Meeting = 22
+	Mitarbeiter = Beschäftigung
 End Enum
 
 ''' <summary>
@@ -1522,6 +1710,7 @@ End Enum
 Public Enum TreeListMyDay
 	NichtInMyDayAnzeigen = 0
 	InMyDayAnzeigen = 1
+	[Is] = InMyDayAnzeigen
 End Enum
 
 ''' <summary>
@@ -1542,6 +1731,8 @@ End Enum
 Public Enum TreeListVorlage
 	keineVorlage = 0
 	Vorlage = 1
+	Ist_Vorlage = Vorlage
+	Ist_keine_Vorlage = keineVorlage
 End Enum
 
 Public Enum TypTypen
@@ -1616,6 +1807,21 @@ Public Enum TypTypen
 	''' OKR Feeds
 	''' </summary>
 	Feeds = 74
+	Chapters = Chapter
+	Familienangehörige = 75
+	GeldkontoMetadaten = 76
+	Project = 77
+	Activity = 78
+	Issue = 79
+	Lead = 80
+	Treelisteneinträge = 81
+	EventFunktion = 82
+	Angebote = 83
+	BPForYou = 84
+	Aufgabe = 85
+	AbrechnungslaufTyp = 86
+	Allgemein = 87
+	Fortbildung = 88
 End Enum
 
 ''' <summary>
@@ -1702,6 +1908,8 @@ Public Enum Unternehmensformen
 	AG = 15
 	gAG = 16
 	InvAG = 17
+	AGAktG = AG
+	Andere = 18
 End Enum
 
 Public Enum UrlaubsberechnungsbasisEnum
@@ -1710,6 +1918,7 @@ Public Enum UrlaubsberechnungsbasisEnum
 	''' </summary>
 	Monat = 12
 	Tag = 365
+	Monate = Monat
 End Enum
 
 Public Enum UrlaubsvorgabetypEnum
@@ -1732,6 +1941,10 @@ Public Enum UserStoryExpenditureIntervall
 	Minutes = 0
 	Hours = 1
 	Days = 2
+	Minuten = Minutes
+	Stunden = Hours
+	Tage = Days
+	Monthly = 3
 End Enum
 
 ''' <summary>
@@ -1741,6 +1954,9 @@ Public Enum UserStoryMarker
 	Keine
 	RoteFlagge
 	BlaueFlagge
+	Keiner = Keine
+	RoteFahne = RoteFlagge
+	BlaueFahne = BlaueFlagge
 End Enum
 
 ''' <summary>
@@ -1765,6 +1981,8 @@ End Enum
 Public Enum UserStoryTemplate
 	NoTemplate = 0
 	Template = 1
+	keine_Vorlage = NoTemplate
+	Vorlage = Template
 End Enum
 
 ''' <summary>
@@ -1887,6 +2105,7 @@ Public Enum VorgangMwStTypen
 	Normal
 	AusserHaus
 	EU
+	OutOfHouse = AusserHaus
 End Enum
 
 ''' <summary>
@@ -1965,6 +2184,9 @@ Public Enum Vorgangstypen
 	Lieferung
 	Rechnung
 	Gutschrift
+	Auftragsbestätigung = Auftrag
+	Lieferschein = Lieferung
+	Nachlass = 5
 End Enum
 
 Public Enum VorlagenProjektauswahl

@@ -17,6 +17,12 @@ Public Enum ZeitVergleichsOptionen
     IstGleich
     GroesserGleich
     Groesser
+    Aus = Keine
+    Nichtpruefen = Keine
+    Gleich = IstGleich
+    GroßerAls = Groesser
+    GroßerAlsOderGleich = GroesserGleich
+    KleinerAlsOderGleich = KleinerGleich
 End Enum
 
 ''' <summary>
@@ -33,6 +39,7 @@ Public Enum ZeitenMitarbeiterAktion
     ''' </summary>
     ''' <remarks>entweder unique und in Wunsch gebucht oder unique in Korrektur und noch nicht in Kommen oder Gehen</remarks>
     MitLeitungKlären = 11
+    leer = OKKeineAktionNotwendig
 End Enum
 
 Public Enum ZeitenStatusEinsatz
@@ -49,6 +56,11 @@ Public Enum ZeitenStatusEinsatz
     KorrekturÜbernommen = 39
     Merken = 98
     Genehmigt = 99
+    Ausgewählt = Genehmigt
+    Korrekturgenehmigt = KorrekturÜbernommen
+    leer = 100
+    Bestätigt = 101
+    Geloescht = 102
 End Enum
 
 ''' <summary>
@@ -59,6 +71,14 @@ Public Enum ZuschlagsgruppenAuswahl
     TimeDifference
     ValueDifference = 3
     HighestValue
+    SFN_Zeitdifferenz = TimeDifference
+    Wert_Differenz = ValueDifference
+    Höchster_Wert = HighestValue
+    KeinAuswahl = 5
+    Einzeln = 6
+    Differenzbetrachtung = 7
+    Höchstbetrag = 8
+    Alle = 9
 End Enum
 
 ''' <summary>
@@ -69,12 +89,19 @@ Public Enum WerteUmkehren
     Keine
     NegativeWerte
     PositiveWerte
+    Negative = NegativeWerte
+    Positive = PositiveWerte
+    NegativPositiv = 3
+    PositivNegativ = 4
 End Enum
 
 Public Enum WunschartEnum
     Arbeitszeit = 0
     Freizeit = 1
     Unklar = 2
+    Wunsch = Arbeitszeit
+    Frei = Freizeit
+    Vielleicht = Unklar
 End Enum
 
 ''' <summary>

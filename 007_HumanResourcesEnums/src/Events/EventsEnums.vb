@@ -18,6 +18,9 @@ Namespace Events
         Assistent = 10
         Controller = 20
         Planer = 30
+        Creator = Manager
+        Organisator = 31
+        Undefiniert = 32
     End Enum
 
     ''' <summary>
@@ -39,6 +42,12 @@ Namespace Events
         ''' creator only.
         ''' </summary>
         All = 2
+        Alle = All
+        Company = All
+        [Private] = OnlyCreator
+        Editors = OnlyEditors
+        Manager = 3
+        Sachbearbeiter = 4
     End Enum
 
 End Namespace

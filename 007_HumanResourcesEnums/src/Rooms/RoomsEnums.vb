@@ -11,5 +11,7 @@ Namespace Rooms
     Public Enum SeatingPlanTypes
         Template
         SpecialRequest
+        Standard = 2
+        Backup = 3
     End Enum
 End Namespace

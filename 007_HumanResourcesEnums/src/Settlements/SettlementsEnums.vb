@@ -8,6 +8,9 @@ Namespace Settlements
         Hours
         Days
         Amount
+        HourValue = Hours
+        DayValue = Days
+        NonAbsence = 3
     End Enum
 
     Public Enum CalculationValueTypes
@@ -17,12 +20,20 @@ Namespace Settlements
         WorkdaysInBatch
         AbsenceDaysInBatch
         WorkAndAbsenceDaysInBatch
+        Konstante = Fixed
+        Monatsfaktor = 6
+        Fehlzeiten = 7
+        Zeitabgleich = 8
+        ZeitabgleichAbValue = 9
+        MonatsfaktorPlusFehlzeiten = 10
     End Enum
 
     Public Enum ModelTargets
         SettlementOnly
         BatchExport
         EmploymentAccount
+        PayrollProgram = BatchExport
+        Buchung = 3
     End Enum
 
     ''' <summary>
@@ -31,6 +42,7 @@ Namespace Settlements
     Public Enum ModelBookingDate
         FirstDayOfBatch
         LastDayOfBatch
+        ModelBerechnungStart = 2
     End Enum
 
     ''' <summary>
@@ -41,5 +53,9 @@ Namespace Settlements
         Minus
         Multiply
         Divide
+        Addieren = Plus
+        Subtrahieren = Minus
+        Multiplizieren = Multiply
+        Dividieren = Divide
     End Enum
 End Namespace

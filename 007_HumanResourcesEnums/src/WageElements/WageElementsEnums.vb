@@ -33,6 +33,7 @@ Namespace WageElements
         FirstDayOfMonth
         LastDayOfMonth
         FixedDay
+        Undefined = 4
     End Enum
 
 End Namespace

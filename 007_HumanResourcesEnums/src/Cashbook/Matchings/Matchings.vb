@@ -9,6 +9,11 @@ Namespace Cashbook.Matchings
         SmallerThan = 5
         SmallerThanOrEquals = 6
         Between = 7
+        NotEquals = EqualsNot
+        GreaterThanOrEqual = GreaterThanOrEquals
+        LessThan = SmallerThan
+        LessThanOrEqual = SmallerThanOrEquals
+        NoRestriction = None
     End Enum
 
     ''' <summary>
@@ -19,6 +24,9 @@ Namespace Cashbook.Matchings
         None = 0
         Equals = 1
         EqualsNot = 2
+        [Is] = Equals
+        [IsNot] = EqualsNot
+        NoRestriction = None
     End Enum
 
 End Namespace
