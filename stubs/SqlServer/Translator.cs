@@ -258,6 +258,8 @@ namespace SqlServerStandIn
                     result.Add(new Token(TokenKind.Space, " "));
                     if (chain.Count == 2 && chain[0].Text.Equals("sys", StringComparison.OrdinalIgnoreCase))
                         result.Add(new Token(TokenKind.Word, OwnDatabase + "." + chain[1]));
+                    else if (chain.Count == 2 && chain[0].Text.Equals("information_schema", StringComparison.OrdinalIgnoreCase))
+                        result.Add(new Token(TokenKind.Word, chain[0] + "." + chain[1]));
                     else
                         result.Add(chain.Count == 3 ? new Token(TokenKind.Word, chain[0] + "." + chain[2]) : chain[chain.Count - 1]);
                     i = last;
