@@ -1,3 +1,4 @@
+Imports ContactPersonSearchFields = Models.CustomerManagement.ContactSearchFields
 Imports Models.TaskManagement
 Imports Models.CustomerManagement
 Imports Models.Repositories

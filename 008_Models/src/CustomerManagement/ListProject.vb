@@ -6,7 +6,7 @@ Namespace CustomerManagement
     ''' <summary>
     ''' A slim project record holding a Guid key, an Integer Id and a title.
     ''' </summary>
-    Public Class ListProject
+    Partial Public Class ListProject
         Public Property UniqueId As Guid
         Public Property Id As Integer
         Public Property Title As String

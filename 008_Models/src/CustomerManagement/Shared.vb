@@ -1,5 +1,5 @@
 Namespace CustomerManagement
-    Public Class ListProject
+    Partial Public Class ListProject
         Public Property ProjectUID As Guid
         Public Property Color As Integer
         Public Property Name As String

@@ -5,5 +5,6 @@ Public Enum RestStates As Integer
     ''' </summary>
     RestOk = 0
     RestToShort = 1
+    Rest11h = RestToShort
 End Enum
 End Namespace

@@ -10,7 +10,7 @@ Public Class ListRoleAssignment
 
     Public Property EmploymentId As Guid
 
-    Public Property Source As HumanResourcesEnums.RoleSources
+    Public Property Source As RoleSources
 
     Public Property RoleId As Guid
 

@@ -38,7 +38,7 @@ Namespace Events
         ''' <summary>
         ''' The repository to handle Tags
         ''' </summary>
-        ReadOnly Property Tags() As ITagsRepository
+        ReadOnly Property Tags() As TaskManagement.Tags.ITagsRepository
 
         ''' <summary>
         ''' ClearChanges and SaveChanges act on the whole unit, not on a single repository.

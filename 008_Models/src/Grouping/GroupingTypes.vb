@@ -101,6 +101,32 @@ Namespace Grouping
 		''' <returns>Gruppierung</returns>
 		Property Groupable_ParentId() As Guid?
 
+		''' <summary>
+		''' Name der Gruppe
+		''' </summary>
+		Property Groupable_Name() As String
+
+		''' <summary>
+		''' Sortiernummer der Gruppe
+		''' </summary>
+		Property Groupable_Sort() As Integer
+
+		''' <summary>
+		''' Farbe der Gruppe
+		''' </summary>
+		Property Groupable_Color() As Integer
+
+		''' <summary>
+		''' Symbol der Gruppe
+		''' </summary>
+		Property Groupable_Icon() As Byte()
+
+		''' <summary>
+		''' Gruppierungsart
+		''' </summary>
+		''' <returns>Gruppierungsart</returns>
+		Property Groupable_Type() As DateGroupingTypes
+
 	End Interface
 End Namespace
 
@@ -199,11 +225,6 @@ Namespace Grouping
 		''' </summary>
 		''' <returns>Datumswert</returns>
 		ReadOnly Property Groupable_Date() As Date
-		''' <summary>
-		''' Gruppierungsart
-		''' </summary>
-		''' <returns>Gruppierungsart</returns>
-		Property Groupable_Type() As DateGroupingTypes
 	End Interface
 
 	''' <summary>
@@ -257,6 +278,36 @@ Namespace Grouping
 
 	End Interface
 
+
+	''' <summary>
+	''' State information for grouping.
+	''' </summary>
+	Public Interface IStateGroupable : Inherits IGroupable
+		''' <summary>
+		''' Id of the state.
+		''' </summary>
+		ReadOnly Property Groupable_StateId() As Guid?
+
+		''' <summary>
+		''' Name of the state.
+		''' </summary>
+		ReadOnly Property Groupable_StateName() As String
+
+		''' <summary>
+		''' Sort of the state.
+		''' </summary>
+		ReadOnly Property Groupable_StateSort() As Integer
+
+		''' <summary>
+		''' Color of the state.
+		''' </summary>
+		ReadOnly Property Groupable_StateColor() As Integer
+
+		''' <summary>
+		''' Icon of the state.
+		''' </summary>
+		ReadOnly Property Groupable_StateIcon() As Byte()
+	End Interface
 
 	''' <summary>
 	''' Grouping information for customer projects, in the pattern of the other IGroupable

@@ -1,3 +1,5 @@
+Imports Models.Infoboard
+
 Namespace LoginLogging
     ''' <summary>
     ''' Repository für Login-Codes

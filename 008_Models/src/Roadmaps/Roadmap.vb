@@ -68,14 +68,11 @@ Namespace Roadmaps
         ''' </summary>
         Public Property Groupable_Id As Guid? Implements IGroupable.Groupable_Id
         Public Property Groupable_ParentId As Guid? Implements IGroupable.Groupable_ParentId
-        ''' <summary>
-        ''' Name, sort, color and icon here are plain properties outside any interface, like the
-        ''' shortnames and customer fields.
-        ''' </summary>
-        Public Property Groupable_Name As String
-        Public Property Groupable_Sort As Integer
-        Public Property Groupable_Color As Integer
-        Public Property Groupable_Icon As Byte()
+        Public Property Groupable_Name As String Implements IGroupable.Groupable_Name
+        Public Property Groupable_Sort As Integer Implements IGroupable.Groupable_Sort
+        Public Property Groupable_Color As Integer Implements IGroupable.Groupable_Color
+        Public Property Groupable_Icon As Byte() Implements IGroupable.Groupable_Icon
+        Public Property Groupable_Type As DateGroupingTypes Implements IGroupable.Groupable_Type
 #End Region
     End Class
 End Namespace

@@ -11,8 +11,8 @@ Namespace SchedulerPlanningResources
         Implements IResource
 
         Public Property BusinessId As Guid
-        Public Property Name As String
-        Public Property Color As Integer
+        Public Property Name As String Implements IResource.Name
+        Public Property Color As Integer Implements IResource.Color
         Public ReadOnly Property Type As ResourceType Implements IResource.Type
             Get
                 Return ResourceType.Business
@@ -29,8 +29,8 @@ Namespace SchedulerPlanningResources
 
         Public Property DepartmentId As Guid
         Public Property BusinessId As Guid
-        Public Property Name As String
-        Public Property Color As Integer
+        Public Property Name As String Implements IResource.Name
+        Public Property Color As Integer Implements IResource.Color
         Public ReadOnly Property Type As ResourceType Implements IResource.Type
             Get
                 Return ResourceType.Department
@@ -50,8 +50,8 @@ Namespace SchedulerPlanningResources
         Public Property DepartmentId As Guid
         Public Property BusinessId As Guid
 
-        Public Property Name As String
-        Public Property Color As Integer
+        Public Property Name As String Implements IResource.Name
+        Public Property Color As Integer Implements IResource.Color
         Public ReadOnly Property Type As ResourceType Implements IResource.Type
             Get
                 Return ResourceType.Workplace

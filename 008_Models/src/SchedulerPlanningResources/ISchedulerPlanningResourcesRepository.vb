@@ -22,6 +22,8 @@ Namespace SchedulerPlanningResources
     Public Interface IResource
         Inherits IResourceIds
         ReadOnly Property Type As ResourceType
+        ReadOnly Property Name As String
+        ReadOnly Property Color As Integer
     End Interface
 
     Public Interface ISchedulerPlanningResourcesRepository

@@ -14,8 +14,8 @@ Namespace SchedulerPlanningResources
         ''' no parent.
         ''' </summary>
         Public ReadOnly Property ParentId As ResourceKey? Implements IResourceIds.ParentId
-        Public ReadOnly Property Name As String
-        Public ReadOnly Property Color As Integer
+        Public ReadOnly Property Name As String Implements IResource.Name
+        Public ReadOnly Property Color As Integer Implements IResource.Color
         Public ReadOnly Property Type As ResourceType Implements IResource.Type
         Public ReadOnly Property SourceObject As IResource
 

@@ -4,7 +4,7 @@ Namespace SimpleList
     ''' Also inherits IRepository; LinkedObject is itself a unit of work, nested inside this one.
     ''' </summary>
     Public Interface ISimpleListUnitOfWork
-        Inherits Repositories.IRepository
+        Inherits IRepository
 
         ReadOnly Property SimpleList As ISimpleListRepository
         ReadOnly Property SimpleListItem As ISimpleListItemRepository

@@ -17,5 +17,25 @@ Namespace TELDARA
         ''' Gibt an, dass der Wert geändert wurde bzw. geändert werden soll.
         ''' </summary>
         Changed
+
+        ''' <summary>
+        ''' Wie <see cref="Added"/>.
+        ''' </summary>
+        Add = Added
+
+        ''' <summary>
+        ''' Wie <see cref="Deleted"/>.
+        ''' </summary>
+        Remove = Deleted
+
+        ''' <summary>
+        ''' Wie <see cref="Changed"/>.
+        ''' </summary>
+        Update = Changed
+
+        ''' <summary>
+        ''' Wie <see cref="Changed"/>.
+        ''' </summary>
+        Edit = Changed
     End Enum
 End Namespace

@@ -5,7 +5,7 @@ Namespace TaskManagement
     ''' </summary>
     ''' <remarks></remarks>
     Public Interface IFlatTaskUnitOfWork
-        Inherits Repositories.IRepository
+        Inherits IRepository
         Inherits TreeLists.ITreeListUnitOfWork
 
         ''' <summary>

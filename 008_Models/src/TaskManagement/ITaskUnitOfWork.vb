@@ -5,7 +5,7 @@ Namespace TaskManagement
     ''' </summary>
     ''' <remarks></remarks>
     Public Interface ITaskUnitOfWork
-        Inherits Repositories.IRepository
+        Inherits IRepository
         Inherits Documents.IDocumentsUnitOfWork
         Inherits IFlatTaskUnitOfWork
 

@@ -2,8 +2,7 @@ Imports Models.Grouping
 
 Namespace TaskManagement
 ''' <summary>
-''' Context node in a hierarchy linked through ContextUID and ParentUID. Only the id and parent id
-''' members are bound to IGroupable.
+''' Context node in a hierarchy linked through ContextUID and ParentUID.
 ''' </summary>
 Public Class TaskContext
     Implements IGroupable
@@ -16,7 +15,7 @@ Public Class TaskContext
     Public Property ContextUID As Guid
     Public Property ParentUID As Guid
 
-    Public Property Groupable_Color As Integer
+    Public Property Groupable_Color As Integer Implements IGroupable.Groupable_Color
         Get
             Return _Color
         End Get
@@ -27,7 +26,7 @@ Public Class TaskContext
 
     Public Property IsDeleted As Boolean
 
-    Public Property Groupable_Name As String
+    Public Property Groupable_Name As String Implements IGroupable.Groupable_Name
         Get
             Return _Name
         End Get
@@ -42,7 +41,7 @@ Public Class TaskContext
     ''' <summary>
     ''' Ruft die Sortierpriorität eines Projektes ab oder legt sie fest.
     ''' </summary>
-    Public Property Groupable_Sort As Integer
+    Public Property Groupable_Sort As Integer Implements IGroupable.Groupable_Sort
         Get
             Return _SortId
         End Get
@@ -53,7 +52,7 @@ Public Class TaskContext
 
     Public Property SymbolUID As Guid?
 
-    Public Property Groupable_Icon As Byte()
+    Public Property Groupable_Icon As Byte() Implements IGroupable.Groupable_Icon
         Get
             Return _Icon
         End Get
@@ -61,6 +60,8 @@ Public Class TaskContext
             _Icon = value
         End Set
     End Property
+
+    Public Property Groupable_Type As DateGroupingTypes Implements IGroupable.Groupable_Type
 
     ''' <summary>
     ''' The getter widens ContextUID, so it never returns Nothing.

@@ -918,16 +918,16 @@ Namespace TaskManagement
     End Property
 
     ''' <summary>
-    ''' These four are plain auto-properties, separate from every backing field above. CopyFrom does
+    ''' These four are auto-properties, separate from every backing field above. CopyFrom does
     ''' not copy them.
     ''' </summary>
-    Public Property Groupable_Name As String
+    Public Property Groupable_Name As String Implements Grouping.IGroupable.Groupable_Name
 
-    Public Property Groupable_Sort As Integer
+    Public Property Groupable_Sort As Integer Implements Grouping.IGroupable.Groupable_Sort
 
-    Public Property Groupable_Color As Integer
+    Public Property Groupable_Color As Integer Implements Grouping.IGroupable.Groupable_Color
 
-    Public Property Groupable_Icon As Byte()
+    Public Property Groupable_Icon As Byte() Implements Grouping.IGroupable.Groupable_Icon
 
     ''' <summary>
     ''' The state grouping keys are read-only and return the inherited state members. Change them

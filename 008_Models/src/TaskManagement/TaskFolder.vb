@@ -11,8 +11,8 @@ Namespace TaskManagement
         Public Property ProjectUID As Guid
         Public Property ParentUID As Guid
         Public Property ParentFolderName As String
-        Public Property Groupable_Color As Integer
-        Public Property Groupable_Name As String
+        Public Property Groupable_Color As Integer Implements IGroupable.Groupable_Color
+        Public Property Groupable_Name As String Implements IGroupable.Groupable_Name
         Public Property Shortname As String
         Public Property CreatorUID As Guid
         Public Property CreatorName As String
@@ -39,13 +39,14 @@ Namespace TaskManagement
         Public Property IdPrefix As String
         Public Property Id As Integer
         Public Property IdSuffix As String
-        Public Property Groupable_Sort As Integer
+        Public Property Groupable_Sort As Integer Implements IGroupable.Groupable_Sort
         Public Property DefaultTemplate As String
         Public Property IsDefaultForSupport As Boolean
         Public Property IsDefaultForSimpleTasks As Boolean
         Public Property IsDefaultForInfoTasks As Boolean
         Public Property SymbolUID As Guid?
-        Public Property Groupable_Icon As Byte()
+        Public Property Groupable_Icon As Byte() Implements IGroupable.Groupable_Icon
+        Public Property Groupable_Type As DateGroupingTypes Implements IGroupable.Groupable_Type
 
 
         Public ReadOnly Property IdComplete As String

@@ -6,6 +6,8 @@ Namespace TaskManagement
     Public Enum TimeRangeActualities
         Last
         Coming
+        Past = Last
+        Future = Coming
     End Enum
 
 End Namespace

@@ -250,6 +250,10 @@ Namespace Documents.IO
             _found = System.IO.File.Exists(_Path)
         End Sub
 
+        Public Sub New(ByVal [file] As LocalFile)
+            Me.New([file].Name, [file].Filename, [file].Extension, [file].Path, [file].Data)
+        End Sub
+
         Public Sub New()
         End Sub
 

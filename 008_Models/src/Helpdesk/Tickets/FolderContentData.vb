@@ -22,7 +22,7 @@ Public Class FolderContentData
     ''' <summary>
     ''' Without an underlying folder content this reads Guid.Empty, and writes are dropped.
     ''' </summary>
-    Public Property FolderId As Guid
+    Public Property FolderId As Guid Implements IFolderContent.FolderId
         Get
             Return If(contentBase?.FolderId, Guid.Empty)
         End Get

@@ -42,7 +42,7 @@ Namespace Helpdesk.Tickets
         ''' <summary>
         ''' A repository for tags related to the editor.
         ''' </summary>
-        ReadOnly Property Tags() As ITagsRepository
+        ReadOnly Property Tags() As TaskManagement.Tags.ITagsRepository
 
         ''' <summary>
         ''' Clears all changes made by the unit of work.

@@ -38,12 +38,8 @@ Namespace Helpdesk.Tickets
 		Public Property CreatorShortname As String Implements ICreatorContent.CreatorShortname
 		Public Property CreatedAt As DateTime Implements ICreatorContent.CreatedAt
 
-		''' <summary>
-		''' Only EditorShortname belongs to IEditorContent; EditorId and EditorName are reachable
-		''' only through TaskItem.
-		''' </summary>
-		Public Property EditorId As Guid?
-		Public Property EditorName As String
+		Public Property EditorId As Guid? Implements IEditorContent.EditorId
+		Public Property EditorName As String Implements IEditorContent.EditorName
 		Public Property EditorShortname As String Implements IEditorContent.EditorShortname
 
 		Public Property StateId As Guid? Implements IStateContent.StateId

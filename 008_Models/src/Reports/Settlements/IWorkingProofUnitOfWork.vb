@@ -8,7 +8,7 @@ Namespace Reports.Settlements
     ''' reads.
     ''' </summary>
     Public Interface IWorkingProofUnitOfWork
-        ReadOnly Property Worktimes As IWorktimesRepository
+        ReadOnly Property Worktimes As Employees.IWorktimesRepository
         ReadOnly Property Absences As IAbsencesRepository
         ReadOnly Property Employments As IEmploymentsRepository
         ReadOnly Property ModelResults As IModelResultsRepository

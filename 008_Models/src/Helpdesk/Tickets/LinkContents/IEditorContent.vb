@@ -5,6 +5,16 @@ Namespace Helpdesk.Tickets.LinkContents
     Public Interface IEditorContent
 
         ''' <summary>
+        ''' The id of the editor.
+        ''' </summary>
+        Property EditorId() As Guid?
+
+        ''' <summary>
+        ''' The name of the editor.
+        ''' </summary>
+        Property EditorName() As String
+
+        ''' <summary>
         ''' The shortname of the editor.
         ''' </summary>
         Property EditorShortname() As String

@@ -5,6 +5,11 @@ Namespace Helpdesk.Tickets.LinkContents
     Public Interface IFolderContent
 
         ''' <summary>
+        ''' The id of the folder.
+        ''' </summary>
+        Property FolderId() As Guid
+
+        ''' <summary>
         ''' The shortname of the folder.
         ''' </summary>
         Property FolderShortname() As String
