@@ -14,10 +14,7 @@ Namespace CustomerManagement
 #Region "Eigenschaften"
 
         Public Property CustomerUID As Guid
-        ''' <summary>
-        ''' Date is bracketed because it is a Visual Basic keyword as well as the type name.
-        ''' </summary>
-        Public Property Day As [Date]
+        Public Property Day As Date
         Public Property OpenPositions As Integer
         Public Property PaidAt As Nullable(Of Date)
         Public Property ProcessUID As Guid
