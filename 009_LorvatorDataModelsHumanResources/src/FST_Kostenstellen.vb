@@ -23,10 +23,10 @@ Public Class FST_Kostenstellen
     ''' <summary>
     ''' Overridable lets Entity Framework override these navigation properties for lazy loading.
     ''' </summary>
-    Public Overridable Property ADR_Beschäftigungen As ICollection(Of Lorvator.DataModels.HumanResources.ADR_Beschäftigungen) = New HashSet(Of Lorvator.DataModels.HumanResources.ADR_Beschäftigungen)
-    Public Overridable Property FST_Arbeitsplätze As ICollection(Of Lorvator.DataModels.HumanResources.FST_Arbeitsplätze) = New HashSet(Of Lorvator.DataModels.HumanResources.FST_Arbeitsplätze)
-    Public Overridable Property FST_BedienerZuordnungen As ICollection(Of Lorvator.DataModels.HumanResources.FST_BedienerZuordnungen) = New HashSet(Of Lorvator.DataModels.HumanResources.FST_BedienerZuordnungen)
-    Public Overridable Property FST_Umsatzbestände As ICollection(Of Lorvator.DataModels.HumanResources.FST_Umsatzbestände) = New HashSet(Of Lorvator.DataModels.HumanResources.FST_Umsatzbestände)
+    Public Overridable Property ADR_Beschäftigungen As ICollection(Of Global.Lorvator.DataModels.HumanResources.ADR_Beschäftigungen) = New HashSet(Of Global.Lorvator.DataModels.HumanResources.ADR_Beschäftigungen)
+    Public Overridable Property FST_Arbeitsplätze As ICollection(Of Global.Lorvator.DataModels.HumanResources.FST_Arbeitsplätze) = New HashSet(Of Global.Lorvator.DataModels.HumanResources.FST_Arbeitsplätze)
+    Public Overridable Property FST_BedienerZuordnungen As ICollection(Of Global.Lorvator.DataModels.HumanResources.FST_BedienerZuordnungen) = New HashSet(Of Global.Lorvator.DataModels.HumanResources.FST_BedienerZuordnungen)
+    Public Overridable Property FST_Umsatzbestände As ICollection(Of Global.Lorvator.DataModels.HumanResources.FST_Umsatzbestände) = New HashSet(Of Global.Lorvator.DataModels.HumanResources.FST_Umsatzbestände)
     Public Overridable Property FST_Betriebe As ICollection(Of FST_Betriebe) = New HashSet(Of FST_Betriebe)
     Public Overridable Property ZeitraumUmsätzeMatching As ICollection(Of ZeitraumUmsätzeMatching) = New HashSet(Of ZeitraumUmsätzeMatching)
     Public Overridable Property CockpitElemente As ICollection(Of CockpitElemente) = New HashSet(Of CockpitElemente)

@@ -25,10 +25,6 @@ Public Class FST_Organisationen
     'dependent entities (has required dependents)
     Public Overridable Property FST_Firmen As ICollection(Of HumanResources.FST_Firmen) = New HashSet(Of HumanResources.FST_Firmen)
     'dependent entities (have optional dependents)
-    Public Overridable Property FragebogenZuordnungen As ICollection(Of Lorvator.FragebogenZuordnungen) = New HashSet(Of Lorvator.FragebogenZuordnungen)
-    ''' <summary>
-    ''' FragebogenZuordnungen and BesondereTage come from the Lorvator namespace, not
-    ''' HumanResources.
-    ''' </summary>
-    Public Overridable Property BesondereTage As ICollection(Of Lorvator.BesondereTage) = New HashSet(Of Lorvator.BesondereTage)
+    Public Overridable Property FragebogenZuordnungen As ICollection(Of Global.Lorvator.DataModels.HumanResources.FragebogenZuordnungen) = New HashSet(Of Global.Lorvator.DataModels.HumanResources.FragebogenZuordnungen)
+    Public Overridable Property BesondereTage As ICollection(Of Global.Lorvator.DataModels.HumanResources.BesondereTage) = New HashSet(Of Global.Lorvator.DataModels.HumanResources.BesondereTage)
 End Class

@@ -1,4 +1,4 @@
-Imports Lorvator.HumanResourcesEnums
+Imports HumanResourcesEnums
 
 Public Class Seriennummern
 
