@@ -35,6 +35,12 @@ Partial Public Class SelectableCollection(Of TType)
         Me.New(collection)
         Me._isSelectedChangedAction = isSelectedChanged
     End Sub
+    ''' <summary>
+    ''' Wraps each object; isSelected gives its first check state, and Nothing leaves all unticked.
+    ''' </summary>
+    Public Sub New(collection As IEnumerable(Of TType), isSelected As Func(Of TType, Boolean))
+        Me.New(collection.Select(Function(x) New Selectable(Of TType) With {.SelectableObject = x, .IsSelected = isSelected IsNot Nothing AndAlso isSelected(x)}))
+    End Sub
     Public Sub New(collection As IEnumerable(Of TType), isSelectedChanged As Action(Of Selectable(Of TType)))
         ' The cast picks the overload taking a Func, since a bare Nothing would not select
         ' one.
