@@ -657,7 +657,7 @@ Partial Public Class EmployeeAdministrationViewModel
 
     Private _companyRepository As ICompanyRepository
 
-    Private _personPropertyRepository As IPersonPropertyRepository
+    Private _personPropertyRepository As Models.EmployeesAdministration.Employee.IPersonPropertyRepository
 
     Private _propertyRepository As IPropertyRepository
 

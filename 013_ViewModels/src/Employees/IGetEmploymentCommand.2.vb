@@ -4,7 +4,7 @@ Namespace Employees
     ''' <summary>
     ''' Declares no members of its own; everything comes from the inherited ICommand.
     ''' </summary>
-    Public Interface IGetEmploymentCommand
+    Partial Public Interface IGetEmploymentCommand
         Inherits ICommand
     End Interface
 End Namespace

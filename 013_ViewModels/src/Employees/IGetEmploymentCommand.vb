@@ -1,5 +1,5 @@
 Namespace Employees
-	Public Interface IGetEmploymentCommand
+	Partial Public Interface IGetEmploymentCommand
 
 		''' <summary>
 		''' Looks up one employment by Id.

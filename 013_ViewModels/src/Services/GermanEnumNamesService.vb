@@ -1290,13 +1290,13 @@ Public Class GermanEnumNamesService
 	''' <summary>
 	''' ThreeQuarterHour shows as "3/4 Stunde". Tag and Stunde keep their member names.
 	''' </summary>
-	Public Function GetName(interval As Rooms.PriceIntervals) As String Implements IEnumNamesService.GetName
+	Public Function GetName(interval As HumanResourcesEnums.Rooms.PriceIntervals) As String Implements IEnumNamesService.GetName
 		Select Case interval
-			Case Rooms.PriceIntervals.Tag
+			Case HumanResourcesEnums.Rooms.PriceIntervals.Tag
 				Return "Tag"
-			Case Rooms.PriceIntervals.Stunde
+			Case HumanResourcesEnums.Rooms.PriceIntervals.Stunde
 				Return "Stunde"
-			Case Rooms.PriceIntervals.ThreeQuarterHour
+			Case HumanResourcesEnums.Rooms.PriceIntervals.ThreeQuarterHour
 				Return "3/4 Stunde"
 			Case Else
 				Return interval.ToString
@@ -2509,15 +2509,15 @@ Public Class GermanEnumNamesService
 	''' <summary>
 	''' Calculation operators show as their arithmetic symbols, not as words.
 	''' </summary>
-	Public Function GetName(op As Settlements.CalculationOperators) As String Implements IEnumNamesService.GetName
+	Public Function GetName(op As HumanResourcesEnums.Settlements.CalculationOperators) As String Implements IEnumNamesService.GetName
 		Select Case op
-			Case Settlements.CalculationOperators.Division
+			Case HumanResourcesEnums.Settlements.CalculationOperators.Division
 				Return "/"
-			Case Settlements.CalculationOperators.Subtraction
+			Case HumanResourcesEnums.Settlements.CalculationOperators.Subtraction
 				Return "-"
-			Case Settlements.CalculationOperators.Multiplication
+			Case HumanResourcesEnums.Settlements.CalculationOperators.Multiplication
 				Return "*"
-			Case Settlements.CalculationOperators.Addition
+			Case HumanResourcesEnums.Settlements.CalculationOperators.Addition
 				Return "+"
 			Case Else
 				Return op.ToString
@@ -2527,19 +2527,19 @@ Public Class GermanEnumNamesService
 	''' The double underscore in Fehltage__Arbeitstage__Abrechnungszeitraum has no effect on the
 	''' label, which reads "Arbeits- + Fehltage (Abrechnungszeitraum)".
 	''' </summary>
-	Public Function GetName(type As Settlements.CalculationValueTypes) As String Implements IEnumNamesService.GetName
+	Public Function GetName(type As HumanResourcesEnums.Settlements.CalculationValueTypes) As String Implements IEnumNamesService.GetName
 		Select Case type
-			Case Settlements.CalculationValueTypes.Fehltage_Abrechnungszeitraum
+			Case HumanResourcesEnums.Settlements.CalculationValueTypes.Fehltage_Abrechnungszeitraum
 				Return "Fehltage (Abrechnungszeitraum)"
-			Case Settlements.CalculationValueTypes.Fehltage_Quellzeitraum
+			Case HumanResourcesEnums.Settlements.CalculationValueTypes.Fehltage_Quellzeitraum
 				Return "Fehltage (Quellzeitraum)"
-			Case Settlements.CalculationValueTypes.FixerWert
+			Case HumanResourcesEnums.Settlements.CalculationValueTypes.FixerWert
 				Return "Fixer Wert"
-			Case Settlements.CalculationValueTypes.Fehltage__Arbeitstage__Abrechnungszeitraum
+			Case HumanResourcesEnums.Settlements.CalculationValueTypes.Fehltage__Arbeitstage__Abrechnungszeitraum
 				Return "Arbeits- + Fehltage (Abrechnungszeitraum)"
-			Case Settlements.CalculationValueTypes.Arbeitstage_Abrechnungszeitraum
+			Case HumanResourcesEnums.Settlements.CalculationValueTypes.Arbeitstage_Abrechnungszeitraum
 				Return "Arbeitstage (Abrechnungszeitraum)"
-			Case Settlements.CalculationValueTypes.Arbeitstage_Quellzeitraum
+			Case HumanResourcesEnums.Settlements.CalculationValueTypes.Arbeitstage_Quellzeitraum
 				Return "Arbeitstage (Quellzeitraum)"
 			Case Else
 				Return type.ToString
@@ -2548,11 +2548,11 @@ Public Class GermanEnumNamesService
 	''' <summary>
 	''' First and Last are shown relative to the settlement period, as its first and last day.
 	''' </summary>
-	Public Function GetName(day As Settlements.ModelBookingDate) As String Implements IEnumNamesService.GetName
+	Public Function GetName(day As HumanResourcesEnums.Settlements.ModelBookingDate) As String Implements IEnumNamesService.GetName
 		Select Case day
-			Case Settlements.ModelBookingDate.First
+			Case HumanResourcesEnums.Settlements.ModelBookingDate.First
 				Return "Erster Abrechnungstag"
-			Case Settlements.ModelBookingDate.Last
+			Case HumanResourcesEnums.Settlements.ModelBookingDate.Last
 				Return "Letzter Abrechnungstag"
 			Case Else
 				Return day.ToString
@@ -2561,13 +2561,13 @@ Public Class GermanEnumNamesService
 	''' <summary>
 	''' Employee shows as "Mitarbeiterkonto" and NoPosting as "Nur abrechnen".
 	''' </summary>
-	Public Function GetName(target As Settlements.ModelTargets) As String Implements IEnumNamesService.GetName
+	Public Function GetName(target As HumanResourcesEnums.Settlements.ModelTargets) As String Implements IEnumNamesService.GetName
 		Select Case target
-			Case Settlements.ModelTargets.Employee
+			Case HumanResourcesEnums.Settlements.ModelTargets.Employee
 				Return "Mitarbeiterkonto"
-			Case Settlements.ModelTargets.Export
+			Case HumanResourcesEnums.Settlements.ModelTargets.Export
 				Return "Export"
-			Case Settlements.ModelTargets.NoPosting
+			Case HumanResourcesEnums.Settlements.ModelTargets.NoPosting
 				Return "Nur abrechnen"
 			Case Else
 				Return target.ToString
@@ -2620,13 +2620,13 @@ Public Class GermanEnumNamesService
 	''' Betrag, Tage and Stunden are shown exactly as their member names. Any other field type falls
 	''' back to its member name.
 	''' </summary>
-	Public Function GetName(type As Settlements.ModelExportFieldTypes) As String Implements IEnumNamesService.GetName
+	Public Function GetName(type As HumanResourcesEnums.Settlements.ModelExportFieldTypes) As String Implements IEnumNamesService.GetName
 		Select Case type
-			Case Settlements.ModelExportFieldTypes.Betrag
+			Case HumanResourcesEnums.Settlements.ModelExportFieldTypes.Betrag
 				Return "Betrag"
-			Case Settlements.ModelExportFieldTypes.Tage
+			Case HumanResourcesEnums.Settlements.ModelExportFieldTypes.Tage
 				Return "Tage"
-			Case Settlements.ModelExportFieldTypes.Stunden
+			Case HumanResourcesEnums.Settlements.ModelExportFieldTypes.Stunden
 				Return "Stunden"
 			Case Else
 				Return type.ToString
@@ -2636,19 +2636,19 @@ Public Class GermanEnumNamesService
 	''' <summary>
 	''' Only KeinSachbezug has a label. Every other benefit shows its member name.
 	''' </summary>
-	Public Function GetName(benefit As WageElements.EmployeeBenefits) As String Implements IEnumNamesService.GetName
+	Public Function GetName(benefit As HumanResourcesEnums.WageElements.EmployeeBenefits) As String Implements IEnumNamesService.GetName
 		Select Case benefit
-			Case WageElements.EmployeeBenefits.KeinSachbezug
+			Case HumanResourcesEnums.WageElements.EmployeeBenefits.KeinSachbezug
 				Return "Kein Sachbezug"
 			Case Else
 				Return benefit.ToString
 		End Select
 	End Function
-	Public Function GetName(insurance As WageElements.InsuranceFees) As String Implements IEnumNamesService.GetName
+	Public Function GetName(insurance As HumanResourcesEnums.WageElements.InsuranceFees) As String Implements IEnumNamesService.GetName
 		Select Case insurance
-			Case WageElements.InsuranceFees.SVFrei
+			Case HumanResourcesEnums.WageElements.InsuranceFees.SVFrei
 				Return "SV-Frei"
-			Case WageElements.InsuranceFees.SVPflichtig
+			Case HumanResourcesEnums.WageElements.InsuranceFees.SVPflichtig
 				Return "SV-Pflichtig"
 			Case Else
 				Return insurance.ToString
@@ -2658,15 +2658,15 @@ Public Class GermanEnumNamesService
 	''' NichtAuszahlen shows as "Keine Auszahlung". The other options spell out the day of the
 	''' month.
 	''' </summary>
-	Public Function GetName(opt As WageElements.PaymentDayOptions) As String Implements IEnumNamesService.GetName
+	Public Function GetName(opt As HumanResourcesEnums.WageElements.PaymentDayOptions) As String Implements IEnumNamesService.GetName
 		Select Case opt
-			Case WageElements.PaymentDayOptions.EsteTagMonat
+			Case HumanResourcesEnums.WageElements.PaymentDayOptions.EsteTagMonat
 				Return "Erster Tag des Monats"
-			Case WageElements.PaymentDayOptions.FesterTag
+			Case HumanResourcesEnums.WageElements.PaymentDayOptions.FesterTag
 				Return "Fester Tag"
-			Case WageElements.PaymentDayOptions.LetzterTagMonat
+			Case HumanResourcesEnums.WageElements.PaymentDayOptions.LetzterTagMonat
 				Return "Letzter Tag des Monats"
-			Case WageElements.PaymentDayOptions.NichtAuszahlen
+			Case HumanResourcesEnums.WageElements.PaymentDayOptions.NichtAuszahlen
 				Return "Keine Auszahlung"
 			Case Else
 				Return opt.ToString
@@ -2675,13 +2675,13 @@ Public Class GermanEnumNamesService
 	''' <summary>
 	''' Zusatzzahlung shows as "Freiwillige Leistung", so the label does not match the member name.
 	''' </summary>
-	Public Function GetName(tariff As WageElements.Tariffs) As String Implements IEnumNamesService.GetName
+	Public Function GetName(tariff As HumanResourcesEnums.WageElements.Tariffs) As String Implements IEnumNamesService.GetName
 		Select Case tariff
-			Case WageElements.Tariffs.Tarif
+			Case HumanResourcesEnums.WageElements.Tariffs.Tarif
 				Return "Tariflich"
-			Case WageElements.Tariffs.Übertarif
+			Case HumanResourcesEnums.WageElements.Tariffs.Übertarif
 				Return "Übertariflich"
-			Case WageElements.Tariffs.Zusatzzahlung
+			Case HumanResourcesEnums.WageElements.Tariffs.Zusatzzahlung
 				Return "Freiwillige Leistung"
 			Case Else
 				Return tariff.ToString
@@ -2691,13 +2691,13 @@ Public Class GermanEnumNamesService
 	''' Each tax option gets a short label that does not repeat the member name. For example,
 	''' SteuerkartePlusSoliPlusKirchensteuer shows as "Nach Steuerkarte".
 	''' </summary>
-	Public Function GetName(taxOption As WageElements.Tax) As String Implements IEnumNamesService.GetName
+	Public Function GetName(taxOption As HumanResourcesEnums.WageElements.Tax) As String Implements IEnumNamesService.GetName
 		Select Case taxOption
-			Case WageElements.Tax.Pausch
+			Case HumanResourcesEnums.WageElements.Tax.Pausch
 				Return "Pauschal"
-			Case WageElements.Tax.SteuerfreiProZeitraum
+			Case HumanResourcesEnums.WageElements.Tax.SteuerfreiProZeitraum
 				Return "Steuerfrei"
-			Case WageElements.Tax.SteuerkartePlusSoliPlusKirchensteuer
+			Case HumanResourcesEnums.WageElements.Tax.SteuerkartePlusSoliPlusKirchensteuer
 				Return "Nach Steuerkarte"
 			Case Else
 				Return taxOption.ToString
@@ -2707,11 +2707,11 @@ Public Class GermanEnumNamesService
 	''' The parameter is declared as [base] but used without brackets. Base is not a reserved word,
 	''' so both forms name the same parameter.
 	''' </summary>
-	Public Function GetName([base] As WageElements.TaxBase) As String Implements IEnumNamesService.GetName
+	Public Function GetName([base] As HumanResourcesEnums.WageElements.TaxBase) As String Implements IEnumNamesService.GetName
 		Select Case base
-			Case WageElements.TaxBase.Brutto
+			Case HumanResourcesEnums.WageElements.TaxBase.Brutto
 				Return "Brutto"
-			Case WageElements.TaxBase.Netto
+			Case HumanResourcesEnums.WageElements.TaxBase.Netto
 				Return "Netto"
 			Case Else
 				Return base.ToString

@@ -102,7 +102,7 @@ Namespace CustomerManagement.DataAccess
         ''' <summary>
         ''' The cash book's money and Lorvator accounts are reachable from the customer side.
         ''' </summary>
-        ReadOnly Property MoneyAccounts As IMoneyAccountsRepository
+        ReadOnly Property MoneyAccounts As Models.Assignment.IMoneyAccountsRepository
 
         ReadOnly Property LorvatorAccounts As ILorvatorAccountsRepository
 
