@@ -72,5 +72,33 @@ Namespace DataModelsHumanResources
                 Assert.Equal("Steuerklasse", Assert.Single(status.EfErrors).MemberNames.Single())
             End Using
         End Sub
+        <Fact>
+        Public Sub EmploymentNameIsTheRufnameOfTheEmploymentsEmployee()
+            Dim employee = New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Rufname = "Hanne"}
+            Dim employment = New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID}
+            Using context = New Entities(ConnectionString())
+                context.ADRSet.Add(employee)
+                context.ADR_BeschäftigungenSet.Add(employment)
+                context.SaveChanges()
+            End Using
+            Using context = New Entities(ConnectionString())
+                Assert.Equal("Hanne", context.GetEmploymentName(employment.BeschäftigungUID))
+                Assert.Null(context.GetEmploymentName(Guid.NewGuid()))
+                Assert.Null(context.GetEmploymentName(Nothing))
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub CityIsFoundByItsPostCodeInAnyAddressTable()
+            ' A post code of this run only, so rows of earlier runs do not answer.
+            Dim postCode = New Random().Next(10000, 99999).ToString()
+            Using context = New Entities(ConnectionString())
+                context.FST_BetriebeSet.RemoveRange(context.FST_BetriebeSet.Where(Function(x) x.PLZ = postCode))
+                context.FST_BetriebeSet.Add(New FST_Betriebe With {.BetriebUID = Guid.NewGuid(), .PLZ = postCode, .Ort = "Lindau"})
+                context.SaveChanges()
+                Assert.Equal("Lindau", context.GetCityFromPostCode(postCode))
+                Assert.Equal(String.Empty, context.GetCityFromPostCode(postCode.Substring(1)))
+            End Using
+        End Sub
     End Class
 End Namespace
