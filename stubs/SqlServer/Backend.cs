@@ -160,13 +160,19 @@ namespace SqlServerStandIn
                         return new[] { new Outcome() };
                     }
                 default:
-                    if (step.UsesSysDatabases)
-                    {
-                        Execute(_db, $"INSERT IGNORE INTO {Translator.OwnDatabase}.databases (name) SELECT SCHEMA_NAME FROM information_schema.SCHEMATA");
-                        Execute(_db, $"DELETE FROM {Translator.OwnDatabase}.databases WHERE name NOT IN (SELECT SCHEMA_NAME FROM information_schema.SCHEMATA)");
-                    }
-                    return Query(step.Sql, parameters);
+                    // Synced before a read of sys.databases and after CREATE/DROP DATABASE, so a
+                    // dropped database takes its broker flag with it.
+                    if (step.UsesSysDatabases) SyncDatabases();
+                    var outcomes = Query(step.Sql, parameters);
+                    if (step.UsesSysDatabases) SyncDatabases();
+                    return outcomes;
             }
+        }
+
+        private void SyncDatabases()
+        {
+            Execute(_db, $"INSERT IGNORE INTO {Translator.OwnDatabase}.databases (name) SELECT SCHEMA_NAME FROM information_schema.SCHEMATA");
+            Execute(_db, $"DELETE FROM {Translator.OwnDatabase}.databases WHERE name NOT IN (SELECT SCHEMA_NAME FROM information_schema.SCHEMATA)");
         }
 
         private List<Outcome> Query(string sql, List<KeyValuePair<string, object>> parameters)

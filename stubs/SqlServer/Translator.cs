@@ -117,7 +117,8 @@ namespace SqlServerStandIn
         private static IEnumerable<Token> Significant(IEnumerable<Token> tokens) => tokens.Where(t => t.Kind != TokenKind.Space);
 
         private static bool UsesSysDatabases(List<Token> tokens) =>
-            Significant(tokens).Any(t => t.Text.Equals("databases", StringComparison.OrdinalIgnoreCase));
+            Significant(tokens).Any(t => t.Text.Equals("databases", StringComparison.OrdinalIgnoreCase)
+                                         || t.Text.Equals("database", StringComparison.OrdinalIgnoreCase));
 
         private static string Render(IEnumerable<Token> tokens) => string.Concat(tokens.Select(t => t.ToString()));
 
