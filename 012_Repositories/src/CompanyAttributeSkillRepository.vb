@@ -90,7 +90,7 @@ Public Class CompanyAttributeSkillRepository
     ''' This overload only stages the changes in the caller's context. The caller must save that
     ''' context and then call ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities) Implements Models.ICompanyAttributeSkillRepository.SaveChanges
+    Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities)
         If _changed.Count > 0 Then SaveChangedCompanyAttributesSkills(context)
         If _deleted.Count > 0 Then SaveDeletedCompanyAttributesSkills(context)
         If _added.Count > 0 Then SaveNewCompanyAttributesSkills(context)

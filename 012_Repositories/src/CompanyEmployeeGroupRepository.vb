@@ -68,7 +68,7 @@ Public Class CompanyEmployeeGroupRepository
     ''' Only stages the edits in the given context. The caller must call SaveChanges on the
     ''' context and then ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities) Implements ICompanyEmployeeGroupRepository.SaveChanges
+    Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities)
         If _changed.Count > 0 Then SaveChangedCompanyEmployeeGroups(context)
         If _deleted.Count > 0 Then SaveDeletedCompanyEmployeeGroups(context)
         If _added.Count > 0 Then SaveNewCompanyEmployeeGroups(context)

@@ -72,7 +72,7 @@ Public Class CompanyRepository
     ''' This stages changes on the caller's context without writing them or clearing the pending
     ''' sets. The caller must call SaveChanges on the context and then ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(ByVal context As HumanResources.Entities) Implements ICompanyRepository.SaveChanges 'hier Context.SaveChanges nicht aufrufen
+    Public Sub SaveChanges(ByVal context As HumanResources.Entities) 'hier Context.SaveChanges nicht aufrufen
         If _changed.Count > 0 Then SaveChangedCompanies(context)
         If _deleted.Count > 0 Then SaveDeletedCompanies(context)
         ' Inserts come last. A company that is both added and changed has no stored row yet, so

@@ -68,7 +68,7 @@ Public Class EmployeeAddressRepository
     ''' This overload only stages the changes in the caller's context. The caller must call
     ''' context.SaveChanges and then ClearChanges itself.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements IAddressRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         If _changed.Count > 0 Then SaveChangedEmployeeAddresses(context)
         If _deleted.Count > 0 Then SaveDeletedEmployeeAddresses(context)
         If _added.Count > 0 Then SaveNewEmployeeAddresses(context)

@@ -90,7 +90,7 @@ Public Class EmployeeDegreeOfDisabilityRepository
     ''' Only stages the pending changes on the given context. The caller must save that context
     ''' and then call ClearChanges, because the sets are not cleared here.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements IDegreeOfDisabilityRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
 
         If _changed.Count > 0 Then
             SaveChangedEmployeeDegreesOfDisability(context)

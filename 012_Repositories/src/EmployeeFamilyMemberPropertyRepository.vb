@@ -68,7 +68,7 @@ Public Class EmployeeFamilyMemberPropertyRepository
   ''' Stages the pending work on a caller-supplied context. It neither saves that context nor clears
   ''' the pending sets, so the caller must do both.
   ''' </summary>
-  Public Sub SaveChanges(context As Entities) Implements IFamilyMemberPropertyRepository.SaveChanges
+  Public Sub SaveChanges(context As Entities)
     If _changed.Count > 0 Then
       SaveChangedFamilyMemberProperty(context)
     End If

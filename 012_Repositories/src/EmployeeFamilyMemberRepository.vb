@@ -79,7 +79,7 @@ Public Class EmployeeFamilyMemberRepository
     ''' Only stages the changes in the given context. The caller must call SaveChanges on that
     ''' context to write them.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements IFamilyMemberRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         If _changed.Count > 0 Then SaveChangedEmployeeFamilyMembers(context)
         If _deleted.Count > 0 Then SaveDeletedEmployeeFamilyMembers(context)
         If _added.Count > 0 Then SaveNewEmployeeFamilyMembers(context)

@@ -76,7 +76,7 @@ Public Class EmployeePhotoRepository : Implements Employee.IPhotoRepository
     ''' Keep the changed photos first. They are queried from the database, and the deletions
     ''' attach key-only entities to the same context.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements Employee.IPhotoRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
 
         'Reihenfolge der Methodenaufrufe beachten. Lesen bevor "delete" aufgerufen wird.
         If _changed.Count > 0 Then

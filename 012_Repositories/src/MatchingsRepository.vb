@@ -39,7 +39,7 @@ Public Class MatchingsRepository
 	''' Stages inserts, updates and deletes on the given context without committing them; the caller
 	''' saves the context. Pending lists are not cleared here.
 	''' </summary>
-	Public Sub SaveChanges(context As Entities) Implements IMatchingsRepository.SaveChanges
+	Public Sub SaveChanges(context As Entities)
 		If _added.Count > 0 Then
 			SaveAdded(context)
 		End If

@@ -111,7 +111,7 @@ Namespace Cashbook
         ''' This only stages the changes in the caller's context. The caller must save the context
         ''' and then call ClearChanges.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IDenominationsRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changedDenominations.Count > 0 Then SaveChangedDenominations(context)
             If _deletedDenominations.Count > 0 Then SaveDeletedDenominations(context)
             If _newDenominations.Count > 0 Then SaveNewDenominations(context)

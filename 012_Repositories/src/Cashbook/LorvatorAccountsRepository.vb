@@ -86,7 +86,7 @@ Partial Public Class LorvatorAccountsRepository
     ''' <summary>
     ''' Stages only; the caller must call context.SaveChanges and then ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(ByVal context As Entities) Implements ILorvatorAccountsRepository.SaveChanges
+    Public Sub SaveChanges(ByVal context As Entities)
         If _changedAccounts.Count > 0 Then SaveChangedAccounts(context)
         If _newAccounts.Count > 0 Then SaveNewAccounts(context)
     End Sub

@@ -168,7 +168,7 @@ Public Class SideTerminalsRepository
     ''' <summary>
     ''' Speichert alle Änderungen
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements ISideTerminalsRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
 
         ' Does not call context.SaveChanges or clear pending changes; the caller must do both.
         If _changedTerminals.Count > 0 Then

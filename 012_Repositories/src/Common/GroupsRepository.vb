@@ -141,7 +141,7 @@ Namespace Common
     ''' Only stages inserts, updates and removals on the given context. The caller must call
     ''' SaveChanges on it, and until then the pending sets stay filled.
     ''' </summary>
-    Public Sub SaveChanges(context As HumanResources.Entities) Implements IGroupsRepository.SaveChanges
+    Public Sub SaveChanges(context As HumanResources.Entities)
 
       If _changedGroups.Count > 0 Then
 

@@ -300,7 +300,7 @@ Namespace Common
         ''' context.SaveChanges and then ClearChanges. That lets these writes share one save with
         ''' other work on the same context.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IReceiversRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changedReceivers.Count > 0 Then
                 SaveChangedReceivers(context)
             End If

@@ -107,7 +107,7 @@ Namespace Common
         ''' Queues the changes on a caller's context without saving or clearing them. The caller
         ''' must call SaveChanges on the context and then ClearChanges.
         ''' </summary>
-        Public Sub SaveChanges(ByVal context As HumanResources.Entities) Implements IRemindersRepository.SaveChanges
+        Public Sub SaveChanges(ByVal context As HumanResources.Entities)
             If _changedReminders.Count > 0 Then SaveChangedReminders(context)
             If _deletedReminders.Count > 0 Then SaveDeletedReminders(context)
             If _newReminders.Count > 0 Then SaveNewReminders(context)

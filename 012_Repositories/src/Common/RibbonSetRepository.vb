@@ -138,7 +138,7 @@ Public Class [RibbonSetRepository]
     ''' This only stages the changes in the given context. The caller must save the context and call
     ''' ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements IRibbonSetRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         If _changedRibbonSets.Count > 0 Then SaveChangedRibbonSets(context)
         If _deletedRibbonSets.Count > 0 Then SaveDeletedRibbonSets(context)
         If _newRibbonSets.Count > 0 Then SaveNewRibbonSets(context)

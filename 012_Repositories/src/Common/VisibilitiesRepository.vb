@@ -119,7 +119,7 @@ Public Class VisibilitiesRepository
         _new.Clear()
     End Sub
 
-    Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities) Implements Models.Common.IVisibilitiesRepository.SaveChanges
+    Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities)
         ' Delete already removes items from the changed set, so an update and a removal never
         ' target the same row.
         If (_changed.Count > 0) Then SaveChanged(context)

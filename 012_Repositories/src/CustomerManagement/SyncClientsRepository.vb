@@ -136,7 +136,7 @@ Namespace CustomerManagement
     ''' Only stages the changes on the given context. The caller must call context.SaveChanges and
     ''' then ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements ISyncClientsRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
       If _changedClients.Count > 0 Then
         SaveChangedClients(context)
       End If

@@ -145,7 +145,7 @@ Namespace CustomerManagement
     ''' Only adds the staged changes to the caller's context. The caller must call SaveChanges on
     ''' that context and then ClearChanges, or the same changes are staged again on the next save.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements ISyncMastersRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
       ' Updates run first, then removals, then inserts.
       If _changedMasters.Count > 0 Then SaveChangedMasters(context)
       If _deletedMasters.Count > 0 Then SaveDeletedMasters(context)

@@ -133,7 +133,7 @@ Namespace CustomerManagement
         ''' Only stages the changes on the given context; the caller must call SaveChanges on it and
         ''' then ClearChanges.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements ISystemAccessesRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changedAccesses.Count > 0 Then SaveChangedAccesses(context)
             If _deletedAccesses.Count > 0 Then SaveDeletedAccesses(context)
             If _newAccesses.Count > 0 Then SaveNewAccesses(context)

@@ -134,7 +134,7 @@ Namespace CustomerManagement
         ''' This overload only stages the pending work on the caller's context. It neither saves the
         ''' context nor clears the pending sets, so the caller must do both.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements ISystemProgramsRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
 
             ' Edits, deletions and additions are all staged on one context and written together by
             ' a single context save.

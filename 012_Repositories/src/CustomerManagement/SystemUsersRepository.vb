@@ -152,7 +152,7 @@ Namespace CustomerManagement
       End Using
     End Sub
 
-    Public Sub SaveChanges(context As Entities) Implements ISystemUsersRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
       If _changedUsers.Count > 0 Then SaveChangedUsers(context)
       If _deletedUsers.Count > 0 Then SaveDeletedUsers(context)
       If _newUsers.Count > 0 Then SaveNewUsers(context)

@@ -116,7 +116,7 @@ Public Class SystemsRepository
     ''' This only stages edits in the given context. The caller must call context.SaveChanges, and
     ''' the pending sets are not cleared.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements ISystemsRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         If _changedSystems.Count > 0 Then SaveChangedSystems(context)
 
         If _deletedSystems.Count > 0 Then SaveDeletedSystems(context)

@@ -141,7 +141,7 @@ Public Class LoginCodesRepository
     ''' Only stages the changes on the given context; the caller must commit them and then call
     ''' ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(context As HumanResources.Entities) Implements ILoginCodesRepository.SaveChanges
+    Public Sub SaveChanges(context As HumanResources.Entities)
 
         If _changed.Count > 0 Then SaveChanged(context, _changed)
         If _deleted.Count > 0 Then SaveDeleted(context, _deleted)

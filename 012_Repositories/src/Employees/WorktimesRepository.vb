@@ -206,7 +206,7 @@ Public Class WorktimesRepository
     ''' This overload neither saves the context nor clears the pending sets; the caller must do
     ''' both.
     ''' </summary>
-    Public Sub SaveChanges(context As HumanResources.Entities) Implements IWorktimesRepository.SaveChanges
+    Public Sub SaveChanges(context As HumanResources.Entities)
         If _changedTimes.Count > 0 Then
             SaveChangedTimes(context)
         End If

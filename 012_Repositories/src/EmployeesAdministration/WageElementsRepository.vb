@@ -66,7 +66,7 @@ Namespace EmployeesAdministration
 
 #Region " Save Changes "
 
-        Public Overloads Sub SaveChanges(ByVal context As HumanResources.Entities) Implements IWageElementsRepository.SaveChanges
+        Public Overloads Sub SaveChanges(ByVal context As HumanResources.Entities)
 
             ' These only stage changes on the given context and never call context.SaveChanges, so
             ' the caller must commit. The local lists are not cleared here.

@@ -151,7 +151,7 @@ Public Class EmploymentRightsRepository
 	''' This only stages the pending work on the given context, and the caller still has to save
 	''' that context. The pending sets stay filled until ClearChanges is called.
 	''' </summary>
-	Public Sub SaveChanges(context As Entities) Implements IEmploymentRightsRepository.SaveChanges
+	Public Sub SaveChanges(context As Entities)
 		If _changed.Count > 0 Then SaveChanged(context, _changed)
 		If _deleted.Count > 0 Then SaveDeleted(context, _deleted)
 		If _new.Count > 0 Then SaveNew(context, _new)

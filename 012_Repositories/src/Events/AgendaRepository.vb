@@ -120,7 +120,7 @@ Namespace Events
     ''' Only stages work on the caller's context. Nothing is written until that context is saved,
     ''' and the pending sets stay filled until ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities) Implements IAgendaRepository.SaveChanges
+    Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities)
       If _changedTops.Count > 0 Then SaveChangedTops(context)
       If _deletedTops.Count > 0 Then SaveDeletedTops(context)
       If _newTops.Count > 0 Then SaveNewTops(context)

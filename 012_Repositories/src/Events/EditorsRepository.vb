@@ -132,7 +132,7 @@ Partial Public Class EditorsRepository : Implements IEditorsRepository
     ''' aufgerufen werden.
     ''' </summary>
     ''' <param name="context">Verwendeter Kontext.</param>
-    Public Sub SaveChanges(context As Entities) Implements IEditorsRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         ' Changes are only staged on the context; the caller still has to save the context. The
         ' pending sets are kept, so ClearChanges must follow.
         If _changedEditors.Count > 0 Then

@@ -175,7 +175,7 @@ Namespace Events
 		''' Only stages updates, removals and inserts on the given context; it does not call
 		''' SaveChanges on it and does not clear the pending sets.
 		''' </summary>
-		Public Sub SaveChanges(context As Entities) Implements IFunctionsRepository.SaveChanges
+		Public Sub SaveChanges(context As Entities)
 
 			If _changed.Count > 0 Then SaveChanged(context)
 			If _deleted.Count > 0 Then SaveDeleted(context)

@@ -118,7 +118,7 @@ Namespace Events
             _newAssignments.Clear()
         End Sub
 
-        Public Sub SaveChanges(ByVal context As Entities) Implements ILocationAssignmentsRepository.SaveChanges
+        Public Sub SaveChanges(ByVal context As Entities)
             ' This only stages the pending changes on the given context. Nothing here writes them
             ' to the database or clears the pending sets; call ClearChanges after a successful
             ' save.

@@ -129,7 +129,7 @@ Namespace Events
         ''' This only stages changes in the context. The caller must save the context and then call
         ''' ClearChanges, or the same changes are staged again next time.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IEventMapMarkersRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changed.Count > 0 Then SaveChanged(context, _changed)
             If _deleted.Count > 0 Then SaveDeleted(context, _deleted)
             If _new.Count > 0 Then SaveNew(context, _new)

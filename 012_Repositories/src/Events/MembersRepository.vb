@@ -225,7 +225,7 @@ Namespace Events
         ''' This only stages changes on the given context. It neither commits them nor clears the
         ''' pending sets; ClearChanges does the latter.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IMembersRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changedMembers.Count > 0 Then
                 SaveChangedMembers(context)
             End If

@@ -99,7 +99,7 @@ Namespace Feeds
         ''' This only stages the pending work on the given context. The caller must call
         ''' context.SaveChanges to write it.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IFeedStickersRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changedStickers.Count > 0 Then
                 SaveChangedStickers(context)
             End If

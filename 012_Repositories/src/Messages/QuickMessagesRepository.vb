@@ -46,7 +46,7 @@ Public Class QuickMessagesRepository
     ''' <summary>
     ''' Notes stay in _added after this; only ClearChanges empties it.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements Models.Messages.IQuickMessagesRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         SaveAdded(context)
     End Sub
 #End Region

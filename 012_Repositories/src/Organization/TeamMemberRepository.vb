@@ -139,7 +139,7 @@ Partial Public Class TeamMemberRepository
     ''' <remarks>
     ''' Der übergebene Context bleibt offen, die Verbindung wird nicht geöffnet.
     ''' </remarks>
-    Public Sub SaveChanges(context As HR.Entities) Implements ORGM.ITeamMemberRepository.SaveChanges
+    Public Sub SaveChanges(context As HR.Entities)
         ' Updates and removals are applied to loaded rows before the new rows are queued with
         ' AddRange.
         If _changedMembers.Count > 0 Then

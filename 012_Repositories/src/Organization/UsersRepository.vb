@@ -130,7 +130,7 @@ Namespace Organization
         ''' This overload only stages changes on the given context. The caller must call SaveChanges
         ''' on the context and then ClearChanges.
         ''' </summary>
-        Public Sub SaveChanges(context As DM.Entities) Implements IUsersRepository.SaveChanges
+        Public Sub SaveChanges(context As DM.Entities)
             If _changedUsers.Count > 0 Then SaveChangedUsers(context)
             If _deletedUsers.Count > 0 Then SaveDeletedUsers(context)
             If _newUsers.Count > 0 Then SaveNewUsers(context)

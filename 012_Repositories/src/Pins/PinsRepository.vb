@@ -78,7 +78,7 @@ Partial Public Class PinsRepository
     ''' These steps only stage work in the context. Nothing is written until the context's
     ''' SaveChanges runs.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements IPinRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         If _changedPins.Count > 0 Then SaveChangedPins(context)
         If _deletedPins.Count > 0 Then SaveRemovePins(context)
         If _newPins.Count > 0 Then SaveNewPins(context)

@@ -67,7 +67,7 @@ Public Class PinsUnitOfWork
     ''' <summary>
     ''' The caller owns the context and must call its SaveChanges for the staged pins to be written.
     ''' </summary>
-    Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities) Implements IPinUnitOfWork.SaveChanges
+    Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities)
         _pins.SaveChanges(context)
         ' Pending pins are cleared once staged, before the context writes. A later call has
         ' nothing left to send.

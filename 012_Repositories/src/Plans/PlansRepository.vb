@@ -567,7 +567,7 @@ Partial Public Class PlansRepository
     ''' until the caller saves that context. The pending sets stay filled until ClearChanges is
     ''' called.
     ''' </summary>
-    Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities) Implements Models.Plans.IPlansRepository.SaveChanges
+    Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities)
 
         ' Each set is staged only when it is not empty, so no query runs for an empty set.
         If _changed.Count > 0 Then SaveChangedPlans(context, _changed)

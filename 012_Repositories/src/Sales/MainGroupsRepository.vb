@@ -84,7 +84,7 @@ Public Class MainGroupsRepository
     ''' This only stages inserts, updates and removals on the context. Nothing is written until the
     ''' caller calls context.SaveChanges. Empty lists are skipped, so no query is sent for them.
     ''' </summary>
-    Public Overloads Sub SaveChanges(context As Entities) Implements IMainGroupsRepository.SaveChanges
+    Public Overloads Sub SaveChanges(context As Entities)
         If _added.Count > 0 Then SaveAdded(context)
         If _changed.Count > 0 Then SaveChanged(context)
         If _deleted.Count > 0 Then SaveDeleted(context)

@@ -52,7 +52,7 @@ Namespace ScrumBuckets
         ''' Queues deletes and inserts on the given context without saving it. The caller must call
         ''' SaveChanges on that context, and the pending changes here are not cleared.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IBucketSetBucketRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             ' Deletes are queued on the context before inserts.
             If _deletedSets.Count > 0 Then SaveDeletedSets(context)
             If _newSets.Count > 0 Then SaveNewSets(context)

@@ -96,7 +96,7 @@ Public Class BucketSetRepository
 	''' <summary>
 	''' This only queues work in the context. The caller must call context.SaveChanges to commit it.
 	''' </summary>
-	Public Sub SaveChanges(context As Entities) Implements IBucketSetRepository.SaveChanges
+	Public Sub SaveChanges(context As Entities)
 
 		If Me._changedBucketSets.Count > 0 Then SaveChangedBucketSets(context)
 		If Me._deletedBucketSets.Count > 0 Then SaveDeletedBucketSets(context)

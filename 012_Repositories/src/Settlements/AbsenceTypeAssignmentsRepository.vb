@@ -77,7 +77,7 @@ Partial Public Class AbsenceTypeAssignmentsRepository
     ''' Only stages edits in the caller's context and never calls its SaveChanges or clears the
     ''' pending sets, so the caller commits and then calls ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements IAbsenceTypeAssignmentsRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         If _changedAssignments.Count > 0 Then SaveChangedAssignments(context)
         If _deletedAssignments.Count > 0 Then SaveDeletedAssignments(context)
         If _newAssignments.Count > 0 Then SaveNewAssignments(context)

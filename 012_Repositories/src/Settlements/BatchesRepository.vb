@@ -132,7 +132,7 @@ Namespace Settlements
         ''' clears the tracked sets, so a second call stages the same changes again unless
         ''' ClearChanges runs in between.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IBatchesRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changedBatches.Count > 0 Then
                 SaveChangedBatches(context)
             End If

@@ -136,7 +136,7 @@ Namespace Settlements
         ''' are not cleared here, so calling this again stages the same inserts again until
         ''' ClearChanges is called.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IModelDefaultAssignmentsRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
 
             If Me._changedAssignments.Count > 0 Then
                 Me.SaveChangedAssignments(context)

@@ -221,7 +221,7 @@ Namespace Settlements
 
         End Sub
 
-        Public Sub SaveChanges(context As DataModels.Entities) Implements IModelResultsRepository.SaveChanges
+        Public Sub SaveChanges(context As DataModels.Entities)
 
             ' The order is update, then delete, then insert. This only stages work on the given
             ' context; nothing reaches the database until that context is saved. The pending sets

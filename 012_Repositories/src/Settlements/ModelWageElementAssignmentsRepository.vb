@@ -54,7 +54,7 @@ Public Class ModelWageElementAssignmentsRepository
         MyBase.ClearChanges()
     End Sub
 
-    Public Overloads Sub SaveChanges(context As Entities) Implements IModelWageElementAssignmentsRepository.SaveChanges
+    Public Overloads Sub SaveChanges(context As Entities)
         ' Each step runs only when its list has entries, so an empty list costs no database query.
         If _added.Count > 0 Then _
             SaveAdded(context)

@@ -249,7 +249,7 @@ Namespace Settlements
         ''' caller calls SaveChanges on it. The tracking sets are not cleared here, so a second call
         ''' before ClearChanges stages the same work again.
         ''' </summary>
-        Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities) Implements ISettlementModelsRepository.SaveChanges
+        Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities)
 
             If _changedModels.Count > 0 Then SaveChangedModels(context)
             If _deletedModels.Count > 0 Then SaveDeletedModels(context)

@@ -105,7 +105,7 @@ Namespace Settlements
     End Sub
 
     ''' <inheritdoc />
-    Public Sub SaveChanges(context As Entities) Implements ISourceTypesRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
       ' These steps only stage updates, deletes and inserts on the context and keep the pending
       ' sets; the caller must call SaveChanges on the context and then ClearChanges.
       If _changedAssignments.Count > 0 Then SaveChangedAssignments(context)

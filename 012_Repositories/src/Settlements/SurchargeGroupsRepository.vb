@@ -104,7 +104,7 @@ Public Class SurchargeGroupsRepository
         _newGroups.Clear()
     End Sub
 
-    Public Sub SaveChanges(context As HumanResources.Entities) Implements ISurchargeGroupsRepository.SaveChanges
+    Public Sub SaveChanges(context As HumanResources.Entities)
         ' Nothing is written here. The caller's context.SaveChanges commits what these steps
         ' stage.
         If _changedGroups.Count > 0 Then SaveChangedGroups(context)

@@ -99,7 +99,7 @@ Public Class TypeAssignmentsRepository
   ''' Only stages changes on the given context; the caller commits. The pending sets are kept, so
   ''' ClearChanges must follow a commit or a second call stages the same additions again.
   ''' </summary>
-  Public Sub SaveChanges(context As Entities) Implements ITypeAssignmentsRepository.SaveChanges
+  Public Sub SaveChanges(context As Entities)
     If _changedAssignments.Count > 0 Then SaveChangedAssignments(context)
     If _deletedAssignments.Count > 0 Then SaveDeletedAssignments(context)
     If _newAssignments.Count > 0 Then SaveNewAssignments(context)

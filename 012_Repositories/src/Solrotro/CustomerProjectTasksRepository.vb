@@ -114,7 +114,7 @@ Namespace Solrotro
             _changedTasks.Clear()
         End Sub
 
-        Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities) Implements Models.Solrotro.ICustomerProjectTasksRepository.SaveChanges
+        Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities)
             If _changedTasks.Count > 0 Then SaveChangedTasks(context)
         End Sub
 

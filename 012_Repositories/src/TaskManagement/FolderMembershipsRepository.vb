@@ -96,7 +96,7 @@ Namespace TaskManagement
         ''' changed and deleted ends up removed. New rows are added last, and the update and removal
         ''' queries only match rows already in the database.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements ITaskFoldersMembersRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             SaveChangedEmploymentMemberships(context)
             SaveChangedTeamMemberships(context)
             SaveDeletedEmploymentMemberships(context)

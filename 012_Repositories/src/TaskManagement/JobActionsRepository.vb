@@ -168,7 +168,7 @@ Namespace TaskManagement
         ''' Stages changed and new actions in the given context without committing it or clearing
         ''' pending actions. The caller must do both.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IJobActionsRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             SaveChangedActions(context)
             SaveNewActions(context)
         End Sub

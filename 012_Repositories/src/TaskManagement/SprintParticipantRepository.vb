@@ -61,7 +61,7 @@ Partial Public Class SprintParticipantRepository
 		End Using
 	End Sub
 
-	Public Sub SaveChanges(context As Source.Entities) Implements ISprintParticipantsRepository.SaveChanges
+	Public Sub SaveChanges(context As Source.Entities)
 		' Changes are applied before deletions so a participant that was edited and then deleted
 		' is never left modified, because Delete removes it from the changed set. Inserts come
 		' last.

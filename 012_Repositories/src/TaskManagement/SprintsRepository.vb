@@ -85,7 +85,7 @@ Namespace TaskManagement
         ''' caller must call context.SaveChanges. Changes run first, then deletions, then additions,
         ''' so a re-added id is removed before it is inserted again.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements ISprintsRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changedSprints.Count > 0 Then SaveChangedSprints(context)
             If _deletedSprints.Count > 0 Then SaveDeletedSprints(context)
             If _newSprints.Count > 0 Then SaveNewSprints(context)

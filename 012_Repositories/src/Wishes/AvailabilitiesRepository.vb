@@ -227,7 +227,7 @@ Namespace Wishes
     ''' committing is left to the caller. The pending sets are not emptied here, so ClearChanges has
     ''' to follow a successful save.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements IAvailabilitiesRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
       If _changedWishes.Count > 0 Then SaveChangedWishes(context)
       If _deletedWishes.Count > 0 Then SaveDeletedWishes(context)
       If _newWishes.Count > 0 Then SaveNewWishes(context)

@@ -153,7 +153,7 @@ Partial Public Class WishesRepository
     ''' This only stages changes on the given context. The caller commits them and calls
     ''' ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements IWishesRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         If _changed.Count > 0 Then SaveChanged(context, _changed)
         If _deleted.Count > 0 Then SaveDeleted(context, _deleted)
     End Sub

@@ -123,7 +123,7 @@ Public Class PerformancesRepository
     ''' commits. The pending sets stay filled until ClearChanges. Changed and deleted entries never
     ''' overlap, because Delete removes the entry from the changed set.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements IWorktimePerformancesRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         ' Save all pending changes
         If _changedEfforts.Count > 0 Then SaveChangedEfforts(context)
         If _deletedEfforts.Count > 0 Then SaveDeletedEfforts(context)

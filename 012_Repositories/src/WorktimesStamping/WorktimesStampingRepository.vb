@@ -246,7 +246,7 @@ Namespace WorktimesStamping
         ''' <summary>
         ''' Speichert Änderungen
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IWorktimesStampingRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
 
             If _changedTimes.Count > 0 Then SaveChangedTimes(context)
 

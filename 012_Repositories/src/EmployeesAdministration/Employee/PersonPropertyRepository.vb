@@ -86,7 +86,7 @@ Namespace EmployeesAdministration.Employee
 		''' Überladung, die einen Datenbankkontext erwartet
 		''' </summary>
 		''' <param name="context">Datenbankkontext</param>
-		Public Sub SaveChanges(context As HumanResources.Entities) Implements Models.EmployeesAdministration.Employee.IPersonPropertyRepository.SaveChanges
+		Public Sub SaveChanges(context As HumanResources.Entities)
 
 			' This overload only stages the changes on the given context. The caller must still
 			' call SaveChanges on that context.

@@ -82,7 +82,7 @@ Namespace EmployeesAdministration.Employment
         ''' Stages the pending work in the caller's context without saving or clearing it, so the
         ''' caller can save it together with other work.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IAnualDataRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changed.Count > 0 Then SaveChangedAnualDatas(context)
             If _deleted.Count > 0 Then SaveDeletedAnualDatas(context)
             If _added.Count > 0 Then SaveNewAnualDatas(context)

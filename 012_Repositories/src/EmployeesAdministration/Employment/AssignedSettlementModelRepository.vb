@@ -109,7 +109,7 @@ Namespace EmployeesAdministration.Employment
         ''' This overload only stages the changes on the given context. The caller must call
         ''' context.SaveChanges itself, which lets this repository share one save with others.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IAssignedSettlementModelRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
 
             If _changed.Count > 0 Then
 

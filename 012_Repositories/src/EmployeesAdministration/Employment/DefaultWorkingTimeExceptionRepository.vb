@@ -105,7 +105,7 @@ Namespace EmployeesAdministration.Employment
 		''' <summary>
 		''' Saves all changes to the database.
 		''' </summary>
-		Public Sub SaveChanges(context As Entities) Implements IDefaultWorkingTimeExceptionRepository.SaveChanges
+		Public Sub SaveChanges(context As Entities)
 
 			If _changed.Count > 0 Then
 				SaveChangedDefaultWorkingTimeExceptions(context)

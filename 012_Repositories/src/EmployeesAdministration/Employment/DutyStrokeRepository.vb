@@ -67,7 +67,7 @@ Public Class DutyStrokeRepository
     ''' This only stages edits on the given context. The caller must save that context, and the
     ''' pending sets are not cleared here.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements IDutyStrokeRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         If _changed.Count > 0 Then SaveChangedDutyStrokes(context)
         If _deleted.Count > 0 Then SaveDeletedDutyStrokes(context)
         If _added.Count > 0 Then SaveNewDutyStrokes(context)

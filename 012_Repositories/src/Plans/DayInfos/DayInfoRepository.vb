@@ -70,7 +70,7 @@ Namespace Plans.DayInfos
         Public Sub ClearChanges() Implements IDayInfoRepository.ClearChanges
 
         End Sub
-        Public Sub SaveChanges(context As Entities) Implements IDayInfoRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
 
         End Sub
 
