@@ -1,0 +1,98 @@
+Imports System.IO
+Imports HumanResourcesEnums
+Imports Models.Common
+Imports Models.Settlements
+Imports TimeRange = Models.Settlements.TimeRange
+Imports Models.TaskManagement
+Imports Xunit
+
+Namespace ModelsTests
+    Public Class ModelsJobsTests
+
+        <Fact>
+        Public Sub DateSpanAndTimeRangeOverlapAndCut()
+            Dim span As New DateSpan(#2024-03-04 08:00#, #2024-03-04 16:00#)
+            Assert.True(span.Contains(New DateSpan(#2024-03-04 15:00#, #2024-03-04 18:00#)))
+            Assert.False(span.Contains(#2024-03-04 16:00#, #2024-03-04 18:00#))
+            Assert.True(span.Contains(#2024-03-04 12:00#))
+            Assert.Equal(New DateSpan(#2024-03-04 08:00#, #2024-03-04 16:00#), span)
+
+            Dim night As New TimeRange(#2024-03-04 22:00#, #2024-03-04 06:00#)
+            Assert.Equal(#2024-03-05 06:00#, night.End)
+            Assert.Equal(8.0, night.Hours)
+            Dim pieces = New TimeRange(#2024-03-04 08:00#, #2024-03-04 16:00#).GetCuttedRanges(New TimeRange(#2024-03-04 10:00#, #2024-03-04 12:00#))
+            Assert.Equal({#2024-03-04 08:00#, #2024-03-04 12:00#}, pieces.Select(Function(p) p.Start))
+            Assert.Equal({#2024-03-04 10:00#, #2024-03-04 16:00#}, pieces.Select(Function(p) p.End))
+        End Sub
+
+        <Fact>
+        Public Sub BookingDateFollowsTheDayChangeOfTheBusiness()
+            Dim tenPm = New TimeSpan(22, 0, 0)
+            Assert.Equal(#2024-03-05#, Models.Utils.GetCorrectedBookingDate(#2024-03-04 23:00#, #2024-03-04 23:00#, tenPm, Tageswechseltypen.Vorlauf))
+            Assert.Equal(#2024-03-04 21:00#, Models.Utils.GetCorrectedBookingDate(#2024-03-04 21:00#, #2024-03-04 21:00#, tenPm, Tageswechseltypen.Vorlauf))
+            Assert.Equal(#2024-03-03#, Models.Utils.GetCorrectedBookingDate(#2024-03-04 03:00#, #2024-03-04 03:00#, New TimeSpan(6, 0, 0), Tageswechseltypen.Nachlauf))
+        End Sub
+
+        <Fact>
+        Public Sub SmartSortOrdersByTheFirstFieldThenByTheNext()
+            Dim sort As New SmartSort()
+            Dim name As New SortField(SortFields.Name, SortOrders.Ascending)
+            sort.AddField(name)
+            sort.AddField(New SortField(SortFields.Priority, SortOrders.Descending))
+            sort.MoveFieldDown(name)
+            Dim tasks = {New TaskData() With {.Name = "b", .Priority = TaskPrioritäten.Hoch},
+                         New TaskData() With {.Name = "a", .Priority = TaskPrioritäten.Niedrig},
+                         New TaskData() With {.Name = "a", .Priority = TaskPrioritäten.Hoch}}
+
+            Dim sorted = sort.GetSorted(tasks).ToList()
+
+            Assert.Equal({"a", "b", "a"}, sorted.Select(Function(t) t.Name))
+            Assert.Equal(New TaskPrioritäten() {TaskPrioritäten.Hoch, TaskPrioritäten.Hoch, TaskPrioritäten.Niedrig}, sorted.Select(Function(t) t.Priority).ToArray())
+        End Sub
+
+        <Fact>
+        Public Sub NameValuePairListsEveryEnumValueWithItsName()
+            Dim all = NameValuePair(Of SortOrders).CreateList(Function(v) "Sort " & v.ToString())
+            Assert.Equal({"Sort Ascending", "Sort Descending"}, all.Select(Function(p) p.Name))
+            Assert.Equal(New SortOrders() {SortOrders.Ascending, SortOrders.Descending}, all.Select(Function(p) p.Value).ToArray())
+
+            Dim rest = NameValuePair(Of SortOrders).CreateList(Function(v) v.ToString(), {SortOrders.Ascending})
+            Assert.Equal(New SortOrders() {SortOrders.Descending}, rest.Select(Function(p) p.Value).ToArray())
+            Dim byName = NameValuePair(Of SortOrders).CreateList(Function(v) If(v = SortOrders.Ascending, "z", "a"), Function(p) p.Name)
+            Assert.Equal(New SortOrders() {SortOrders.Descending, SortOrders.Ascending}, byName.Select(Function(p) p.Value).ToArray())
+        End Sub
+
+        <Fact>
+        Public Sub DefaultExportParameterIsLohnUndGehaltAndKeepsItsEncodingByName()
+            Dim firm = Guid.NewGuid()
+            Dim parameter = ExportParameter.GetDefaultExportParameter(firm)
+
+            Assert.IsType(Of ExportParameterLohnUndGehalt)(parameter)
+            Assert.Equal(firm, parameter.FirmUID)
+            Assert.Equal(ExportParameter.ExportFormatEnum.LohnUndGehalt, parameter.ExportFormat)
+            Assert.Equal(";"c, ExportParameter.GetChar(parameter.FieldDelimiter, parameter.OtherFieldDelimiter))
+            Assert.Equal("us-ascii", parameter.DataFileEncodingWebName)
+            parameter.DataFileEncodingWebName = "utf-8"
+            Assert.Equal(Text.Encoding.UTF8.WebName, parameter.DataFileEncoding.WebName)
+            parameter.DataFileEncodingWebName = "no-such-encoding"
+            Assert.Equal(Text.Encoding.Unicode, parameter.DataFileEncoding)
+        End Sub
+
+        <Fact>
+        Public Sub SettlementModelCountsOnlyItsWindowOnValidDays()
+            Dim night As New SettlementModel() With {.Mo = True, .Tu = True, .IntervalStart = New TimeSpan(22, 0, 0), .IntervalEnd = New TimeSpan(6, 0, 0),
+                                                   .SummaryThresholdMinimum = 1D}
+            Dim noHolidays = New Date() {}
+
+            Dim ranges = night.GetValidTimeRanges(#2024-03-04 20:00#, #2024-03-05 02:00#, noHolidays, noHolidays)
+            Assert.Equal(1, ranges.Count)
+            Assert.Equal(#2024-03-04 22:00#, ranges(0).Start)
+            Assert.Equal(#2024-03-05 02:00#, ranges(0).End)
+            Assert.Empty(night.GetValidTimeRanges(#2024-03-04 20:00#, #2024-03-05 02:00#, {#2024-03-04#}, noHolidays))
+            Assert.False(night.IsTimespanInModel(#2024-03-06 20:00#, #2024-03-07 02:00#, noHolidays, noHolidays))
+            Assert.True(night.IsValueInThreshold(1D))
+            Assert.False(night.IsValueInThreshold(0.5D))
+        End Sub
+
+    End Class
+End Namespace
