@@ -1530,7 +1530,7 @@ CREATE TABLE IF NOT EXISTS `Info_Einträge` (
   `InfoID` INT NOT NULL,
   `Wert` DOUBLE NULL,
   `Notiz` LONGTEXT NULL,
-  PRIMARY KEY (`InfotypUID`)
+  PRIMARY KEY (`InfotypUID`, `Datum`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `InfoItemFrames` (
   `InfoItemFrameUID` CHAR(36) NOT NULL,

@@ -85,7 +85,7 @@ Namespace DataUpdates
             Dim tempDate1 As Integer = reader1.GetOrdinal("Datum")
             Dim tempValue1 As Integer = reader1.GetOrdinal("Wert")
             Dim tempType2 As Guid = reader1.GetFieldValue(Of Guid)(tempType1)
-            Dim tempDate2 As Date = reader1.GetFieldValue(Of Date)(tempDate1).Date
+            Dim tempDate2 As Date = reader1.GetFieldValue(Of Date)(tempDate1)
             Dim totalValue As Double = reader1.GetFieldValue(Of Double?)(tempValue1).GetValueOrDefault(0)
             While reader1.Read
               totalValue += reader1.GetFieldValue(Of Double?)(tempValue1).GetValueOrDefault(0)

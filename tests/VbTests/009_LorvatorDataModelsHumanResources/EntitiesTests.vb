@@ -12,18 +12,11 @@ Namespace DataModelsHumanResources
         ''' from services/services.env (an environment variable of the same name wins).
         ''' </summary>
         Friend Shared Function ConnectionString() As String
-            Dim dir = New FileInfo(GetType(EntitiesTests).Assembly.Location).Directory
-            While Not File.Exists(Path.Combine(dir.FullName, "services", "services.env"))
-                dir = dir.Parent
-            End While
-            Dim settings = File.ReadAllLines(Path.Combine(dir.FullName, "services", "services.env")).
-                Where(Function(x) x.Contains("=") AndAlso Not x.StartsWith("#")).
-                ToDictionary(Function(x) x.Split("="c)(0), Function(x) If(Environment.GetEnvironmentVariable(x.Split("="c)(0)), x.Substring(x.IndexOf("="c) + 1)))
             Return New EntityConnectionStringBuilder With {
                 .Metadata = Alles.Metadata,
                 .Provider = "MySql.Data.MySqlClient",
-                .ProviderConnectionString = $"server=127.0.0.1;port={settings("MARIADB_PORT")};database={settings("MARIADB_DATABASE")};" &
-                    $"user id={settings("MARIADB_USER")};password={settings("MARIADB_PASSWORD")};charset=utf8mb4;" &
+                .ProviderConnectionString = $"server=127.0.0.1;port={ServiceSettings.Get("MARIADB_PORT")};database={ServiceSettings.Get("MARIADB_DATABASE")};" &
+                    $"user id={ServiceSettings.Get("MARIADB_USER")};password={ServiceSettings.Get("MARIADB_PASSWORD")};charset=utf8mb4;" &
                     "commandinterceptors=Lorvator.DataModels.HumanResources.MariaDbCollations, LorvatorDataModelsHumanResources"
             }.ConnectionString
         End Function
