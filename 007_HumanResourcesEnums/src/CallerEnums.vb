@@ -1171,3 +1171,82 @@ End Enum
 Public Enum TaskTypes
     Aufgabe = TaskArten.Task
 End Enum
+''' <summary>
+''' 013 names the three filters after the date they read: Buchungsdatum, EinsatzStartdatum (ErfasstVon) and Stempeldatum (GerundetVon).
+''' </summary>
+Public Enum DateFilterTyp
+    Erfassungsdatum
+    Erfassungszeitraum
+    Zeiterfassungszeitraum
+    Buchungsdatum = Erfassungsdatum
+    EinsatzStartdatum = Erfassungszeitraum
+    Stempeldatum = Zeiterfassungszeitraum
+End Enum
+
+Public Enum DateAssignmentTyp
+    Öffnungstag
+    Vonzeit
+End Enum
+
+Public Enum GoalPlannedEffortInterval
+    Hour
+    Day
+    Week
+End Enum
+
+''' <summary>
+''' Same numbers as UserStoryPriority; Largest is the lowest priority, shown as "Niedrig".
+''' </summary>
+Public Enum GoalPriority
+    Largest = 0
+    Normal
+    Hoch
+    SehrHoch
+    Akut
+End Enum
+
+''' <summary>
+''' Same numbers as UserStoryPriority; Largest is the lowest priority, shown as "Niedrig".
+''' </summary>
+Public Enum ChapterPriority
+    Largest = 0
+    Normal
+    Hoch
+    SehrHoch
+    Akut
+End Enum
+
+''' <summary>
+''' Same numbers as UserStoryMarker.
+''' </summary>
+Public Enum ChapterMarker
+    Keiner
+    RoteFahne
+    BlaueFahne
+    GruneFahne
+End Enum
+
+Public Enum MailStatus
+    Aktuell
+    Archiv
+End Enum
+
+Public Enum MailDirections
+    Incomings
+    Outgoings
+    Outgoing = Outgoings
+End Enum
+
+Public Enum MailInboxSystems
+    POP
+    IMAP
+End Enum
+
+Public Enum MailOutboxSystems
+    SMTP
+End Enum
+
+Public Enum MailMarker
+    None
+    Important
+End Enum
