@@ -1250,3 +1250,53 @@ Public Enum MailMarker
     None
     Important
 End Enum
+Public Enum BasefolderStoreType
+    LocalFileSytem
+End Enum
+
+Public Enum EmployeeWeekplanPlanReportTemplate
+    Einfach
+    Komplett
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum Einstellungstypen
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number (Kunden's Adresstyp) passes through unchanged.
+''' </summary>
+Public Enum KundenAdresstypen
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number (Lesevermerke's Anzeigestatus) passes through unchanged.
+''' </summary>
+Public Enum LesevermerkAnzeigestatus
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum LesevermerkLinkTypen
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number (ADR_Beschäftigungen's Erfassungsstatus) passes through unchanged.
+''' </summary>
+Public Enum ErfassungsstatusEnum
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member.
+''' </summary>
+Public Enum MailSources
+    Keine = 0
+End Enum
