@@ -347,14 +347,15 @@ Public Enum EVonZeitenRunden
 End Enum
 
 ''' <summary>
-''' A bit combination: EnumNames lists one label per contained member.
+''' A bit combination: EnumNames lists one label per contained member, in value order, where
+''' Planzeile comes before Unterbeschäftigung.
 ''' </summary>
 <Flags>
 Public Enum EinsetzbarkeitTyp
-    Unterbeschäftigung = 1
-    AzubiAbteilungsplan = 2
-    EinarbeitungProbe = 4
-    Planzeile = 8
+    Planzeile = 1
+    Unterbeschäftigung = 2
+    AzubiAbteilungsplan = 4
+    EinarbeitungProbe = 8
     EinsetzbarkeitFähigkeit = 16
 End Enum
 
