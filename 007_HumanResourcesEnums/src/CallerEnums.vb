@@ -1088,10 +1088,6 @@ Public Enum Kundenprojektfunktionen
     Beobachter
 End Enum
 
-Public Enum LinkTypes
-    Aufgabe
-End Enum
-
 Public Enum MailLinkTypen
     NotSet
     Employee
