@@ -1297,3 +1297,35 @@ End Enum
 Public Enum MailSources
     Keine = 0
 End Enum
+''' <summary>
+''' How a notification was shown (NotificationsProtokolle's Hinweistyp): the delivery kinds that
+''' NotificationLevel's labels name, with its numbers.
+''' </summary>
+Public Enum NotificationType
+    NoNotification = NotificationLevel.NoNotification
+    Low = NotificationLevel.Low
+    Normal = NotificationLevel.Normal
+    High = NotificationLevel.High
+    VeryHigh = NotificationLevel.VeryHigh
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum EKachelAnimation
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum EKachelLinkTyp
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum Benutzerrollen
+    Keine = 0
+End Enum
