@@ -297,7 +297,8 @@ Public Enum EPausenRunden
 End Enum
 
 ''' <summary>
-''' The stored number picks the break source: 009's FST_Stempelmodelle and 013's StampmodelsCalculator
+''' The stored number picks the break source: 009's FST_Stempelmodelle and 013's
+''' StampmodelsCalculator
 ''' read the same values under their own names. Alle to Übersteuerpausen are the break sources of a
 ''' single worktime.
 ''' </summary>
@@ -1027,7 +1028,8 @@ Public Enum FehlzeitenStatus
 End Enum
 
 ''' <summary>
-''' The members of the FilterTimeSpans nested in 010's TimeRangeBoundViewModelBase, with the same numbers.
+''' The members of the FilterTimeSpans nested in 010's TimeRangeBoundViewModelBase, with the same
+''' numbers.
 ''' </summary>
 Public Enum FilterTimeSpans
     Week
@@ -1037,7 +1039,8 @@ Public Enum FilterTimeSpans
 End Enum
 
 ''' <summary>
-''' The members of the FilterTimeSpanActualities nested in 010's TimeRangeBoundViewModelBase, with the same numbers.
+''' The members of the FilterTimeSpanActualities nested in 010's TimeRangeBoundViewModelBase, with
+''' the same numbers.
 ''' </summary>
 Public Enum FilterTimeSpanActualities
     PreviousToLast
@@ -1169,7 +1172,8 @@ Public Enum TaskTypes
     Aufgabe = TaskArten.Task
 End Enum
 ''' <summary>
-''' 013 names the three filters after the date they read: Buchungsdatum, EinsatzStartdatum (ErfasstVon) and Stempeldatum (GerundetVon).
+''' 013 names the three filters after the date they read: Buchungsdatum, EinsatzStartdatum
+''' (ErfasstVon) and Stempeldatum (GerundetVon).
 ''' </summary>
 Public Enum DateFilterTyp
     Erfassungsdatum
@@ -1271,7 +1275,8 @@ Public Enum KundenAdresstypen
 End Enum
 
 ''' <summary>
-''' No caller names a member: the stored number (Lesevermerke's Anzeigestatus) passes through unchanged.
+''' No caller names a member: the stored number (Lesevermerke's Anzeigestatus) passes through
+''' unchanged.
 ''' </summary>
 Public Enum LesevermerkAnzeigestatus
     Keine = 0
@@ -1285,7 +1290,8 @@ Public Enum LesevermerkLinkTypen
 End Enum
 
 ''' <summary>
-''' No caller names a member: the stored number (ADR_Beschäftigungen's Erfassungsstatus) passes through unchanged.
+''' No caller names a member: the stored number (ADR_Beschäftigungen's Erfassungsstatus) passes
+''' through unchanged.
 ''' </summary>
 Public Enum ErfassungsstatusEnum
     Keine = 0
