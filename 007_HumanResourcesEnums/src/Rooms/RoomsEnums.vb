@@ -6,6 +6,8 @@ Namespace Rooms
         Day
         Hour
         ThreeQuarterHour
+        Tag = Day
+        Stunde = Hour
     End Enum
 
     Public Enum SeatingPlanTypes

@@ -11,6 +11,9 @@ Namespace Settlements
         HourValue = Hours
         DayValue = Days
         NonAbsence = 3
+        Betrag = Amount
+        Tage = Days
+        Stunden = Hours
     End Enum
 
     Public Enum CalculationValueTypes
@@ -26,6 +29,12 @@ Namespace Settlements
         Zeitabgleich = 8
         ZeitabgleichAbValue = 9
         MonatsfaktorPlusFehlzeiten = 10
+        FixerWert = Fixed
+        Arbeitstage_Quellzeitraum = WorkdaysInSourceSpan
+        Fehltage_Quellzeitraum = AbsenceDaysInSourceSpan
+        Arbeitstage_Abrechnungszeitraum = WorkdaysInBatch
+        Fehltage_Abrechnungszeitraum = AbsenceDaysInBatch
+        Fehltage__Arbeitstage__Abrechnungszeitraum = WorkAndAbsenceDaysInBatch
     End Enum
 
     Public Enum ModelTargets
@@ -34,6 +43,9 @@ Namespace Settlements
         EmploymentAccount
         PayrollProgram = BatchExport
         Buchung = 3
+        Employee = EmploymentAccount
+        Export = BatchExport
+        NoPosting = SettlementOnly
     End Enum
 
     ''' <summary>
@@ -43,6 +55,8 @@ Namespace Settlements
         FirstDayOfBatch
         LastDayOfBatch
         ModelBerechnungStart = 2
+        First = FirstDayOfBatch
+        Last = LastDayOfBatch
     End Enum
 
     ''' <summary>
@@ -57,5 +71,9 @@ Namespace Settlements
         Subtrahieren = Minus
         Multiplizieren = Multiply
         Dividieren = Divide
+        Addition = Plus
+        Subtraction = Minus
+        Multiplication = Multiply
+        Division = Divide
     End Enum
 End Namespace

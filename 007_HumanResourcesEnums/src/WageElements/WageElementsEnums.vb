@@ -3,26 +3,37 @@ Namespace WageElements
         NoTax
         TaxCard
         Flat
+        Pausch = Flat
+        SteuerfreiProZeitraum = NoTax
+        SteuerkartePlusSoliPlusKirchensteuer = TaxCard
     End Enum
 
     Public Enum InsuranceFees
         NoFees
         WithFees
+        SVFrei = NoFees
+        SVPflichtig = WithFees
     End Enum
 
     Public Enum EmployeeBenefits
         NoBenefit 'no benefit
+        KeinSachbezug = NoBenefit
     End Enum
 
     Public Enum Tariffs
         LikeTariff
         MoreThanTariff
         Voluntary
+        Tarif = LikeTariff
+        Übertarif = MoreThanTariff
+        Zusatzzahlung = Voluntary
     End Enum
 
     Public Enum TaxBase
         Gross
         Net
+        Brutto = Gross
+        Netto = Net
     End Enum
 
     ''' <summary>
@@ -34,6 +45,10 @@ Namespace WageElements
         LastDayOfMonth
         FixedDay
         Undefined = 4
+        NichtAuszahlen = NoPayment
+        EsteTagMonat = FirstDayOfMonth
+        LetzterTagMonat = LastDayOfMonth
+        FesterTag = FixedDay
     End Enum
 
 End Namespace
