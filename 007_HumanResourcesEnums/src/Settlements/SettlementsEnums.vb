@@ -54,7 +54,7 @@ Namespace Settlements
     Public Enum ModelBookingDate
         FirstDayOfBatch
         LastDayOfBatch
-        ModelBerechnungStart = 2
+        ModelBerechnungStart = FirstDayOfBatch
         First = FirstDayOfBatch
         Last = LastDayOfBatch
     End Enum
