@@ -297,7 +297,8 @@ Public Enum EPausenRunden
 End Enum
 
 ''' <summary>
-''' The stored number picks the break source: 009's FST_Stempelmodelle and 013's StampmodelsCalculator
+''' The stored number picks the break source: 009's FST_Stempelmodelle and 013's
+''' StampmodelsCalculator
 ''' read the same values under their own names. Alle to Übersteuerpausen are the break sources of a
 ''' single worktime.
 ''' </summary>
@@ -347,14 +348,15 @@ Public Enum EVonZeitenRunden
 End Enum
 
 ''' <summary>
-''' A bit combination: EnumNames lists one label per contained member.
+''' A bit combination: EnumNames lists one label per contained member, in value order, where
+''' Planzeile comes before Unterbeschäftigung.
 ''' </summary>
 <Flags>
 Public Enum EinsetzbarkeitTyp
-    Unterbeschäftigung = 1
-    AzubiAbteilungsplan = 2
-    EinarbeitungProbe = 4
-    Planzeile = 8
+    Planzeile = 1
+    Unterbeschäftigung = 2
+    AzubiAbteilungsplan = 4
+    EinarbeitungProbe = 8
     EinsetzbarkeitFähigkeit = 16
 End Enum
 
@@ -1026,7 +1028,8 @@ Public Enum FehlzeitenStatus
 End Enum
 
 ''' <summary>
-''' The members of the FilterTimeSpans nested in 010's TimeRangeBoundViewModelBase, with the same numbers.
+''' The members of the FilterTimeSpans nested in 010's TimeRangeBoundViewModelBase, with the same
+''' numbers.
 ''' </summary>
 Public Enum FilterTimeSpans
     Week
@@ -1036,7 +1039,8 @@ Public Enum FilterTimeSpans
 End Enum
 
 ''' <summary>
-''' The members of the FilterTimeSpanActualities nested in 010's TimeRangeBoundViewModelBase, with the same numbers.
+''' The members of the FilterTimeSpanActualities nested in 010's TimeRangeBoundViewModelBase, with
+''' the same numbers.
 ''' </summary>
 Public Enum FilterTimeSpanActualities
     PreviousToLast
@@ -1085,10 +1089,6 @@ Public Enum Kundenprojektfunktionen
     Bearbeiter
     Assistent
     Beobachter
-End Enum
-
-Public Enum LinkTypes
-    Aufgabe
 End Enum
 
 Public Enum MailLinkTypen
@@ -1170,4 +1170,168 @@ End Enum
 ''' </summary>
 Public Enum TaskTypes
     Aufgabe = TaskArten.Task
+End Enum
+''' <summary>
+''' 013 names the three filters after the date they read: Buchungsdatum, EinsatzStartdatum
+''' (ErfasstVon) and Stempeldatum (GerundetVon).
+''' </summary>
+Public Enum DateFilterTyp
+    Erfassungsdatum
+    Erfassungszeitraum
+    Zeiterfassungszeitraum
+    Buchungsdatum = Erfassungsdatum
+    EinsatzStartdatum = Erfassungszeitraum
+    Stempeldatum = Zeiterfassungszeitraum
+End Enum
+
+Public Enum DateAssignmentTyp
+    Öffnungstag
+    Vonzeit
+End Enum
+
+Public Enum GoalPlannedEffortInterval
+    Hour
+    Day
+    Week
+End Enum
+
+''' <summary>
+''' Same numbers as UserStoryPriority; Largest is the lowest priority, shown as "Niedrig".
+''' </summary>
+Public Enum GoalPriority
+    Largest = 0
+    Normal
+    Hoch
+    SehrHoch
+    Akut
+End Enum
+
+''' <summary>
+''' Same numbers as UserStoryPriority; Largest is the lowest priority, shown as "Niedrig".
+''' </summary>
+Public Enum ChapterPriority
+    Largest = 0
+    Normal
+    Hoch
+    SehrHoch
+    Akut
+End Enum
+
+''' <summary>
+''' Same numbers as UserStoryMarker.
+''' </summary>
+Public Enum ChapterMarker
+    Keiner
+    RoteFahne
+    BlaueFahne
+    GruneFahne
+End Enum
+
+Public Enum MailStatus
+    Aktuell
+    Archiv
+End Enum
+
+Public Enum MailDirections
+    Incomings
+    Outgoings
+    Outgoing = Outgoings
+End Enum
+
+Public Enum MailInboxSystems
+    POP
+    IMAP
+End Enum
+
+Public Enum MailOutboxSystems
+    SMTP
+End Enum
+
+Public Enum MailMarker
+    None
+    Important
+End Enum
+Public Enum BasefolderStoreType
+    LocalFileSytem
+End Enum
+
+Public Enum EmployeeWeekplanPlanReportTemplate
+    Einfach
+    Komplett
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum Einstellungstypen
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number (Kunden's Adresstyp) passes through unchanged.
+''' </summary>
+Public Enum KundenAdresstypen
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number (Lesevermerke's Anzeigestatus) passes through
+''' unchanged.
+''' </summary>
+Public Enum LesevermerkAnzeigestatus
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum LesevermerkLinkTypen
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number (ADR_Beschäftigungen's Erfassungsstatus) passes
+''' through unchanged.
+''' </summary>
+Public Enum ErfassungsstatusEnum
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member.
+''' </summary>
+Public Enum MailSources
+    Keine = 0
+End Enum
+''' <summary>
+''' How a notification was shown (NotificationsProtokolle's Hinweistyp): the delivery kinds that
+''' NotificationLevel's labels name, with its numbers.
+''' </summary>
+Public Enum NotificationType
+    NoNotification = NotificationLevel.NoNotification
+    Low = NotificationLevel.Low
+    Normal = NotificationLevel.Normal
+    High = NotificationLevel.High
+    VeryHigh = NotificationLevel.VeryHigh
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum EKachelAnimation
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum EKachelLinkTyp
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum Benutzerrollen
+    Keine = 0
 End Enum
