@@ -599,7 +599,7 @@ Public Class SpreadTools
                 ' After the loop, the last group is closed by appending a subtotal row after the
                 ' final row.
                 iZeile = SheetView.RowCount
-                InsertZwischensumme(FpSpread, SheetView, iZeile, ZeilentypCol, Zwischensummen(iConsiderLevel), Cols, Art, LastSubTotalRow, iInsertRow)
+                InsertZwischensumme(FpSpread, SheetView, iZeile, ZeilentypCol, Zwischensummen(iConsiderLevel), Cols, Art, LastSubTotalRow, iZeile - 1)
             Next
 
             '   Determine sums and averages.

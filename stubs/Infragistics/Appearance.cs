@@ -39,6 +39,8 @@ namespace Infragistics.Win
     {
         public Color BackColor { get; set; }
         public Color ForeColor { get; set; }
+        /// <summary>The second color of a gradient; WinForms controls show BackColor alone.</summary>
+        public Color BackColor2 { get; set; }
         public GradientStyle BackGradientStyle { get; set; }
         public Cursor Cursor { get; set; }
         public FontData FontData { get; } = new FontData();
