@@ -94,5 +94,30 @@ Namespace ModelsTests
             Assert.False(night.IsValueInThreshold(0.5D))
         End Sub
 
+        <Fact>
+        Public Sub LocalDirectoryScansTheTreeUpToTheDepthLimit()
+            Dim root = Path.Combine(Path.GetTempPath(), "models-tree-" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(Path.Combine(root, "a", "a1", "a11"))
+            Directory.CreateDirectory(Path.Combine(root, "b"))
+            Dim filePath = Path.Combine(root, "a", "report.2024.pdf")
+            File.WriteAllText(filePath, "x")
+            Try
+                Dim tree = Models.Documents.IO.LocalDirectory.Create(root)
+                Assert.True(tree.Exists)
+                Assert.Equal({"a", "b"}, tree.Subdirectories.Select(Function(d) d.Name).OrderBy(Function(n) n))
+                Assert.Equal(4, tree.QueryDirectories(Function(d) d.DepthLevel > 0).Count())
+
+                Dim limited = Models.Documents.IO.LocalDirectory.Create(root, True, 0)
+                Assert.All(limited.Subdirectories, Sub(d) Assert.Empty(d.Subdirectories))
+                Assert.False(Models.Documents.IO.LocalDirectory.Create(Path.Combine(root, "missing")).Exists)
+
+                Dim found As New Models.Documents.IO.LocalFile("report", "report.2024.pdf", Models.Documents.IO.LocalFile.GetExtension("report.2024.pdf"), filePath, Nothing)
+                Assert.True(found.Found)
+                Assert.Equal("pdf", found.Extension)
+            Finally
+                Directory.Delete(root, True)
+            End Try
+        End Sub
+
     End Class
 End Namespace
