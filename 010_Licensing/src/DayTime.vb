@@ -40,7 +40,7 @@ Public Class DayTime
 
 #Region "Funktionen"
 
-    Private Shared Servers As String() = {"129.6.15.28", "129.6.15.29", "132.163.4.101", "132.163.4.102", "132.163.4.103", "128.138.140.44", "192.43.244.18", "131.107.13.100", "69.25.96.13", "206.246.118.250", "208.184.49.9", "64.125.78.85", "207.200.81.113", "64.236.96.53", "68.216.79.113", "71.13.91.122", "64.113.32.5"}
+    Private Shared Servers As String() = My.Settings.TimeServers.Split(","c)
     Public Shared LastHost As String = String.Empty 'Wird für die Fehleranalyse genutzt, WO genau er die falsche Zeit angezeigt hat
 
     ''' <summary>

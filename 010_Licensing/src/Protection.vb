@@ -27,6 +27,8 @@ Public Class Protection
     End Enum
 
     Public Shared w As Protection
+    ''' <summary>The demo licence a host program may set; while it is set, the splash lists only its visible modules and limits.</summary>
+    Public Shared DemoLizenz As Protection
     Public Const NoDownloads As Boolean = False
     Private Const _intFirmCode As EFirmCodes = EFirmCodes.Lorvator
 
@@ -105,6 +107,12 @@ Public Class Protection
         AktiviertKeinLizenzEintrag = 3099
         LizenzAbgelaufen = 4001
         LizenzNichtAbgelaufen = 9099
+        ' The older names the splash still asks for: Demo is the demo without a serial number;
+        ' the others head their groups and are never set by the checks.
+        Demo = DemoKeineSeriennummer
+        Seriennummer = 1000
+        Aktivierung = 3000
+        Vollversion = 9000
     End Enum
 
     Public Enum NetzVersionEnum

@@ -38,6 +38,7 @@ namespace Infragistics.Win
     public class Appearance
     {
         public Color BackColor { get; set; }
+        public Color BackColor2 { get; set; }
         public Color ForeColor { get; set; }
         public GradientStyle BackGradientStyle { get; set; }
         public Cursor Cursor { get; set; }
