@@ -162,7 +162,7 @@ Public Class EmployeeAddressRepository
     ''' This returns assigned addresses for all employees. Pending in-memory addresses are included
     ''' without any LinkTyp filter.
     ''' </summary>
-    Public Function GetAllAddresses() As IEnumerable(Of Address)
+    Public Function GetAllAddresses() As IEnumerable(Of Address) Implements IAddressRepository.GetAllAddresses
         Using context = _contextFactory().SetAsReadOnly()
 
             Dim ergänzendeAdressen = From x In _changed.Union(_added)

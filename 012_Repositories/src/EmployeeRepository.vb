@@ -52,7 +52,7 @@ Public Class EmployeeRepository
         End If
     End Sub
 
-    Public Sub ClearChanges()
+    Public Sub ClearChanges() Implements Employee.IEmployeeRepository.ClearChanges
         _added.Clear()
         _changed.Clear()
         _deleted.Clear()

@@ -19,19 +19,19 @@ Public Class MatchingsRepository
 		_contextFactory = contextFactory
 	End Sub
 
-	Public Overrides Sub Add(matching As Matching)
+	Public Overrides Sub Add(matching As Matching) Implements IMatchingsRepository.Add
 		MyBase.Add(matching)
 	End Sub
 
-	Public Overrides Sub Delete(matching As Matching)
+	Public Overrides Sub Delete(matching As Matching) Implements IMatchingsRepository.Delete
 		MyBase.Delete(matching)
 	End Sub
 
-	Public Overrides Sub MarkAsChanged(matching As Matching)
+	Public Overrides Sub MarkAsChanged(matching As Matching) Implements IMatchingsRepository.MarkAsChanged
 		MyBase.MarkAsChanged(matching)
 	End Sub
 
-	Public Overrides Sub ClearChanges()
+	Public Overrides Sub ClearChanges() Implements IMatchingsRepository.ClearChanges
 		MyBase.ClearChanges()
 	End Sub
 

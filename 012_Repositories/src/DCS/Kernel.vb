@@ -122,7 +122,7 @@ Namespace DCS
         ''' list. Passing IDataComponentSystem itself therefore yields Nothing. Each call creates
         ''' new repository instances, and nothing is cached between calls.
         ''' </summary>
-        Public Function [Get](Of TComponentSystem)() As TComponentSystem
+        Public Function [Get](Of TComponentSystem)() As TComponentSystem Implements IDataComponentSystemKernel.Get
 
             If Not GetType(TComponentSystem).GetInterfaces().Contains(GetType(Models.IDataComponentSystem)) Then
                 Return Nothing

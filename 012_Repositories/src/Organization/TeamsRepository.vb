@@ -115,13 +115,13 @@ Namespace Organization
 										  .EmploymentIds = employmentIDs})
 		End Function
 
-		Public Sub ClearChanges()
+		Public Sub ClearChanges() Implements IGenericRepository(Of Team).ClearChanges
 			_changedTeams.Clear()
 			_deletedTeams.Clear()
 			_newTeams.Clear()
 		End Sub
 
-		Public Sub SaveChanges() Implements IGenericRepository(Of Team).SaveChanges, ITeamsRepository.SaveChanges
+		Public Sub SaveChanges() Implements IGenericRepository(Of Team).SaveChanges
 			' No context is opened when nothing is pending.
 			If (_changedTeams.Count <> 0 OrElse
 					_deletedTeams.Count <> 0 OrElse

@@ -100,7 +100,7 @@ Namespace Organization
 
 
 #Region " SaveChanges "
-    Public Sub ClearChanges()
+    Public Sub ClearChanges() Implements ITerminalsRepository.ClearChanges
       _changed.Clear()
       _deleted.Clear()
       _new.Clear()
