@@ -102,7 +102,7 @@ Namespace EmployeesAdministration.Employment
         ''' In DEBUG builds this overload implements the interface member; in release builds it is
         ''' visible only inside this assembly.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements Models.ITaxDataRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
 #Else
         Friend Sub SaveChanges(context As Entities)
 #End If
