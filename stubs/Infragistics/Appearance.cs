@@ -38,7 +38,6 @@ namespace Infragistics.Win
     public class Appearance
     {
         public Color BackColor { get; set; }
-        public Color BackColor2 { get; set; }
         public Color ForeColor { get; set; }
         /// <summary>The second color of a gradient; WinForms controls show BackColor alone.</summary>
         public Color BackColor2 { get; set; }
