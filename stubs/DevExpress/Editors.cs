@@ -62,6 +62,8 @@ namespace DevExpress.XtraEditors
         public ImageOptions ImageOptions { get; } = new ImageOptions();
         public ImageAlignToText ImageAlignToText { get; set; }
         public LabelAutoSizeMode AutoSizeMode { get; set; }
+        public string ToolTip { get => toolTip.GetToolTip(this); set => toolTip.SetToolTip(this, value); }
+        private readonly ToolTip toolTip = new ToolTip();
 
         protected override void OnHandleCreated(EventArgs e)
         {
@@ -109,6 +111,7 @@ namespace DevExpress.XtraEditors
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public SimpleButtonImageOptions ImageOptions { get; } = new SimpleButtonImageOptions();
         public PaintStyles PaintStyle { get; set; }
+        public BorderStyles ButtonStyle { get; set; }
         public DefaultBoolean ShowFocusRectangle { get; set; }
         public bool AllowFocus { get; set; } = true;
         public string ToolTip { get => toolTip.GetToolTip(this); set => toolTip.SetToolTip(this, value); }
@@ -122,7 +125,7 @@ namespace DevExpress.XtraEditors
                 if (string.IsNullOrEmpty(Text) || ImageOptions.Location == ImageLocation.MiddleCenter) ImageAlign = ContentAlignment.MiddleCenter;
                 else { ImageAlign = ContentAlignment.MiddleLeft; TextImageRelation = TextImageRelation.ImageBeforeText; }
             }
-            if (PaintStyle == PaintStyles.Light) { FlatStyle = FlatStyle.Flat; FlatAppearance.BorderSize = 0; }
+            if (PaintStyle == PaintStyles.Light || ButtonStyle == BorderStyles.NoBorder) { FlatStyle = FlatStyle.Flat; FlatAppearance.BorderSize = 0; }
             base.OnHandleCreated(e);
         }
     }

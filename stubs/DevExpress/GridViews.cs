@@ -72,6 +72,9 @@ namespace DevExpress.XtraGrid.Views.Grid
 
         internal override Control ViewControl => table;
 
+        /// <summary>Groups are always shown expanded here.</summary>
+        public void ExpandAllGroups() { }
+
         protected override IList<GridColumn> GroupColumns =>
             SortInfo.Take(GroupCount).Select(i => i.Column)
                 .Concat(Columns.Where(c => c.GroupIndex >= 0).OrderBy(c => c.GroupIndex)).Distinct().ToList();

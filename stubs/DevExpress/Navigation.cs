@@ -48,6 +48,7 @@ namespace DevExpress.XtraBars.Navigation
         private string caption;
         public string Caption { get => caption; set { caption = value; CaptionChanged?.Invoke(this, EventArgs.Empty); } }
         public string PageText { get; set; }
+        public Padding BackgroundPadding { get => Padding; set => Padding = value; }
         public NavigationPageImageOptions ImageOptions { get; } = new NavigationPageImageOptions();
         internal event EventHandler CaptionChanged;
         internal string HeaderText => string.IsNullOrEmpty(PageText) ? Caption : PageText;
@@ -246,7 +247,7 @@ namespace DevExpress.XtraBars.Navigation
             {
                 var button = new Button
                 {
-                    Text = element.Text, Image = element.Image, Tag = element, Dock = DockStyle.Top, Height = 40,
+                    Text = element.Text, Image = element.Image, Tag = element, Dock = DockStyle.Top, Height = 40, ForeColor = ForeColor, BackColor = BackColor,
                     FlatStyle = FlatStyle.Flat, TextAlign = ContentAlignment.MiddleLeft, ImageAlign = ContentAlignment.MiddleLeft,
                     TextImageRelation = TextImageRelation.ImageBeforeText, Padding = new Padding(8, 0, 0, 0),
                 };

@@ -24,6 +24,8 @@ namespace DevExpress.XtraEditors
 
     public class TileItemElementImageOptions
     {
+        public Image Image { get; set; }
+        public Point ImageLocation { get; set; }
         public TileItemContentAlignment ImageAlignment { get; set; }
         public TileItemImageScaleMode ImageScaleMode { get; set; }
         public Size ImageSize { get; set; }
@@ -41,6 +43,8 @@ namespace DevExpress.XtraEditors
         public bool ImageVisible { get; set; } = true;
         public int ColumnIndex { get; set; }
         public int RowIndex { get; set; }
+        public int ColumnSpan { get; set; } = 1;
+        public int RowSpan { get; set; } = 1;
         public Point TextLocation { get; set; }
         public TileItemContentAlignment TextAlignment { get; set; }
         public TileItemAppearances Appearance { get; private set; } = new TileItemAppearances();
@@ -181,6 +185,30 @@ namespace DevExpress.XtraEditors
         public void PerformItemClick(TileItem item) { ItemClick?.Invoke(this, new TileItemEventArgs(item)); Invalidate(); }
     }
 
+    /// <summary>Radio buttons for the groups of a tile control (its PageNavigationClient); choosing one shows that group.</summary>
+    public class RadioGroup : FlowLayoutPanel
+    {
+        private TileControl client;
+
+        public TileControl PageNavigationClient
+        {
+            get => client;
+            set
+            {
+                client = value;
+                Controls.Clear();
+                if (client == null) return;
+                foreach (var group in client.Groups)
+                {
+                    var g = group;
+                    var radio = new RadioButton { Text = g.Text, AutoSize = true, Checked = Controls.Count == 0 };
+                    radio.CheckedChanged += (s, e) => { if (radio.Checked) client.ShowGroup(g); };
+                    Controls.Add(radio);
+                }
+            }
+        }
+    }
+
     /// <summary>Draws a tile: its background, then each element's image and text in its table cell.</summary>
     internal static class TilePainter
     {
@@ -196,14 +224,19 @@ namespace DevExpress.XtraEditors
             foreach (var element in elements)
             {
                 int c = Math.Min(element.ColumnIndex, xs.Count - 2), r = Math.Min(element.RowIndex, ys.Count - 2);
-                var cell = Rectangle.FromLTRB(xs[c], ys[r], xs[c + 1], ys[r + 1]);
+                int c2 = Math.Min(c + Math.Max(1, element.ColumnSpan), xs.Count - 1), r2 = Math.Min(r + Math.Max(1, element.RowSpan), ys.Count - 1);
+                var cell = Rectangle.FromLTRB(xs[c], ys[r], xs[c2], ys[r2]);
                 if (!element.Appearance.Normal.BackColor.IsEmpty)
                     using (var cellBack = new SolidBrush(element.Appearance.Normal.BackColor)) g.FillRectangle(cellBack, cell);
-                if (element.ImageVisible && element.Image != null)
+                var image = element.Image ?? element.ImageOptions.Image;
+                if (element.ImageVisible && image != null)
                 {
-                    var size = element.ImageOptions.ImageSize.IsEmpty ? Fit(element.Image.Size, cell.Size) : element.ImageOptions.ImageSize;
+                    var size = element.ImageOptions.ImageSize.IsEmpty ? Fit(image.Size, cell.Size) : element.ImageOptions.ImageSize;
                     if (element.ImageOptions.ImageScaleMode == TileItemImageScaleMode.Stretch) size = cell.Size;
-                    g.DrawImage(element.Image, Align(cell, size, element.ImageOptions.ImageAlignment));
+                    var place = element.ImageOptions.ImageAlignment == TileItemContentAlignment.Default
+                        ? new Rectangle(new Point(cell.Left + element.ImageOptions.ImageLocation.X, cell.Top + element.ImageOptions.ImageLocation.Y), size)
+                        : Align(cell, size, element.ImageOptions.ImageAlignment);
+                    g.DrawImage(image, place);
                 }
                 if (element.TextVisible && !string.IsNullOrEmpty(element.Text))
                 {

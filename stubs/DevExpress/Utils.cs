@@ -122,11 +122,21 @@ namespace DevExpress.Utils.Win
 namespace DevExpress.Utils.Svg
 {
     /// <summary>An SVG image kept as its text; it is not rendered, controls show their raster image instead.</summary>
-    [Serializable]
+    [Serializable, TypeConverter(typeof(SvgImageConverter))]
     public class SvgImage
     {
         public SvgImage(string svgText) { SvgText = svgText; }
         public string SvgText { get; }
+    }
+
+    /// <summary>Reads an SvgImage from its SVG text, as resource files hold it.</summary>
+    public class SvgImageConverter : TypeConverter
+    {
+        public override bool CanConvertFrom(ITypeDescriptorContext context, Type sourceType) =>
+            sourceType == typeof(string) || base.CanConvertFrom(context, sourceType);
+
+        public override object ConvertFrom(ITypeDescriptorContext context, System.Globalization.CultureInfo culture, object value) =>
+            value is string text ? new SvgImage(text) : base.ConvertFrom(context, culture, value);
     }
 }
 

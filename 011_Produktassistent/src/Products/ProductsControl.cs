@@ -33,7 +33,7 @@ namespace Produktassistent.Products
             // The serializer has to know how to turn the DiagramItem values stored in item and
             // page Tags back into objects before any document is loaded. Without this, Tag comes
             // back unusable and the casts in SetDiagramData and SelectionChanged yield null.
-            DevExpress.Utils.Serializing.Helpers.ObjectConverter.Instance.RegisterConverter(new DevExpressHelpers.Converter.OneTypeObjectConverterWrapper(new TortaLinModels.Products.DiagramItemConverter()));
+            DevExpress.Utils.Serializing.Helpers.ObjectConverter.Instance.RegisterConverter(new DevExpressHelpers.Converter.OneTypeObjectConverterWrapper(new CongaSupportModels.Products.DiagramItemConverter()));
         }
 
         public void SetBindings(ProductsViewModel vm)
@@ -83,7 +83,7 @@ namespace Produktassistent.Products
 
             // The page Tag of the loaded diagram carries its links. The cast yields null when the
             // Tag holds something other than a DiagramItem.
-            vm.CurrentDiagramLinks = diagramProducts.Page.Tag as TortaLinModels.Products.DiagramItem;
+            vm.CurrentDiagramLinks = diagramProducts.Page.Tag as CongaSupportModels.Products.DiagramItem;
         }
 
         private void HandleOverlay()
@@ -147,7 +147,7 @@ namespace Produktassistent.Products
 
             // With several items selected, the last one decides. Items whose Tag is not a
             // DiagramItem set SelectedItem to null.
-            var item = diagramProducts.SelectedItems.LastOrDefault()?.Tag as TortaLinModels.Products.DiagramItem;
+            var item = diagramProducts.SelectedItems.LastOrDefault()?.Tag as CongaSupportModels.Products.DiagramItem;
             vm.SelectedItem = item;
             await vm.LoadLinkedDiagramAsync();
         }

@@ -32,7 +32,7 @@ namespace Produktassistent.Settings
             => new Settings()
             {
                 ApiBaseUrl = "https://portal.example/support/",
-                DownloadsFolder = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments), "conga\\Downloads")
+                DownloadsFolder = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments), "conga", "Downloads")
             };
 
         public string ApiBaseUrl

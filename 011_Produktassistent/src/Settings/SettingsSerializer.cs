@@ -10,7 +10,7 @@ namespace Produktassistent.Settings
         public static Settings GetSettingsFromDefaultPath()
         {
             var folderPath = System.IO.Path.Combine(Environment.GetFolderPath(
-                Environment.SpecialFolder.CommonDocuments), @"Conga\Produktassistent");
+                Environment.SpecialFolder.CommonDocuments), "Conga", "Produktassistent");
 
             // A missing folder is created and null returned without reading, so callers must
             // handle null as "no settings yet".
@@ -35,7 +35,7 @@ namespace Produktassistent.Settings
                 return;
 
             var folderPath = System.IO.Path.Combine(Environment.GetFolderPath(
-                Environment.SpecialFolder.CommonDocuments), @"Conga\Produktassistent");
+                Environment.SpecialFolder.CommonDocuments), "Conga", "Produktassistent");
 
             if (!Directory.Exists(folderPath))
                 Directory.CreateDirectory(folderPath);

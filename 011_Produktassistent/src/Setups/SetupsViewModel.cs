@@ -1,5 +1,5 @@
-using EvreniaSupportDataClients;
-using EvreniaSupportModels.Setups;
+using CongaSupportDataClients;
+using CongaSupportModels.Setups;
 using Models.Common;
 using System;
 using System.Collections.Generic;
@@ -513,12 +513,12 @@ namespace Produktassistent.Setups
 
         private static Tuple<InstallationStates, string> GetInstallationState(SetupData setup, long setupVersion)
         {
-            if (setup.CheckMethod == CheckMethods.NoCheck)
+            if (setup.CheckMethod == CheckMethods.Undefined)
                 return new Tuple<InstallationStates, string>(InstallationStates.NoInformation, null);
 
             try
             {
-                if (setup.CheckMethod == CheckMethods.FileInformation)
+                if (setup.CheckMethod == CheckMethods.File)
                 {
                     if (string.IsNullOrWhiteSpace(setup.CheckPath) || string.IsNullOrWhiteSpace(setup.CheckFile))
                         return new Tuple<InstallationStates, string>(InstallationStates.NoInformation, null);

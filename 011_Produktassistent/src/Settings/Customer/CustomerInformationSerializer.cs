@@ -13,7 +13,7 @@ namespace Produktassistent.Settings.Customer
     {
         public static CustomerInformation GetSettingsFromDefaultPath()
         {
-            string path = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments), "Evrenia\\Produktassistent");
+            string path = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments), "Evrenia", "Produktassistent");
             string saveFile = Path.Combine(path, "Kundeninformationen.json");
 
             // A missing folder means nothing was saved yet, so it is created and null returned. If
@@ -35,7 +35,7 @@ namespace Produktassistent.Settings.Customer
             // A null settings object writes nothing and leaves any existing file untouched.
             if (settings is null) return;
 
-            string path = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments), "Evrenia\\Produktassistent");
+            string path = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments), "Evrenia", "Produktassistent");
             string saveFile = Path.Combine(path, "Kundeninformationen.json");
 
             if (!Directory.Exists(path)) Directory.CreateDirectory(path);
