@@ -14,7 +14,7 @@ namespace DevExpressHelpers.Converter
             this.converter = converter ?? throw new ArgumentNullException(nameof(converter));
         }
 
-        public Type Type => converter.Type;
+        public System.Type Type => converter.Type;
 
         public object FromString(string str) => converter.FromString(str);
 
