@@ -210,9 +210,6 @@ Namespace Roadmaps
 
 #Region "Command System"
 
-        Private Class CommandComponentSystem
-
-        End Class
 
 #End Region
 
