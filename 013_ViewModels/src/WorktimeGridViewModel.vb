@@ -2,6 +2,7 @@ Imports HumanResourcesEnums
 Imports Models.Employees
 Imports Models.Worktimes
 Imports Models.Worktimes.CorrectionRequests
+Imports Worktime = Models.Worktimes.Worktime
 
 Public Class WorktimeGridViewModel
     Inherits ViewModelBase
@@ -222,7 +223,7 @@ Public Class WorktimeGridViewModel
         Set(value As String)
             ' The value goes through GetCuttedString before the comparison, so the check runs
             ' against the text that would actually be stored.
-            value = GetCuttedString(value)
+            value = GetCuttedString(value, 255)
 
             If HasWorktime AndAlso Not String.Equals(_worktime.Note, value) Then
                 _worktime.Note = value

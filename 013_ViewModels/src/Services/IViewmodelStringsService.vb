@@ -425,5 +425,6 @@ Namespace Services
         ReadOnly Property Note As String
         ReadOnly Property Employment As String
         ReadOnly Property ErrorLoadingPeriodEndClosings As String
+        ReadOnly Property BookingHasBeenNullified(batchName As String) As String
     End Interface
 End Namespace
