@@ -21,7 +21,7 @@ namespace CongaSupportModels.Products
   {
     private static DiagramItem EmptyItem = new DiagramItem();
 
-    public Type Type
+    public System.Type Type
     {
       get { return typeof (DiagramItem); }
     }

@@ -6,6 +6,7 @@ namespace CongaSupportModels.Protocol
   public enum ComponentProducts
   {
     TeamOnline = 0,
-    Office = 0x0A // 10
+    Office = 0x0A, // 10
+    Online = TeamOnline
   }
 }

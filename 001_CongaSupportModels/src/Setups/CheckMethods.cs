@@ -8,6 +8,10 @@ namespace CongaSupportModels.Setups
     Undefined = 00,
     File = 01,
     Ini = 10,
-    Registry = 20
+    Registry = 20,
+    NoCheck = Undefined,
+    NichtDefiniert = Undefined,
+    FileInformation = File,
+    Datei = File
   }
 }

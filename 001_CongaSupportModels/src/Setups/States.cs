@@ -11,6 +11,11 @@ namespace CongaSupportModels.Setups
     Preview = 30,
     Public = 40,
     Dying = 50,
-    Archive = 60
+    Archive = 60,
+    Prototyp = Prototype,
+    ErsterTest = FirstTest,
+    Öffentlich = Public,
+    Auslaufen = Dying,
+    Archiv = Archive
   }
 }

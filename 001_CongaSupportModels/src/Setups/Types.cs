@@ -7,6 +7,8 @@ namespace CongaSupportModels.Setups
   {
     Product = 00,
     BaseComponent = 10,
-    Update = 20
+    Update = 20,
+    Produkt = Product,
+    Basiskomponente = BaseComponent
   }
 }

@@ -7,6 +7,7 @@ namespace CongaSupportModels.Setups
   {
     Intern = 00,
     Customer = 10,
-    Partner = 20
+    Partner = 20,
+    Kunde = Customer
   }
 }
