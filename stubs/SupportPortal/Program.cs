@@ -2,6 +2,10 @@
 // answers the calls of CongaSupportDataClients' WebApiClient on http://127.0.0.1:PORT/support/
 // from the files of its data folder (customers, news, setups with their files, serial numbers,
 // products, diagrams and documents with their content). Start: start.sh beside this file.
+// A diagram's Data is the bytes of its file in Data/diagrams, the XML that the DiagramControl
+// stand-in's LoadDocument reads: a root <Diagram Tag TagType> holding <Shape Content X Y Width
+// Height Tag TagType/> and <Connector BeginItem EndItem/> (0-based shape numbers); each Tag is
+// the text of DiagramItemConverter, "ProductId;NextDiagram" with the empty Guid for none.
 using System;
 using System.Collections.Concurrent;
 using System.IO;
