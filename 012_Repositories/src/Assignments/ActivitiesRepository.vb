@@ -90,7 +90,7 @@ Namespace Assignments
             Next
         End Sub
 
-        Public Function GetAllActivities(Optional deleted As Boolean = False) As IEnumerable(Of Models.Assignment.Activity)
+        Public Function GetAllActivities(Optional deleted As Boolean = False) As IEnumerable(Of Models.Assignment.Activity) Implements Models.Assignment.IActivitiesRepository.GetAllActivities
             Using context = _contextFactory.Invoke()
                 Return GetActivitites(context) _
                     .Where(Function(s) If(deleted, True, s.IsDeleted = False)) _

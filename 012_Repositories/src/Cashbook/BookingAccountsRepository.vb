@@ -27,7 +27,7 @@ Namespace Cashbook
         End Sub
 
         ' Methods
-        Public Sub Add(account As BookingAccount) Implements IRepository(Of BookingAccount).Add
+        Public Sub Add(account As BookingAccount) Implements IRepository(Of BookingAccount).Add, IBookingAccountsRepository.Add
             ' Null and accounts already pending as new are ignored. Equality is the set's own
             ' equality for BookingAccount.
             If account Is Nothing OrElse Me._newAccounts.Contains(account) Then Return
@@ -35,7 +35,7 @@ Namespace Cashbook
             Me._newAccounts.Add(account)
         End Sub
 
-        Public Sub Delete(account As BookingAccount) Implements IRepository(Of BookingAccount).Delete
+        Public Sub Delete(account As BookingAccount) Implements IRepository(Of BookingAccount).Delete, IBookingAccountsRepository.Delete
             If account Is Nothing Then Return
 
             ' An unsaved new account is simply dropped, so no delete is sent for a row that was
@@ -50,7 +50,7 @@ Namespace Cashbook
             Me._changedAccounts.Remove(account)
         End Sub
 
-        Public Sub MarkAsChanged(account As BookingAccount) Implements IRepository(Of BookingAccount).MarkAsChanged
+        Public Sub MarkAsChanged(account As BookingAccount) Implements IRepository(Of BookingAccount).MarkAsChanged, IBookingAccountsRepository.MarkAsChanged
             If account Is Nothing OrElse Me._changedAccounts.Contains(account) Then Return
 
             Me._changedAccounts.Add(account)
@@ -148,13 +148,13 @@ Namespace Cashbook
         End Function
 
         ' IChangeHandler Interface
-        Public Sub ClearChanges() Implements IChangeHandler.ClearChanges
+        Public Sub ClearChanges() Implements IChangeHandler.ClearChanges, IBookingAccountsRepository.ClearChanges
             Me._changedAccounts.Clear()
             Me._deletedAccounts.Clear()
             Me._newAccounts.Clear()
         End Sub
 
-        Public Sub SaveChanges() Implements IChangeHandler.SaveChanges
+        Public Sub SaveChanges() Implements IChangeHandler.SaveChanges, IBookingAccountsRepository.SaveChanges
             If Me._changedAccounts.Count = 0 AndAlso Me._deletedAccounts.Count = 0 AndAlso Me._newAccounts.Count = 0 Then Return
 
             Using context As HumanResources.Entities = Me._contextFactory.Invoke()

@@ -96,7 +96,7 @@ Public Class BookingTemplateSetsRepository
         })
     End Function
 
-    Public Sub ClearChanges()
+    Public Sub ClearChanges() Implements IBookingTemplateSetsRepository.ClearChanges
         _changedSets.Clear()
         _deletedSets.Clear()
         _newSets.Clear()

@@ -20,15 +20,15 @@ Namespace Cashbook
             _contextFactory = contextFactory
         End Sub
 
-        Public Overrides Sub Add(booking As Booking)
+        Public Overrides Sub Add(booking As Booking) Implements IBookingsRepository.Add
             MyBase.Add(booking)
         End Sub
 
-        Public Overrides Sub Delete(booking As Booking)
+        Public Overrides Sub Delete(booking As Booking) Implements IBookingsRepository.Delete
             MyBase.Delete(booking)
         End Sub
 
-        Public Overrides Sub MarkAsChanged(booking As Booking)
+        Public Overrides Sub MarkAsChanged(booking As Booking) Implements IBookingsRepository.MarkAsChanged
             MyBase.MarkAsChanged(booking)
         End Sub
 
@@ -268,11 +268,11 @@ Namespace Cashbook
             Next
         End Sub
 
-        Public Overrides Sub ClearChanges()
+        Public Overrides Sub ClearChanges() Implements IBookingsRepository.ClearChanges
             MyBase.ClearChanges()
         End Sub
 
-        Public Overrides Sub SaveChanges()
+        Public Overrides Sub SaveChanges() Implements IBookingsRepository.SaveChanges
             ' With nothing pending, no context or connection is created.
             If _changed.Count = 0 AndAlso _deleted.Count = 0 AndAlso _added.Count = 0 Then Exit Sub
             Using context = _contextFactory.Invoke

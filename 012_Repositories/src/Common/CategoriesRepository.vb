@@ -100,7 +100,7 @@ Namespace Common
 
 #Region " Save the changed categories "
 
-    Public Sub ClearChanges()
+    Public Sub ClearChanges() Implements IRepository.ClearChanges
       _changedCategories.Clear()
       _newCategories.Clear()
     End Sub

@@ -90,12 +90,12 @@ Namespace Common
 				   }
 		End Function
 
-		Public Sub ClearChanges()
+		Public Sub ClearChanges() Implements ILayoutsRepository.ClearChanges
 			_changedLayouts.Clear()
 			_newLayouts.Clear()
 		End Sub
 
-		Public Sub SaveChanges() Implements IRepository.SaveChanges
+		Public Sub SaveChanges() Implements IRepository.SaveChanges, ILayoutsRepository.SaveChanges
 			If _changedLayouts.Count > 0 OrElse _newLayouts.Count > 0 Then
 				Using context = _contextFactory.Invoke
 					' Keeps one open connection for the lookup of changed rows and the final save.

@@ -22,7 +22,7 @@ Namespace Common
 
         End Sub
 
-        Public Sub Add(note As Note)
+        Public Sub Add(note As Note) Implements INotesRepository.Add
             ' Adding the same note twice has no effect, and Nothing is ignored.
             If note Is Nothing OrElse _newNotes.Contains(note) Then Exit Sub
             _newNotes.Add(note)
@@ -33,7 +33,7 @@ Namespace Common
         ''' database. A stored note is queued by id. Either way it is dropped from the changed list
         ''' so no update is written.
         ''' </summary>
-        Public Sub Delete(note As Note)
+        Public Sub Delete(note As Note) Implements INotesRepository.Delete
             If note Is Nothing Then Exit Sub
 
             If _newNotes.Contains(note) Then
@@ -44,14 +44,14 @@ Namespace Common
             _changedNotes.Remove(note)
         End Sub
 
-        Public Sub MarkAsChanged(note As Note)
+        Public Sub MarkAsChanged(note As Note) Implements INotesRepository.MarkAsChanged
             ' New notes are not tracked as changed because the insert already writes their current
             ' values.
             If note Is Nothing OrElse _changedNotes.Contains(note) OrElse _newNotes.Contains(note) Then Exit Sub
             _changedNotes.Add(note)
         End Sub
 
-        Public Function GetNote(id As Guid) As Note
+        Public Function GetNote(id As Guid) As Note Implements INotesRepository.GetNote
             ' Pending local notes take precedence over the stored copy; the database is queried
             ' only when no local note has this id.
             Dim result As Note = (From x In _newNotes.Union(_changedNotes) Where x.NoteUID = id).FirstOrDefault
@@ -113,7 +113,7 @@ Namespace Common
         ''' <summary>
         ''' Returns only non-private notes, with no filter on state or day.
         ''' </summary>
-        Public Function GetNotes(linkTyp As NotizenLinkTypen, linkId As Guid) As IEnumerable(Of Note)
+        Public Function GetNotes(linkTyp As NotizenLinkTypen, linkId As Guid) As IEnumerable(Of Note) Implements INotesRepository.GetNotes
             Dim result As IEnumerable(Of Note)
             Using context As Entities = _contextFactory.Invoke
                 context.SetAsReadOnly()

@@ -86,7 +86,7 @@ Namespace Common
         ''' <summary>
         ''' Returns the first match. In the merged list, stored rows come before pending marks.
         ''' </summary>
-        Public Function GetReadMark(linkType As LesevermerkLinkTypen, linkUID As Guid, employmentUID As Guid) As ReadMark
+        Public Function GetReadMark(linkType As LesevermerkLinkTypen, linkUID As Guid, employmentUID As Guid) As ReadMark Implements Models.Common.IReadMarksRepository.GetReadMark
 
             Return GetItems(Function(x) x.LinkUID = linkUID AndAlso x.LinkType = linkType AndAlso
                                         x.EmploymentUID = employmentUID).FirstOrDefault()

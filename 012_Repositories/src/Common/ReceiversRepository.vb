@@ -38,7 +38,7 @@ Namespace Common
 
 #Region "IRepository"
 
-        Public Sub Add(item As Receiver)
+        Public Sub Add(item As Receiver) Implements IReceiversRepository.Add
 
             ' Adding the same item twice has no effect.
             If item Is Nothing OrElse _newReceivers.Contains(item) Then Return
@@ -46,7 +46,7 @@ Namespace Common
             _newReceivers.Add(item)
         End Sub
 
-        Public Sub Delete(item As Receiver)
+        Public Sub Delete(item As Receiver) Implements IReceiversRepository.Delete
 
             If item Is Nothing OrElse _deletedReceivers.Contains(item.AssignmentUID) Then Return
 
@@ -63,7 +63,7 @@ Namespace Common
             _changedReceivers.Remove(item)
         End Sub
 
-        Public Sub MarkAsChanged(item As Receiver)
+        Public Sub MarkAsChanged(item As Receiver) Implements IReceiversRepository.MarkAsChanged
 
             ' New receivers are not marked as changed because their insert already carries their
             ' current values.
@@ -72,7 +72,7 @@ Namespace Common
             _changedReceivers.Add(item)
         End Sub
 
-        Public Function GetItem(id As Guid) As Receiver
+        Public Function GetItem(id As Guid) As Receiver Implements IReceiversRepository.GetItem
 
             Dim item As Receiver = _newReceivers.FirstOrDefault(Function(x) x.AssignmentUID = id)
 

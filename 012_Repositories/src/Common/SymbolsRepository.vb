@@ -20,15 +20,15 @@ Namespace Common
       _contextFactory = contextFactory
     End Sub
 
-    Public Overrides Sub Add(symbol As Models.Common.Symbol)
+    Public Overrides Sub Add(symbol As Models.Common.Symbol) Implements Models.Common.ISymbolsRepository.Add
       MyBase.Add(symbol)
     End Sub
 
-    Public Overrides Sub Delete(symbol As Models.Common.Symbol)
+    Public Overrides Sub Delete(symbol As Models.Common.Symbol) Implements Models.Common.ISymbolsRepository.Delete
       MyBase.Delete(symbol)
     End Sub
 
-    Public Overrides Sub MarkAsChanged(symbol As Models.Common.Symbol)
+    Public Overrides Sub MarkAsChanged(symbol As Models.Common.Symbol) Implements Models.Common.ISymbolsRepository.MarkAsChanged
       MyBase.MarkAsChanged(symbol)
     End Sub
 
@@ -98,14 +98,14 @@ Namespace Common
                                                    }).ToList
     End Function
 
-    Public Overrides Sub ClearChanges()
+    Public Overrides Sub ClearChanges() Implements Models.Common.ISymbolsRepository.ClearChanges
       MyBase.ClearChanges()
     End Sub
 
     ''' <summary>
     ''' Saves all changes.
     ''' </summary>
-    Public Overloads Sub SaveChanges()
+    Public Overloads Sub SaveChanges() Implements Models.Common.ISymbolsRepository.SaveChanges
       ' Returns early so that no context or connection is opened when nothing is pending.
       If (_added.Count = 0) AndAlso (_deleted.Count = 0) AndAlso (_changed.Count = 0) Then
         Return

@@ -144,12 +144,12 @@ Namespace CustomerManagement
             Return projects
         End Function
 
-        Public Function GetCustomerContactProjects(contactId As Guid) As IList(Of CustomerProject)
+        Public Function GetCustomerContactProjects(contactId As Guid) As IList(Of CustomerProject) Implements ICustomerProjectRepository.GetCustomerContactProjects
             ' Reads only the database.
             Return GetProjects(Function(x) x.Kundenprojektpartner.Where(Function(part) part.AnsprechpartnerUID = contactId).Count > 0)
         End Function
 
-        Public Function GetCustomerProjects(customerId As Guid, visibilityLevel As HumanResourcesEnums.Sichtbarkeitslevel, getDeleted As Boolean) As IList(Of CustomerProject)
+        Public Function GetCustomerProjects(customerId As Guid, visibilityLevel As HumanResourcesEnums.Sichtbarkeitslevel, getDeleted As Boolean) As IList(Of CustomerProject) Implements ICustomerProjectRepository.GetCustomerProjects
             Dim projects = GetProjects(Function(x) x.KundeUID = customerId AndAlso
                                            x.Sichtbarkeitslevel <= visibilityLevel AndAlso
                                            (getDeleted OrElse Not x.Storniert))

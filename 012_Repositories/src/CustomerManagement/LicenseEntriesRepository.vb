@@ -55,13 +55,13 @@ Namespace CustomerManagement
 
 #Region "ILicenseEntriesRepository implementation"
 
-        Public Sub Add(entry As LicenseEntry)
+        Public Sub Add(entry As LicenseEntry) Implements ILicenseEntriesRepository.Add
 
             If Not entry Is Nothing AndAlso Not _newEntries.Contains(entry) Then _newEntries.Add(entry)
 
         End Sub
 
-        Public Sub Delete(entry As LicenseEntry)
+        Public Sub Delete(entry As LicenseEntry) Implements ILicenseEntriesRepository.Delete
 
             If Not entry Is Nothing Then
 
@@ -78,13 +78,13 @@ Namespace CustomerManagement
 
         End Sub
 
-        Public Sub MarkAsChanged(entry As LicenseEntry)
+        Public Sub MarkAsChanged(entry As LicenseEntry) Implements ILicenseEntriesRepository.MarkAsChanged
 
             If Not entry Is Nothing AndAlso Not _changedEntries.Contains(entry) Then _changedEntries.Add(entry)
 
         End Sub
 
-        Public Function GetEntry(id As Guid) As LicenseEntry
+        Public Function GetEntry(id As Guid) As LicenseEntry Implements ILicenseEntriesRepository.GetEntry
 
             ' Pending changed and new entries are searched first, so unsaved edits take precedence
             ' over the stored row.
@@ -158,7 +158,7 @@ Namespace CustomerManagement
 
         End Function
 
-        Public Sub ClearChanges()
+        Public Sub ClearChanges() Implements ILicenseEntriesRepository.ClearChanges
 
             _changedEntries.Clear()
             _deletedEntries.Clear()
@@ -167,7 +167,7 @@ Namespace CustomerManagement
         End Sub
 
 
-        Public Sub SaveChanges()
+        Public Sub SaveChanges() Implements ILicenseEntriesRepository.SaveChanges
 
             Using context As Entities = _contextFactory.Invoke()
 

@@ -117,7 +117,7 @@ Public Class ProjectPartnersRepository
                                                                                                                })
     End Function
 
-    Public Sub ClearChanges()
+    Public Sub ClearChanges() Implements IGenericRepository(Of CustomerProjectPartner).ClearChanges
         _changedPartners.Clear()
         _deletedPartners.Clear()
         _newPartners.Clear()
@@ -126,7 +126,7 @@ Public Class ProjectPartnersRepository
     ''' <summary>
     ''' Saves all pending changes to the database
     ''' </summary>
-    Sub SaveChanges()
+    Sub SaveChanges() Implements IGenericRepository(Of CustomerProjectPartner).SaveChanges
         If _changedPartners.Count <> 0 OrElse _deletedPartners.Count <> 0 OrElse _newPartners.Count <> 0 Then
             Using context = _contextFactory.Invoke
                 ' Opening the connection here keeps it open for the whole Using block, so the

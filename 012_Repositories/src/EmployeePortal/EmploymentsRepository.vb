@@ -30,7 +30,7 @@ Namespace EmployeePortal
 
 #Region "Methods"
 
-    Public Sub MarkAsChanged(employment As Employment)
+    Public Sub MarkAsChanged(employment As Employment) Implements IEmploymentsRepository.MarkAsChanged
       If (employment IsNot Nothing AndAlso Not _changedEmployments.Contains(employment)) Then
         _changedEmployments.Add(employment)
       End If

@@ -12,7 +12,7 @@ Namespace EmployeePortal
             _contextFactory = contextFactory
         End Sub
 
-        Public Function GetItem(id As Guid) As EmployeePortalModels.Worktime Implements IReadOnlyRepository(Of EmployeePortalModels.Worktime, Guid).GetItem
+        Public Function GetItem(id As Guid) As EmployeePortalModels.Worktime Implements IReadOnlyRepository(Of EmployeePortalModels.Worktime, Guid).GetItem, IGenericReadOnlyRepository(Of Worktime, Guid).GetItem, IGenericReadOnlyRepository(Of Worktime, Guid).GetItem
             Using context = _contextFactory.Invoke
                 ' Returns Nothing when no worktime has this UID. The query runs before the context
                 ' is disposed.

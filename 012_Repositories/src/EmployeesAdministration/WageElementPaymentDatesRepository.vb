@@ -23,25 +23,25 @@ Namespace EmployeesAdministration
         End Sub
 
 
-        Public Overrides Sub Add(payment As WageElementPaymentDate)
+        Public Overrides Sub Add(payment As WageElementPaymentDate) Implements IWageElementPaymentDatesRepository.Add
 
             MyBase.Add(payment)
 
         End Sub
 
-        Public Overrides Sub Delete(payment As WageElementPaymentDate)
+        Public Overrides Sub Delete(payment As WageElementPaymentDate) Implements IWageElementPaymentDatesRepository.Delete
 
             MyBase.Delete(payment)
 
         End Sub
 
-        Public Overrides Sub MarkAsChanged(payment As WageElementPaymentDate)
+        Public Overrides Sub MarkAsChanged(payment As WageElementPaymentDate) Implements IWageElementPaymentDatesRepository.MarkAsChanged
 
             MyBase.MarkAsChanged(payment)
 
         End Sub
 
-        Public Overrides Sub ClearChanges()
+        Public Overrides Sub ClearChanges() Implements IWageElementPaymentDatesRepository.ClearChanges
 
             MyBase.ClearChanges()
 

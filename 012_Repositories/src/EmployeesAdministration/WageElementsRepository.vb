@@ -42,22 +42,22 @@ Namespace EmployeesAdministration
 
 #Region " Add/Update/Delete "
 
-        Public Overrides Sub Add(element As WageElement)
+        Public Overrides Sub Add(element As WageElement) Implements IWageElementsRepository.Add
 
             MyBase.Add(element)
         End Sub
 
-        Public Overrides Sub Delete(element As WageElement)
+        Public Overrides Sub Delete(element As WageElement) Implements IWageElementsRepository.Delete
 
             MyBase.Delete(element)
         End Sub
 
-        Public Overrides Sub MarkAsChanged(element As WageElement)
+        Public Overrides Sub MarkAsChanged(element As WageElement) Implements IWageElementsRepository.MarkAsChanged
 
             MyBase.MarkAsChanged(element)
         End Sub
 
-        Public Overrides Sub ClearChanges()
+        Public Overrides Sub ClearChanges() Implements IWageElementsRepository.ClearChanges
 
             MyBase.ClearChanges()
         End Sub

@@ -95,7 +95,7 @@ Namespace Employments
         ''' <summary>
         ''' Verwirft alle Änderungen.
         ''' </summary>
-        Public Sub ClearChanges()
+        Public Sub ClearChanges() Implements IGenericRepository(Of EmployeeRole).ClearChanges
             _changedRoles.Clear()
             _deletedRoles.Clear()
             _newRoles.Clear()

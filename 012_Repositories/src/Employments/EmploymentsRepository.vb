@@ -76,7 +76,7 @@ Partial Public Class EmploymentsRepository
 
     End Sub
 
-    Public Function GetItem(id As Guid) As Employment
+    Public Function GetItem(id As Guid) As Employment Implements IGenericRepository(Of Employment).GetItem
 
         Dim result As Employment
 

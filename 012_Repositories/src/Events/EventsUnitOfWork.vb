@@ -169,7 +169,7 @@ Namespace Events
     End Property
 
     ''' <inheritdoc />
-    Public ReadOnly Property Events As IEventsRepository Implements IEventsUnitOfWork.Events
+    Public ReadOnly Property Events As IEventsRepository Implements IEventsUnitOfWork.Events, ISetPlanStatesUnitOfWork.Events
       Get
         Return _events
       End Get
@@ -191,7 +191,7 @@ Namespace Events
     Private ReadOnly _lorvatorAccounts As Models.Cashbook.ILorvatorAccountsRepository
 
     ''' <inheritdoc />
-    Public ReadOnly Property Groups As Models.Common.IGroupsRepository Implements IEventsUnitOfWork.Groups
+    Public ReadOnly Property Groups As Models.Common.IGroupsRepository Implements IEventsUnitOfWork.Groups, IDocumentsUnitOfWork.Groups, IBookingsUnitOfWork.Groups
       Get
         Return _groups
       End Get
@@ -241,7 +241,7 @@ Namespace Events
     End Property
 
     ''' <inheritdoc />
-    Public ReadOnly Property Plans As Models.Plans.IPlansRepository Implements IEventsUnitOfWork.Plans
+    Public ReadOnly Property Plans As Models.Plans.IPlansRepository Implements IEventsUnitOfWork.Plans, ISetPlanStatesUnitOfWork.Plans
       Get
         Return _plans
       End Get
@@ -460,7 +460,7 @@ Namespace Events
     End Sub
 
     ''' <inheritdoc />
-    Public Sub ClearChanges() Implements IUnitOfWork.ClearChanges
+    Public Sub ClearChanges() Implements IUnitOfWork.ClearChanges, IRepository.ClearChanges
       ' Keep this list in step with SaveChanges, in the same order, so the two can be compared
       ' line by line. A store that is saved but not cleared would still hold its pending changes
       ' after a save. Absences, businesses, categories, customers, departments, both employments
@@ -501,7 +501,7 @@ Namespace Events
     End Sub
 
     ''' <inheritdoc />
-    Public Sub SaveChanges() Implements IUnitOfWork.SaveChanges
+    Public Sub SaveChanges() Implements IUnitOfWork.SaveChanges, IRepository.SaveChanges
       ' A fresh context is taken from the factory on every save. The Using block disposes it even
       ' when a store or the final save throws.
       Using databaseContext As HumanResourcesEntities = _contextFactory.Invoke

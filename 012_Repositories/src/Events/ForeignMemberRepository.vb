@@ -45,13 +45,13 @@ Namespace Events
 #End Region
 
 #Region "Interface IRepository"
-    Public Sub ClearChanges() Implements IRepository.ClearChanges
+    Public Sub ClearChanges() Implements IRepository.ClearChanges, IForeignMemberRepository.ClearChanges
       _changedForeignMembers.Clear()
       _deletedForeignMembers.Clear()
       _newForeignMembers.Clear()
     End Sub
 
-    Public Sub SaveChanges() Implements IRepository.SaveChanges
+    Public Sub SaveChanges() Implements IRepository.SaveChanges, IForeignMemberRepository.SaveChanges
       Using Context As Lorvator.DataModels.HumanResources.Entities = _contextFactory.Invoke()
         ' The connection is opened by hand so that the context keeps it open through the lookups
         ' and the final save, and closes it only when disposed.

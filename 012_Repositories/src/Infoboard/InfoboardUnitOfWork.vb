@@ -193,7 +193,7 @@ Namespace Infoboard
         ''' Discards the pending changes of tasks and task histories without writing them. The other
         ''' repositories are left as they are.
         ''' </summary>
-        Public Sub ClearChanges()
+        Public Sub ClearChanges() Implements Models.Infoboard.IInfoboardUnitOfWork.ClearChanges
             _tasks.ClearChanges()
             _taskHistories.ClearChanges()
         End Sub
@@ -202,7 +202,7 @@ Namespace Infoboard
         ''' Writes the pending task and task history changes through one context created for this
         ''' call, then clears them.
         ''' </summary>
-        Public Sub SaveChanges()
+        Public Sub SaveChanges() Implements Models.Infoboard.IInfoboardUnitOfWork.SaveChanges
             Using context = _contextFactory.Invoke
                 ' Opening the connection explicitly keeps it open until the context is disposed.
                 ' Both repository saves and the final SaveChanges then run over one connection.

@@ -43,7 +43,7 @@ Partial Public Class TasksRepository
         _changedTasks.Remove(item)
     End Sub
 
-    Public Sub MarkAsChanged(item As Task)
+    Public Sub MarkAsChanged(item As Task) Implements IGenericRepository(Of Task).MarkAsChanged
         If item Is Nothing OrElse _changedTasks.Contains(item) Then Exit Sub
 
         _changedTasks.Add(item)

@@ -72,7 +72,7 @@ Public Class LocalEmploymentMailServerAssignmentsRepository
 
     End Sub
 
-    Public Sub ClearChanges()
+    Public Sub ClearChanges() Implements Models.Mails.IEmploymentMailServerAssignment.ClearChanges
 
         _newAssignments.Clear()
         _changedAssignments.Clear()

@@ -69,7 +69,7 @@ Public Class LocalMailServerRepository
 
     End Sub
 
-    Public Sub ClearChanges()
+    Public Sub ClearChanges() Implements Models.Mails.IMailServerRepository.ClearChanges
 
         _newServers.Clear()
         _deletedServers.Clear()

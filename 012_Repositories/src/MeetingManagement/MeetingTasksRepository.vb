@@ -62,7 +62,7 @@ Namespace MeetingManagement
 		''' Fügt diesem Repository einen neuen Nebeneintrag hinzu.
 		''' </summary>
 		''' <param name="assignment">Nebeneintrag.</param>
-		Public Sub Add(assignment As MeetingTask)
+		Public Sub Add(assignment As MeetingTask) Implements IMeetingTasksRepository.Add
 			If assignment Is Nothing Then Return
 			If Not _newAssignments.Contains(assignment) Then
 				_newAssignments.Add(assignment)

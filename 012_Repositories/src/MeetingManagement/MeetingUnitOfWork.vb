@@ -79,17 +79,17 @@ Namespace MeetingManagement
 			End Get
 		End Property
 
-		ReadOnly Property Attachments As IAttachmentsRepository
+		ReadOnly Property Attachments As IAttachmentsRepository Implements IMeetingsUnitOfWork.Attachments
 			Get
 				Return _attachments
 			End Get
 		End Property
-		ReadOnly Property Businesses As Models.Assignment.IBusinessesRepository Implements IMeetingsUnitOfWork.Businesses
+		ReadOnly Property Businesses As Models.Assignment.IBusinessesRepository Implements IMeetingsUnitOfWork.Businesses, IFlatTaskUnitOfWork.Businesses
 			Get
 				Return _businesses
 			End Get
 		End Property
-		Public ReadOnly Property Categories As Models.Common.ICategoriesRepository Implements IMeetingsUnitOfWork.Categories
+		Public ReadOnly Property Categories As Models.Common.ICategoriesRepository Implements IMeetingsUnitOfWork.Categories, IFlatTaskUnitOfWork.Categories
 			Get
 				Return _categories
 			End Get
@@ -101,7 +101,7 @@ Namespace MeetingManagement
 			End Get
 		End Property
 
-		Public ReadOnly Property Departments As Models.Assignment.IDepartmentsRepository Implements IMeetingsUnitOfWork.Departments
+		Public ReadOnly Property Departments As Models.Assignment.IDepartmentsRepository Implements IMeetingsUnitOfWork.Departments, IFlatTaskUnitOfWork.Departments
 			Get
 				Return _departments
 			End Get
@@ -122,7 +122,7 @@ Namespace MeetingManagement
 			End Get
 		End Property
 
-		ReadOnly Property Participants As IParticipantsRepository Implements IMeetingsUnitOfWork.Participants
+		ReadOnly Property Participants As IParticipantsRepository Implements IMeetingsUnitOfWork.Participants, IProtocolsUnitOfWork.Participants
 			Get
 				Return _participants
 			End Get
@@ -146,13 +146,13 @@ Namespace MeetingManagement
 			End Get
 		End Property
 
-		ReadOnly Property Protocols As Models.Common.IProtocolsRepository Implements IMeetingsUnitOfWork.Protocols
+		ReadOnly Property Protocols As Models.Common.IProtocolsRepository Implements IMeetingsUnitOfWork.Protocols, IProtocolsUnitOfWork.Protocols
 			Get
 				Return _protocols
 			End Get
 		End Property
 
-		Public ReadOnly Property States As Models.Common.IStatesRepository Implements IMeetingsUnitOfWork.States
+		Public ReadOnly Property States As Models.Common.IStatesRepository Implements IMeetingsUnitOfWork.States, IFlatTaskUnitOfWork.States
 			Get
 				Return _states
 			End Get

@@ -30,7 +30,7 @@ Namespace MeetingManagement
             _contextFactory = contextFactory
         End Sub
 
-        Public Sub Add(participant As Participant)
+        Public Sub Add(participant As Participant) Implements IParticipantsRepository.Add
             ' Null is ignored. Equality is that of Participant; adding one already pending keeps a
             ' single entry.
             If participant IsNot Nothing AndAlso Not _newParticipants.Contains(participant) Then
@@ -38,13 +38,13 @@ Namespace MeetingManagement
             End If
         End Sub
 
-        Public Sub Add(foreign As ForeignParticipant)
+        Public Sub Add(foreign As ForeignParticipant) Implements IParticipantsRepository.Add
             If foreign IsNot Nothing AndAlso Not _newForeignParticipants.Contains(foreign) Then
                 _newForeignParticipants.Add(foreign)
             End If
         End Sub
 
-        Public Sub Delete(participant As Participant)
+        Public Sub Delete(participant As Participant) Implements IParticipantsRepository.Delete
             If participant IsNot Nothing Then
                 ' A pending foreign participant is a different type, so it is matched by
                 ' ParticipantUID. Deleting a pending add just cancels it; only participants
@@ -66,7 +66,7 @@ Namespace MeetingManagement
         ''' <summary>
         ''' Until saved, reads return this object in place of its stored row.
         ''' </summary>
-        Public Sub MarkAsChanged(participant As Participant)
+        Public Sub MarkAsChanged(participant As Participant) Implements IParticipantsRepository.MarkAsChanged
             If participant IsNot Nothing AndAlso Not _changedParticipants.Contains(participant) Then
                 _changedParticipants.Add(participant)
             End If

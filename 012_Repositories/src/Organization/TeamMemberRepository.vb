@@ -211,7 +211,7 @@ Partial Public Class TeamMemberRepository
         Next
     End Sub
 
-    Public Function GetTeamMembers(teamId As Guid) As IList(Of ORGM.TeamMember)
+    Public Function GetTeamMembers(teamId As Guid) As IList(Of ORGM.TeamMember) Implements ORGM.ITeamMemberRepository.GetTeamMembers
         Using context As HR.Entities = _contextFactory.Invoke().SetAsReadOnly()
             context.Database.Connection.Open()
             ' ToList loads the rows before the context is disposed at End Using. A deferred query

@@ -106,7 +106,7 @@ Namespace Roadmaps
             SaveChanges(context.EntitiesContext)
         End Sub
 
-        Public Sub ClearChanges()
+        Public Sub ClearChanges() Implements IRepository.ClearChanges
             _new.Clear()
             _changed.Clear()
             _deleted.Clear()

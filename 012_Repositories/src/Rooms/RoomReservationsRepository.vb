@@ -250,7 +250,7 @@ Public Class RoomReservationsRepository
 	''' <summary>
 	''' Does nothing on purpose. Writes only happen through the overloads that take a context.
 	''' </summary>
-	Public Overloads Sub SaveChanges()
+	Public Overloads Sub SaveChanges() Implements IRepository.SaveChanges
 		'/* NOP */
 	End Sub
 

@@ -17,7 +17,7 @@ Namespace Rooms
             End Get
         End Property
 
-        Public ReadOnly Property Categories As Models.Common.ICategoriesRepository Implements IRoomsUnitOfWork.Categories
+        Public ReadOnly Property Categories As Models.Common.ICategoriesRepository Implements IRoomsUnitOfWork.Categories, IFlatTaskUnitOfWork.Categories
             Get
                 Return _categories
             End Get

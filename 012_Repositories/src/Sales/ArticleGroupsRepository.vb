@@ -18,19 +18,19 @@ Namespace Sales
 		End Sub
 
 
-		Public Overrides Sub Add(group As ArticleGroup)
+		Public Overrides Sub Add(group As ArticleGroup) Implements IArticleGroupsRepository.Add
 			MyBase.Add(group)
 		End Sub
 
-		Public Overrides Sub Delete(group As ArticleGroup)
+		Public Overrides Sub Delete(group As ArticleGroup) Implements IArticleGroupsRepository.Delete
 			MyBase.Delete(group)
 		End Sub
 
-		Public Overrides Sub MarkAsChanged(group As ArticleGroup)
+		Public Overrides Sub MarkAsChanged(group As ArticleGroup) Implements IArticleGroupsRepository.MarkAsChanged
 			MyBase.MarkAsChanged(group)
 		End Sub
 
-		Public Overrides Sub ClearChanges()
+		Public Overrides Sub ClearChanges() Implements IArticleGroupsRepository.ClearChanges
 			MyBase.ClearChanges()
 		End Sub
 

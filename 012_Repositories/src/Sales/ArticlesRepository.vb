@@ -12,16 +12,16 @@ Namespace Sales
             If contextFactory Is Nothing Then Throw New ArgumentNullException("contextFactory")
             _contextFactory = contextFactory
         End Sub
-        Public Overrides Sub Add(article As Models.Sales.Article)
+        Public Overrides Sub Add(article As Models.Sales.Article) Implements Models.Sales.Repositories.IArticlesRepository.Add
             MyBase.Add(article)
         End Sub
-        Public Overrides Sub Delete(article As Models.Sales.Article)
+        Public Overrides Sub Delete(article As Models.Sales.Article) Implements Models.Sales.Repositories.IArticlesRepository.Delete
             MyBase.Delete(article)
         End Sub
-        Public Overrides Sub MarkAsChanged(article As Models.Sales.Article)
+        Public Overrides Sub MarkAsChanged(article As Models.Sales.Article) Implements Models.Sales.Repositories.IArticlesRepository.MarkAsChanged
             MyBase.MarkAsChanged(article)
         End Sub
-        Public Overrides Sub ClearChanges()
+        Public Overrides Sub ClearChanges() Implements Models.Sales.Repositories.IArticlesRepository.ClearChanges
             MyBase.ClearChanges()
         End Sub
         Public Function GetStockArticles(stock As Integer) As IList(Of Models.Sales.Article) Implements Models.Sales.Repositories.IArticlesRepository.GetStockArticles

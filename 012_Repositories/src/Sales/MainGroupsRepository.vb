@@ -27,15 +27,15 @@ Public Class MainGroupsRepository
     End Sub
 
 
-    Public Overrides Sub Add(group As MainGroup)
+    Public Overrides Sub Add(group As MainGroup) Implements IMainGroupsRepository.Add
         MyBase.Add(group)
     End Sub
 
-    Public Overrides Sub Delete(group As MainGroup)
+    Public Overrides Sub Delete(group As MainGroup) Implements IMainGroupsRepository.Delete
         MyBase.Delete(group)
     End Sub
 
-    Public Overrides Sub MarkAsChanged(group As MainGroup)
+    Public Overrides Sub MarkAsChanged(group As MainGroup) Implements IMainGroupsRepository.MarkAsChanged
         MyBase.MarkAsChanged(group)
     End Sub
 

@@ -15,19 +15,19 @@ Namespace Sales
             _contextFactory = contextFactory
         End Sub
 
-        Public Overrides Sub Add(ByVal group As Waiter)
+        Public Overrides Sub Add(ByVal group As Waiter) Implements IWaitersRepository.Add
             MyBase.Add(group)
         End Sub
 
-        Public Overrides Sub Delete(ByVal group As Waiter)
+        Public Overrides Sub Delete(ByVal group As Waiter) Implements IWaitersRepository.Delete
             MyBase.Delete(group)
         End Sub
 
-        Public Overrides Sub MarkAsChanged(ByVal group As Waiter)
+        Public Overrides Sub MarkAsChanged(ByVal group As Waiter) Implements IWaitersRepository.MarkAsChanged
             MyBase.MarkAsChanged(group)
         End Sub
 
-        Public Overrides Sub ClearChanges()
+        Public Overrides Sub ClearChanges() Implements IWaitersRepository.ClearChanges
             MyBase.ClearChanges()
         End Sub
 

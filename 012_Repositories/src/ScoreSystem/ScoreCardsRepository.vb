@@ -21,18 +21,18 @@ Namespace ScoreSystem
         Private ReadOnly _changed As New HashSet(Of ScoreCard)
         Private ReadOnly _delted As New HashSet(Of Guid)
 
-        Public Sub Add(card As ScoreCard)
+        Public Sub Add(card As ScoreCard) Implements Models.ScoreSystem.IScoreCardRepository.Add
             If card Is Nothing OrElse _new.Contains(card) = True Then Return
             _new.Add(card)
         End Sub
 
-        Public Sub MarkAsChanged(card As ScoreCard)
+        Public Sub MarkAsChanged(card As ScoreCard) Implements Models.ScoreSystem.IScoreCardRepository.MarkAsChanged
             ' New cards are inserted with their current values anyway, so they need no update.
             If card Is Nothing OrElse _new.Contains(card) = True OrElse _changed.Contains(card) = True Then Return
             _changed.Add(card)
         End Sub
 
-        Public Sub Delete(card As ScoreCard)
+        Public Sub Delete(card As ScoreCard) Implements Models.ScoreSystem.IScoreCardRepository.Delete
             ' A card that was added but never saved only leaves the insert set; no delete is
             ' recorded for it.
             If card Is Nothing OrElse _new.Remove(card) = True Then Return
@@ -41,7 +41,7 @@ Namespace ScoreSystem
             _changed.Remove(card)
         End Sub
 
-        Public Sub ClearChanges()
+        Public Sub ClearChanges() Implements IRepository.ClearChanges
             _new.Clear()
             _changed.Clear()
             _delted.Clear()
@@ -51,7 +51,7 @@ Namespace ScoreSystem
         ''' Pending sets are cleared only after the database save returns. If it throws, they are
         ''' kept and can be saved again.
         ''' </summary>
-        Public Sub SaveChanges()
+        Public Sub SaveChanges() Implements IRepository.SaveChanges
             Using dbContext = _contextFactory()
                 ' When the connection is opened by hand, Entity Framework leaves it open, so the
                 ' queries and the save share one connection until the context is disposed.

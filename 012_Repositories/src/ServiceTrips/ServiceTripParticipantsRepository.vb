@@ -64,7 +64,7 @@ Namespace ServiceTrips
         ''' Fügt Teilnehmer hinzu.
         ''' </summary>
         ''' <param name="participant">Der Teilnehmer.</param>
-        Public Sub Add(participant As ServiceTripParticipant)
+        Public Sub Add(participant As ServiceTripParticipant) Implements IServiceTripParticipantsRepository.Add
             ' Only Nothing is ignored; a participant already queued for insert is not queued
             ' twice.
             If participant IsNot Nothing AndAlso Not _newParticipants.Contains(participant) Then
@@ -76,7 +76,7 @@ Namespace ServiceTrips
         ''' Löscht Teilnehmer
         ''' </summary>
         ''' <param name="participant">Der Teilnehmer.</param>
-        Public Sub Delete(participant As ServiceTripParticipant)
+        Public Sub Delete(participant As ServiceTripParticipant) Implements IServiceTripParticipantsRepository.Delete
             If participant IsNot Nothing Then
                 ' A participant still pending insert has no database row, so deleting it only
                 ' drops the pending insert and queues no delete.
@@ -96,7 +96,7 @@ Namespace ServiceTrips
         ''' Markiert den Teilnehmer als verändert.
         ''' </summary>
         ''' <param name="participant">Der Teilnehmer.</param>
-        Public Sub MarkAsChanged(participant As ServiceTripParticipant)
+        Public Sub MarkAsChanged(participant As ServiceTripParticipant) Implements IServiceTripParticipantsRepository.MarkAsChanged
             If participant IsNot Nothing Then
                 ' New participants are inserted with their current values, so they never need a
                 ' separate update.

@@ -27,19 +27,19 @@ Namespace Settlements
 
 		' Public Methods (5) 
 
-		Public Overrides Sub Add(calculation As EndValueCalculation)
+		Public Overrides Sub Add(calculation As EndValueCalculation) Implements IEndValueCalculationsRepository.Add
 			MyBase.Add(calculation)
 		End Sub
 
-		Public Overrides Sub Delete(calculation As EndValueCalculation)
+		Public Overrides Sub Delete(calculation As EndValueCalculation) Implements IEndValueCalculationsRepository.Delete
 			MyBase.Delete(calculation)
 		End Sub
 
-		Public Overrides Sub MarkAsChanged(calculation As EndValueCalculation)
+		Public Overrides Sub MarkAsChanged(calculation As EndValueCalculation) Implements IEndValueCalculationsRepository.MarkAsChanged
 			MyBase.MarkAsChanged(calculation)
 		End Sub
 
-		Public Overrides Sub ClearChanges()
+		Public Overrides Sub ClearChanges() Implements IEndValueCalculationsRepository.ClearChanges
 			MyBase.ClearChanges()
 		End Sub
 

@@ -16,19 +16,19 @@ Public Class ExportOptionsRepository
         _contextFactory = contextFactory
     End Sub
 
-    Public Overrides Sub Add(options As ModelExportOptions)
+    Public Overrides Sub Add(options As ModelExportOptions) Implements IExportOptionsRepository.Add
         MyBase.Add(options)
     End Sub
 
-    Public Overrides Sub Delete(options As ModelExportOptions)
+    Public Overrides Sub Delete(options As ModelExportOptions) Implements IExportOptionsRepository.Delete
         MyBase.Delete(options)
     End Sub
 
-    Public Overrides Sub MarkAsChanged(options As ModelExportOptions)
+    Public Overrides Sub MarkAsChanged(options As ModelExportOptions) Implements IExportOptionsRepository.MarkAsChanged
         MyBase.MarkAsChanged(options)
     End Sub
 
-    Public Overrides Sub ClearChanges()
+    Public Overrides Sub ClearChanges() Implements IExportOptionsRepository.ClearChanges
         MyBase.ClearChanges()
     End Sub
 

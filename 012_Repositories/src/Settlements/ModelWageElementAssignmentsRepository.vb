@@ -27,7 +27,7 @@ Public Class ModelWageElementAssignmentsRepository
     ''' Adds an assignment to the repository.
     ''' </summary>
     ''' <param name="assignment">The wage element-to-model assignment to be added.</param>
-    Public Overrides Sub Add(assignment As ModelWageElementAssignment)
+    Public Overrides Sub Add(assignment As ModelWageElementAssignment) Implements IModelWageElementAssignmentsRepository.Add
         MyBase.Add(assignment)
     End Sub
 
@@ -35,7 +35,7 @@ Public Class ModelWageElementAssignmentsRepository
     ''' Deletes a wage element-to-model assignment from the repository.
     ''' </summary>
     ''' <param name="assignment">The wage element-to-model assignment to be deleted.</param>
-    Public Overrides Sub Delete(assignment As ModelWageElementAssignment)
+    Public Overrides Sub Delete(assignment As ModelWageElementAssignment) Implements IModelWageElementAssignmentsRepository.Delete
         MyBase.Delete(assignment)
     End Sub
 
@@ -43,14 +43,14 @@ Public Class ModelWageElementAssignmentsRepository
     ''' Marks an assignment as changed in order to save it later on.
     ''' </summary>
     ''' <param name="assignment">The assignment to be marked as changed.</param>
-    Public Overrides Sub MarkAsChanged(assignment As ModelWageElementAssignment)
+    Public Overrides Sub MarkAsChanged(assignment As ModelWageElementAssignment) Implements IModelWageElementAssignmentsRepository.MarkAsChanged
         MyBase.MarkAsChanged(assignment)
     End Sub
 
     ''' <summary>
     ''' Clears the caches of changed entities.
     ''' </summary>
-    Public Overrides Sub ClearChanges()
+    Public Overrides Sub ClearChanges() Implements IModelWageElementAssignmentsRepository.ClearChanges
         MyBase.ClearChanges()
     End Sub
 

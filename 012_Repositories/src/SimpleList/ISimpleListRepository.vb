@@ -34,7 +34,7 @@ Namespace SimpleList
 
 #Region " Edit "
 
-        Public Sub Add(ByVal list As Models.SimpleList.SimpleList)
+        Public Sub Add(ByVal list As Models.SimpleList.SimpleList) Implements ISimpleListRepository.Add
             If list IsNot Nothing Then
                 If Not _newLists.Contains(list) Then
                     _newLists.Add(list)
@@ -42,7 +42,7 @@ Namespace SimpleList
             End If
         End Sub
 
-        Public Sub Delete(ByVal list As Models.SimpleList.SimpleList)
+        Public Sub Delete(ByVal list As Models.SimpleList.SimpleList) Implements ISimpleListRepository.Delete
             If list IsNot Nothing Then
                 ' A list that was never saved is only dropped from the pending inserts; a stored
                 ' list is queued for deletion by its UID. Either way, it is taken out of the
@@ -56,7 +56,7 @@ Namespace SimpleList
             End If
         End Sub
 
-        Public Sub MarkAsChanged(ByVal list As Models.SimpleList.SimpleList)
+        Public Sub MarkAsChanged(ByVal list As Models.SimpleList.SimpleList) Implements ISimpleListRepository.MarkAsChanged
             ' New lists are not tracked as changed because their insert already uses their current
             ' values.
             If list IsNot Nothing AndAlso Not _newLists.Contains(list) AndAlso Not _changedLists.Contains(list) Then
@@ -250,12 +250,12 @@ Namespace SimpleList
             _contextFactory = contextFactory
         End Sub
 
-        Public Sub ClearChanges() Implements IUnitOfWork.ClearChanges
+        Public Sub ClearChanges() Implements IUnitOfWork.ClearChanges, IRepository.ClearChanges
             _simpleList.ClearChanges()
             _simpleListItem.ClearChanges()
         End Sub
 
-        Public Sub SaveChanges() Implements IUnitOfWork.SaveChanges
+        Public Sub SaveChanges() Implements IUnitOfWork.SaveChanges, IRepository.SaveChanges
             Using db = _contextFactory.Invoke
                 db.Database.Connection.Open()
                 SaveChanges(db)

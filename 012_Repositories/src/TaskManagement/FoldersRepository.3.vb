@@ -116,7 +116,7 @@ Namespace TaskManagement
             _newProjects.Clear()
         End Sub
 
-        Public Sub SaveChanges() Implements ITaskFoldersRepository.SaveChanges
+        Public Sub SaveChanges() Implements ITaskFoldersRepository.SaveChanges, IRepository.SaveChanges
         End Sub
 
         Public Sub SaveChanges(context As DataComponentContext) Implements IDataComponent.SaveChanges

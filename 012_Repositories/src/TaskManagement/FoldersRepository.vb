@@ -59,7 +59,7 @@ Namespace TaskManagement
 
         End Sub
 
-        Public Function GetItem(id As Guid) As TaskFolder Implements IReadOnlyRepository(Of TaskFolder).GetItem
+        Public Function GetItem(id As Guid) As TaskFolder Implements IReadOnlyRepository(Of TaskFolder).GetItem, ITaskFoldersRepository.GetItem
 
             ' In-memory copies are looked up first, so a pending edit wins over the stored row.
             Dim folder = _changedProjects.FirstOrDefault(Function(x) x.ProjectUID = id)

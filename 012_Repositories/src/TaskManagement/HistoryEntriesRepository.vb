@@ -51,7 +51,7 @@ Partial Class HistoryEntriesRepository ' ITaskHistoryEntriesRepository
         End If
     End Sub
 
-    Public Sub Delete(item As TaskHistoryEntry)
+    Public Sub Delete(item As TaskHistoryEntry) Implements IGenericRepository(Of TaskHistoryEntry).Delete
         ' An entry that was never saved is just dropped from the pending new entries; only stored
         ' entries get their ID recorded for deletion. The entry is also removed from the changed
         ' set, so no update is staged for a deleted row.
@@ -72,7 +72,7 @@ Partial Class HistoryEntriesRepository ' ITaskHistoryEntriesRepository
         End If
     End Sub
 
-    Public Function GetItem(id As Guid) As TaskHistoryEntry
+    Public Function GetItem(id As Guid) As TaskHistoryEntry Implements IGenericRepository(Of TaskHistoryEntry).GetItem
         ' Unsaved new and changed entries are checked before the database, so pending edits win
         ' over the stored row.
         Dim entry = _newEntries.FirstOrDefault(Function(x) x.HistoryEntryUID = id)
@@ -85,7 +85,7 @@ Partial Class HistoryEntriesRepository ' ITaskHistoryEntriesRepository
         Return entry
     End Function
 
-    Public Function GetEntries(taskUID As Guid) As IEnumerable(Of TaskHistoryEntry)
+    Public Function GetEntries(taskUID As Guid) As IEnumerable(Of TaskHistoryEntry) Implements ITaskHistoryEntriesRepository.GetEntries
         Using context = _contextFactory()
             ' ToList runs the query before the context is disposed.
             Return GetEntries(context).Where(Function(x) x.TaskUID = taskUID).ToList

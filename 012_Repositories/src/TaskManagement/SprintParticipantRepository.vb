@@ -45,7 +45,7 @@ Partial Public Class SprintParticipantRepository
 		_deletedParticipants.Clear()
 	End Sub
 
-	Public Sub SaveChanges()
+	Public Sub SaveChanges() Implements ISprintParticipantsRepository.SaveChanges
 		Using context = _contextFactory.Invoke
 			' Opening the connection here keeps one connection open for every query and the save
 			' in this context.

@@ -32,11 +32,11 @@ Namespace TaskManagement
             _contextFactory = contextFactory
         End Sub
 
-        Public Sub Add(action As TaskActionData)
+        Public Sub Add(action As TaskActionData) Implements ITaskActionsRepository.Add
             If action IsNot Nothing AndAlso Not _newActions.Contains(action) Then _newActions.Add(action)
         End Sub
 
-        Public Sub Delete(action As TaskActionData)
+        Public Sub Delete(action As TaskActionData) Implements ITaskActionsRepository.Delete
             If action IsNot Nothing Then
                 ' A step that was never saved only has to leave the pending inserts, so no
                 ' database delete is queued for it.
@@ -52,7 +52,7 @@ Namespace TaskManagement
             End If
         End Sub
 
-        Public Sub MarkAsChanged(action As TaskActionData)
+        Public Sub MarkAsChanged(action As TaskActionData) Implements ITaskActionsRepository.MarkAsChanged
             ' New steps are not tracked as changed, because the insert already writes their
             ' current values.
             If action IsNot Nothing AndAlso Not _changedActions.Contains(action) AndAlso Not _newActions.Contains(action) Then
@@ -60,7 +60,7 @@ Namespace TaskManagement
             End If
         End Sub
 
-        Public Function GetTaskActions(taskId As Guid) As IEnumerable(Of TaskActionData)
+        Public Function GetTaskActions(taskId As Guid) As IEnumerable(Of TaskActionData) Implements ITaskActionsRepository.GetTaskActions
             Using context = _contextFactory()
                 ' Stored rows with a pending edit or delete are left out, so edited steps show
                 ' their unsaved values and deleted ones disappear.

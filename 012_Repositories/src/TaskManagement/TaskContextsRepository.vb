@@ -50,7 +50,7 @@ Public Class TaskContextsRepository
     End Sub
 
 
-    Public Function GetItem(id As Guid) As TaskContext Implements IBasicRepository(Of TaskContext).GetItem
+    Public Function GetItem(id As Guid) As TaskContext Implements IBasicRepository(Of TaskContext).GetItem, ITaskContextsRepository.GetItem
         ' Each read opens and disposes its own Entities. The query is materialized before
         ' disposal, and this returns Nothing when no ID matches.
         Using context = _contextFactory()

@@ -86,13 +86,13 @@ Namespace TaskManagement
             Return result
         End Function
 
-        Public Sub ClearChanges()
+        Public Sub ClearChanges() Implements IGenericRepository(Of TaskTemplateAction).ClearChanges
             _changedActions.Clear()
             _deletedActions.Clear()
             _newActions.Clear()
         End Sub
 
-        Public Sub SaveChanges()
+        Public Sub SaveChanges() Implements IGenericRepository(Of TaskTemplateAction).SaveChanges
             If _changedActions.Count <> 0 OrElse
                _deletedActions.Count <> 0 OrElse
                _newActions.Count <> 0 Then

@@ -46,7 +46,7 @@ Namespace TaskManagement
             If item IsNot Nothing AndAlso Not _changedVisibilities.Contains(item) AndAlso Not _newVisibilities.Contains(item) Then _changedVisibilities.Add(item)
         End Sub
 
-        Public Function GetItem(id As Guid) As Visibility Implements IRepository(Of Visibility, Guid).GetItem
+        Public Function GetItem(id As Guid) As Visibility Implements IRepository(Of Visibility, Guid).GetItem, IGenericRepository(Of Visibility).GetItem
             ' Pending changed or new copies take precedence over the database row.
             Dim result = _changedVisibilities.FirstOrDefault(Function(x) x.VisibilityUID = id)
             If result Is Nothing Then result = _newVisibilities.FirstOrDefault(Function(x) x.VisibilityUID = id)

@@ -48,7 +48,7 @@ Partial Public Class TaskTemplatesRepository
         End If
     End Sub
 
-    Public Function GetItem(id As Guid) As TaskTemplate Implements IGenericReadRepository(Of TaskTemplate).GetItem
+    Public Function GetItem(id As Guid) As TaskTemplate Implements IGenericReadRepository(Of TaskTemplate).GetItem, IGenericRepository(Of TaskTemplate).GetItem
         ' Pending changed and new templates are checked before the database, so unsaved edits are
         ' returned.
         Dim template As TaskTemplate = _changedTemplates.FirstOrDefault(Function(x) x.TemplateUID = id)
@@ -98,13 +98,13 @@ Partial Public Class TaskTemplatesRepository
         Return result
     End Function
 
-    Public Sub ClearChanges() Implements ISaveRepository.ClearChanges
+    Public Sub ClearChanges() Implements ISaveRepository.ClearChanges, IGenericRepository(Of TaskTemplate).ClearChanges
         _changedTemplates.Clear()
         _deletedTemplates.Clear()
         _newTemplates.Clear()
     End Sub
 
-    Public Sub SaveChanges() Implements ISaveRepository.SaveChanges
+    Public Sub SaveChanges() Implements ISaveRepository.SaveChanges, IGenericRepository(Of TaskTemplate).SaveChanges
         If _changedTemplates.Count <> 0 OrElse _deletedTemplates.Count <> 0 OrElse _newTemplates.Count <> 0 Then
             Using context As Entities = _contextFactory.Invoke
                 ' Opening the connection by hand keeps one connection open for the whole lifetime

@@ -58,7 +58,7 @@ Namespace TaskManagement
     Private ReadOnly _contextFactory As Func(Of HumanResourcesEntities)
 
     ''' <inheritdoc />
-    Public ReadOnly Property Actions As ITaskActionsRepository Implements ITaskUnitOfWork.Actions
+    Public ReadOnly Property Actions As ITaskActionsRepository Implements ITaskUnitOfWork.Actions, IFlatTaskUnitOfWork.Actions
       Get
         Return _actions
       End Get
@@ -72,7 +72,7 @@ Namespace TaskManagement
     End Property
 
     ''' <inheritdoc />
-    Public ReadOnly Property Categories As ICategoriesRepository Implements ITaskUnitOfWork.Categories
+    Public ReadOnly Property Categories As ICategoriesRepository Implements ITaskUnitOfWork.Categories, IFlatTaskUnitOfWork.Categories
       Get
         Return _categories
       End Get
@@ -191,7 +191,7 @@ Namespace TaskManagement
     End Property
 
     ''' <inheritdoc />
-    Public ReadOnly Property VersionInfo As IVersionInfoRepository Implements ITaskUnitOfWork.VersionInfo
+    Public ReadOnly Property VersionInfo As IVersionInfoRepository Implements ITaskUnitOfWork.VersionInfo, IFlatTaskUnitOfWork.VersionInfo
       Get
         Return _versionInfo
       End Get
@@ -212,14 +212,14 @@ Namespace TaskManagement
     End Property
 
     ''' <inheritdoc />
-    Public ReadOnly Property States As IStatesRepository Implements ITaskUnitOfWork.States
+    Public ReadOnly Property States As IStatesRepository Implements ITaskUnitOfWork.States, IFlatTaskUnitOfWork.States
       Get
         Return _state
       End Get
     End Property
 
     ''' <inheritdoc />
-    Public ReadOnly Property Types As ITypesRepository Implements ITaskUnitOfWork.Types
+    Public ReadOnly Property Types As ITypesRepository Implements ITaskUnitOfWork.Types, ITreeListUnitOfWork.Types
       Get
         Return _types
       End Get
@@ -337,7 +337,7 @@ Namespace TaskManagement
     End Sub
 
     ''' <inheritdoc />
-    Public Sub ClearChanges() Implements IUnitOfWork.ClearChanges
+    Public Sub ClearChanges() Implements IUnitOfWork.ClearChanges, IRepository.ClearChanges
       ' This list must match SaveChanges(context), in the same order. Categories, customer
       ' projects, customers, employments, groups, project rights, sprints, states, tags, types,
       ' businesses, departments, teams and tree employments appear in neither list, so this unit
@@ -365,7 +365,7 @@ Namespace TaskManagement
     End Sub
 
     ''' <inheritdoc />
-    Public Sub SaveChanges() Implements IUnitOfWork.SaveChanges
+    Public Sub SaveChanges() Implements IUnitOfWork.SaveChanges, IRepository.SaveChanges
       ' Used when this unit is saved on its own, with a fresh context that is disposed even on
       ' failure. When this unit is nested in EventsUnitOfWork, the overload taking a context is
       ' called instead and this method is not used.

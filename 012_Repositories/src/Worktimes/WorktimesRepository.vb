@@ -38,7 +38,7 @@ Namespace Worktimes
         ''' Not part of IWorktimesRepository. Queues a time for insertion; Nothing and repeats are
         ''' ignored.
         ''' </summary>
-        Public Sub Add(time As Worktime)
+        Public Sub Add(time As Worktime) Implements IWorktimesRepository.Add
             If time IsNot Nothing AndAlso Not _newTimes.Contains(time) Then
                 _newTimes.Add(time)
             End If
@@ -48,7 +48,7 @@ Namespace Worktimes
         ''' Registered times replace stored rows with the same Id in the getters. SaveChanges only
         ''' updates rows that already exist.
         ''' </summary>
-        Public Sub MarkAsChanged(time As Worktime)
+        Public Sub MarkAsChanged(time As Worktime) Implements IWorktimesRepository.MarkAsChanged
             If time IsNot Nothing AndAlso Not _changedTimes.Contains(time) Then
                 _changedTimes.Add(time)
             End If

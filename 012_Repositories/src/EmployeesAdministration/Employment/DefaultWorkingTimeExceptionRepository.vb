@@ -35,7 +35,7 @@ Namespace EmployeesAdministration.Employment
 		''' <summary>
 		''' Adds an item.
 		''' </summary>
-		Public Sub Add(defaultWorkingTimeException As DefaultWorkingTimeException)
+		Public Sub Add(defaultWorkingTimeException As DefaultWorkingTimeException) Implements IDefaultWorkingTimeExceptionRepository.Add
 			' Nothing items are ignored. The HashSet would also ignore a duplicate without the
 			' Contains check.
 			If defaultWorkingTimeException IsNot Nothing AndAlso Not _added.Contains(defaultWorkingTimeException) Then
@@ -46,7 +46,7 @@ Namespace EmployeesAdministration.Employment
 		''' <summary>
 		''' Marks an item as deleted.
 		''' </summary>
-		Public Sub Delete(defaultWorkingTimeException As DefaultWorkingTimeException)
+		Public Sub Delete(defaultWorkingTimeException As DefaultWorkingTimeException) Implements IDefaultWorkingTimeExceptionRepository.Delete
 			If defaultWorkingTimeException IsNot Nothing Then
 				' An item that was added but never saved is simply dropped, so nothing reaches the
 				' database. Only stored items have their UID queued for deletion.
@@ -66,7 +66,7 @@ Namespace EmployeesAdministration.Employment
 		''' <summary>
 		''' Marks an item as changed.
 		''' </summary>
-		Public Sub MarkAsChanged(defaultWorkingTimeException As DefaultWorkingTimeException)
+		Public Sub MarkAsChanged(defaultWorkingTimeException As DefaultWorkingTimeException) Implements IDefaultWorkingTimeExceptionRepository.MarkAsChanged
 			If defaultWorkingTimeException IsNot Nothing AndAlso Not _changed.Contains(defaultWorkingTimeException) Then
 				_changed.Add(defaultWorkingTimeException)
 			End If
@@ -75,7 +75,7 @@ Namespace EmployeesAdministration.Employment
 		''' <summary>
 		''' Clears all changes.
 		''' </summary>
-		Public Sub ClearChanges()
+		Public Sub ClearChanges() Implements IDefaultWorkingTimeExceptionRepository.ClearChanges
 			_added.Clear()
 			_changed.Clear()
 			_deleted.Clear()
