@@ -122,7 +122,7 @@ Namespace Common
     ''' This overload neither calls SaveChanges on the context nor clears pending changes; the
     ''' caller does both.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements ICategoriesRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
       If _changedCategories.Count > 0 Then SaveChangedCategories(context)
       If _newCategories.Count > 0 Then SaveNewCategories(context)
     End Sub

@@ -59,7 +59,7 @@ Namespace Common
         ''' <summary>
         ''' The caller owns the context and its lifetime; both queries run on it.
         ''' </summary>
-        Public Function GetEmploymentHolidays(context As Entities, employmentUID As Guid, intervalStart As Date, intervalEnd As Date) As IEnumerable(Of Holiday) Implements IHolidaysRepository.GetEmploymentHolidays
+        Public Function GetEmploymentHolidays(context As Entities, employmentUID As Guid, intervalStart As Date, intervalEnd As Date) As IEnumerable(Of Holiday)
 
             ' FirstOrDefault yields Guid.Empty when the employment is not found, so the next query
             ' then matches only nationwide assignments.

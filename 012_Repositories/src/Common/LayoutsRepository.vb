@@ -79,7 +79,7 @@ Namespace Common
 
 		End Function
 
-		Public Function GetLayouts(context As HrData.Entities) As IQueryable(Of Layout) Implements ILayoutsRepository.GetLayouts
+		Public Function GetLayouts(context As HrData.Entities) As IQueryable(Of Layout)
 			Return From x In context.LayoutsSet
 				   Select New Layout With {
 					   .IsDeleted = x.Storno,

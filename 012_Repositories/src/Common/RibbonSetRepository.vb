@@ -100,7 +100,7 @@ Public Class [RibbonSetRepository]
         End Using
     End Function
 
-    Public Overloads Function GetRibbonSets(context As Entities, roleUID As Guid, userUID As Guid) As List(Of RibbonSet) Implements IRibbonSetRepository.GetRibbonSets
+    Public Overloads Function GetRibbonSets(context As Entities, roleUID As Guid, userUID As Guid) As List(Of RibbonSet)
         ' Ribbon sets are the settings rows with LinkTyp 30, the same value SaveNewRibbonSets
         ' writes. All such rows are loaded and converted before filtering, so the filter runs in
         ' memory.

@@ -72,7 +72,7 @@ Namespace Common
     ''' Only stages the changes on the given context. The caller must call its SaveChanges and then
     ''' ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(context As DataModels.HumanResources.Entities) Implements Models.Common.ISettingsRepository.SaveChanges
+    Public Sub SaveChanges(context As DataModels.HumanResources.Entities)
       If _changedSettings.Count > 0 Then
         SaveChangedSettings(context)
       End If

@@ -160,7 +160,7 @@ Namespace Common
         ''' This overload only stages the changes on the given context. The caller must call
         ''' SaveChanges on that context and then ClearChanges.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IStickersRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changedStickers.Count > 0 Then
                 SaveChangedStickers(context)
             End If

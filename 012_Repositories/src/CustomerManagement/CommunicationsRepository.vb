@@ -107,7 +107,7 @@ Namespace CustomerManagement
       ''' This overload only stages changes on the given context. The caller must call SaveChanges
       ''' on the context and then ClearChanges.
       ''' </summary>
-      Public Sub SaveChanges(context As Entities) Implements ICommunicationsRepository.SaveChanges
+      Public Sub SaveChanges(context As Entities)
          If _changedCommunications.Count > 0 Then SaveChangedCommunications(context)
          If _deletedCommunications.Count > 0 Then SaveDeletedCommunications(context)
          If _newCommunications.Count > 0 Then SaveNewCommunications(context)

@@ -75,7 +75,7 @@ Namespace CustomerManagement
             Return result
         End Function
 
-        Public Function GetContacts(context As Entities, ids As IEnumerable(Of Guid)) As IEnumerable(Of Contact) Implements IContactsRepository.GetContacts
+        Public Function GetContacts(context As Entities, ids As IEnumerable(Of Guid)) As IEnumerable(Of Contact)
             Dim result = _newContacts.Where(Function(x) ids.Contains(x.ContactUID))
 
             If result Is Nothing Then result = _changedContacts.Where(Function(x) ids.Contains(x.ContactUID))
@@ -129,7 +129,7 @@ Namespace CustomerManagement
         ''' This only stages changes in the given context. The caller must call context.SaveChanges
         ''' and then ClearChanges.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IContactsRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changedContacts.Count > 0 Then SaveChangedContacts(context)
             If _deletedContacts.Count > 0 Then SaveDeletedContacts(context)
             If _newContacts.Count > 0 Then SaveNewContacts(context)

@@ -114,7 +114,7 @@ Namespace CustomerManagement
         ''' This overload only stages the pending articles on the given context. The caller must
         ''' call context.SaveChanges and then ClearChanges.
         ''' </summary>
-        Public Sub SaveChanges(ByVal context As HumanResources.Entities) Implements IContractArticlesRepository.SaveChanges
+        Public Sub SaveChanges(ByVal context As HumanResources.Entities)
             If _changedArticles.Count > 0 Then
                 SaveChangedArticles(context)
             End If

@@ -168,7 +168,7 @@ Namespace CustomerManagement
 			End Using
 		End Sub
 
-		Public Sub SaveChanges(context As Entities) Implements IContractItemsRepository.SaveChanges
+		Public Sub SaveChanges(context As Entities)
 			' Changed items are updated first, then deletions are removed and new items added, all
 			' on the same context and committed by the caller's single SaveChanges.
 			If _changedItems.Count > 0 Then SaveChangedItems(context)

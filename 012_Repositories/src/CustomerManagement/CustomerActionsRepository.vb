@@ -65,7 +65,7 @@ Namespace CustomerManagement
         ''' This overload only stages changes. The caller must call SaveChanges on the context and
         ''' then ClearChanges.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements ICustomerActionsRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changedActions.Count > 0 Then SaveChangedActions(context)
             If _deletedActions.Count > 0 Then SaveDeletedActions(context)
             If _newActions.Count > 0 Then SaveNewActions(context)

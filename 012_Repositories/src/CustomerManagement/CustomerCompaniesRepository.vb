@@ -152,7 +152,7 @@ Namespace CustomerManagement
         ''' Does not commit. The caller owns the context and calls SaveChanges on it, so these edits
         ''' can share one save with other work on the same context.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements Models.CustomerManagement.ICustomerCompaniesRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changedCompanies.Count > 0 Then SaveChangedCompanies(context)
             If _deletdCompanies.Count > 0 Then SaveDeletedCompanies(context)
             If _newCompanies.Count > 0 Then SaveNewCompanies(context)

@@ -118,7 +118,7 @@ Namespace CustomerManagement
         ''' <summary>
         ''' Uses the caller's context and neither opens nor disposes it.
         ''' </summary>
-        Public Function GetContactWays(context As Entities, customerContactIds As IEnumerable(Of Guid)) As IList(Of Models.CustomerManagement.ContactWay) Implements IContactWaysRepository.GetContactWays
+        Public Function GetContactWays(context As Entities, customerContactIds As IEnumerable(Of Guid)) As IList(Of Models.CustomerManagement.ContactWay)
 
             If customerContactIds Is Nothing Then Return New Models.CustomerManagement.ContactWay() {}
 
@@ -209,7 +209,7 @@ Namespace CustomerManagement
         ''' Only stages the edits on the given context. The caller must call context.SaveChanges and
         ''' then ClearChanges, or the same edits are staged again next time.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IContactWaysRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
 
             If _changedWays.Count > 0 Then SaveChangedWays(context)
             If _deletedWays.Count > 0 Then SaveDeletedWays(context)

@@ -98,7 +98,7 @@ Namespace CustomerManagement
         ''' This overload only stages changes on the given context. The caller must call
         ''' context.SaveChanges and then ClearChanges, so several repositories can share one save.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements ICustomerPartnersRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changedPartners.Count > 0 Then SaveChangedPartners(context)
             If _deletedPartners.Count > 0 Then SaveDeletedPartners(context)
             If _newPartners.Count > 0 Then SaveNewPartners(context)

@@ -145,7 +145,7 @@ Namespace CustomerManagement
 		''' Only stages inserts, updates and removals on the given context. Nothing is written until
 		''' the caller saves that context.
 		''' </summary>
-		Public Sub SaveChanges(context As Entities) Implements ICustomerVisibilitiesRepository.SaveChanges
+		Public Sub SaveChanges(context As Entities)
 			If _changedVisibilities.Count > 0 Then SaveChangedVisibilities(context)
 			If _deletedVisibilities.Count > 0 Then SaveDeletedVisibilities(context)
 			If _newVisibilities.Count > 0 Then SaveNewVisibilities(context)

@@ -194,7 +194,7 @@ Public Class CustomersRepository
 		_newCustomers.Clear()
 	End Sub
 
-	Public Sub SaveChanges(context As Entities) Implements Models.CustomerManagement.ICustomersRepository.SaveChanges
+	Public Sub SaveChanges(context As Entities)
 		' Customers are only staged on the given context here. The caller saves that context. The
 		' pending set is not emptied until ClearChanges is called.
 		If _newCustomers.Count > 0 Then

@@ -123,7 +123,7 @@ Namespace CustomerManagement
         ''' This overload lets a caller stage several repositories in one context. It neither
         ''' commits nor clears; the caller does both.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IGenericRepository(Of DeliveryInfo).SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changedDeliveries.Count > 0 Then
                 SaveChangedDeliveries(context)
             End If

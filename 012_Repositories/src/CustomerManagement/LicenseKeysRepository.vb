@@ -146,7 +146,7 @@ Public Class LicenseKeysRepository
     ''' This only stages the rows in the given context and keeps the pending sets. The caller must
     ''' call context.SaveChanges and then ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements ILicenseKeysRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         If (_changedKeys.Count > 0) Then
             SaveChangedKeys(context)
         End If

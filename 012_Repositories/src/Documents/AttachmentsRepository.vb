@@ -127,7 +127,7 @@ Partial Public Class AttachmentsRepository
     ''' This only stages the pending changes into the given context. It neither saves that context
     ''' nor clears the pending sets, so the caller must do both.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements IAttachmentsRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         If _changedAttachments.Count > 0 Then SaveChangedAttachments(context)
         If _deletedAttachments.Count > 0 Then SaveDeletedAttachments(context)
         If _newAttachments.Count > 0 Then SaveNewAttachments(context)

@@ -65,7 +65,7 @@ Public Class DocumentsUnitOfWork
     ''' <summary>
     ''' The caller owns this context and must dispose it. Only attachment changes are written.
     ''' </summary>
-    Public Sub SaveChanges(context As DataModels.HumanResources.Entities) Implements IDocumentsUnitOfWork.SaveChanges
+    Public Sub SaveChanges(context As DataModels.HumanResources.Entities)
         _attachments.SaveChanges(context)
 
         ' Runs only after the save returns, so a failing save keeps the pending attachment changes

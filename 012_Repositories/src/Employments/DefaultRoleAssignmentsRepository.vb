@@ -85,7 +85,7 @@ Partial Public Class DefaultRoleAssignmentsRepository
 		End Using
 		Return result
 	End Function
-	Public Function GetEmploymentRoleAssignments(context As Entities, employmentId As Guid) As IList(Of DefaultAssignment) Implements IDefaultAssignmentsRepository.GetEmploymentRoleAssignments
+	Public Function GetEmploymentRoleAssignments(context As Entities, employmentId As Guid) As IList(Of DefaultAssignment)
 		Dim entry = (From emp In context.ADR_BeschäftigungenSet
 					 Join business In context.FST_BetriebeSet On emp.StammbetriebUID Equals business.BetriebUID
 					 Where emp.BeschäftigungUID = employmentId

@@ -74,7 +74,7 @@ Namespace Events
       End Using
     End Function
 
-    Public Function GetEventTops(context As Lorvator.DataModels.HumanResources.Entities, eventId As Guid) As IList(Of AgendaTop) Implements IAgendaRepository.GetEventTops
+    Public Function GetEventTops(context As Lorvator.DataModels.HumanResources.Entities, eventId As Guid) As IList(Of AgendaTop)
       ' Changed items are excluded from the stored rows too, so their in-memory version replaces
       ' them. Example: an item moved from event A to event B drops out of A's list and appears in
       ' B's.

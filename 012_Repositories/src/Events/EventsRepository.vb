@@ -78,7 +78,7 @@ Partial Public Class EventsRepository
     ''' <summary>
     ''' Same order as above, but the database lookup runs on the given context.
     ''' </summary>
-    Public Function GetEvent(ByVal context As Entities, ByVal id As Guid) As [Event] Implements IEventsRepository.GetEvent
+    Public Function GetEvent(ByVal context As Entities, ByVal id As Guid) As [Event]
         Return If(_newEvents.FirstOrDefault(Function(x) x.EventUID = id),
                   If(_changedEvents.FirstOrDefault(Function(x) x.EventUID = id),
                      GetEvents(context, Function(x) x.EventUID = id).FirstOrDefault()))

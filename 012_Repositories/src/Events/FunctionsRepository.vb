@@ -84,7 +84,7 @@ Namespace Events
 			Return query
 
 		End Function
-		Public Function GetEventFunctions(context As Entities, eventId As Guid) As IList(Of EventFunction) Implements IFunctionsRepository.GetEventFunctions
+		Public Function GetEventFunctions(context As Entities, eventId As Guid) As IList(Of EventFunction)
 
 			Dim ignore = _changed.Select(Function(x) x.Id).Union(_deleted)
 			Dim query = GetFunctions(context, Function(x) Not ignore.Contains(x.FunctionUID) AndAlso x.EventUID = eventId)

@@ -66,7 +66,7 @@ Namespace Events
             Return assignments
         End Function
 
-        Public Function GetEventAssignments(ByVal context As Entities, ByVal eventId As Guid) As IList(Of LocationAssignment) Implements ILocationAssignmentsRepository.GetEventAssignments
+        Public Function GetEventAssignments(ByVal context As Entities, ByVal eventId As Guid) As IList(Of LocationAssignment)
             Dim assignments As List(Of LocationAssignment) = Me.GetAssignments(context, Function(x) x.EventUID = eventId)
 
             Dim modifiedOrDeletedIds = New HashSet(Of Guid)(_changedAssignments.Select(Function(x) x.AssignmentId).Union(_deletedAssignments))

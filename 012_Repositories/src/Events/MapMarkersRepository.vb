@@ -79,7 +79,7 @@ Namespace Events
         ''' Uses the caller's context as given, without opening its connection or marking it
         ''' read-only.
         ''' </summary>
-        Public Function GetEventMarkers(context As Entities, eventId As Guid, locations As IEnumerable(Of Guid)) As IList(Of LocationAssignmentMapMarker) Implements IEventMapMarkersRepository.GetEventMarkers
+        Public Function GetEventMarkers(context As Entities, eventId As Guid, locations As IEnumerable(Of Guid)) As IList(Of LocationAssignmentMapMarker)
             If locations Is Nothing OrElse locations.Count = 0 Then Return {}
 
             Dim query As Expression(Of Func(Of MapMarker, [Boolean])) = Function(x) locations.Contains(x.LocationUID) AndAlso (x.EventUID Is Nothing OrElse x.EventUID.Value = eventId)

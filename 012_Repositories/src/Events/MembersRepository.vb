@@ -80,7 +80,7 @@ Namespace Events
         ''' Uses the caller's context as is. It does not mark the context read-only, open its
         ''' connection, or dispose it.
         ''' </summary>
-        Public Function GetEventMembers(context As Entities, eventId As Guid) As IEnumerable(Of EventMember) Implements IMembersRepository.GetEventMembers
+        Public Function GetEventMembers(context As Entities, eventId As Guid) As IEnumerable(Of EventMember)
             Dim ignoredIds = _changedMembers.Select(Function(x) x.EventMemberUID).Union(_deletedMembers)
 
             Dim members = GetDbMembers(context, Function(x) x.EventUID = eventId AndAlso Not ignoredIds.Contains(x.EventTeilnehmerUID))

@@ -107,7 +107,7 @@ Partial Public Class TasksRepository
     ''' Only stages changes in the given context; the caller must save the context and then call
     ''' ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements IGenericRepository(Of Task).SaveChanges
+    Public Sub SaveChanges(context As Entities)
         ' Updates run first, then deletions, then inserts.
         If _changedTasks.Count > 0 Then SaveChangedTasks(context)
         If _deletedTasks.Count > 0 Then SaveDeletedTasks(context)

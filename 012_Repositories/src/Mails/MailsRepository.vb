@@ -107,7 +107,7 @@ Namespace Mails
         ''' caller must call context.SaveChanges and then ClearChanges, or the pending sets stay and
         ''' are applied again next time.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IMailsRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changed.Count > 0 Then SaveChanged(context)
             If _deleted.Count > 0 Then SaveDeleted(context)
             If _new.Count > 0 Then SaveNew(context)

@@ -321,7 +321,7 @@ Namespace Rooms
         ''' clearing are the caller's job, as the parameterless overload shows. Use it to combine
         ''' these changes with other work in one context.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements Models.Rooms.IRoomsUnitOfWork.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             _categories.SaveChanges(context)
             _documents.SaveChanges(context)
             _events.SaveChanges(context)

@@ -156,7 +156,7 @@ Public Class ScoreTypesRepository
         End Using
     End Function
 
-    Public Function GetScoreTypes(context As Entities, cardId As Guid) As IList(Of ScoreType) Implements IScoreTypeRepository.GetScoreTypes
+    Public Function GetScoreTypes(context As Entities, cardId As Guid) As IList(Of ScoreType)
 
         ' This query is not run on its own. It is composed into the query below as a subquery.
         Dim cardTypeIds = (From s In context.ScoreCardTypenSet Where s.CardUID = cardId Select s.TypUID)

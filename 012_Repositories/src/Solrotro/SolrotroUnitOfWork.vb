@@ -99,7 +99,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property States As Models.Common.IStatesRepository _ Implements IMeetingsUnitOfWork.States, ITaskUnitOfWork.States, IFlatTaskUnitOfWork.States
+        Public ReadOnly Property States As Models.Common.IStatesRepository Implements IMeetingsUnitOfWork.States, ITaskUnitOfWork.States, IFlatTaskUnitOfWork.States
             Implements ISolrotroUnitOfWork.States
             Get
                 Return _states
@@ -139,14 +139,14 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Notes As Models.Notes.INotesRepository _ Implements IMeetingsUnitOfWork.Notes, ITaskUnitOfWork.Notes
+        Public ReadOnly Property Notes As Models.Notes.INotesRepository Implements IMeetingsUnitOfWork.Notes, ITaskUnitOfWork.Notes
             Implements ISolrotroUnitOfWork.Notes
             Get
                 Return _notes
             End Get
         End Property
 
-        Public ReadOnly Property Documents As Models.Documents.IDocumentsUnitOfWork _ Implements IMeetingsUnitOfWork.Documents
+        Public ReadOnly Property Documents As Models.Documents.IDocumentsUnitOfWork Implements IMeetingsUnitOfWork.Documents
             Implements ISolrotroUnitOfWork.Documents
             Get
                 Return _documents
@@ -167,21 +167,21 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Typs As Models.Common.ITypesRepository _ Implements ISolrotroUnitOfWork.Typs
+        Public ReadOnly Property Typs As Models.Common.ITypesRepository Implements ISolrotroUnitOfWork.Typs
             Implements ISolrotroUnitOfWork.Types
             Get
                 Return _typ
             End Get
         End Property
 
-        Public ReadOnly Property Categorys As Models.Common.ICategoriesRepository _ Implements ISolrotroUnitOfWork.Categorys, IDocumentsUnitOfWork.Categorys
+        Public ReadOnly Property Categorys As Models.Common.ICategoriesRepository Implements ISolrotroUnitOfWork.Categorys, IDocumentsUnitOfWork.Categorys
             Implements ISolrotroUnitOfWork.Categories
             Get
                 Return _category
             End Get
         End Property
 
-        Public ReadOnly Property Groups As Models.Common.IGroupsRepository _ Implements IMeetingsUnitOfWork.Groups, IDocumentsUnitOfWork.Groups, IRoomsUnitOfWork.Groups, IBookingsUnitOfWork.Groups
+        Public ReadOnly Property Groups As Models.Common.IGroupsRepository Implements IMeetingsUnitOfWork.Groups, IDocumentsUnitOfWork.Groups, IRoomsUnitOfWork.Groups, IBookingsUnitOfWork.Groups
             Implements ISolrotroUnitOfWork.Groups
             Get
                 Return _group
@@ -195,7 +195,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property SimpleList As Models.SimpleList.ISimpleListUnitOfWork _ Implements IFlatTaskUnitOfWork.SimpleList
+        Public ReadOnly Property SimpleList As Models.SimpleList.ISimpleListUnitOfWork Implements IFlatTaskUnitOfWork.SimpleList
             Implements ISolrotroUnitOfWork.SimpleList
             Get
                 Return _simpleList
@@ -216,7 +216,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Holidays As Models.Common.IHolidaysRepository _ Implements IRoomsUnitOfWork.Holidays
+        Public ReadOnly Property Holidays As Models.Common.IHolidaysRepository Implements IRoomsUnitOfWork.Holidays
             Implements ISolrotroUnitOfWork.Holidays
             Get
                 Return _holidays
@@ -230,14 +230,14 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property MeetingAlternativesVotingsRepository As Models.MeetingManagement.IAlternativeVotingsRepository _ Implements ISolrotroUnitOfWork.MeetingAlternativesVotingsRepository
+        Public ReadOnly Property MeetingAlternativesVotingsRepository As Models.MeetingManagement.IAlternativeVotingsRepository Implements ISolrotroUnitOfWork.MeetingAlternativesVotingsRepository
             Implements ISolrotroUnitOfWork.MeetingAlternativesVotings
             Get
                 Return _meetingAlternativesVotings
             End Get
         End Property
 
-        Public ReadOnly Property SettingsUnitOfWork As Models.Common.ISettingsRepository _ Implements ISolrotroUnitOfWork.SettingsUnitOfWork
+        Public ReadOnly Property SettingsUnitOfWork As Models.Common.ISettingsRepository Implements ISolrotroUnitOfWork.SettingsUnitOfWork
             Implements ISolrotroUnitOfWork.Settings
             Get
                 Return _settings
@@ -264,21 +264,21 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property TaskBoardRepository As Models.Solrotro.Tasks.ITaskBoardRepository _ Implements ISolrotroUnitOfWork.TaskBoardRepository
+        Public ReadOnly Property TaskBoardRepository As Models.Solrotro.Tasks.ITaskBoardRepository Implements ISolrotroUnitOfWork.TaskBoardRepository
             Implements Models.Solrotro.ISolrotroUnitOfWork.TaskBoards
             Get
                 Return _taskBoardRepository
             End Get
         End Property
 
-        Public ReadOnly Property ViewsRepository As Models.Common.IViewsRepository _ Implements ISolrotroUnitOfWork.ViewsRepository
+        Public ReadOnly Property ViewsRepository As Models.Common.IViewsRepository Implements ISolrotroUnitOfWork.ViewsRepository
             Implements ISolrotroUnitOfWork.Views
             Get
                 Return _views
             End Get
         End Property
 
-        Public ReadOnly Property TaskFolders As Models.TaskManagement.ITaskFoldersRepository _ Implements IMeetingsUnitOfWork.TaskFolders, ITaskUnitOfWork.TaskFolders
+        Public ReadOnly Property TaskFolders As Models.TaskManagement.ITaskFoldersRepository Implements IMeetingsUnitOfWork.TaskFolders, ITaskUnitOfWork.TaskFolders
             Implements ISolrotroUnitOfWork.TaskFolders
             Get
                 Return _taskFolders
@@ -313,7 +313,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Remindings As Models.Remindings.IRemindingsRepository _ Implements IFlatTaskUnitOfWork.Remindings
+        Public ReadOnly Property Remindings As Models.Remindings.IRemindingsRepository Implements IFlatTaskUnitOfWork.Remindings
             Implements ISolrotroUnitOfWork.Remindings
             Get
                 Return _remindings
@@ -334,14 +334,14 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Attachments As Models.Documents.IAttachmentsRepository _ Implements IDocumentsUnitOfWork.Attachments
+        Public ReadOnly Property Attachments As Models.Documents.IAttachmentsRepository Implements IDocumentsUnitOfWork.Attachments
             Implements ISolrotroUnitOfWork.Attachments
             Get
                 Return _attachments
             End Get
         End Property
 
-        Public ReadOnly Property Businesses As Models.Assignment.IBusinessesRepository _ Implements IMeetingsUnitOfWork.Businesses, IFlatTaskUnitOfWork.Businesses, IPlansUnitOfWork.Businesses
+        Public ReadOnly Property Businesses As Models.Assignment.IBusinessesRepository Implements IMeetingsUnitOfWork.Businesses, IFlatTaskUnitOfWork.Businesses, IPlansUnitOfWork.Businesses
             Implements ISolrotroUnitOfWork.Businesses
             Get
                 Return _businesses
@@ -355,7 +355,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Departments As Models.Assignment.IDepartmentsRepository _ Implements IMeetingsUnitOfWork.Departments, IFlatTaskUnitOfWork.Departments, IPlansUnitOfWork.Departments
+        Public ReadOnly Property Departments As Models.Assignment.IDepartmentsRepository Implements IMeetingsUnitOfWork.Departments, IFlatTaskUnitOfWork.Departments, IPlansUnitOfWork.Departments
             Implements ISolrotroUnitOfWork.Departments
             Get
                 Return _departments
@@ -373,7 +373,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Participants As Models.MeetingManagement.IParticipantsRepository _ Implements IProtocolsUnitOfWork.Participants
+        Public ReadOnly Property Participants As Models.MeetingManagement.IParticipantsRepository Implements IProtocolsUnitOfWork.Participants
             Implements ISolrotroUnitOfWork.Participants
             Get
                 Return _participants
@@ -401,7 +401,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Protocols As Models.Common.IProtocolsRepository _ Implements IProtocolsUnitOfWork.Protocols
+        Public ReadOnly Property Protocols As Models.Common.IProtocolsRepository Implements IProtocolsUnitOfWork.Protocols
             Implements ISolrotroUnitOfWork.Protocols
             Get
                 Return _protocols
@@ -474,7 +474,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Rooms As Models.Rooms.IRoomsUnitOfWork _ Implements IRoomsUnitOfWork.Rooms
+        Public ReadOnly Property Rooms As Models.Rooms.IRoomsUnitOfWork Implements IRoomsUnitOfWork.Rooms
             Implements ISolrotroUnitOfWork.Rooms
             Get
                 Return _rooms
@@ -492,7 +492,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Actions As Models.TaskManagement.ITaskActionsRepository _ Implements IFlatTaskUnitOfWork.Actions
+        Public ReadOnly Property Actions As Models.TaskManagement.ITaskActionsRepository Implements IFlatTaskUnitOfWork.Actions
             Implements ISolrotroUnitOfWork.Actions
             Get
                 Return _taskActions
@@ -552,7 +552,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property VersionInfo As Models.TaskManagement.IVersionInfoRepository _ Implements IFlatTaskUnitOfWork.VersionInfo
+        Public ReadOnly Property VersionInfo As Models.TaskManagement.IVersionInfoRepository Implements IFlatTaskUnitOfWork.VersionInfo
             Implements ISolrotroUnitOfWork.VersionInfo
             Get
                 Return _versionInfo
@@ -577,7 +577,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property ReservationBook As Models.ReservationBook.IReservationBookRepository _ Implements IReservationBookUnitOfWork.ReservationBook
+        Public ReadOnly Property ReservationBook As Models.ReservationBook.IReservationBookRepository Implements IReservationBookUnitOfWork.ReservationBook
             Implements ISolrotroUnitOfWork.ReservationBook
             Get
                 Return _reservationBook

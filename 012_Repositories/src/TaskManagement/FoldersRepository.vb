@@ -130,7 +130,7 @@ Namespace TaskManagement
 
         End Function
 
-        Public Function GetEmploymentFolders(context As Entities, employmentId As Guid) As IList(Of TaskFolder) Implements ITaskFoldersRepository.GetEmploymentFolders
+        Public Function GetEmploymentFolders(context As Entities, employmentId As Guid) As IList(Of TaskFolder)
 
             ' The caller owns the context and disposes it.
             Return GetFoldersWithCache(context, GetEmploymentTaskFolderQuery.GetQuery(context, employmentId)).ToList

@@ -173,7 +173,7 @@ Namespace TaskManagement
             SaveNewActions(context)
         End Sub
 
-        Public Sub SaveChangedActions(context As Entities) Implements IJobActionsRepository.SaveChangedActions
+        Public Sub SaveChangedActions(context As Entities)
             Dim changedIds = _changedActions.Select(Function(y) y.ActionUID)
             ' Changed actions with no database row are skipped below; only existing rows are
             ' updated.
@@ -199,7 +199,7 @@ Namespace TaskManagement
             Next
         End Sub
 
-        Public Sub SaveNewActions(context As Entities) Implements IJobActionsRepository.SaveNewActions
+        Public Sub SaveNewActions(context As Entities)
             ' An action without a job gets a new job row. Its JobUID is then set to that job's ID,
             ' so the action row added below points at it and the in-memory action keeps the new ID
             ' after saving.

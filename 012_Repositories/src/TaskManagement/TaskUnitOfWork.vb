@@ -387,7 +387,7 @@ Namespace TaskManagement
 
     ''' <summary> Saves all changes to database via the given context. </summary>
     ''' <param name="context"> A context for the unit of work. </param>
-    Public Sub SaveChanges(context As HumanResourcesEntities) Implements ITaskUnitOfWork.SaveChanges
+    Public Sub SaveChanges(context As HumanResourcesEntities)
       ' Only hands the pending changes to the given context. It creates no context, never calls
       ' DbContext.SaveChanges and never clears. The caller must write and then clear afterwards,
       ' as the parameterless SaveChanges here and EventsUnitOfWork.SaveChanges both do.
