@@ -61,11 +61,26 @@ Namespace ReservationBook
 		Private Function GetReservations(ByVal context As Entities, ByVal query As Expression(Of Func(Of Reservation, Boolean))) As IList(Of Reservation)
 			' Only deletions of room reservations are passed along.
 			Dim reservationIds As IEnumerable(Of Guid) = _deletedReservations _
-				.Where(Function(s) s.Typ = ReservationTyp.room) _
+				.Where(Function(s) s.Typ = ReservationTyp.RoomReservation) _
 				.Select(Function(s) s.Id)
 
 			' ToList runs the query while the context is still open.
 			Return GetRoomReservations(context, reservationIds).Where(query).ToList
+		End Function
+
+
+		''' <summary>
+		''' The room reservations as <see cref="Reservation"/> items, less the given ids; the query
+		''' runs when the caller enumerates it.
+		''' </summary>
+		Private Function GetRoomReservations(ByVal context As Entities, ByVal excludedIds As IEnumerable(Of Guid)) As IQueryable(Of Reservation)
+			Return context.RaumreservierungenSet _
+				.Where(Function(s) Not excludedIds.Contains(s.ReservierungUID)) _
+				.Select(Function(s) New Reservation With {
+					.Id = s.ReservierungUID, .Typ = ReservationTyp.RoomReservation, .StartDate = s.Beginn, .EndDate = s.Ende,
+					.StateId = s.StatusUID, .StateColor = If(s.Statuswerte Is Nothing, 0, s.Statuswerte.Farbe), .Color = s.Räume.Farbe,
+					.Titel = s.Titel, .Persons = s.AnzahlPersonen, .CustomerId = s.KundeUID,
+					.CustomerName = If(s.Kunden Is Nothing, Nothing, s.Kunden.Bezeichnung), .RoomId = s.RaumUID})
 		End Function
 
 #End Region 'IRepository Implementation
@@ -156,7 +171,7 @@ Namespace ReservationBook
 			' Only room reservations map to room rows. Reservations of other types are left out of
 			' the delete.
 			Dim ids As IEnumerable(Of Guid) = _deletedReservations _
-				.Where(Function(s) s.Typ = ReservationTyp.room) _
+				.Where(Function(s) s.Typ = ReservationTyp.RoomReservation) _
 				.Select(Function(s) s.Id)
 
 			' The matching rows are loaded and marked for removal here. They are deleted when the
@@ -168,7 +183,7 @@ Namespace ReservationBook
 
 		Private Sub SaveChangedReservations(ByVal context As Entities)
 			Dim ids As IEnumerable(Of Guid) = _changedReservations _
-				.Where(Function(s) s.Typ = ReservationTyp.room) _
+				.Where(Function(s) s.Typ = ReservationTyp.RoomReservation) _
 				.Select(Function(s) s.Id)
 
 			' ToDictionary throws if two rows share a ReservierungUID, so that value must be
