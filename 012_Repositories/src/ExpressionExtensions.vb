@@ -24,6 +24,7 @@ Public Module ExpressionExtensions
         End Function
     End Class
 
+    <System.Runtime.CompilerServices.Extension>
     Public Function [AndAlso](Of TDelegate)(ByVal left As Expression(Of TDelegate), ByVal right As Expression(Of TDelegate)) As Expression(Of TDelegate)
         ' Only the first parameter is substituted, so these helpers fit lambdas with exactly one
         ' parameter.
@@ -36,6 +37,7 @@ Public Module ExpressionExtensions
         Return Expression.Lambda(Of TDelegate)(body, p)
     End Function
 
+    <System.Runtime.CompilerServices.Extension>
     Public Function [And](Of TDelegate)(ByVal left As Expression(Of TDelegate), ByVal right As Expression(Of TDelegate)) As Expression(Of TDelegate)
         Dim p = left.Parameters(0)
         Dim visitor = New SubstExpressionVisitor()
@@ -46,6 +48,7 @@ Public Module ExpressionExtensions
         Return Expression.Lambda(Of TDelegate)(body, p)
     End Function
 
+    <System.Runtime.CompilerServices.Extension>
     Public Function [OrElse](Of TDelegate)(ByVal left As Expression(Of TDelegate), ByVal right As Expression(Of TDelegate)) As Expression(Of TDelegate)
         Dim p = left.Parameters(0)
         Dim visitor = New SubstExpressionVisitor()
@@ -56,6 +59,7 @@ Public Module ExpressionExtensions
         Return Expression.Lambda(Of TDelegate)(body, p)
     End Function
 
+    <System.Runtime.CompilerServices.Extension>
     Public Function [Or](Of TDelegate)(ByVal left As Expression(Of TDelegate), ByVal right As Expression(Of TDelegate)) As Expression(Of TDelegate)
         Dim p = left.Parameters(0)
         Dim visitor = New SubstExpressionVisitor()

@@ -6,7 +6,7 @@ Namespace Assignments
     ''' </summary>
     <RepositoryComponent>
     Public Class ActivitiesRepository
-        Implements Models.Assignment.IActivitiesRepository
+        Implements Models.Assignment.IActivitiesRepository, Models.Repositories.IGenericReadOnlyRepository(Of Models.Assignment.Activity, Guid)
 
         Private _contextFactory As Func(Of Lorvator.DataModels.HumanResources.Entities)
 

@@ -120,7 +120,7 @@ Public Class LocalEmploymentMailServerAssignmentsRepository
 
     Private Sub SaveDeletedAssignments(assignments As LiteCollection(Of EmploymentMailServerAssignment))
 
-        assignments.Delete(Function(s) _deletedAssignments.Contains(s.Id))
+        assignments.DeleteMany(Function(s) _deletedAssignments.Contains(s.Id))
 
     End Sub
 

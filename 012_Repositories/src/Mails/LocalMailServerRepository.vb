@@ -118,7 +118,7 @@ Public Class LocalMailServerRepository
 
     Private Sub SaveDeletedServers(servers As LiteCollection(Of MailServer))
 
-        servers.Delete(Function(s) _deletedServers.Contains(s.Id))
+        servers.DeleteMany(Function(s) _deletedServers.Contains(s.Id))
 
     End Sub
 

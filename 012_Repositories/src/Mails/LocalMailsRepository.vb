@@ -102,7 +102,7 @@ Public Class LocalMailsRepository
     End Sub
 
     Private Sub SaveDeletedMails(mails As LiteCollection(Of MailBase))
-        mails.Delete(Function(s) _deletedMails.Contains(s.Id))
+        mails.DeleteMany(Function(s) _deletedMails.Contains(s.Id))
     End Sub
 
     Public Function GetMails(ids As IEnumerable(Of Guid)) As IList(Of MailBase) Implements ILocalMailsRepository.GetMails
