@@ -147,8 +147,7 @@ Public Class DenominationUnitsRepository : Implements IDenominationUnitsReposito
     ''' Saves the changes.
     ''' </summary>
     ''' <param name="context">The current database context.</param>
-    Public Sub SaveChanges(context As Entities) _
-    Implements IDenominationUnitsRepository.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         ' This overload only stages the edits in the given context. The caller must save that
         ' context and call ClearChanges.
         If _changedUnits.Count > 0 Then SaveChangedUnits(context)

@@ -95,7 +95,7 @@ Namespace Common
 			_newLayouts.Clear()
 		End Sub
 
-		Public Sub SaveChanges() Implements IRepository.SaveChanges, ILayoutsRepository.SaveChanges
+		Public Sub SaveChanges() Implements ILayoutsRepository.SaveChanges
 			If _changedLayouts.Count > 0 OrElse _newLayouts.Count > 0 Then
 				Using context = _contextFactory.Invoke
 					' Keeps one open connection for the lookup of changed rows and the final save.

@@ -82,7 +82,7 @@ Public Class [RibbonSetRepository]
         Return result
     End Function
 
-    Public Function GetRibbonSets(roleUID As Guid, UserUID As Guid) As IEnumerable(Of RibbonSet) Implements IRibbonSetRepository.GetRibbonSets
+    Public Overloads Function GetRibbonSets(roleUID As Guid, UserUID As Guid) As IEnumerable(Of RibbonSet) Implements IRibbonSetRepository.GetRibbonSets
         Using context = _contextFactory()
             context.SetAsReadOnly()
 

@@ -72,7 +72,7 @@ Namespace Common
     ''' Loads symbols.
     ''' </summary>
     ''' <param name="query">the predicate</param>
-    Public Function GetSymbols(query As Expression(Of Func(Of HR.Symbole, Boolean))) As List(Of Models.Common.Symbol) Implements Models.Common.ISymbolsRepository.GetSymbols
+    Public Function GetSymbols(query As Expression(Of Func(Of HR.Symbole, Boolean))) As List(Of Models.Common.Symbol)
       Using context As Entities = _contextFactory.Invoke
         context.SetAsReadOnly
 

@@ -11,7 +11,6 @@ Imports Models.Events
 Namespace Events
     Partial Public Class EventsRepository
 
-        Private _contextFactory As Func(Of Entities)
 
 #Region " Set Event States "
 

@@ -6,9 +6,6 @@ Imports System.Data.Entity
 Namespace Events
 	Partial Public Class EventsRepository
 		Implements IEventsRepository, IDataComponent
-		Private _changedEvents As HashSet(Of [Event])
-		Private _deletedEvents As HashSet(Of Guid)
-		Private _newEvents As HashSet(Of [Event])
 
 		Private Sub AddGroups(context As Entities, groupIds As IEnumerable(Of Guid), events As IEnumerable(Of ListEvent))
 			' groupIds.Contains becomes an IN filter in SQL, so only the requested groups are
