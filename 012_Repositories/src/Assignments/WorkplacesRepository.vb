@@ -69,7 +69,7 @@ Namespace Assignments
             End Using
         End Function
 
-        Public Function GetItems(query As IQuery(Of Workplace)) As IEnumerable(Of Workplace) Implements IReadOnlyRepository(Of Workplace).GetItems
+        Public Function GetItems(query As IQuery(Of Workplace)) As IEnumerable(Of Workplace) Implements IGenericReadOnlyRepository(Of Workplace, Guid).GetItems
             Using context = _contextFactory.Invoke
                 context.SetAsReadOnly()
                 ' The query expression must be translatable by Entity Framework, or ToList throws.

@@ -26,12 +26,12 @@ Namespace EmployeePortal
             _contextFactory = contextFactory
         End Sub
 
-        Public Sub Add(Item As Wish) Implements IWritableRepository(Of Wish).Add, IGenericRepository(Of Wish).Add
+        Public Sub Add(Item As Wish) Implements IGenericRepository(Of Wish).Add
             If Item Is Nothing OrElse _newWishes.Contains(Item) Then Exit Sub
             _newWishes.Add(Item)
         End Sub
 
-        Public Sub Delete(Item As Wish) Implements IWritableRepository(Of Wish).Delete, IGenericRepository(Of Wish).Delete
+        Public Sub Delete(Item As Wish) Implements IGenericRepository(Of Wish).Delete
             If Item Is Nothing OrElse _deletedWishes.Contains(Item) Then Exit Sub
             ' A wish that is still only queued as new never reached the database, so it is just
             ' dropped from the queue.
@@ -44,17 +44,17 @@ Namespace EmployeePortal
             _changedWishes.Remove(Item)
         End Sub
 
-        Public Sub MarkAsChanged(Item As Wish) Implements IWritableRepository(Of Wish).MarkAsChanged, IGenericRepository(Of Wish).MarkAsChanged
+        Public Sub MarkAsChanged(Item As Wish) Implements IGenericRepository(Of Wish).MarkAsChanged
             If Item Is Nothing OrElse _changedWishes.Contains(Item) Then Exit Sub
             _changedWishes.Add(Item)
         End Sub
 
-        Public Function GetItem(id As Guid) As Wish Implements IReadOnlyRepository(Of Wish, Guid).GetItem, IGenericRepository(Of Wish).GetItem
+        Public Function GetItem(id As Guid) As Wish Implements IGenericRepository(Of Wish).GetItem
             ' Always throws; wishes can only be read through GetItems.
             Throw New NotSupportedException()
         End Function
 
-        Public Function GetItems(query As IQuery(Of Wish)) As IEnumerable(Of Wish) Implements IReadOnlyRepository(Of Wish, Guid).GetItems
+        Public Function GetItems(query As IQuery(Of Wish)) As IEnumerable(Of Wish) Implements IGenericRepository(Of Wish).GetItems
             If query Is Nothing Then Throw New ArgumentNullException(NameOf(query))
             Using context = _contextFactory.Invoke
                 ' ToList runs the query now, because the context is disposed at End Using.
@@ -91,13 +91,13 @@ Namespace EmployeePortal
             Return result
         End Function
 
-        Public Sub ClearChanges() Implements IWritableRepository(Of Wish).ClearChanges, IGenericRepository(Of Wish).ClearChanges
+        Public Sub ClearChanges() Implements IGenericRepository(Of Wish).ClearChanges
             _changedWishes.Clear()
             _deletedWishes.Clear()
             _newWishes.Clear()
         End Sub
 
-        Public Sub SaveChanges() Implements IWritableRepository(Of Wish).SaveChanges, IGenericRepository(Of Wish).SaveChanges
+        Public Sub SaveChanges() Implements IGenericRepository(Of Wish).SaveChanges
             ' With an empty queue no context or connection is opened.
             If _changedWishes.Count = 0 AndAlso _deletedWishes.Count = 0 AndAlso _newWishes.Count = 0 Then Return
 
@@ -116,7 +116,7 @@ Namespace EmployeePortal
         ''' Applies the queue to a context supplied by the caller without saving it or clearing the
         ''' queue. The caller must call SaveChanges on the context and then ClearChanges.
         ''' </summary>
-        Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities) Implements IWritableRepository(Of Wish).SaveChanges
+        Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities)
             If _changedWishes.Count > 0 Then SaveChangedWishes(context)
             If _deletedWishes.Count > 0 Then SaveDeletedWishes(context)
             If _newWishes.Count > 0 Then SaveNewWishes(context)

@@ -12,7 +12,7 @@ Namespace EmployeePortal
             _contextFactory = contextFactory
         End Sub
 
-        Public Function GetItem(id As Guid) As EmployeePortalModels.Worktime Implements IReadOnlyRepository(Of EmployeePortalModels.Worktime, Guid).GetItem, IGenericReadOnlyRepository(Of Worktime, Guid).GetItem, IGenericReadOnlyRepository(Of Worktime, Guid).GetItem
+        Public Function GetItem(id As Guid) As EmployeePortalModels.Worktime Implements IGenericReadOnlyRepository(Of Worktime, Guid).GetItem
             Using context = _contextFactory.Invoke
                 ' Returns Nothing when no worktime has this UID. The query runs before the context
                 ' is disposed.
@@ -20,7 +20,7 @@ Namespace EmployeePortal
             End Using
         End Function
 
-        Public Function GetItems(query As IQuery(Of EmployeePortalModels.Worktime)) As IEnumerable(Of EmployeePortalModels.Worktime) Implements IReadOnlyRepository(Of EmployeePortalModels.Worktime, Guid).GetItems
+        Public Function GetItems(query As IQuery(Of EmployeePortalModels.Worktime)) As IEnumerable(Of EmployeePortalModels.Worktime) Implements IGenericReadOnlyRepository(Of EmployeePortalModels.Worktime, Guid).GetItems
             If query Is Nothing Then Throw New ArgumentNullException(NameOf(query))
             Using context = _contextFactory.Invoke
                 ' ToList materializes the results while the context is still open. A null query is

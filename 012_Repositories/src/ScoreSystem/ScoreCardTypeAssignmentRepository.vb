@@ -69,7 +69,7 @@ Namespace ScoreSystem
         ''' Pending changes are cleared only after context.SaveChanges succeeds, so if it throws
         ''' they stay queued and SaveChanges can be called again.
         ''' </summary>
-        Public Sub SaveChanges() Implements ISaveChangesFromRepository.SaveChanges, IRepository.SaveChanges
+        Public Sub SaveChanges() Implements IRepository.SaveChanges
             Using context = _contextFactory()
                 SaveChanges(context)
                 context.SaveChanges()
@@ -85,7 +85,7 @@ Namespace ScoreSystem
             SaveChanges(context.EntitiesContext)
         End Sub
 
-        Public Sub ClearChanges() Implements ISaveChangesFromRepository.ClearChanges, IRepository.ClearChanges
+        Public Sub ClearChanges() Implements IRepository.ClearChanges
             _new.Clear()
             _changed.Clear()
             _deleted.Clear()

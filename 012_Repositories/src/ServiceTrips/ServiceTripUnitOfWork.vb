@@ -88,7 +88,7 @@ Public Class ServiceTripUnitOfWork
         _meetings = New MeetingManagement.MeetingsRepository(_contextFactory)
     End Sub
 
-    Public Sub SaveChanges() Implements Models.IUnitOfWork.SaveChanges, IRepository.SaveChanges
+    Public Sub SaveChanges() Implements IRepository.SaveChanges
         ' A new context is made for each call, and one context.SaveChanges commits the changes
         ' from both repositories.
         Using context = _contextFactory()
@@ -106,7 +106,7 @@ Public Class ServiceTripUnitOfWork
     ''' Only stages changes in the given context. The caller must call its SaveChanges to commit
     ''' them.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements Models.IUnitOfWork.SaveChanges
+    Public Sub SaveChanges(context As Entities)
         _serviceTrips.SaveChanges(context)
         _participants.SaveChanges(context)
     End Sub

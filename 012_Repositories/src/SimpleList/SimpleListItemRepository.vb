@@ -173,7 +173,7 @@ Partial Public Class SimpleListItemRepository
         context.SimpleListItemsSet.RemoveRange(removeEntitites)
     End Sub
 
-    Public Function GetItems(query As IQuery(Of SimpleListItem)) As IEnumerable(Of SimpleListItem) Implements IItemRepository(Of SimpleListItem).GetItems
+    Public Function GetItems(query As IQuery(Of SimpleListItem)) As IEnumerable(Of SimpleListItem) Implements ISimpleListItemRepository.GetItems
         If query Is Nothing Then Throw New ArgumentNullException("query")
 
         Using context = _ContextFactory()

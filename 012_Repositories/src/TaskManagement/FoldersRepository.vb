@@ -59,7 +59,7 @@ Namespace TaskManagement
 
         End Sub
 
-        Public Function GetItem(id As Guid) As TaskFolder Implements IReadOnlyRepository(Of TaskFolder).GetItem, ITaskFoldersRepository.GetItem
+        Public Function GetItem(id As Guid) As TaskFolder Implements ITaskFoldersRepository.GetItem
 
             ' In-memory copies are looked up first, so a pending edit wins over the stored row.
             Dim folder = _changedProjects.FirstOrDefault(Function(x) x.ProjectUID = id)
@@ -76,7 +76,7 @@ Namespace TaskManagement
 
         End Function
 
-        Public Function GetItems(ids As IEnumerable(Of Guid)) As IList(Of TaskFolder) Implements IReadOnlyRepository(Of TaskFolder).GetItems
+        Public Function GetItems(ids As IEnumerable(Of Guid)) As IList(Of TaskFolder) Implements ITaskFoldersRepository.GetItems
 
             ' Empty or missing ids give an empty array without opening a context.
             If ids Is Nothing OrElse ids.Count = 0 Then Return New TaskFolder() {}

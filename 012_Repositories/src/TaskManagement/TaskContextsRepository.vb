@@ -50,7 +50,7 @@ Public Class TaskContextsRepository
     End Sub
 
 
-    Public Function GetItem(id As Guid) As TaskContext Implements IBasicRepository(Of TaskContext).GetItem, ITaskContextsRepository.GetItem
+    Public Function GetItem(id As Guid) As TaskContext Implements ITaskContextsRepository.GetItem
         ' Each read opens and disposes its own Entities. The query is materialized before
         ' disposal, and this returns Nothing when no ID matches.
         Using context = _contextFactory()
@@ -58,7 +58,7 @@ Public Class TaskContextsRepository
         End Using
     End Function
 
-    Public Function GetItems(query As IQuery(Of TaskContext)) As IList(Of TaskContext) Implements IBasicRepository(Of TaskContext).GetItems
+    Public Function GetItems(query As IQuery(Of TaskContext)) As IList(Of TaskContext) Implements ITaskContextsRepository.GetItems
         If query Is Nothing Then
             Throw New ArgumentNullException(NameOf(query))
         End If

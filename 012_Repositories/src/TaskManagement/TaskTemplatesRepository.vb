@@ -48,7 +48,7 @@ Partial Public Class TaskTemplatesRepository
         End If
     End Sub
 
-    Public Function GetItem(id As Guid) As TaskTemplate Implements IGenericReadRepository(Of TaskTemplate).GetItem, IGenericRepository(Of TaskTemplate).GetItem
+    Public Function GetItem(id As Guid) As TaskTemplate Implements IGenericRepository(Of TaskTemplate).GetItem
         ' Pending changed and new templates are checked before the database, so unsaved edits are
         ' returned.
         Dim template As TaskTemplate = _changedTemplates.FirstOrDefault(Function(x) x.TemplateUID = id)
@@ -65,7 +65,7 @@ Partial Public Class TaskTemplatesRepository
     ''' Get multiple templates from the repository, using the given <paramref name="query" />
     ''' </summary>
     ''' <param name="query">The query used to filter the templates</param>
-    Public Function GetItems(query As IQuery(Of TaskTemplate)) As IEnumerable(Of TaskTemplate) Implements IGenericReadRepository(Of TaskTemplate).GetItems
+    Public Function GetItems(query As IQuery(Of TaskTemplate)) As IEnumerable(Of TaskTemplate) Implements IGenericRepository(Of TaskTemplate).GetItems
         If query Is Nothing Then Throw New ArgumentNullException(NameOf(query))
         Using context As Entities = _contextFactory.Invoke
             ' With nothing pending, the filter runs entirely in the database.
