@@ -18,12 +18,14 @@ Namespace Datenbanken
         End Property
 
         ''' <summary>
-        ''' Opens the database file with the given password; False when it can't be opened.
+        ''' Opens the database file with the given password; False when it can't be opened. A missing
+        ''' file makes no connection (under Mono an OleDbConnection's finalizer ends the process).
         ''' </summary>
         Public Function InitDatabase(ByVal Path As String, ByVal User As String, ByVal Password As String,
                                      ByVal [ReadOnly] As Boolean, ByVal Exclusive As Boolean) As Boolean
             _DatabasePath = Path
             Dim mode As String = If([ReadOnly], "Read", "ReadWrite") & If(Exclusive, "|Share Exclusive", "|Share Deny None")
+            If Not IO.File.Exists(Path) Then Return False
             Try
                 DBConnection = New OleDbConnection($"Provider=Microsoft.Jet.OLEDB.4.0; Data Source={Path};Jet OLEDB:Database Password={Password};Mode={mode}")
                 DBConnection.Open()
