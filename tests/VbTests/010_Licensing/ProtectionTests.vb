@@ -165,9 +165,7 @@ Namespace LicensingTests
             Dim found As String = Nothing
             Dim source As Protection.SerialNumberSource
 
-            Using key = Registry.CurrentUser.CreateSubKey(userKey.RegistryKey)
-                key.SetValue(userKey.Value, serial)
-            End Using
+            Assert.True(Protection.SetSeriennummer(info, serial, Protection.SerialNumberSource.CurrentUser, New Settings))
             Assert.True(Protection.GetSeriennummer(info, ProgId, False, New Settings, found, source))
             Assert.Equal(serial, found)
             Assert.Equal(Protection.SerialNumberSource.CurrentUser, source)
