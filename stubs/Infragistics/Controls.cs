@@ -50,8 +50,10 @@ namespace Infragistics.Win.Misc
         private void FitImage() { if (Image != null && !_imageSize.IsEmpty && Image.Size != _imageSize) Image = new Bitmap(Image, _imageSize); }
     }
 
-    public class UltraGroupBox : GroupBox
+    public class UltraGroupBox : GroupBox, ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         private Appearance _appearance;
         public Appearance Appearance { get => _appearance; set { _appearance = value; value?.ApplyTo(this); } }
         public Appearance HeaderAppearance { get; set; }
@@ -81,7 +83,11 @@ namespace Infragistics.Win.UltraWinEditors
         public void EndInit() { }
     }
 
-    public class UltraCheckEditor : CheckBox { }
+    public class UltraCheckEditor : CheckBox, ISupportInitialize
+    {
+        public void BeginInit() { }
+        public void EndInit() { }
+    }
 
     public class UltraPictureBox : PictureBox
     {

@@ -42,18 +42,22 @@ Namespace MelsaTix
             buff.Insert(0, path)
             ' If any step throws, the full path is returned unshortened.
             Try
-                Dim g As Graphics = ctrl.CreateGraphics()
-                Dim hdc As IntPtr = g.GetHdc()
-                Dim hfont As IntPtr = usedFont.ToHfont()
-                ' The control's font is selected so text is measured with that font, not the
-                ' device context's default.
-                SelectObject(hdc, hfont)
-                ' PathCompactPath rewrites the buffer in place, replacing middle segments with an
-                ' ellipsis so the text fits within width pixels.
-                PathCompactPath(hdc, buff, width)
-                g.ReleaseHdc(hdc)
-                DeleteObject(hfont)
-                g.Dispose()
+                Using g As Graphics = ctrl.CreateGraphics()
+                    Dim hdc As IntPtr = g.GetHdc()
+                    ' The device context goes back to the Graphics even when a call below throws.
+                    Try
+                        Dim hfont As IntPtr = usedFont.ToHfont()
+                        ' The control's font is selected so text is measured with that font, not the
+                        ' device context's default.
+                        SelectObject(hdc, hfont)
+                        ' PathCompactPath rewrites the buffer in place, replacing middle segments with an
+                        ' ellipsis so the text fits within width pixels.
+                        PathCompactPath(hdc, buff, width)
+                        DeleteObject(hfont)
+                    Finally
+                        g.ReleaseHdc(hdc)
+                    End Try
+                End Using
             Catch ex As System.Exception
 
             End Try
