@@ -106,6 +106,14 @@ Namespace Settlements
 
 #Region "Methods"
         ''' <summary>
+        ''' Gehören beide Modelle zur selben Zuschlagsgruppe? Ohne Zuschlagsgruppe steht ein Modell
+        ''' für sich.
+        ''' </summary>
+        Public Function IsSameDependencyGroup(other As SettlementModel) As Boolean
+            Return other IsNot Nothing AndAlso SurchargeGroupId.HasValue AndAlso SurchargeGroupId.Equals(other.SurchargeGroupId)
+        End Function
+
+        ''' <summary>
         ''' Liegt der Wert innerhalb der Schwellen (beide Grenzen eingeschlossen)?
         ''' </summary>
         Public Function IsValueInThreshold(value As Decimal) As Boolean

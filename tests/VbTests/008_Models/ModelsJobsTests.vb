@@ -92,6 +92,11 @@ Namespace ModelsTests
             Assert.False(night.IsTimespanInModel(#2024-03-06 20:00#, #2024-03-07 02:00#, noHolidays, noHolidays))
             Assert.True(night.IsValueInThreshold(1D))
             Assert.False(night.IsValueInThreshold(0.5D))
+
+            Dim group = Guid.NewGuid()
+            night.SurchargeGroupId = group
+            Assert.True(night.IsSameDependencyGroup(New SettlementModel() With {.SurchargeGroupId = group}))
+            Assert.False(New SettlementModel().IsSameDependencyGroup(New SettlementModel()))
         End Sub
 
         <Fact>
