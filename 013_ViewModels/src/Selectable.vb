@@ -12,6 +12,12 @@ Public Class Selectable(Of T)
   Public Property SelectableObject As T
   Public Property SelectableObjectId As Guid?
 
+  Public Sub New()
+  End Sub
+
+  Public Sub New(selectableObject As T)
+    Me.SelectableObject = selectableObject
+  End Sub
   Private _isSelected As Boolean
   Public Property IsSelected As Boolean
     Get

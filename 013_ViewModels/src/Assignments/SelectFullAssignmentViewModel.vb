@@ -1,5 +1,9 @@
 Imports Models.Assignment
 Imports Models.Organization
+Imports Business = Models.Assignment.Business
+Imports Department = Models.Assignment.Department
+Imports Workplace = Models.Assignment.Workplace
+Imports Activity = Models.Assignment.Activity
 
 Namespace Assignments
 

@@ -11,6 +11,7 @@ Imports Models.Cashbook
 Imports ViewModels.Common
 Imports System.Runtime.CompilerServices
 Imports NodaTime
+Imports BookingAccount = Models.Cashbook.BookingAccount
 
 Namespace Cashbook
   Public Class BookingAccountsViewModel

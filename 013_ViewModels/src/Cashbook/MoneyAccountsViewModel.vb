@@ -9,6 +9,7 @@ Imports Models.Common
 Imports Models.Repositories
 Imports ViewModels.Common
 Imports ViewModels.Services
+Imports MoneyAccount = Models.Cashbook.MoneyAccount
 
 Namespace Cashbook
 ''' <summary>

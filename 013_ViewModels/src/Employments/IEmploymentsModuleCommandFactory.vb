@@ -28,7 +28,7 @@ Namespace Employments
 		''' </summary>
 		Function GetFeedsCommand() As IFeedEntryCommand
 
-		Function GetSendMailCommand() As ISendMailCommand
+		Function GetSendMailCommand() As ViewModels.Common.Commands.ISendMailCommand
 
 		Function GetCreateTaskCommand() As ICreateTaskCommand
 	End Interface

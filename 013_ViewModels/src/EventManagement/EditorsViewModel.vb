@@ -8,6 +8,7 @@ Imports ViewModels.Employees.Command
 Imports ViewModels.EventManagement.Commands
 Imports ViewModels.Services
 Imports HRM = HumanResourcesEnums
+Imports Employment = Models.Employees.Employment
 
 Namespace EventManagement
 Partial Public Class EditorsViewModel

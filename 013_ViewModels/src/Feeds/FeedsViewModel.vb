@@ -19,6 +19,7 @@ Imports ViewModels.Notes
 Imports Models.Common
 Imports Models.ProjectManagement
 Imports ViewModels.ProjectManagement
+Imports Employment = Models.Feeds.Employment
 
 Namespace Feeds
 ''' <summary>

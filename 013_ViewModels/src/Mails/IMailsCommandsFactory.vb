@@ -21,7 +21,7 @@ Namespace Mails
 
 		Function GetEditMailServersCommand() As IEditMailServerCommand
 
-		Function GetSendMailCommand() As ISendMailCommand
+		Function GetSendMailCommand() As ViewModels.Mails.Commands.ISendMailCommand
 
 		Function GetGetMAPIFolderCommand() As IGetMAPIFolderCommand
 

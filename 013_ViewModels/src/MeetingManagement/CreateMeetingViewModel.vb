@@ -15,6 +15,7 @@ Imports ViewModels.IO
 Imports ViewModels.IO.Commands
 Imports ViewModels.MeetingManagement.Commands
 Imports ViewModels.Services
+Imports ParticipantType = Models.MeetingManagement.ParticipantType
 
 Namespace MeetingManagement
 	''' <summary>

@@ -17,6 +17,7 @@ Imports Models.Assignment
 Imports Models.TaskManagement
 Imports Models
 Imports NodaTime
+Imports ParticipantType = Models.MeetingManagement.ParticipantType
 
 Namespace MeetingManagement
 

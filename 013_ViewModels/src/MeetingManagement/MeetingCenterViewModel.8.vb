@@ -22,6 +22,7 @@ Imports Models.TaskManagement
 Imports NodaTime
 Imports Newtonsoft.Json
 Imports ViewModels.TaskManagement
+Imports ParticipantType = Models.MeetingManagement.ParticipantType
 
 Namespace MeetingManagement
 

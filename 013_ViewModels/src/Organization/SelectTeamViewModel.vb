@@ -11,6 +11,7 @@ Imports Models.Common
 Imports Models.Organization
 Imports Models.Repositories
 Imports ViewModels.Services
+Imports Business = Models.Assignment.Business
 
 
 Namespace Organization

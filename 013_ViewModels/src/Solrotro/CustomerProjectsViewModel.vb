@@ -8,6 +8,8 @@ Imports Models.Feeds
 Imports ViewModels.Solrotro.Queries
 Imports ViewModels.Pins
 Imports Models.Repositories
+Imports CustomerProject = Models.CustomerManagement.CustomerProject
+Imports Meeting = Models.Solrotro.Meeting
 
 Namespace Solrotro
 Partial Public Class CustomerProjectsViewModel

@@ -7,6 +7,7 @@ Imports Models.Feeds
 Imports Models.TaskManagement
 Imports HumanResourcesEnums
 Imports ViewModels.Services
+Imports Employment = Models.Feeds.Employment
 
 Namespace Solrotro
     Partial Public Class SelectSprintViewModel

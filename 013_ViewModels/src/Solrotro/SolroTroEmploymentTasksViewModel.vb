@@ -4,6 +4,7 @@ Imports Models.Employees
 Imports Models.Solrotro
 Imports Models.Solrotro.Tasks
 Imports Models.TaskManagement
+Imports Employment = Models.Employees.Employment
 
 Namespace Solrotro
 	Public Class SolroTroEmploymentTasksViewModel

@@ -913,7 +913,7 @@ Namespace TaskManagement
             If _selectEmploymentCommand Is Nothing Then
                 Return
             End If
-            Dim editor As Employment = _selectEmploymentCommand.GetEmployment(New Guid() {}, True, Nothing, Nothing)
+            Dim editor As Models.Employees.Employment = _selectEmploymentCommand.GetEmployment(New Guid() {}, True, Nothing, Nothing)
 
             If Not editor Is Nothing Then
                 ' With no action selected, this assignment is a no-op, but the displayed name

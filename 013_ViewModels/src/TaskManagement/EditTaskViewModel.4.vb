@@ -50,7 +50,7 @@ Namespace TaskManagement
 
                 ' The repository call runs on a worker thread. A missing task yields Nothing, and
                 ' every name below then falls back.
-                Dim loadedTask As TaskData = Await System.Threading.Tasks.Task.Factory.StartNew(Function() _repository.Tasks.GetTask(taskUID))
+                Dim loadedTask As Models.TaskManagement.TaskData = Await System.Threading.Tasks.Task.Factory.StartNew(Function() _repository.Tasks.GetTask(taskUID))
 
                 Task = loadedTask
                 _canPrint = _printTaskCommand IsNot Nothing

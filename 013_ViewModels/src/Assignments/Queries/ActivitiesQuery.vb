@@ -2,6 +2,7 @@ Imports System.Linq.Expressions
 Imports Models.Assignment
 Imports Models.Repositories
 Imports Models.Organization
+Imports Activity = Models.Assignment.Activity
 
 Namespace Assignments.Queries
 Public Class ActivitiesQuery

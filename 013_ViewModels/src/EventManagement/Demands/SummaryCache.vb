@@ -1,6 +1,8 @@
 Imports Models.Events
 Imports Models.Plans
 Imports Models.Worktimes
+Imports Plan = Models.Plans.Plan
+Imports [Event] = Models.Events.Event
 Namespace EventManagement.Demands
 ''' <summary>
 ''' Collects plans and worktimes into per cost centre, per day and per half-hour totals. Each list

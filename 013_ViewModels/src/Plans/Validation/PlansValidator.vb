@@ -1,6 +1,7 @@
 Imports Models.Employees
 Imports Models.Plans
 Imports Models.Plans.Validation
+Imports Plan = Models.Plans.Plan
 
 Namespace Plans.Validation
 Public Class PlansValidator

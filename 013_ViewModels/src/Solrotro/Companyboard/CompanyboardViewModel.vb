@@ -6,6 +6,8 @@ Imports Models.Organization
 Imports Models.Solrotro.Companyboard
 Imports Models.Solrotro
 Imports System.Threading.Tasks
+Imports Business = Models.Assignment.Business
+Imports Department = Models.Assignment.Department
 
 Namespace Solrotro.Companyboard
 	Public Class CompanyboardViewModel

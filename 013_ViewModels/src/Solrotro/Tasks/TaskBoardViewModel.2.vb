@@ -13,6 +13,7 @@ Imports ViewModels.Services
 Imports ViewModels.Solrotro.Queries
 Imports System.Threading.Tasks
 Imports ExtensionMethods
+Imports Employment = Models.Feeds.Employment
 
 Namespace Solrotro.Tasks
     Partial Public Class TaskBoardViewModel

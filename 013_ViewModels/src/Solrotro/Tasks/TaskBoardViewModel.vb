@@ -9,6 +9,8 @@ Imports Models.TaskManagement
 Imports Models.Solrotro.Tasks
 Imports ViewModels.Services
 Imports Models.Solrotro
+Imports TaskData = Models.TaskManagement.TaskData
+Imports Employment = Models.Feeds.Employment
 
 Namespace Solrotro.Tasks
     Partial Public Class TaskBoardViewModel

@@ -99,7 +99,7 @@ Partial Public Class EditUserStoryViewModel : Inherits AutoSaveViewModelBase : I
         ' Nothing when no services are available. The name getters then fall back to
         ' NotAssignedText anyway.
         Dim notAssigned As String = ServicesFactory?.GetLocalizationService?.NotAssigned
-        Dim employmentData As Employment = GetUserEmploymentData()
+        Dim employmentData As Models.Employees.Employment = GetUserEmploymentData()
 
         Return New UserStory With {
             .Color = -1,
