@@ -242,11 +242,6 @@ Partial Public Class EmployeeAdministrationViewModel
 
 #Region "Knowen Towns of the Employees"
 
-    ''' <summary>
-    ''' Gets the known employee's towns.
-    ''' </summary>
-    ''' <value>The known employee's towns.</value>
-    Private ReadOnly Property _knownEmployeesTowns As List(Of EmployeeTown)
 
 #End Region
 

@@ -18,6 +18,7 @@ Public Class Selectable(Of T)
   Public Sub New(selectableObject As T)
     Me.SelectableObject = selectableObject
   End Sub
+
   Private _isSelected As Boolean
   Public Property IsSelected As Boolean
     Get
