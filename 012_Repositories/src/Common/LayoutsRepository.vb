@@ -79,7 +79,7 @@ Namespace Common
 
 		End Function
 
-		Public Function GetLayouts(context As HrData.Entities) As IQueryable(Of Layout) Implements ILayoutsRepository.GetLayouts
+		Public Function GetLayouts(context As HrData.Entities) As IQueryable(Of Layout)
 			Return From x In context.LayoutsSet
 				   Select New Layout With {
 					   .IsDeleted = x.Storno,
@@ -90,12 +90,12 @@ Namespace Common
 				   }
 		End Function
 
-		Public Sub ClearChanges()
+		Public Sub ClearChanges() Implements ILayoutsRepository.ClearChanges
 			_changedLayouts.Clear()
 			_newLayouts.Clear()
 		End Sub
 
-		Public Sub SaveChanges() Implements IRepository.SaveChanges
+		Public Sub SaveChanges() Implements ILayoutsRepository.SaveChanges
 			If _changedLayouts.Count > 0 OrElse _newLayouts.Count > 0 Then
 				Using context = _contextFactory.Invoke
 					' Keeps one open connection for the lookup of changed rows and the final save.

@@ -82,7 +82,7 @@ Public Class [RibbonSetRepository]
         Return result
     End Function
 
-    Public Function GetRibbonSets(roleUID As Guid, UserUID As Guid) As IEnumerable(Of RibbonSet) Implements IRibbonSetRepository.GetRibbonSets
+    Public Overloads Function GetRibbonSets(roleUID As Guid, UserUID As Guid) As IEnumerable(Of RibbonSet) Implements IRibbonSetRepository.GetRibbonSets
         Using context = _contextFactory()
             context.SetAsReadOnly()
 
@@ -100,7 +100,7 @@ Public Class [RibbonSetRepository]
         End Using
     End Function
 
-    Public Overloads Function GetRibbonSets(context As Entities, roleUID As Guid, userUID As Guid) As List(Of RibbonSet) Implements IRibbonSetRepository.GetRibbonSets
+    Public Overloads Function GetRibbonSets(context As Entities, roleUID As Guid, userUID As Guid) As List(Of RibbonSet)
         ' Ribbon sets are the settings rows with LinkTyp 30, the same value SaveNewRibbonSets
         ' writes. All such rows are loaded and converted before filtering, so the filter runs in
         ' memory.
