@@ -1,0 +1,13 @@
+Imports Models.Roadmaps.Chapters
+Imports Models.Roadmaps.Goals
+Imports Models.TaskManagement
+
+Namespace Roadmaps
+    ''' <summary>
+    ''' The data components that the roadmap view models load and save together: roadmaps, their
+    ''' goals, chapters, user stories and tasks.
+    ''' </summary>
+    Public Interface IRoadmapsDataComponentSystem
+        Inherits IDataComponentSystem, IRoadmapsDataComponent, IGoalsDataComponent, IChaptersDataComponent, IUserStoryDataComponent, ITaskDataComponent
+    End Interface
+End Namespace
