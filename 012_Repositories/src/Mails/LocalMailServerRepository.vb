@@ -162,7 +162,7 @@ Public Class LocalMailServerRepository
         Using db As LiteDatabase = _dbFactory.Invoke
             Dim servers As LiteCollection(Of MailServer) = db.GetCollection(Of MailServer)(dbTableName)
             ' Returns one server even if several share the inbox, and Nothing when none matches.
-            GetMailServerByInbox = servers.FindOne(Function(s) s.InboxServer = inbox)
+            GetMailServerByInbox = servers.FindOne(Query.EQ(NameOf(MailServer.InboxServer), inbox))
         End Using
     End Function
 

@@ -58,5 +58,42 @@ Namespace RepositoriesTests
             Assert.Equal(2, businesses.GetBusinesses(ids, deleted:=True).Count())
             Assert.Contains(businesses.GetBusinesses({Guid.Empty}, IfContainsAllItemLoadAll:=True), Function(b) b.BusinessUID = open.BetriebUID)
         End Sub
+
+        <Fact>
+        Public Sub RoomsAndTheirReservationsWithinAPeriod()
+            Dim businessId = Guid.NewGuid()
+            Using context = ContextFactory()
+                context.FST_BetriebeSet.Add(New FST_Betriebe With {.BetriebUID = businessId, .Bezeichnung = "Tagungshaus", .Kürzel = "TH"})
+                context.SaveChanges()
+            End Using
+            Dim rooms As New Rooms.RoomsRepository(ContextFactory)
+            Dim room As New Models.Rooms.Room With {.Id = Guid.NewGuid(), .BusinessId = businessId, .Name = "Saal 1", .Shortname = "S1", .Color = 7}
+            rooms.Add(room)
+            ' Rooms are a data component: they are saved into the shared context, as the data
+            ' component system's proxy does.
+            Using context = New DataComponentContextFactory(ContextFactory, Nothing).CreateContext()
+                rooms.SaveChanges(context)
+                context.EntitiesContext.SaveChanges()
+            End Using
+            Assert.Equal({"Saal 1"}, New Rooms.RoomsRepository(ContextFactory).GetBusinessRooms(businessId).Select(Function(r) r.Name).ToArray())
+
+            Dim inside As New Raumreservierungen With {.ReservierungUID = Guid.NewGuid(), .RaumUID = room.Id, .Titel = "Schulung", .Beginn = #2031-03-02 09:00:00#, .Ende = #2031-03-02 12:00:00#, .AnzahlPersonen = 12}
+            Dim across As New Raumreservierungen With {.ReservierungUID = Guid.NewGuid(), .RaumUID = room.Id, .Titel = "Messe", .Beginn = #2031-03-30 09:00:00#, .Ende = #2031-04-02 12:00:00#}
+            Using context = ContextFactory()
+                context.RaumreservierungenSet.Add(inside)
+                context.RaumreservierungenSet.Add(across)
+                context.SaveChanges()
+            End Using
+
+            Dim book As New ReservationBook.ReservationBookRepository(ContextFactory)
+            Dim found = book.GetReservations(#2031-03-01#, #2031-03-31#).Where(Function(r) r.RoomId = room.Id).ToList()
+            Assert.Equal({"Schulung"}, found.Select(Function(r) r.Titel).ToArray())
+            Assert.Equal(7, found(0).Color)
+            Assert.Equal(Models.ReservationBook.ReservationTyp.RoomReservation, found(0).Typ)
+
+            book.Delete(found(0))
+            book.SaveChanges()
+            Assert.Empty(New ReservationBook.ReservationBookRepository(ContextFactory).GetReservations(#2031-03-01#, #2031-03-31#).Where(Function(r) r.RoomId = room.Id))
+        End Sub
     End Class
 End Namespace
