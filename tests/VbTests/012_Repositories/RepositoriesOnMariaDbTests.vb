@@ -11,6 +11,16 @@ Namespace RepositoriesTests
     Public Class RepositoriesOnMariaDbTests
         Private Shared ReadOnly ContextFactory As Func(Of Entities) = Function() New Entities(DataModelsHumanResources.EntitiesTests.ConnectionString())
 
+        ''' <summary>Writes rows straight through Entities, for what the repository under test only reads.</summary>
+        Private Shared Sub Store(ParamArray rows As Object())
+            Using context = ContextFactory()
+                For Each row In rows
+                    context.Set(row.GetType()).Add(row)
+                Next
+                context.SaveChanges()
+            End Using
+        End Sub
+
         <Fact>
         Public Sub StatesAreSavedLoadedAndCancelled()
             Dim states As New Common.StatesRepository(ContextFactory)
@@ -46,11 +56,7 @@ Namespace RepositoriesTests
         Public Sub BusinessesLeaveCancelledOnesOutUnlessAsked()
             Dim open As New FST_Betriebe With {.BetriebUID = Guid.NewGuid(), .Bezeichnung = "Werk Ost", .Kürzel = "WO", .TageswechselTyp = 1}
             Dim cancelled As New FST_Betriebe With {.BetriebUID = Guid.NewGuid(), .Bezeichnung = "Werk Alt", .Kürzel = "WA", .Storno = True}
-            Using context = ContextFactory()
-                context.FST_BetriebeSet.Add(open)
-                context.FST_BetriebeSet.Add(cancelled)
-                context.SaveChanges()
-            End Using
+            Store(open, cancelled)
 
             Dim businesses As New Assignments.BusinessesRepository(ContextFactory)
             Dim ids = {open.BetriebUID, cancelled.BetriebUID}
@@ -62,10 +68,7 @@ Namespace RepositoriesTests
         <Fact>
         Public Sub RoomsAndTheirReservationsWithinAPeriod()
             Dim businessId = Guid.NewGuid()
-            Using context = ContextFactory()
-                context.FST_BetriebeSet.Add(New FST_Betriebe With {.BetriebUID = businessId, .Bezeichnung = "Tagungshaus", .Kürzel = "TH"})
-                context.SaveChanges()
-            End Using
+            Store(New FST_Betriebe With {.BetriebUID = businessId, .Bezeichnung = "Tagungshaus", .Kürzel = "TH"})
             Dim rooms As New Rooms.RoomsRepository(ContextFactory)
             Dim room As New Models.Rooms.Room With {.Id = Guid.NewGuid(), .BusinessId = businessId, .Name = "Saal 1", .Shortname = "S1", .Color = 7}
             rooms.Add(room)
@@ -79,11 +82,7 @@ Namespace RepositoriesTests
 
             Dim inside As New Raumreservierungen With {.ReservierungUID = Guid.NewGuid(), .RaumUID = room.Id, .Titel = "Schulung", .Beginn = #2031-03-02 09:00:00#, .Ende = #2031-03-02 12:00:00#, .AnzahlPersonen = 12}
             Dim across As New Raumreservierungen With {.ReservierungUID = Guid.NewGuid(), .RaumUID = room.Id, .Titel = "Messe", .Beginn = #2031-03-30 09:00:00#, .Ende = #2031-04-02 12:00:00#}
-            Using context = ContextFactory()
-                context.RaumreservierungenSet.Add(inside)
-                context.RaumreservierungenSet.Add(across)
-                context.SaveChanges()
-            End Using
+            Store(inside, across)
 
             Dim book As New ReservationBook.ReservationBookRepository(ContextFactory)
             Dim found = book.GetReservations(#2031-03-01#, #2031-03-31#).Where(Function(r) r.RoomId = room.Id).ToList()
