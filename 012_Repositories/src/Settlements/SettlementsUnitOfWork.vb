@@ -22,7 +22,7 @@ Public Class SettlementsUnitOfWork
 
     Private _batches As BatchesRepository
 
-    Private _bookingAccounts As BookingAccountsRepository
+    Private _bookingAccounts As Assignments.BookingAccountsRepository
 
     Private _bookings As BookingsRepository
 
@@ -244,7 +244,7 @@ Public Class SettlementsUnitOfWork
         _contextFactory = contextFactory
         _absenceTypeAssignments = New AbsenceTypeAssignmentsRepository(contextFactory)
         _batches = New BatchesRepository(contextFactory)
-        _bookingAccounts = New BookingAccountsRepository(contextFactory)
+        _bookingAccounts = New Assignments.BookingAccountsRepository(contextFactory)
         _bookings = New BookingsRepository(contextFactory)
         _businesses = New BusinessesRepository(contextFactory)
         _categories = New CategoriesRepository(contextFactory)
