@@ -66,7 +66,7 @@ Namespace Common
                            .Shortname = x.Kürzel,
                            .SortId = x.SortId,
                            .SymbolUID = x.SymbolUID,
-                           .Type = x.Typ,
+                           .pk = x.Typ,
                            .TypeUID = x.TypUID
                         }).ToList()
             End Using
@@ -88,7 +88,7 @@ Namespace Common
                            .Shortname = x.Kürzel,
                            .SortId = x.SortId,
                            .SymbolUID = x.SymbolUID,
-                           .Type = x.Typ,
+                           .pk = x.Typ,
                            .TypeUID = x.TypUID
                         }).FirstOrDefault()
             End Using
@@ -108,7 +108,7 @@ Namespace Common
                            .Shortname = x.Kürzel,
                            .SortId = x.SortId,
                            .SymbolUID = x.SymbolUID,
-                           .Type = x.Typ,
+                           .pk = x.Typ,
                            .TypeUID = x.TypUID
                         }).ToList()
             End Using
@@ -192,7 +192,7 @@ Namespace Common
                                .Notiz = type.Note,
                                .SortId = type.SortId,
                                .SymbolUID = type.SymbolUID,
-                               .Typ = type.Type,
+                               .Typ = type.pk,
                                .TypUID = type.TypeUID
                            }
             context.TypenSet.AddRange(newTypes)

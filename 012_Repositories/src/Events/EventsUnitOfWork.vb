@@ -460,7 +460,7 @@ Namespace Events
     End Sub
 
     ''' <inheritdoc />
-    Public Sub ClearChanges() Implements IRepository.ClearChanges
+    Public Sub ClearChanges() Implements Models.IRepository.ClearChanges
       ' Keep this list in step with SaveChanges, in the same order, so the two can be compared
       ' line by line. A store that is saved but not cleared would still hold its pending changes
       ' after a save. Absences, businesses, categories, customers, departments, both employments
@@ -501,7 +501,7 @@ Namespace Events
     End Sub
 
     ''' <inheritdoc />
-    Public Sub SaveChanges() Implements IRepository.SaveChanges
+    Public Sub SaveChanges() Implements Models.IRepository.SaveChanges
       ' A fresh context is taken from the factory on every save. The Using block disposes it even
       ' when a store or the final save throws.
       Using databaseContext As HumanResourcesEntities = _contextFactory.Invoke

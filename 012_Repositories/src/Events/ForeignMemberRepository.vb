@@ -45,13 +45,13 @@ Namespace Events
 #End Region
 
 #Region "Interface IRepository"
-    Public Sub ClearChanges() Implements IRepository.ClearChanges, IForeignMemberRepository.ClearChanges
+    Public Sub ClearChanges() Implements Models.IRepository.ClearChanges, IForeignMemberRepository.ClearChanges
       _changedForeignMembers.Clear()
       _deletedForeignMembers.Clear()
       _newForeignMembers.Clear()
     End Sub
 
-    Public Sub SaveChanges() Implements IRepository.SaveChanges, IForeignMemberRepository.SaveChanges
+    Public Sub SaveChanges() Implements Models.IRepository.SaveChanges, IForeignMemberRepository.SaveChanges
       Using Context As Lorvator.DataModels.HumanResources.Entities = _contextFactory.Invoke()
         ' The connection is opened by hand so that the context keeps it open through the lookups
         ' and the final save, and closes it only when disposed.
@@ -68,7 +68,7 @@ Namespace Events
     ''' Only stages the pending changes on the given context. The caller must call
     ''' Context.SaveChanges and then ClearChanges, because the pending sets are not cleared here.
     ''' </summary>
-    Public Sub SaveChanges(Context As Lorvator.DataModels.HumanResources.Entities) Implements IRepository.SaveChanges
+    Public Sub SaveChanges(Context As Lorvator.DataModels.HumanResources.Entities) Implements Models.IRepository.SaveChanges
       ' Changed members that were also added since the last save have no row yet, so the update
       ' step skips them and the insert step writes their current values.
       If _changedForeignMembers.Count > 0 Then SaveChangedForeignMembers(Context)

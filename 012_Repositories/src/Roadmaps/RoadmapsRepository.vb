@@ -106,7 +106,7 @@ Namespace Roadmaps
             SaveChanges(context.EntitiesContext)
         End Sub
 
-        Public Sub ClearChanges() Implements IRepository.ClearChanges
+        Public Sub ClearChanges() Implements Models.IRepository.ClearChanges
             _new.Clear()
             _changed.Clear()
             _deleted.Clear()
@@ -117,8 +117,8 @@ Namespace Roadmaps
                 .Bezeichnung = roadmap.Name,
                 .Ende = roadmap.Until,
                 .Farbe = roadmap.Color,
-                .GruppeUID = roadmap.GroupId,
-                .KategorieUID = roadmap.CategoryId,
+                .GruppeUID = roadmap.Groupable_GroupId,
+                .KategorieUID = roadmap.Groupable_CategoryId,
                 .KundeUID = roadmap.CustomerId,
                 .Kürzel = roadmap.Shortname,
                 .Notiz = roadmap.Note,
@@ -127,7 +127,7 @@ Namespace Roadmaps
                 .RootUID = roadmap.RootId,
                 .SortId = roadmap.SortId,
                 .Start = roadmap.From,
-                .StatusUID = roadmap.StateId,
+                .StatusUID = roadmap.Groupable_StateId,
                 .TypUID = roadmap.TypeId
                 }
             context.RoadmapsSet.AddRange(items)
@@ -146,8 +146,8 @@ Namespace Roadmaps
                         .Bezeichnung = roadmap.Name
                         .Ende = roadmap.Until
                         .Farbe = roadmap.Color
-                        .GruppeUID = roadmap.GroupId
-                        .KategorieUID = roadmap.CategoryId
+                        .GruppeUID = roadmap.Groupable_GroupId
+                        .KategorieUID = roadmap.Groupable_CategoryId
                         .KundeUID = roadmap.CustomerId
                         .Kürzel = roadmap.Shortname
                         .Notiz = roadmap.Note
@@ -155,7 +155,7 @@ Namespace Roadmaps
                         .RootUID = roadmap.RootId
                         .SortId = roadmap.SortId
                         .Start = roadmap.From
-                        .StatusUID = roadmap.StateId
+                        .StatusUID = roadmap.Groupable_StateId
                         .TypUID = roadmap.TypeId
                     End With
                 End If
@@ -228,9 +228,9 @@ Namespace Roadmaps
                 .Until = roadmap.Ende,
                 .Note = roadmap.Notiz,
                 .TypeId = roadmap.TypUID,
-                .StateId = roadmap.StatusUID,
-                .CategoryId = roadmap.KategorieUID,
-                .GroupId = roadmap.GruppeUID,
+                .Groupable_StateId = roadmap.StatusUID,
+                .Groupable_CategoryId = roadmap.KategorieUID,
+                .Groupable_GroupId = roadmap.GruppeUID,
                 .CustomerId = roadmap.KundeUID
                 }).Where(query).ToList()
 
@@ -271,18 +271,18 @@ Namespace Roadmaps
                     result.RoadmapsWithTypes.Add(roadmap)
                 End If
 
-                If roadmap.StateId.HasValue Then
-                    result.StateIds.Add(roadmap.StateId.Value)
+                If roadmap.Groupable_StateId.HasValue Then
+                    result.StateIds.Add(roadmap.Groupable_StateId.Value)
                     result.RoadmapWithStates.Add(roadmap)
                 End If
 
-                If roadmap.CategoryId.HasValue Then
-                    result.CategoryIds.Add(roadmap.CategoryId.Value)
+                If roadmap.Groupable_CategoryId.HasValue Then
+                    result.CategoryIds.Add(roadmap.Groupable_CategoryId.Value)
                     result.RoadmapWithCategories.Add(roadmap)
                 End If
 
-                If roadmap.GroupId.HasValue Then
-                    result.GroupIds.Add(roadmap.GroupId.Value)
+                If roadmap.Groupable_GroupId.HasValue Then
+                    result.GroupIds.Add(roadmap.Groupable_GroupId.Value)
                     result.RoadmapWithGroups.Add(roadmap)
                 End If
 
@@ -347,11 +347,11 @@ Namespace Roadmaps
             }).ToDictionary(Function(k) k.Id, Function(v) v)
             Dim stateData As NameColorData = Nothing
             For Each roadmap In roadmaps
-                If states.TryGetValue(roadmap.StateId.Value, stateData) Then
-                    roadmap.StateName = stateData.Name
-                    roadmap.StateColor = stateData.Color
-                    roadmap.StateIcon = stateData.Icon
-                    roadmap.StateSortId = stateData.SortId
+                If states.TryGetValue(roadmap.Groupable_StateId.Value, stateData) Then
+                    roadmap.Groupable_StateName = stateData.Name
+                    roadmap.Groupable_StateColor = stateData.Color
+                    roadmap.Groupable_StateIcon = stateData.Icon
+                    roadmap.Groupable_StateSort = stateData.SortId
                 End If
             Next
         End Sub
@@ -370,11 +370,11 @@ Namespace Roadmaps
             }).ToDictionary(Function(k) k.Id, Function(v) v)
             Dim categoryData As NameColorData = Nothing
             For Each roadmap In roadmaps
-                If categories.TryGetValue(roadmap.CategoryId.Value, categoryData) Then
-                    roadmap.CategoryName = categoryData.Name
-                    roadmap.CategoryColor = categoryData.Color
+                If categories.TryGetValue(roadmap.Groupable_CategoryId.Value, categoryData) Then
+                    roadmap.Groupable_CategoryName = categoryData.Name
+                    roadmap.Groupable_CategoryColor = categoryData.Color
                     roadmap.CategoryShortname = categoryData.Shortname
-                    roadmap.CategorySortId = categoryData.SortId
+                    roadmap.Groupable_CategorySortId = categoryData.SortId
                 End If
             Next
         End Sub
@@ -393,11 +393,11 @@ Namespace Roadmaps
             }).ToDictionary(Function(k) k.Id, Function(v) v)
             Dim groupData As NameColorData = Nothing
             For Each roadmap In roadmaps
-                If groups.TryGetValue(roadmap.GroupId.Value, groupData) Then
-                    roadmap.GroupName = groupData.Name
-                    roadmap.GroupColor = groupData.Color
+                If groups.TryGetValue(roadmap.Groupable_GroupId.Value, groupData) Then
+                    roadmap.Groupable_GroupName = groupData.Name
+                    roadmap.Groupable_GroupColor = groupData.Color
                     roadmap.GroupShortname = groupData.Shortname
-                    roadmap.GroupSortId = groupData.SortId
+                    roadmap.Groupable_GroupSortId = groupData.SortId
                 End If
             Next
         End Sub

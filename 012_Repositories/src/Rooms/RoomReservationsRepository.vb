@@ -250,7 +250,7 @@ Public Class RoomReservationsRepository
 	''' <summary>
 	''' Does nothing on purpose. Writes only happen through the overloads that take a context.
 	''' </summary>
-	Public Overloads Sub SaveChanges() Implements IRepository.SaveChanges
+	Public Overloads Sub SaveChanges() Implements Models.IRepository.SaveChanges
 		'/* NOP */
 	End Sub
 

@@ -41,7 +41,7 @@ Namespace ScoreSystem
             _changed.Remove(card)
         End Sub
 
-        Public Sub ClearChanges() Implements IRepository.ClearChanges
+        Public Sub ClearChanges() Implements Models.IRepository.ClearChanges
             _new.Clear()
             _changed.Clear()
             _delted.Clear()
@@ -51,7 +51,7 @@ Namespace ScoreSystem
         ''' Pending sets are cleared only after the database save returns. If it throws, they are
         ''' kept and can be saved again.
         ''' </summary>
-        Public Sub SaveChanges() Implements IRepository.SaveChanges
+        Public Sub SaveChanges() Implements Models.IRepository.SaveChanges
             Using dbContext = _contextFactory()
                 ' When the connection is opened by hand, Entity Framework leaves it open, so the
                 ' queries and the save share one connection until the context is disposed.

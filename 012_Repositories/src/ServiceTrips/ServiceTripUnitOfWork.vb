@@ -88,7 +88,7 @@ Public Class ServiceTripUnitOfWork
         _meetings = New MeetingManagement.MeetingsRepository(_contextFactory)
     End Sub
 
-    Public Sub SaveChanges() Implements IRepository.SaveChanges
+    Public Sub SaveChanges() Implements Models.IRepository.SaveChanges
         ' A new context is made for each call, and one context.SaveChanges commits the changes
         ' from both repositories.
         Using context = _contextFactory()

@@ -250,12 +250,12 @@ Namespace SimpleList
             _contextFactory = contextFactory
         End Sub
 
-        Public Sub ClearChanges() Implements IRepository.ClearChanges
+        Public Sub ClearChanges() Implements Models.IRepository.ClearChanges
             _simpleList.ClearChanges()
             _simpleListItem.ClearChanges()
         End Sub
 
-        Public Sub SaveChanges() Implements IRepository.SaveChanges
+        Public Sub SaveChanges() Implements Models.IRepository.SaveChanges
             Using db = _contextFactory.Invoke
                 db.Database.Connection.Open()
                 SaveChanges(db)

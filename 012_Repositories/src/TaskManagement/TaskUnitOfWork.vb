@@ -337,7 +337,7 @@ Namespace TaskManagement
     End Sub
 
     ''' <inheritdoc />
-    Public Sub ClearChanges() Implements IRepository.ClearChanges
+    Public Sub ClearChanges() Implements Models.IRepository.ClearChanges
       ' This list must match SaveChanges(context), in the same order. Categories, customer
       ' projects, customers, employments, groups, project rights, sprints, states, tags, types,
       ' businesses, departments, teams and tree employments appear in neither list, so this unit
@@ -365,7 +365,7 @@ Namespace TaskManagement
     End Sub
 
     ''' <inheritdoc />
-    Public Sub SaveChanges() Implements IRepository.SaveChanges
+    Public Sub SaveChanges() Implements Models.IRepository.SaveChanges
       ' Used when this unit is saved on its own, with a fresh context that is disposed even on
       ' failure. When this unit is nested in EventsUnitOfWork, the overload taking a context is
       ' called instead and this method is not used.

@@ -74,7 +74,7 @@ Namespace Roadmaps.Goals
         ''' <summary>
         ''' This discards all pending goal and assignment changes without writing them.
         ''' </summary>
-        Public Sub ClearChanges() Implements IRepository.ClearChanges
+        Public Sub ClearChanges() Implements Models.IRepository.ClearChanges
             _new.Clear()
             _changed.Clear()
             _deleted.Clear()
