@@ -59,7 +59,7 @@ Namespace CustomerManagement
             Return result
         End Function
 
-        Public Function GetContacts(ids As IEnumerable(Of Guid)) As IEnumerable(Of Contact) Implements IContactsRepository.GetContacts
+        Public Function GetContacts(ids As IEnumerable(Of Guid)) As IEnumerable(Of Contact)
             Dim result = _newContacts.Where(Function(x) ids.Contains(x.ContactUID))
 
             If result Is Nothing Then result = _changedContacts.Where(Function(x) ids.Contains(x.ContactUID))

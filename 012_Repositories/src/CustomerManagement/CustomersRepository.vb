@@ -190,7 +190,7 @@ Public Class CustomersRepository
 		Next
 	End Sub
 
-	Public Sub ClearChanges() Implements Models.CustomerManagement.ICustomersRepository.ClearChanges
+	Public Sub ClearChanges()
 		_newCustomers.Clear()
 	End Sub
 

@@ -39,7 +39,7 @@ Public Class MainGroupsRepository
         MyBase.MarkAsChanged(group)
     End Sub
 
-    Public Overrides Sub ClearChanges() Implements Models.IRepository.ClearChanges, IMainGroupsRepository.ClearChanges
+    Public Overrides Sub ClearChanges() Implements IMainGroupsRepository.ClearChanges
         MyBase.ClearChanges()
     End Sub
 

@@ -82,7 +82,7 @@ Namespace ScoreSystem
             SaveChanges(context.EntitiesContext)
         End Sub
 
-        Public Sub ClearChanges() Implements IObjectScoresRepository.ClearChanges, IDataComponent.ClearChanges
+        Public Sub ClearChanges() Implements IObjectScoresRepository.ClearChanges
             _new.Clear()
             _changed.Clear()
             _deleted.Clear()

@@ -37,7 +37,7 @@ Namespace Settlements
 
         End Sub
 
-        Public ReadOnly Property FirmUID As Guid Implements IExportParameterRepository.FirmUID
+        Public ReadOnly Property FirmUID As Guid
             Get
                 Return _FirmUID
             End Get

@@ -94,8 +94,8 @@ Public Class DutyStrokeRepository
         ' A stub entity carrying only the key is marked deleted, so rows are removed without
         ' loading them first.
         Dim deleteEntities = _deleted.Select(Function(d) New ADR_Arbeitswege() With {.ArbeitswegUID = d})
-        For Each delete In deleteEntities
-            context.Entry(delete).State = EntityState.Deleted
+        For Each deleteEntity In deleteEntities
+            context.Entry(deleteEntity).State = EntityState.Deleted
         Next
     End Sub
 
