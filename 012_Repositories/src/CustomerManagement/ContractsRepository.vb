@@ -214,6 +214,51 @@ Namespace CustomerManagement
             context.VerträgeSet.AddRange(dbContract)
         End Sub
 
+        ''' <summary>
+        ''' The stored rows as Contract items; the query runs when the caller enumerates it.
+        ''' </summary>
+        Private Function GetContracts(context As Lorvator.DataModels.HumanResources.Entities) As IQueryable(Of Contract)
+            Return context.VerträgeSet.Select(Function(x) New Contract With {
+                .SentAt = x.AusgegebenAm,
+                .BankConnectionUID = x.BankverbindungUID,
+                .AmountBrutto = x.BetragBrutto,
+                .AmountTax = x.BetragMwSt,
+                .AmountNetto = x.BetragNetto,
+                .CustomerAddressUID = x.BetriebUID,
+                .Name = x.Bezeichnung,
+                .BookingType = x.Buchungsart,
+                .NeedsBill = x.BrauchtRechnung,
+                .Debitor = x.Debitor,
+                .SalesAccount = x.Erlöskonto,
+                .CreatorUID = x.ErstellerUID,
+                .CreatedAt = x.ErstelltAm,
+                .DeadlineMonth = x.Fälligkeitsmonat,
+                .DeadlineDay = x.Fälligkeitstag,
+                .CustomerCompanyUID = x.FirmaUID,
+                .LorvatorAccountUID = x.GLKontoUID,
+                .ValidFrom = x.GültigAb,
+                .ValidTo = x.GültigBis,
+                .IncludedRemoteSupport = x.InklusivStundenFernwartung,
+                .IncludedTelefoneSupport = x.InklusivStundenTelefon,
+                .IntervalType = x.IntervallTyp,
+                .Creditor = x.Kreditor,
+                .CustomerUID = x.KundeUID,
+                .ParentContractUID = x.ParentVertragUID,
+                .RootContractUID = x.RootVertragUID,
+                .BatchContractUID = x.SammelvertragUID,
+                .SortId = x.SortId,
+                .StateUID = x.StatusUID,
+                .IsDeleted = x.Storno,
+                .TypeUID = x.TypUID,
+                .Id = x.VertragNr,
+                .IdPrefix = x.VertragPräfix,
+                .IdSuffix = x.VertragSuffix,
+                .ContractUID = x.VertragUID,
+                .Usage1 = x.Verwendungszweck1,
+                .Usage2 = x.Verwendungszweck2,
+                .PaymentType = x.Zahltyp})
+        End Function
+
     End Class
 
 End Namespace

@@ -118,6 +118,36 @@ Namespace CustomerManagement
 
             context.KundenpartnerSet.AddRange(dtos)
         End Sub
+
+        ''' <summary>
+        ''' The stored rows as CustomerPartner items; the query runs when the caller enumerates it.
+        ''' </summary>
+        Private Function GetPartners(context As Lorvator.DataModels.HumanResources.Entities) As IQueryable(Of CustomerPartner)
+            Return context.KundenpartnerSet.Select(Function(x) New CustomerPartner With {
+                .PartnerFunction = x.Funktion,
+                .GroupUID = x.GruppeUID,
+                .ValidFrom = x.GültigAb,
+                .ValidTo = x.GültigBis,
+                .CategoryUID = x.KategorieUID,
+                .CustomerUID = x.KundeUID,
+                .Note = x.Notiz,
+                .PartnerUID = x.PartnerUID,
+                .StateUID = x.StatusUID,
+                .CustomerPartnerUID = x.ZuweisungUID})
+        End Function
+
+        ''' <summary>
+        ''' The stored partners of the customer less those pending a change or deletion, then the
+        ''' pending new and changed ones.
+        ''' </summary>
+        Public Function GetCustomerPartners(customerId As Guid) As IEnumerable(Of CustomerPartner) Implements ICustomerPartnersRepository.GetCustomerPartners
+            Dim pendingIds = _changedPartners.Select(Function(x) x.CustomerPartnerUID).Union(_deletedPartners).ToList
+            Using context = _contextFactory.Invoke
+                Dim result = GetPartners(context).Where(Function(x) x.CustomerUID = customerId AndAlso Not pendingIds.Contains(x.CustomerPartnerUID)).ToList
+                result.AddRange(_newPartners.Union(_changedPartners).Where(Function(x) x.CustomerUID = customerId))
+                Return result
+            End Using
+        End Function
         Private Sub SaveDeletedPartners(context As Entities)
             ' Rows are loaded first because RemoveRange needs tracked entities.
             Dim partners = context.KundenpartnerSet.Where(Function(x) _deletedPartners.Contains(x.ZuweisungUID)).

@@ -150,5 +150,17 @@ Namespace CustomerManagement
             })
       context.KundenprojektteilnehmerSet.AddRange(participants)
     End Sub
+
+    ''' <summary>
+    ''' The stored rows as CustomerProjectParticipant items; the query runs when the caller enumerates it.
+    ''' </summary>
+    Private Function GetParticipants(context As Lorvator.DataModels.HumanResources.Entities) As IQueryable(Of CustomerProjectParticipant)
+        Return context.KundenprojektteilnehmerSet.Select(Function(x) New CustomerProjectParticipant With {
+            .ParticipantUID = x.BeschäftigungUID,
+            .Function = x.Funktion,
+            .AssignmentUID = x.ProjektbearbeiterUID,
+            .ProjectUID = x.ProjektUID,
+            .SortId = x.SortId})
+    End Function
   End Class
 End Namespace

@@ -154,5 +154,17 @@ Namespace Feeds
             context.StickerLinksSet.AddRange(newDbStickers)
         End Sub
 
+        ''' <summary>
+        ''' The stored feed sticker links as FeedSticker items; the query runs when the caller enumerates it.
+        ''' </summary>
+        Private Function GetStickers(context As Lorvator.DataModels.HumanResources.Entities) As IQueryable(Of FeedSticker)
+            Return context.StickerLinksSet.Where(Function(x) x.LinkTyp = PostingType.Feed).Select(Function(x) New FeedSticker With {
+                .EmploymentUID = x.BeschäftigungUID,
+                .FeedUID = x.LinkUID,
+                .Note = x.Notiz,
+                .StickerUID = x.StickerUID,
+                .AssignmentUID = x.ZuweisungUID})
+        End Function
+
     End Class
 End Namespace
