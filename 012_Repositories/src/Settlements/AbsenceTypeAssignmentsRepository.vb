@@ -113,5 +113,15 @@ Partial Public Class AbsenceTypeAssignmentsRepository
                                                                                                               .ZuweisungUID = assignment.AssignmentUID}))
     End Sub
 
+    ''' <summary>
+    ''' The stored rows as AbsenceTypeAssignment items; the query runs when the caller enumerates it.
+    ''' </summary>
+    Private Function GetAssignments(context As Entities) As IQueryable(Of AbsenceTypeAssignment)
+        Return context.FST_Abrechnungsmodelle_FehlgründeSet.Select(Function(x) New AbsenceTypeAssignment With {
+            .TypeUID = x.FehlgrundUID,
+            .ModelUID = x.ModellUID,
+            .AssignmentUID = x.ZuweisungUID})
+    End Function
+
 End Class
 End Namespace

@@ -208,6 +208,21 @@ Namespace Settlements
 
         End Sub
 
+        ''' <summary>
+        ''' The stored rows as ModelDefaultAssignment items; the query runs when the caller enumerates it.
+        ''' </summary>
+        Private Function GetAssignments(context As Entities) As IQueryable(Of ModelDefaultAssignment)
+            Return context.FST_Abrechnungsmodelle_StandardzuweisungenSet.Select(Function(x) New ModelDefaultAssignment With {
+                .DepartmentUID = x.AbteilungUID,
+                .BusinessUID = x.BetriebUID,
+                .ValidTo = x.GültigBis,
+                .ValidFrom = x.GültigVon,
+                .EmploymentGroupUID = x.MitarbeitergruppeUID,
+                .EmployeeCategorie = CType(x.Mitarbeiterkategorie, HumanResourcesEnums.MitarbeiterKategorie?),
+                .ModelUID = x.ModellUID,
+                .AssignmentUID = x.ZuweisungUID})
+        End Function
+
 #End Region
 
     End Class
