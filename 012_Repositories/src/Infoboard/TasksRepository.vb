@@ -154,5 +154,20 @@ Partial Public Class TasksRepository
                                           })
         context.TasksSet.AddRange(newDbTasks)
     End Sub
+
+    ''' <summary>
+    ''' The stored rows as Task items; the query runs when the caller enumerates it.
+    ''' </summary>
+    Private Function GetTasks(context As Entities) As IQueryable(Of Task)
+        Return context.TasksSet.Select(Function(x) New Task With {
+            .DepartmentUID = x.AbteilungUID,
+            .BusinessUID = x.BetriebUID,
+            .Color = x.Farbe,
+            .Deadline = x.Fälligkeit,
+            .StateUID = x.StatusUID,
+            .Text = x.RTFText,
+            .TaskUID = x.TaskUID,
+            .Title = x.Titel})
+    End Function
 End Class
 End Namespace
