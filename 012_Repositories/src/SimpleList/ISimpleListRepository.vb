@@ -118,6 +118,23 @@ Namespace SimpleList
                                                              }))
         End Sub
 
+        ''' <summary>
+        ''' The stored rows as SimpleList items; the query runs when the caller enumerates it.
+        ''' </summary>
+        Private Function GetSimpleLists(context As Lorvator.DataModels.HumanResources.Entities) As IQueryable(Of Models.SimpleList.SimpleList)
+            Return context.SimpleListsSet.Select(Function(x) New Models.SimpleList.SimpleList With {
+                .DepartmentUID = x.AbteilungUID,
+                .BusinessUID = x.BetriebUID,
+                .Name = x.Bezeichnung,
+                .ShortName = x.Kürzel,
+                .LinkTyp = x.LinkTyp,
+                .LinkUID = x.LinkUID,
+                .ListUID = x.ListenUID,
+                .CustomerUID = x.PartnerUID,
+                .Sort = x.Sort,
+                .State = x.Status})
+        End Function
+
         Private Sub SaveChangedLists(context As Lorvator.DataModels.HumanResources.Entities)
             Dim changesUIDs = _changedLists.Select(Function(s) s.ListUID)
             ' ToDictionary throws if two stored rows share a ListenUID.

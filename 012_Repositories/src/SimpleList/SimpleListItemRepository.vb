@@ -125,6 +125,33 @@ Partial Public Class SimpleListItemRepository
         context.SimpleListItemsSet.AddRange(newEntities)
     End Sub
 
+    ''' <summary>
+    ''' The stored rows as SimpleListItem items; the query runs when the caller enumerates it.
+    ''' </summary>
+    Private Function GetItems(context As Entities) As IQueryable(Of SimpleListItem)
+        Return context.SimpleListItemsSet.Select(Function(x) New SimpleListItem With {
+            .Count = x.Anzahl,
+            .Name = x.Bezeichnung,
+            .ItemUID = x.EintragUID,
+            .CompletedAt = x.ErledigtAm,
+            .CompletedFromUID = x.ErledigtVonUID,
+            .CreatedAt = x.ErstelltAm,
+            .CreatorUID = x.ErstelltVonUID,
+            .GroupUID = x.GruppeUID,
+            .CategoryUID = x.KategorieUID,
+            .Comment = x.Kommentar,
+            .LinkTyp = x.LinkTyp,
+            .LinkUID = x.LinkUID,
+            .Note = x.Notiz,
+            .Price = x.Preis,
+            .Privat = x.Privat,
+            .SimpleListUID = x.SimpleListUID,
+            .Sort = x.Sort,
+            .TypUID = x.TypUID,
+            .State = x.Status,
+            .Visibility = x.Sichtbarkeit})
+    End Function
+
     Private Sub SaveChangedItems(context As Entities)
         Dim ids = From x In _changedItems Select x.ItemUID
 
