@@ -211,6 +211,47 @@ Namespace Employees
         End Function
 
         ''' <summary>
+        ''' Each employment with its employee and the names of its home business and department;
+        ''' the query runs when the caller enumerates it.
+        ''' </summary>
+        Private Function GetEmployments(context As Entities) As IQueryable(Of Employment)
+            Return From employment In context.ADR_BeschäftigungenSet
+                   Join employee In context.ADRSet On employment.MitarbeiterUID Equals employee.MitarbeiterUID
+                   Select New Employment With {
+                       .EmploymentUID = employment.BeschäftigungUID,
+                       .EmployeeUID = employee.MitarbeiterUID,
+                       .EmployeeBirthday = employee.GebDat,
+                       .EmployeeFirstName = employee.Vorname,
+                       .EmployeeLastName = employee.Name,
+                       .EmployeeName = employee.Rufname,
+                       .EmployeeShortName = employee.Kürzel,
+                       .EmployeeId = employment.BeschäftigungId,
+                       .EmployeeColor = employment.Farbe,
+                       .EmployeePostcode = employee.PLZ,
+                       .EmployeeCity = employee.Ort,
+                       .EmployeeStreet = employee.Strasse,
+                       .Gender = employee.Geschlecht,
+                       .Category = CType(employment.Mitarbeiterkategorie, HumanResourcesEnums.MitarbeiterKategorie),
+                       .State = CType(employment.Status, HumanResourcesEnums.Beschäftigungsstatus),
+                       .EmploymentStart = employment.Von,
+                       .EmploymentEnd = employment.Bis,
+                       .IsDeleted = employment.Storno,
+                       .CompanyId = employment.FirmaUID,
+                       .DefaultBusiness = employment.StammbetriebUID,
+                       .BusinessName = context.FST_BetriebeSet.Where(Function(b) b.BetriebUID = employment.StammbetriebUID).Select(Function(b) b.Bezeichnung).FirstOrDefault(),
+                       .BusinessShortname = context.FST_BetriebeSet.Where(Function(b) b.BetriebUID = employment.StammbetriebUID).Select(Function(b) b.Kürzel).FirstOrDefault(),
+                       .DefaultDepartment = employment.StammabteilungUID,
+                       .DepartmentName = context.FST_AbteilungenSet.Where(Function(d) d.AbteilungUID = employment.StammabteilungUID).Select(Function(d) d.Bezeichnung).FirstOrDefault(),
+                       .DefaultActivity = employment.StammtätigkeitUID,
+                       .DefaultWorkplace = employment.StammarbeitsplatzUID}
+        End Function
+
+        Private Function GetEmployments(context As Entities, query As Expression(Of Func(Of ADR_Beschäftigungen, Boolean))) As List(Of Employment)
+            Dim ids = context.ADR_BeschäftigungenSet.Where(query).Select(Function(x) x.BeschäftigungUID)
+            Return GetEmployments(context).Where(Function(x) ids.Contains(x.EmploymentUID)).ToList
+        End Function
+
+        ''' <summary>
         ''' The caller owns the context. The inner join drops employments without a matching
         ''' employee, and ToDictionary throws if the join yields one employment id twice.
         ''' </summary>
