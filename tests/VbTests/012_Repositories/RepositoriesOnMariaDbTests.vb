@@ -94,5 +94,25 @@ Namespace RepositoriesTests
             book.SaveChanges()
             Assert.Empty(New ReservationBook.ReservationBookRepository(ContextFactory).GetReservations(#2031-03-01#, #2031-03-31#).Where(Function(r) r.RoomId = room.Id))
         End Sub
+
+        <Fact>
+        Public Sub EmploymentsOfABusinessOnADayWithTheirEmployee()
+            Dim businessId = Guid.NewGuid()
+            Dim departmentId = Guid.NewGuid()
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Vorname = "Jana", .Name = "Ost", .Rufname = "Jana", .Kürzel = "JO"}
+            Dim active As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = businessId, .StammabteilungUID = departmentId, .Status = 2, .Von = #2030-01-01#, .Farbe = 5}
+            Dim ended As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = businessId, .StammabteilungUID = departmentId, .Status = 2, .Von = Date.Today.AddYears(-2), .Bis = Date.Today.AddDays(-1)}
+            Store(New FST_Betriebe With {.BetriebUID = businessId, .Bezeichnung = "Werk Süd", .Kürzel = "WS"}, employee, active, ended)
+
+            Dim employments As New Employees.EmploymentsRepository(ContextFactory)
+            Dim onDay = employments.GetEmployments({businessId}, {departmentId}, #2030-06-01#, Nothing)
+            Assert.Equal({active.BeschäftigungUID}, onDay.Select(Function(e) e.EmploymentUID).ToArray())
+            Assert.Equal("Ost", onDay(0).EmployeeLastName)
+            Assert.Equal("Werk Süd", onDay(0).BusinessName)
+
+            Dim current = New Feeds.EmploymentsRepository(ContextFactory).GetCurrentEmployments().Select(Function(e) e.EmploymentUID).ToList()
+            Assert.Contains(active.BeschäftigungUID, current)
+            Assert.DoesNotContain(ended.BeschäftigungUID, current)
+        End Sub
     End Class
 End Namespace
