@@ -107,6 +107,51 @@ Namespace Cashbook
         End Function
 
         ''' <summary>
+        ''' The bookings that match the query, with the names of what they link to. The caller owns
+        ''' the context.
+        ''' </summary>
+        Public Shared Function GetBookings(context As Entities, query As Expressions.Expression(Of Func(Of Buchungen, Boolean))) As List(Of Booking)
+            Dim bookings = context.BuchungenSet.Where(query).Select(Function(x) New Booking With {
+                .Expenses = x.Abgang,
+                .SettlementId = x.AbrechnungUID,
+                .Amount = x.Anzahl,
+                .BonDay = x.BelegDatum,
+                .EmploymentUID = x.BeschäftigungUID,
+                .Day = x.Buchungsdatum,
+                .BookingText = x.Buchungstext,
+                .BookingType = x.Buchungstyp,
+                .BookingUID = x.BuchungUID,
+                .CreatorUID = x.ErstellerUID,
+                .CreatedAt = x.ErstelltAm,
+                .CreationProgramId = x.ErstelltProgId,
+                .MoneyAccountUID = x.GeldKontoUID,
+                .LorvatorAccountId = x.GLKontoUID,
+                .Factor = x.Faktor,
+                .AccountUID = x.KontoUID,
+                .CostcenterUID = x.KostenstelleUID,
+                .LinkType = x.LinkTyp,
+                .LinkUID = x.LinkUID,
+                .TaxAmount = x.MwSt,
+                .TaxSet = x.MwStProzent,
+                .ExpensesNetto = x.NettoAbgang,
+                .IncomeNetto = x.NettoZugang,
+                .Note = x.Notiz,
+                .PartnerUID = x.PartnerUID,
+                .PlannedExpenses = x.PlanAbgang,
+                .PlannedAmount = x.PlanAnzahl,
+                .PlannedFactor = x.PlanFaktor,
+                .PlannedIncome = x.PlanZugang,
+                .VisibilityLevel = x.Sichtbarkeitslevel,
+                .StateUID = x.StatusUID,
+                .IsDeleted = x.Storniert,
+                .BookingNumber = x.Tagesposition,
+                .Income = x.Zugang,
+                .ProjectUID = x.KundenprojektUID}).ToList()
+            SetLinkInfo(context, bookings)
+            Return bookings
+        End Function
+
+        ''' <summary>
         ''' Collects distinct ids per link kind so each lookup is one query, whatever the booking
         ''' count. For example, 200 bookings in 3 categories give one category query with 3 ids.
         ''' Each list holds only bookings whose id is set, so the setters can use .Value without a
