@@ -27,7 +27,7 @@ Namespace Cashbook
         End Sub
 
         ' Methods
-        Public Sub Add(account As BookingAccount) Implements IRepository(Of BookingAccount).Add, IBookingAccountsRepository.Add
+        Public Sub Add(account As BookingAccount) Implements IBookingAccountsRepository.Add
             ' Null and accounts already pending as new are ignored. Equality is the set's own
             ' equality for BookingAccount.
             If account Is Nothing OrElse Me._newAccounts.Contains(account) Then Return
@@ -35,7 +35,7 @@ Namespace Cashbook
             Me._newAccounts.Add(account)
         End Sub
 
-        Public Sub Delete(account As BookingAccount) Implements IRepository(Of BookingAccount).Delete, IBookingAccountsRepository.Delete
+        Public Sub Delete(account As BookingAccount) Implements IBookingAccountsRepository.Delete
             If account Is Nothing Then Return
 
             ' An unsaved new account is simply dropped, so no delete is sent for a row that was
@@ -50,7 +50,7 @@ Namespace Cashbook
             Me._changedAccounts.Remove(account)
         End Sub
 
-        Public Sub MarkAsChanged(account As BookingAccount) Implements IRepository(Of BookingAccount).MarkAsChanged, IBookingAccountsRepository.MarkAsChanged
+        Public Sub MarkAsChanged(account As BookingAccount) Implements IBookingAccountsRepository.MarkAsChanged
             If account Is Nothing OrElse Me._changedAccounts.Contains(account) Then Return
 
             Me._changedAccounts.Add(account)
@@ -71,7 +71,7 @@ Namespace Cashbook
             Return result
         End Function
 
-        Public Function GetAccounts(query As IQuery(Of BookingAccount)) As IEnumerable(Of BookingAccount) Implements IRepository(Of BookingAccount).GetList
+        Public Function GetAccounts(query As IQuery(Of BookingAccount)) As IEnumerable(Of BookingAccount) Implements IBookingAccountsRepository.GetAccounts
             Dim result As IEnumerable(Of BookingAccount)
 
             If query Is Nothing Then
@@ -147,14 +147,52 @@ Namespace Cashbook
             Return result
         End Function
 
+        ''' <summary>
+        ''' The stored rows as BookingAccount items; the query runs when the caller enumerates it.
+        ''' </summary>
+        Private Function GetAccounts(context As HumanResources.Entities) As IQueryable(Of BookingAccount)
+            Return context.KontenSet.Select(Function(x) New BookingAccount With {
+                .IsActive = x.Aktiv,
+                .EvaluationType = x.Auswertungsberücksichtigung,
+                .Name = x.Bezeichnung,
+                .AccountUID = x.BuchungskontoUID,
+                .DATEVAccount = x.DATEVKonto,
+                .DATEVTaxKey = x.DATEVMwStSchlüssel,
+                .ExportId = x.ExportNr,
+                .Color = x.Farbe,
+                .CompanyUID = x.FirmaUID,
+                .LorvatorAccountId = x.GLKontoUID,
+                .GroupUID = x.GruppeUID,
+                .ImportId = x.ImportNr,
+                .CategoryUID = x.KategorieUID,
+                .AccountNumber = x.KontoNr,
+                .Shortname = x.Kürzel,
+                .Tax = x.MwSt,
+                .TaxAccount = x.MwStKonto,
+                .VisibilityLevel = x.Sichtbarkeitslevel,
+                .SortId = x.SortId,
+                .DefaultAmount = x.StandardBetrag,
+                .DefaultEmploymentUID = x.Standardmitarbeiter,
+                .DefaultType = x.StandardTyp,
+                .SymbolUID = x.SymbolUID,
+                .DayReportGroupUID = x.TagesberichtgruppeUID,
+                .DayEvaluation = x.Tageslosung,
+                .TimeSeriesObject = x.ZeitreihenObjekt})
+        End Function
+
+        Private Function GetAccounts(context As HumanResources.Entities, query As Expressions.Expression(Of Func(Of HumanResources.Konten, Boolean))) As List(Of BookingAccount)
+            Dim ids = context.KontenSet.Where(query).Select(Function(x) x.BuchungskontoUID)
+            Return GetAccounts(context).Where(Function(x) ids.Contains(x.AccountUID)).ToList
+        End Function
+
         ' IChangeHandler Interface
-        Public Sub ClearChanges() Implements IChangeHandler.ClearChanges, IBookingAccountsRepository.ClearChanges
+        Public Sub ClearChanges() Implements IBookingAccountsRepository.ClearChanges
             Me._changedAccounts.Clear()
             Me._deletedAccounts.Clear()
             Me._newAccounts.Clear()
         End Sub
 
-        Public Sub SaveChanges() Implements IChangeHandler.SaveChanges, IBookingAccountsRepository.SaveChanges
+        Public Sub SaveChanges() Implements IBookingAccountsRepository.SaveChanges
             If Me._changedAccounts.Count = 0 AndAlso Me._deletedAccounts.Count = 0 AndAlso Me._newAccounts.Count = 0 Then Return
 
             Using context As HumanResources.Entities = Me._contextFactory.Invoke()
@@ -174,7 +212,7 @@ Namespace Cashbook
         ''' Stages edits on the caller's context without saving or clearing. The caller must call
         ''' SaveChanges and then ClearChanges.
         ''' </summary>
-        Public Sub SaveChanges(context As HumanResources.Entities) Implements IChangeHandler.SaveChanges
+        Public Sub SaveChanges(context As HumanResources.Entities)
             If Me._changedAccounts.Count > 0 Then Me.SaveChangedAccounts(context)
             If Me._deletedAccounts.Count > 0 Then Me.SaveDeletedAccounts(context)
             If Me._newAccounts.Count > 0 Then Me.SaveNewAccounts(context)

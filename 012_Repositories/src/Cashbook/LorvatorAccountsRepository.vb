@@ -66,7 +66,7 @@ Partial Public Class LorvatorAccountsRepository
         Return result
     End Function
 
-    Public Sub ClearChanges() Implements ILorvatorAccountsRepository.ClearChanges
+    Public Sub ClearChanges()
         _newAccounts.Clear()
         _changedAccounts.Clear()
     End Sub
@@ -142,5 +142,24 @@ Partial Public Class LorvatorAccountsRepository
         ' context.SaveChanges.
         context.GLKontenSet.AddRange(newEntities)
     End Sub
+
+    ''' <summary>
+    ''' The stored rows as LorvatorAccount items; the query runs when the caller enumerates it.
+    ''' </summary>
+    Private Function GetAccounts(context As Entities) As IQueryable(Of LorvatorAccount)
+        Return context.GLKontenSet.Select(Function(x) New LorvatorAccount With {
+            .Name = x.Bezeichnung,
+            .DashboardText = x.DashboardText,
+            .DashboardLine = x.DashboardZeile,
+            .Color = x.Farbe,
+            .AccountUID = x.GLKontoUID,
+            .GroupUID = x.GruppeUID,
+            .Comment = x.Hinweis,
+            .CategoryUID = x.KategorieUID,
+            .Shortname = x.Kürzel,
+            .Note = x.Notiz,
+            .SortId = x.SortId,
+            .SymbolUID = x.SymbolUID})
+    End Function
 End Class
 End Namespace
