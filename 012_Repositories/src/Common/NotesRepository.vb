@@ -80,7 +80,7 @@ Namespace Common
         ''' Private notes are returned only to their creator. When day is given, notes without a
         ''' NoteDay are excluded, and the match needs NoteDay to equal day exactly.
         ''' </summary>
-        Public Function GetNotes(employmentUID As Guid, linkType As NotizenLinkTypen, linkId As Guid, day As Date?, Optional states As IEnumerable(Of NotizStatus) = Nothing) As IEnumerable(Of Note)
+        Public Function GetNotes(employmentUID As Guid, linkType As NotizenLinkTypen, linkId As Guid, day As Date?, Optional states As IEnumerable(Of NotizStatus) = Nothing) As IEnumerable(Of Note) Implements INotesRepository.GetNotes
             Dim result As IEnumerable(Of Note)
             Using context As Entities = _contextFactory.Invoke
                 context.SetAsReadOnly()
@@ -228,10 +228,37 @@ Namespace Common
         End Sub
 
         ''' <summary>
+        ''' The stored rows as Note items; the query runs when the caller enumerates it.
+        ''' </summary>
+        Private Function GetNotes(context As Entities) As IQueryable(Of Note)
+            Return context.NotizenSet.Select(Function(x) New Note With {
+                .Amount = x.Betrag,
+                .NoteDay = x.Datum,
+                .CreatorUID = x.ErstellerUID,
+                .CreationDay = x.ErstelltDatum,
+                .LinkType = x.LinkTyp,
+                .LinkUID = x.LinkUID,
+                .Text = x.Notiz,
+                .RtfText = x.NotizRTF,
+                .NoteUID = x.NotizUID,
+                .IsPrivate = x.Privat,
+                .VisibilityLevel = x.Sichtbarkeitslevel,
+                .Title = x.Titel,
+                .Value = x.Wert,
+                .EditFrom = x.BearbeitbarDurch,
+                .ParentNoteUID = x.ParentUID,
+                .RootNoteUID = x.RootUID,
+                .State = x.Status,
+                .SortID = x.SortId,
+                .MyDayDate = x.MyDayDatum,
+                .ShowIn = x.AnzeigenIn})
+        End Function
+
+        ''' <summary>
         ''' The MyDay range is inclusive at both ends. A MyDay note without a MyDayDate is returned
         ''' for any range.
         ''' </summary>
-        Public Function GetNotes(employmentUID As Guid, MyDayStartDate As Date, MyDayEndDate As Date, Optional states As IEnumerable(Of NotizStatus) = Nothing) As IEnumerable(Of Note)
+        Public Function GetNotes(employmentUID As Guid, MyDayStartDate As Date, MyDayEndDate As Date, Optional states As IEnumerable(Of NotizStatus) = Nothing) As IEnumerable(Of Note) Implements INotesRepository.GetNotes
             Dim result As IEnumerable(Of Note)
             Using context As Entities = _contextFactory.Invoke
                 context.SetAsReadOnly()

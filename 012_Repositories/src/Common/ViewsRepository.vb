@@ -75,6 +75,26 @@ Namespace Common
                        .ViewUID = v.AnsichtUID}
         End Function
 
+        ''' <summary>
+        ''' Views whose business, department, employment and type are in the filter's lists; a list
+        ''' left Nothing does not filter. Pending edits replace their stored rows, and pending
+        ''' deletions hide them.
+        ''' </summary>
+        Public Function GetViews(ByVal filter As ViewFilter) As IEnumerable(Of View) Implements IViewsRepository.GetViews
+            Dim matches As Func(Of View, Boolean) =
+                Function(v) (filter.Businesses Is Nothing OrElse filter.Businesses.Contains(v.BusinessUID)) AndAlso
+                            (filter.Departments Is Nothing OrElse filter.Departments.Contains(v.DepartmentUID)) AndAlso
+                            (filter.Employments Is Nothing OrElse filter.Employments.Contains(v.EmploymentUID)) AndAlso
+                            (filter.Types Is Nothing OrElse filter.Types.Contains(v.Type))
+            Dim pendingIds = _changedViews.Select(Function(x) x.ViewUID).Union(_deletedViews).ToList
+
+            Using dbContext = _contextFactory.Invoke()
+                Dim result = GetViews(dbContext).Where(Function(x) Not pendingIds.Contains(x.ViewUID)).ToList.Where(matches).ToList
+                result.AddRange(_newViews.Union(_changedViews).Where(matches))
+                Return result
+            End Using
+        End Function
+
         Public Sub ClearChanges() Implements IViewsRepository.ClearChanges
             _changedViews.Clear()
             _deletedViews.Clear()
