@@ -44,14 +44,14 @@ Namespace TaskManagement
 
             For Each project In projectsWithSymbols
                 ' .Value requires a SymbolUID. An unknown symbol leaves Symbol as Nothing.
-                symbols.TryGetValue(project.SymbolUID.Value, project.Symbol)
+                symbols.TryGetValue(project.SymbolUID.Value, project.Groupable_Icon)
             Next
         End Sub
 
         Private Sub SetParentFolders(context As Entities, parentIds As IEnumerable(Of Guid), allProjects As IEnumerable(Of TaskFolder), projectsWithParents As IEnumerable(Of TaskFolder))
             ' Only parent UIDs present in allProjects are kept, so each folder already in memory
             ' names its own parent without another database read.
-            Dim foldersALL = allProjects?.Where(Function(project) parentIds.Contains(project.ProjectUID)).ToDictionary(Function(project) project.ProjectUID, Function(project) project.Name)
+            Dim foldersALL = allProjects?.Where(Function(project) parentIds.Contains(project.ProjectUID)).ToDictionary(Function(project) project.ProjectUID, Function(project) project.Groupable_Name)
             Dim foldersEXIST = parentIds.Intersect(foldersALL.Select(Function(project) project.Key))
             Dim folders = context.FST_ProjekteSet _
                                  .Where(Function(folder) foldersEXIST.Contains(folder.ProjektUID)) _
@@ -72,7 +72,7 @@ Namespace TaskManagement
             Return context.FST_ProjekteSet _
                           .Where(Function(project) Not project.Storno) _
                           .Select(Function(project) New TaskFolder With {
-                                      .Color = project.Farbe,
+                                      .Groupable_Color = project.Farbe,
                                       .DefaultContextUID = project.StandardKontextUID,
                                       .DefaultTemplate = project.Standardvorlage,
                                       .DepartmentUID = project.AbteilungUID,
@@ -83,12 +83,12 @@ Namespace TaskManagement
                                       .IsDefaultForInfoTasks = project.StandardFürInfo,
                                       .IsDefaultForSimpleTasks = project.StandardFürEinfache,
                                       .IsDefaultForSupport = project.StandardFürSupport,
-                                      .Name = project.Bezeichnung,
+                                      .Groupable_Name = project.Bezeichnung,
                                       .ParentUID = If(project.ParentProjektUID, Guid.Empty),
                                       .ProjectUID = project.ProjektUID,
-                                      .SortId = project.SortId,
+                                      .Groupable_Sort = project.SortId,
                                       .StateUID = project.StatusUID,
-                                      .Symbol = project.Symbole.SymbolKlein,
+                                      .Groupable_Icon = project.Symbole.SymbolKlein,
                                       .SymbolUID = project.SymbolUID,
                                       .ValidFrom = project.Start,
                                       .ValidUntil = project.Ende})
@@ -116,7 +116,7 @@ Namespace TaskManagement
             _newProjects.Clear()
         End Sub
 
-        Public Sub SaveChanges() Implements ITaskFoldersRepository.SaveChanges, IRepository.SaveChanges
+        Public Sub SaveChanges() Implements Models.IRepository.SaveChanges
         End Sub
 
         Public Sub SaveChanges(context As DataComponentContext) Implements IDataComponent.SaveChanges
@@ -161,8 +161,8 @@ Namespace TaskManagement
                         ' Guid.Empty is written as NULL, which reverses the If(..., Guid.Empty)
                         ' mapping used when reading.
                         .BetriebUID = If(folder.FactoryUID <> Guid.Empty, folder.FactoryUID, CType(Nothing, Guid?))
-                        .Bezeichnung = folder.Name
-                        .Farbe = folder.Color
+                        .Bezeichnung = folder.Groupable_Name
+                        .Farbe = folder.Groupable_Color
                         .IdPrefix = folder.IdPrefix
                         .IdSuffix = folder.IdSuffix
                         ' An empty parent UID is stored as NULL, so the folder becomes a top-level
@@ -170,7 +170,7 @@ Namespace TaskManagement
                         .ParentProjektUID = If(folder.ParentUID <> Guid.Empty, CType(folder.ParentUID, Guid?), Nothing)
                         .ProjektID = folder.Id
                         .ProjektUID = folder.ProjectUID
-                        .SortId = folder.SortId
+                        .SortId = folder.Groupable_Sort
                         .StandardFürEinfache = folder.IsDefaultForSimpleTasks
                         .StandardFürInfo = folder.IsDefaultForInfoTasks
                         .StandardFürSupport = folder.IsDefaultForSupport

@@ -103,7 +103,7 @@ Namespace TaskManagement
 
         End Function
 
-        Public Function GetItems(query As IQuery(Of TaskFolder)) As IEnumerable(Of TaskFolder) Implements IRepository(Of TaskFolder).GetItems
+        Public Function GetItems(query As IQuery(Of TaskFolder)) As IEnumerable(Of TaskFolder) Implements ITaskFoldersRepository.GetItems
 
             If query Is Nothing Then Throw New ArgumentNullException("query")
 
@@ -122,7 +122,7 @@ Namespace TaskManagement
 
         End Function
 
-        Public Function GetAllFolders() As IEnumerable(Of TaskFolder) Implements ITaskFoldersRepository.GetAllFolders
+        Public Function GetAllFolders() As IEnumerable(Of TaskFolder)
 
             Using context = _contextFactory.Invoke()
                 Return GetFoldersWithCache(context, Function(s) True)
