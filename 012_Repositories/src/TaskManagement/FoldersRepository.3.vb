@@ -52,13 +52,12 @@ Namespace TaskManagement
             ' Only parent UIDs present in allProjects are kept, so each folder already in memory
             ' names its own parent without another database read.
             Dim foldersALL = allProjects?.Where(Function(project) parentIds.Contains(project.ProjectUID)).ToDictionary(Function(project) project.ProjectUID, Function(project) project.Groupable_Name)
-            Dim foldersEXIST = parentIds.Intersect(foldersALL.Select(Function(project) project.Key))
+            Dim foldersEXIST = parentIds.Except(foldersALL.Select(Function(project) project.Key))
             Dim folders = context.FST_ProjekteSet _
                                  .Where(Function(folder) foldersEXIST.Contains(folder.ProjektUID)) _
                                  .ToDictionary(Function(project) project.ProjektUID, Function(project) project.Bezeichnung)
 
-            ' Union drops only pairs that match in both UID and name. If a UID carries a different
-            ' name in memory than in the database, ToDictionary throws on the duplicate key.
+            ' Parents not in memory are read from the database, so each UID comes from one side.
             Dim allFolders = foldersALL.Union(folders).ToDictionary(Function(c) c.Key, Function(c) c.Value)
 
             For Each project In projectsWithParents

@@ -114,5 +114,25 @@ Namespace RepositoriesTests
             Assert.Contains(active.BeschäftigungUID, current)
             Assert.DoesNotContain(ended.BeschäftigungUID, current)
         End Sub
+
+        <Fact>
+        Public Sub TaskFoldersAreSavedAsADataComponentAndLoadedWithTheirParent()
+            Dim businessId = Guid.NewGuid()
+            Store(New FST_Betriebe With {.BetriebUID = businessId, .Bezeichnung = "Zentrale", .Kürzel = "ZE"})
+            Dim parent As New Models.TaskManagement.TaskFolder With {.ProjectUID = Guid.NewGuid(), .Groupable_Name = "Entwicklung", .Shortname = "EN", .FactoryUID = businessId}
+            Dim child As New Models.TaskManagement.TaskFolder With {.ProjectUID = Guid.NewGuid(), .ParentUID = parent.ProjectUID, .Groupable_Name = "Oberfläche", .Shortname = "OF", .FactoryUID = businessId, .Groupable_Color = 3}
+            Dim folders As New TaskManagement.FoldersRepository(ContextFactory)
+            folders.Add(parent)
+            folders.Add(child)
+            Using context = New DataComponentContextFactory(ContextFactory, Nothing).CreateContext()
+                folders.SaveChanges(context)
+                context.EntitiesContext.SaveChanges()
+            End Using
+
+            Dim loaded = New TaskManagement.FoldersRepository(ContextFactory).GetItem(child.ProjectUID)
+            Assert.Equal("Oberfläche", loaded.Groupable_Name)
+            Assert.Equal(3, loaded.Groupable_Color)
+            Assert.Equal("Entwicklung", loaded.ParentFolderName)
+        End Sub
     End Class
 End Namespace
