@@ -12,6 +12,42 @@ Public Class TaskContext
     Private _SortId As Integer
     Private _Icon As Byte()
 
+    Public Property Name As String
+        Get
+            Return _Name
+        End Get
+        Set(value As String)
+            _Name = value
+        End Set
+    End Property
+
+    Public Property Color As Integer
+        Get
+            Return _Color
+        End Get
+        Set(value As Integer)
+            _Color = value
+        End Set
+    End Property
+
+    Public Property SortId As Integer
+        Get
+            Return _SortId
+        End Get
+        Set(value As Integer)
+            _SortId = value
+        End Set
+    End Property
+
+    Public Property Icon As Byte()
+        Get
+            Return _Icon
+        End Get
+        Set(value As Byte())
+            _Icon = value
+        End Set
+    End Property
+
     Public Property ContextUID As Guid
     Public Property ParentUID As Guid
 

@@ -240,6 +240,60 @@ Namespace TaskManagement
       End Set
     End Property
 
+    Public Property ContextName() As String
+      Get
+        Return Me._ContextName
+      End Get
+      Set(ByVal value As String)
+        Me._ContextName = value
+      End Set
+    End Property
+
+    Public Property ContextColor() As Int32
+      Get
+        Return Me._ContextColor
+      End Get
+      Set(ByVal value As Int32)
+        Me._ContextColor = value
+      End Set
+    End Property
+
+    Public Property ContextSortId() As Int32
+      Get
+        Return Me._ContextSortId
+      End Get
+      Set(ByVal value As Int32)
+        Me._ContextSortId = value
+      End Set
+    End Property
+
+    Public Property ParentContextUID() As Guid?
+      Get
+        Return Me._ParentContextUID
+      End Get
+      Set(ByVal value As Guid?)
+        Me._ParentContextUID = value
+      End Set
+    End Property
+
+    Public Property CustomerProjectName() As String
+      Get
+        Return Me._CustomerProjectName
+      End Get
+      Set(ByVal value As String)
+        Me._CustomerProjectName = value
+      End Set
+    End Property
+
+    Public Property ProjectName() As String
+      Get
+        Return Me._ProjectName
+      End Get
+      Set(ByVal value As String)
+        Me._ProjectName = value
+      End Set
+    End Property
+
     Public Property Groupable_TaskContextParentId As Guid? Implements ITaskContextGroupable.Groupable_TaskContextParentId
       Get
         Return Me._ParentContextUID

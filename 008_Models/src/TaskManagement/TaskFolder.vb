@@ -14,6 +14,38 @@ Namespace TaskManagement
         Public Property Groupable_Color As Integer Implements IGroupable.Groupable_Color
         Public Property Groupable_Name As String Implements IGroupable.Groupable_Name
         Public Property Shortname As String
+        Public Property Name As String
+            Get
+                Return Groupable_Name
+            End Get
+            Set(value As String)
+                Groupable_Name = value
+            End Set
+        End Property
+        Public Property Color As Integer
+            Get
+                Return Groupable_Color
+            End Get
+            Set(value As Integer)
+                Groupable_Color = value
+            End Set
+        End Property
+        Public Property SortId As Integer
+            Get
+                Return Groupable_Sort
+            End Get
+            Set(value As Integer)
+                Groupable_Sort = value
+            End Set
+        End Property
+        Public Property Symbol As Byte()
+            Get
+                Return Groupable_Icon
+            End Get
+            Set(value As Byte())
+                Groupable_Icon = value
+            End Set
+        End Property
         Public Property CreatorUID As Guid
         Public Property CreatorName As String
         Public Property OwnerUID As Guid?

@@ -10,6 +10,7 @@ Namespace TaskManagement
         ''' Explicit values; the first five are 0 to 4, and Chapter follows Goal at 21.
         ''' </summary>
         Bucket = 10
+        Buckets = Bucket
         Goal = 20
         Chapter = 21
     End Enum

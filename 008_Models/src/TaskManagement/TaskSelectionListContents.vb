@@ -10,6 +10,18 @@ Namespace TaskManagement
         Teams
         Employment
         MyDay
+        OverdueTasks
+        ''' <summary>
+        ''' The names the view models use for the same selections.
+        ''' </summary>
+        Both = All
+        CustomerProject = Projects
+        Customers = Projects
+        Sprint = Sprints
+        Dealines = Sprints
+        Employments = Employment
+        People = Employment
+        FutureTasks = MyDay
     End Enum
 
 End Namespace

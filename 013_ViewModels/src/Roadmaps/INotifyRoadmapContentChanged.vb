@@ -1,3 +1,6 @@
+Imports Models.Roadmaps.Chapters
+Imports Models.Roadmaps.Goals
+Imports Models.TaskManagement
 Imports ViewModels.Roadmaps.Lists
 
 Namespace Roadmaps
@@ -9,6 +12,10 @@ Public Interface INotifyRoadmapContentChanged
     Event ContentItemsChanged(sender As Object, e As EventArgs)
 
     ReadOnly Property ContentItems As IEnumerable(Of ContentItem)
+    ReadOnly Property Goals As IEnumerable(Of Goal)
+    ReadOnly Property Chapters As IEnumerable(Of Chapter)
+    ReadOnly Property Stories As IEnumerable(Of UserStory)
+    ReadOnly Property Tasks As IEnumerable(Of TaskData)
 
 End Interface
 End Namespace

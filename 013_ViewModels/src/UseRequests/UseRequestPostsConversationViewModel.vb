@@ -26,7 +26,7 @@ Namespace UseRequests
         Sub New(repository As IUseRequestsRepository, setVoteForUseRequest As Action(Of Integer, Models.UseRequests.UseRequestPost), Optional services As IServicesFactory = Nothing)
             _repository = ArgumentNull(repository, Nothing, ".ctor")
             _setVoteForUseRequest = setVoteForUseRequest
-            Me.services = services
+            SetServices(services)
         End Sub
 
         Public Event PostsChanged(sender As Object, e As EventArgs)

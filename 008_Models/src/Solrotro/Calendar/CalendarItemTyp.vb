@@ -7,5 +7,6 @@ Public Enum CalendarItemTyp
     Meeting
     Holiday
     SpecialDay
+    MeetingDay = Meeting
 End Enum
 End Namespace

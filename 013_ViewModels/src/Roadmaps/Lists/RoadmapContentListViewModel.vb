@@ -51,7 +51,7 @@ Namespace Roadmaps.Lists
         Private _dataComponents As IRoadmapsDataComponentSystem
         Private _commands As CommandComponentSystem
 
-        Public Property [Goals] As IEnumerable(Of Goal)
+        Public Property [Goals] As IEnumerable(Of Goal) Implements INotifyRoadmapContentChanged.Goals
             Get
                 Return _goalItems
             End Get
@@ -81,7 +81,7 @@ Namespace Roadmaps.Lists
             End Set
         End Property
         Private _goalItems As List(Of Goal)
-        Public Property Chapters As IEnumerable(Of Chapter)
+        Public Property Chapters As IEnumerable(Of Chapter) Implements INotifyRoadmapContentChanged.Chapters
             Get
                 Return _chapterItems
             End Get
@@ -106,7 +106,7 @@ Namespace Roadmaps.Lists
             End Set
         End Property
         Private _chapterItems As List(Of Chapter)
-        Public Property Stories As IEnumerable(Of UserStory)
+        Public Property Stories As IEnumerable(Of UserStory) Implements INotifyRoadmapContentChanged.Stories
             Get
                 Return _storyItems
             End Get
@@ -131,7 +131,7 @@ Namespace Roadmaps.Lists
             End Set
         End Property
         Private _storyItems As List(Of UserStory)
-        Public Property Tasks As IEnumerable(Of TaskData)
+        Public Property Tasks As IEnumerable(Of TaskData) Implements INotifyRoadmapContentChanged.Tasks
             Get
                 Return _taskItems
             End Get

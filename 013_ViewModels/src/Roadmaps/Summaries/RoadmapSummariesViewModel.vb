@@ -11,7 +11,7 @@ Namespace Roadmaps.Summaries
 #Region "Construct"
         Public Sub New(roadmapContentChanged As INotifyRoadmapContentChanged, Optional services As ViewModels.Services.IServicesFactory = Nothing)
             _roadmapContent = Me.ArgumentNull(roadmapContentChanged, Nothing, ".ctor")
-            Me.Services = services
+            SetServices(services)
             AddHandler _roadmapContent.ContentItemsChanged, AddressOf HandleRoadmapContentChanged
         End Sub
 #End Region ' Construct

@@ -10,7 +10,7 @@ Public Class TagsViewModel
 
     Public Sub New(ByVal repository As ITagsRepository, Optional ByVal services As IServicesFactory = Nothing, Optional ByVal tagsCommand As ITagsCommand = Nothing)
         _repository = ArgumentNull(repository, Nothing, ".ctor")
-        Me.Services = services
+        SetServices(services)
         _tagsCommand = tagsCommand
     End Sub
 

@@ -10,7 +10,7 @@ Namespace TaskManagement.UserStories
 
         Public Sub New(dataComponents As IUserStoryDataComponentSystem, Optional services As IServicesFactory = Nothing)
             _dataComponents = ArgumentNull(dataComponents, Nothing, ".ctor")
-            ServicesFactory = services
+            SetServices(services)
         End Sub
 
         Public Event StoriesChanged(sender As Object, e As EventArgs)

@@ -14,7 +14,7 @@ Namespace Roadmaps.Goals.Lists
 			MyBase.New()
 
 			_dataComponents = ArgumentNull(dataComponents, Nothing, ".ctor")
-			Me.Services = services
+			SetServices(services)
 			' The field initializer has already created an empty collection, so its changes raise
 			' GoalsChanged from the start.
 			If _goals IsNot Nothing Then AddHandler _goals.CollectionChanged, AddressOf OnGoalsChanged
