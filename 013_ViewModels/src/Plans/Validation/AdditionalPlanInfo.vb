@@ -18,11 +18,8 @@ Public Class AdditionalPlanInfo
     ''' <inheritdoc />
     Public Property WeeklyWorkedHours As Double Implements IAdditionalPlanInformation.WeeklyWorkedHours
 
-    ''' <summary>
-    ''' Interface callers read this value as MonthlyHours. Class callers read it as
-    ''' MonthlyWorkedHours. Both names use one field.
-    ''' </summary>
-    Public Property MonthlyWorkedHours As Double Implements IAdditionalPlanInformation.MonthlyHours
+    ''' <inheritdoc />
+    Public Property MonthlyWorkedHours As Double Implements IAdditionalPlanInformation.MonthlyWorkedHours
         Get
             Return _MonthlyHours
         End Get

@@ -6,7 +6,7 @@ Namespace Plans.Validation
 Public Class PlansValidator
     Private _dataSource As IPlansValidationDataSource
 
-    Private _employmentPlansNotInEvent As New List(Of Plan)()
+    Private _employmentPlansNotInEvent As New List(Of Models.Plans.Plan)()
     Private _employmentInformation As New Dictionary(Of Guid, EmploymentInfo)()
     Private _validationRules As New List(Of PlanValidationRule)()
 
@@ -137,8 +137,8 @@ Public Class PlansValidator
                     ' other objects with the same PlanId.
                     If overlap IsNot plan Then
                         Dim overlappingType As OverlappingTypes = GetOverlappingType(overlap.From, overlap.Until, plan.From, plan.Until)
-                        If overlappingType.HasFlag(OverlappingTypes.StartOverlapping) Then startCount += 1
-                        If overlappingType.HasFlag(OverlappingTypes.EndOverlapping) Then endCount += 1
+                        If overlappingType.HasFlag(OverlappingTypes.StartTime) Then startCount += 1
+                        If overlappingType.HasFlag(OverlappingTypes.EndTime) Then endCount += 1
                         If overlappingType <> OverlappingTypes.None Then overlappings.Add(New PlanOverlapDetails() With {
                         .OverlappingPlanId = overlap.PlanId,
                         .OverlappingType = overlappingType
@@ -174,10 +174,10 @@ Public Class PlansValidator
 
         If intervalStart.HasValue AndAlso intervalEnd.HasValue = False Then
             'interval period only has lower bound
-            Return If(intervalStart <= If(timeStart IsNot Nothing, timeStart, timeEnd), OverlappingTypes.StartOverlapping, OverlappingTypes.None)
+            Return If(intervalStart <= If(timeStart IsNot Nothing, timeStart, timeEnd), OverlappingTypes.StartTime, OverlappingTypes.None)
         ElseIf intervalStart.HasValue = False AndAlso intervalEnd.HasValue Then
             'interval period only has upper bound
-            Return If(If(timeStart IsNot Nothing, timeStart, timeEnd) < intervalEnd, OverlappingTypes.EndOverlapping, OverlappingTypes.None)
+            Return If(If(timeStart IsNot Nothing, timeStart, timeEnd) < intervalEnd, OverlappingTypes.EndTime, OverlappingTypes.None)
         Else
             'both bounds are set
             If timeStart.HasValue AndAlso timeEnd.HasValue Then
@@ -185,23 +185,23 @@ Public Class PlansValidator
                 If timeStart < intervalEnd And timeEnd > intervalStart Then
                     'detect period overlappings
                     If timeStart <= intervalStart And timeEnd <= intervalEnd Then
-                        Return OverlappingTypes.EndOverlapping
+                        Return OverlappingTypes.EndTime
                     ElseIf timeStart <= intervalStart And timeEnd > intervalEnd Then
-                        Return OverlappingTypes.FullOverlapping
+                        Return (OverlappingTypes.StartTime Or OverlappingTypes.EndTime)
                     ElseIf timeStart > intervalStart And timeEnd <= intervalEnd Then
-                        Return OverlappingTypes.FullOverlapping
+                        Return (OverlappingTypes.StartTime Or OverlappingTypes.EndTime)
                     Else
-                        Return OverlappingTypes.StartOverlapping
+                        Return OverlappingTypes.StartTime
                     End If
                 Else
                     Return OverlappingTypes.None
                 End If
             ElseIf timeStart.HasValue Then
                 'the given time period only has a lower bound
-                Return If(timeStart < intervalEnd, OverlappingTypes.StartOverlapping, OverlappingTypes.None)
+                Return If(timeStart < intervalEnd, OverlappingTypes.StartTime, OverlappingTypes.None)
             Else
                 'the given time period only has an upper bound
-                Return If(timeEnd > intervalStart, OverlappingTypes.EndOverlapping, OverlappingTypes.None)
+                Return If(timeEnd > intervalStart, OverlappingTypes.EndTime, OverlappingTypes.None)
             End If
         End If
     End Function
@@ -285,10 +285,10 @@ Public Class PlansValidator
             Dim type As ContractViolationTypes = 0
             If infos.TryGetValue(plan.PlanId, planInfo) AndAlso _employmentInformation.TryGetValue(plan.EmploymentId, employmentInfo) Then
                 If planInfo.WeeklyWorkedHours > employmentInfo.WeeklyHours Then
-                    type = type Or ContractViolationTypes.Weekly
+                    type = type Or ContractViolationTypes.WeeklyHoursExceeded
                 End If
                 If planInfo.MonthlyWorkedHours > employmentInfo.MonthlyHours Then
-                    type = type Or ContractViolationTypes.Monthly
+                    type = type Or ContractViolationTypes.MonthlyHoursExceeded
                 End If
             End If
             result.Add(plan.PlanId, type)
@@ -298,30 +298,30 @@ Public Class PlansValidator
     End Function
 
     Private Function GetValidationCacheData(sourceIntervalStart As Date, sourceIntervalEnd As Date, employmentId As Guid,
-                                            usedPlanIds As IEnumerable(Of Guid)) As Tuple(Of IList(Of Plan), EmploymentInfo)
+                                            usedPlanIds As IEnumerable(Of Guid)) As Tuple(Of IList(Of Models.Plans.Plan), EmploymentInfo)
 
         ' The window is widened beyond the edited range so that the weekly and monthly totals and
         ' the neighbour plans also see stored plans outside it.
         Dim cacheMinDate = GetCacheMinDate(sourceIntervalStart)
         Dim cacheMaxDate = GetCacheMaxDate(sourceIntervalEnd)
 
-        Dim plans As IList(Of Plan) = _dataSource.Plans.GetPlans({employmentId}, cacheMinDate, cacheMaxDate, usedPlanIds)
+        Dim plans As IList(Of Models.Plans.Plan) = _dataSource.Plans.GetPlans({employmentId}, cacheMinDate, cacheMaxDate, usedPlanIds)
         Dim employment As Employment = _dataSource.Employments.GetEmployment(employmentId)
         Dim usabilities As IList(Of EmploymentUsability) = _dataSource.EmploymentUsabilities.GetEmploymentUsabilities(employmentId, False)
         Dim employmentInfo As New EmploymentInfo With {
         .Employment = employment,
         .Usabilities = usabilities
         }
-        Return New Tuple(Of IList(Of Plan), EmploymentInfo)(plans, employmentInfo)
+        Return New Tuple(Of IList(Of Models.Plans.Plan), EmploymentInfo)(plans, employmentInfo)
     End Function
 
     Private Function GetValidationCacheData(sourceIntervalStart As Date, sourceIntervalEnd As Date, employmentIds As IEnumerable(Of Guid),
-                                            usedPlanIds As IEnumerable(Of Guid)) As Tuple(Of List(Of Plan), Dictionary(Of Guid, EmploymentInfo), List(Of PlanValidationRule))
+                                            usedPlanIds As IEnumerable(Of Guid)) As Tuple(Of List(Of Models.Plans.Plan), Dictionary(Of Guid, EmploymentInfo), List(Of PlanValidationRule))
 
         Dim cacheMinDate = GetCacheMinDate(sourceIntervalStart)
         Dim cacheMaxDate = GetCacheMaxDate(sourceIntervalEnd)
 
-        Dim plans As List(Of Plan) = _dataSource.Plans.GetPlans(employmentIds, cacheMinDate, cacheMaxDate, usedPlanIds).ToList()
+        Dim plans As List(Of Models.Plans.Plan) = _dataSource.Plans.GetPlans(employmentIds, cacheMinDate, cacheMaxDate, usedPlanIds).ToList()
         Dim employments As IEnumerable(Of Employment) = _dataSource.Employments.GetEmployments(employmentIds)
         Dim usabilities = (From usability In _dataSource.EmploymentUsabilities.GetEmploymentUsabilities(employmentIds, True)
                            Group usability By usability.EmploymentUID Into Group).ToDictionary(Function(x) x.EmploymentUID, Function(x) x.Group.ToList())
@@ -334,7 +334,7 @@ Public Class PlansValidator
 
         Dim rules = (From rule In _dataSource.PlanValidationRules.GetValidationRules()
                      Order By rule.Priority).ToList()
-        Return New Tuple(Of List(Of Plan), Dictionary(Of Guid, EmploymentInfo), List(Of PlanValidationRule))(plans, employmentsInfo, rules)
+        Return New Tuple(Of List(Of Models.Plans.Plan), Dictionary(Of Guid, EmploymentInfo), List(Of PlanValidationRule))(plans, employmentsInfo, rules)
     End Function
 
     Private Shared Function GetCacheMinDate(eventStart As Date) As Date
@@ -373,7 +373,7 @@ Public Class PlansValidator
                 Next
             End If
 
-            Dim cacheData As Tuple(Of IList(Of Plan), EmploymentInfo) = Await Task.Run(Function() GetValidationCacheData(sourceIntervalStart, sourceIntervalEnd, employmentId, usedPlanIds))
+            Dim cacheData As Tuple(Of IList(Of Models.Plans.Plan), EmploymentInfo) = Await Task.Run(Function() GetValidationCacheData(sourceIntervalStart, sourceIntervalEnd, employmentId, usedPlanIds))
             ' This is checked again after the await, because another call for the same employment
             ' may have filled the cache in the meantime. Without the check, Dictionary.Add would
             ' throw and the plans would be added twice.
@@ -397,7 +397,7 @@ Public Class PlansValidator
             usedEmploymentIds.Remove(Guid.Empty)
         End If
 
-        Dim cacheData As Tuple(Of List(Of Plan), Dictionary(Of Guid, EmploymentInfo), List(Of PlanValidationRule)) = Await Task.Run(Function() GetValidationCacheData(sourceIntervalStart, sourceIntervalEnd, usedEmploymentIds, usedPlanIds))
+        Dim cacheData As Tuple(Of List(Of Models.Plans.Plan), Dictionary(Of Guid, EmploymentInfo), List(Of PlanValidationRule)) = Await Task.Run(Function() GetValidationCacheData(sourceIntervalStart, sourceIntervalEnd, usedEmploymentIds, usedPlanIds))
         ' All three caches are replaced together. Data for employments that are not in sourcePlans
         ' is dropped.
         _employmentPlansNotInEvent = cacheData.Item1

@@ -8,7 +8,7 @@ Namespace Settlements.Calculation
   Friend Class AbsencesCalculator
     Inherits EntityCalculator
 
-    Private Shared ReadOnly EMPTY_RESULT As (decimal, IList(Of AbsenceResult)) = (0D, New AbsenceResult() {})
+    Private Shared ReadOnly EMPTY_RESULT As (factor As Decimal, absences As IList(Of AbsenceResult)) = (0D, New AbsenceResult() {})
 
     ''' <summary>
     ''' Berechnet die Abwesenheiten der Zuweisung
@@ -18,7 +18,7 @@ Namespace Settlements.Calculation
     ''' <param name="holidays1">Feiertagskalender 1</param>
     ''' <param name="holidays2">Feiertagskalender 2</param>
     ''' <returns>Wert und Abwesenheiten</returns>
-    Public Function Calculate(employment As Employment, assignment As ModelAssignment, holidays1 As IEnumerable(Of Date), holidays2 As IEnumerable(Of Date)) As (decimal, IList(Of AbsenceResult))
+    Public Function Calculate(employment As Employment, assignment As ModelAssignment, holidays1 As IEnumerable(Of Date), holidays2 As IEnumerable(Of Date)) As (factor As Decimal, absences As IList(Of AbsenceResult))
 
       ' AbsencesCount is checked, not Absences.Count.
       If employment.AbsencesCount = 0 Then Return EMPTY_RESULT

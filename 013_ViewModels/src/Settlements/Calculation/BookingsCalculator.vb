@@ -8,7 +8,7 @@ Namespace Settlements.Calculation
   Friend Class BookingsCalculator
     Inherits EntityCalculator
 
-    Private Shared ReadOnly EMPTY_RESULT As (decimal, IList(Of BookingResult)) = (0D, New BookingResult() {})
+    Private Shared ReadOnly EMPTY_RESULT As (value As Decimal, bookings As IList(Of BookingResult)) = (0D, New BookingResult() {})
 
     ''' <summary>
     ''' Berechnet die Buchungen
@@ -16,7 +16,7 @@ Namespace Settlements.Calculation
     ''' <param name="employment">Employment</param>
     ''' <param name="assignment">Zuweisung</param>
     ''' <returns>Wert und Buchungen</returns>
-    Public Function Calculate(employment As Employment, assignment As ModelAssignment) As (decimal, IList(Of BookingResult))
+    Public Function Calculate(employment As Employment, assignment As ModelAssignment) As (value As Decimal, bookings As IList(Of BookingResult))
 
       If employment.Bookings Is Nothing OrElse employment.Bookings.Count = 0 Then Return EMPTY_RESULT
 

@@ -7,7 +7,7 @@ Namespace Settlements.Calculation
   ''' </summary>
   Friend Class CompensationsCalculator
 
-    Private Shared ReadOnly EMPTY_RESULT As (decimal, IList(Of CompensationResult))
+    Private Shared ReadOnly EMPTY_RESULT As (value As Decimal, compensations As IList(Of CompensationResult))
 
     ''' <summary>
     ''' Berechnet
@@ -15,7 +15,7 @@ Namespace Settlements.Calculation
     ''' <param name="employment">Employment</param>
     ''' <param name="model">Abrechnungsmodell</param>
     ''' <returns>Wert und Compensations</returns>
-    Public Function Calculate(employment As Employment, model As SettlementModel) As (decimal, IList(Of CompensationResult))
+    Public Function Calculate(employment As Employment, model As SettlementModel) As (value As Decimal, compensations As IList(Of CompensationResult))
 
       If employment.Compensations.Count = 0 Then Return EMPTY_RESULT
 

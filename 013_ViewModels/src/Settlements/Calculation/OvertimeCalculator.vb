@@ -9,7 +9,7 @@ Friend Class OvertimeCalculator
 	''' so, included overtime. Example: 170 worked plus 10 absent is 180; minus 160 monthly hours is
 	''' 20; minus 5 included overtime leaves 15.
 	''' </summary>
-	Public Function Calculate(employment As Employment, assignment As ModelAssignment) As ([decimal] As Decimal, worktimes As IList(Of WorktimeResult), absences As IList(Of AbsenceResult))
+	Public Function Calculate(employment As Employment, assignment As ModelAssignment) As (value As Decimal, worktimes As IList(Of WorktimeResult), absences As IList(Of AbsenceResult))
 		Dim resultDouble As Double
 		Dim worktimes As New List(Of WorktimeResult)
 		Dim absences As List(Of AbsenceResult)

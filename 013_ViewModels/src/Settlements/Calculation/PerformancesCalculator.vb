@@ -8,7 +8,7 @@ Friend Class PerformancesCalculator
 	''' Sums factored performance results for selected times that lie inside the assignment,
 	''' applying the surcharge group rule against results already collected for the group.
 	''' </summary>
-	Public Function Calculate(employment As Employment, assignment As ModelAssignment, group As SurchargeGroup, groupResults As List(Of ModelResult)) As ([decimal] As Decimal, performances As IList(Of PerformanceResult))
+	Public Function Calculate(employment As Employment, assignment As ModelAssignment, group As SurchargeGroup, groupResults As List(Of ModelResult)) As (value As Decimal, performances As IList(Of PerformanceResult))
 		Dim sumValue As Decimal
 		Dim performances = New List(Of PerformanceResult)()
 		Dim model = assignment.Model

@@ -401,7 +401,7 @@ Public Class SettlementCalculator
         Return Math.Round(value, 2, MidpointRounding.AwayFromZero)
     End Function
 
-    Private Shared Function GetCalculationFactor(batch As Batch, employment As Employment, model As SettlementModel, ByRef calc As EndValueCalculationStruct) As Decimal
+    Private Shared Function GetCalculationFactor(batch As Batch, employment As Employment, model As SettlementModel, ByRef calc As EndValueCalculation) As Decimal
         Select Case calc.ValueType
             Case HumanResourcesEnums.Settlements.CalculationValueTypes.Konstante
                 Return calc.Value

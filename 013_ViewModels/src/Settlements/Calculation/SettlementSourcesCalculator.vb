@@ -14,7 +14,7 @@ Namespace Settlements.Calculation
     ''' <param name="model">Assignment for that the SettlementModel will be used</param>
     ''' <param name="employment">Employment, that will be calculated</param>
     ''' <returns>Tuple with sum and list of sources</returns>
-    Public Shared Function Calculate(batch As Batch, model As SettlementModel, employment As Employment) As (decimal, IList(Of SettlementSourceResult))
+    Public Shared Function Calculate(batch As Batch, model As SettlementModel, employment As Employment) As (value As Decimal, settlementSources As IList(Of SettlementSourceResult))
 
       Dim sum As Decimal = 0D
 

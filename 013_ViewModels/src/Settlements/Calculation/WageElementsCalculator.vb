@@ -11,7 +11,7 @@ Namespace Settlements.Calculation
     ''' This shared, fixed-size array is returned to every caller. Adding to it throws
     ''' NotSupportedException.
     ''' </summary>
-    Private Shared ReadOnly EMPTY_RESULT As (decimal, IList(Of WageElementResult)) = (0D, New WageElementResult() {})
+    Private Shared ReadOnly EMPTY_RESULT As (value As Decimal, wageElements As IList(Of WageElementResult)) = (0D, New WageElementResult() {})
 
     ''' <summary>
     ''' Berechnet die WageElements eines Arbeitsverhältnisses
@@ -20,7 +20,7 @@ Namespace Settlements.Calculation
     ''' <param name="employment">Arbeitsverhältnis</param>
     ''' <param name="model">Abrechnungsmodell</param>
     ''' <returns>Wert und Lohnartenverteilungen</returns>
-    Public Shared Function Calculate(batch As Batch, employment As Employment, model As SettlementModel) As (decimal, IList(Of WageElementResult))
+    Public Shared Function Calculate(batch As Batch, employment As Employment, model As SettlementModel) As (value As Decimal, wageElements As IList(Of WageElementResult))
 
       If employment.WageElements.Count = 0 Then Return EMPTY_RESULT
 
