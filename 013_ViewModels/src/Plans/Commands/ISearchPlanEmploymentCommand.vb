@@ -1,6 +1,5 @@
 Imports Models.Employees
 Imports Models.Plans
-Imports Plan = Models.Plans.Plan
 Imports System.Threading.Tasks
 
 Namespace Plans.Commands

@@ -1,7 +1,6 @@
 Imports Models.Employees
 Imports Models.Plans
 Imports Models.Plans.Validation
-Imports Plan = Models.Plans.Plan
 
 Namespace Plans.Validation
 Public Class PlansValidator
