@@ -820,7 +820,7 @@ Partial Public Class SupportManagerViewModel
 
         ' Each marker gets its display name from the enum description service. The second selector
         ' turns the enum value into an Integer.
-        Dim items = NameValuePair(Of TaskMarkierungen).CreateList(Function(x) EnumNamesService.GetDescription(x), Function(x) CInt(x.Value))
+        Dim items = NameValuePair(Of TaskMarkierungen).CreateList(Function(x) EnumNamesService.GetName(x), Function(x) CInt(x.Value))
 
         ' Exposed read-only so consumers cannot add or remove markers.
         _taskMarkers = New ReadOnlyCollection(Of NameValuePair(Of TaskMarkierungen))(items)

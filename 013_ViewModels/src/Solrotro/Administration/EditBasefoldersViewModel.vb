@@ -125,7 +125,7 @@ Namespace Solrotro.Administration
 
         Public Sub ChangeLocalPath(path As String)
             ' A Nothing or nonexistent path is ignored without feedback.
-            If Not IsBasefolderSelected OrElse IO.Directory.Exists(path) = False Then Return
+            If Not IsBasefolderSelected OrElse System.IO.Directory.Exists(path) = False Then Return
             _selectedBasefolder.LocalPath = path
             SaveToEnvironment()
             ' The name is passed explicitly because CallerMemberName would otherwise supply
