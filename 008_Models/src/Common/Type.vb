@@ -26,6 +26,14 @@ Public Class Type
             _Type = value
         End Set
     End Property
+    Public Property Type As TypTypen
+        Get
+            Return _Type
+        End Get
+        Set(value As TypTypen)
+            _Type = value
+        End Set
+    End Property
     Public Property TypeUID As Guid
 End Class
 End Namespace

@@ -11,6 +11,7 @@ Namespace TaskManagement
         ''' </summary>
         Bucket = 10
         Buckets = Bucket
+        Scrum = Bucket
         Goal = 20
         Chapter = 21
     End Enum

@@ -13,7 +13,7 @@ Partial Public Class PostConversationViewModel
 
     Public Sub New(repository As IPostsRepository, Optional services As IServicesFactory = Nothing, Optional pushNotificationsCommand As PushNotifications.IPushNotificationCommand = Nothing)
         _repository = Me.ArgumentNull(repository)
-        _services = services
+        SetServices(services)
         _pushNotificationsCommand = pushNotificationsCommand
     End Sub
 
@@ -111,7 +111,7 @@ Partial Public Class PostConversationViewModel
                              .IsSelected = item.Key = defaultLinkType,
                              .LinkId = item.Value,
                              .LinkType = item.Key,
-                             .Name = If(_services?.GetEnumNamesService()?.GetName(item.Key), item.Key.ToString)})
+                             .Name = If(ena?.GetEnumNamesService()?.GetName(item.Key), item.Key.ToString)})
             Next
             ' The default link sorts first. The sort is stable, so the other links keep their
             ' input order.
@@ -179,7 +179,7 @@ Partial Public Class PostConversationViewModel
             Await LoadPostsAsync(New Generic.KeyValuePair(Of PostLinkType, Guid)() {
                                  New Generic.KeyValuePair(Of PostLinkType, Guid)(linkType, linkId)}, linkEmploymentId)
         Catch ex As Exception
-            _services?.GetExceptionHandler()?.HandleException(_services?.GetLocalizationService()?.ErrorLoadingPosts, ex, NameOf(LoadPostsAsync))
+            ena?.GetExceptionHandler()?.HandleException(ena?.GetLocalizationService()?.ErrorLoadingPosts, ex, NameOf(LoadPostsAsync))
         Finally
             BusyOperations -= 1
         End Try
@@ -205,7 +205,7 @@ Partial Public Class PostConversationViewModel
             ' Raised in both branches because the three link fields change together.
             OnPropertyChanged(NameOf(PostLinksSet))
         Catch ex As Exception
-            _services?.GetExceptionHandler()?.HandleException(_services?.GetLocalizationService()?.ErrorLoadingPosts, ex, NameOf(LoadPostsAsync))
+            ena?.GetExceptionHandler()?.HandleException(ena?.GetLocalizationService()?.ErrorLoadingPosts, ex, NameOf(LoadPostsAsync))
         Finally
             BusyOperations -= 1
         End Try
@@ -217,7 +217,7 @@ Partial Public Class PostConversationViewModel
         ' the member list.
         Posts = Await Task.Factory.StartNew(
             Function()
-                Dim userEmploymentId = _services?.GetEnvironmentProvider()?.GetUserEmploymentId
+                Dim userEmploymentId = ena?.GetEnvironmentProvider()?.GetUserEmploymentId
                 ' Without a current user the thread shows empty instead of failing.
                 If userEmploymentId Is Nothing Then Return New Models.Common.Collections.ObservableCollection(Of ConversationPost)
                 Dim conversations As IEnumerable(Of ConversationPost) = _repository.GetPosts(links).Select(Function(post) ConversationPost.Create(post, userEmploymentId.Value)).OrderBy(Function(s) s.CreatedAt)
@@ -295,7 +295,7 @@ Partial Public Class PostConversationViewModel
 
     Public Sub CreateMessage()
         If HasText AndAlso PostLinksSet Then
-            Dim userEmployment = _services?.GetEnvironmentProvider()?.GetUserEmploymentData
+            Dim userEmployment = ena?.GetEnvironmentProvider()?.GetUserEmploymentData
             If userEmployment Is Nothing Then Exit Sub
             Dim rootId = _Posts.Select(Function(s) s.RootId).FirstOrDefault
             ' No loaded posts means no root yet, so an empty Guid triggers creation of a root post

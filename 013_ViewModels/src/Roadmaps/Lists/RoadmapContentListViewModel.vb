@@ -34,7 +34,7 @@ Namespace Roadmaps.Lists
 
         Sub New(dataComponents As Models.Roadmaps.IRoadmapsDataComponentSystem, selectedRoadmapChanged As INotifySelectedRoadmapChanged, Optional services As IServicesFactory = Nothing, Optional commands As CommandComponentSystem = Nothing)
             _dataComponents = Me.ArgumentNull(dataComponents, Nothing)
-            _services = services
+            SetServices(services)
             _commands = commands
             ' Scores receives this model as its content notifier and is also registered as a
             ' listener of it.

@@ -110,11 +110,11 @@ Namespace Roadmaps.Lists
             MyBase.New()
 
             _repository = Me.ArgumentNull(repository, Nothing, ".ctor")
-            _ServicesFactory = services
+            SetServices(services)
             _commands = commands
             _GroupTypes = New EnumCollection(Of GroupType)(
                 Function(s)
-                    Return _ServicesFactory?.GetEnumNamesService()?.GetName(s)
+                    Return ena?.GetEnumNamesService()?.GetName(s)
                 End Function)
         End Sub
 
@@ -198,17 +198,17 @@ Namespace Roadmaps.Lists
                     IsGroupingEnabled = False
                 Case GroupType.Category
                     IsGroupingEnabled = True
-                    Dim rowGroupService = _ServicesFactory?.GetGroupingServiceFactory()?.GetCategoryGroupService(_ServicesFactory?.GetLocalizationService()?.None)
+                    Dim rowGroupService = ena?.GetGroupingServiceFactory()?.GetCategoryGroupService(ena?.GetLocalizationService()?.None)
                     rowGroupService?.SetGroupings(Grouping)
                     rowGroups = rowGroupService?.GetGroupings(Grouping)?.ToList()
                 Case GroupType.Group
                     IsGroupingEnabled = True
-                    Dim rowGroupService = _ServicesFactory?.GetGroupingServiceFactory()?.GetGroupGroupService(_ServicesFactory?.GetLocalizationService()?.None)
+                    Dim rowGroupService = ena?.GetGroupingServiceFactory()?.GetGroupGroupService(ena?.GetLocalizationService()?.None)
                     rowGroupService?.SetGroupings(Grouping)
                     rowGroups = rowGroupService?.GetGroupings(Grouping)?.ToList()
                 Case GroupType.State
                     IsGroupingEnabled = True
-                    Dim rowGroupService = _ServicesFactory?.GetGroupingServiceFactory()?.GetStateGroupService(_ServicesFactory?.GetLocalizationService()?.None)
+                    Dim rowGroupService = ena?.GetGroupingServiceFactory()?.GetStateGroupService(ena?.GetLocalizationService()?.None)
                     rowGroupService?.SetGroupings(Grouping)
                     rowGroups = rowGroupService?.GetGroupings(Grouping)?.ToList()
             End Select

@@ -13,7 +13,7 @@ Namespace Roadmaps.Scheduler
 
         Public Sub New(dataComponents As Models.Roadmaps.IRoadmapsDataComponentSystem, roadmapContentChanged As INotifyRoadmapContentChanged, optional services As ViewModels.Services.IServicesFactory  = Nothing)
             _dataComponents = ArgumentNull(dataComponents, Nothing, ".ctor")
-            _services = services
+            SetServices(services)
             _roadmapContent = roadmapContentChanged
             ' The constructor does not load anything, so Appointments stays empty until the
             ' content changes or the visible types are set.

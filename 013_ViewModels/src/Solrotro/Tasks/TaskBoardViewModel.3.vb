@@ -144,9 +144,9 @@ Partial Public Class TaskBoardViewModel
         ' A Nothing id set leaves that property unrestricted, but an empty set rejects every task.
         ' The marker and priority sets are query expressions and never Nothing, so those two
         ' checks always apply and are re-enumerated for each task.
-        Return Function(task) (folderIds Is Nothing OrElse folderIds.Contains(task.FolderUID)) AndAlso
+        Return Function(task) (folderIds Is Nothing OrElse folderIds.Contains(task.ProjectUID)) AndAlso
             (contextIds Is Nothing OrElse contextIds.Contains(task.ContextUID)) AndAlso
-            (editorIds Is Nothing OrElse editorIds.Contains(task.CurrentEditorId)) AndAlso
+            (editorIds Is Nothing OrElse editorIds.Contains(If(task.EditorUID, Guid.Empty))) AndAlso
             (typeIds Is Nothing OrElse typeIds.Contains(task.TypeUID)) AndAlso
             (markers Is Nothing OrElse markers.Contains(task.Marker)) AndAlso
             (prios Is Nothing OrElse prios.Contains(task.Priority))
