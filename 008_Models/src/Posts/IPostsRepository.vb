@@ -26,5 +26,10 @@ Namespace Posts
         Correction = 3
         Task = 4
         Meeting = 5
+        Request = 6
+        Absence = 7
+        ExpenseClaim = 8
+        EmployeeNumber = 9
+        WorkItem = 10
     End Enum
 End Namespace
