@@ -257,7 +257,7 @@ Namespace EventManagement
 			For Each plan In _allPlans
 				' Matches by exact Date equality, so `SelectedDay` must equal a stored booking
 				' date, time part included.
-				If plan.Plan.BookingDate = _selectedDay Then
+				If plan.Plan.Day = _selectedDay Then
 					_plans.Add(plan)
 				End If
 			Next
@@ -373,7 +373,7 @@ Namespace EventManagement
 			Dim days As New List(Of NameValuePair(Of Date))()
 
 			For Each copy In data
-				Dim bookingDate = copy.Plan.BookingDate
+				Dim bookingDate = copy.Plan.Day
 
 				If Not applied.Contains(bookingDate) Then
 					days.Add(New NameValuePair(Of Date)(bookingDate.ToString("ddd dd.MM.yyyy"), bookingDate))
@@ -462,13 +462,13 @@ Namespace EventManagement
 
 				Dim newPlan = plan.Plan.Copy()
 
-				newPlan.Id = Guid.NewGuid()
+				newPlan.PlanId = Guid.NewGuid()
 				newPlan.EventId = eventId
 				newPlan.State = _selectedState
 				newPlan.UnmannedPlanState = _selectedUnmannedState
-				newPlan.BookingDate = _targetDay
+				newPlan.Day = _targetDay
 
-				Dim dayDiff = (newPlan.BookingDate - plan.Plan.BookingDate).Days
+				Dim dayDiff = (newPlan.Day - plan.Plan.Day).Days
 				SetPlanDayDifference(newPlan, dayDiff)
 
 				If Not plan.UseEmployment Then
@@ -489,22 +489,22 @@ Namespace EventManagement
 
 			' Result order is by target day first, then by plan order within each day. Each
 			' selected plan yields one copy per day, each with its own new Id.
-			For Each day In days
+			For Each day As Date In days
 				For Each plan In _plans
 					If Not plan.IsSelected Then Continue For
 
 					Dim newPlan = plan.Plan.Copy()
 
-					newPlan.Id = Guid.NewGuid()
+					newPlan.PlanId = Guid.NewGuid()
 					newPlan.EventId = eventId
 					newPlan.State = _selectedState
 					newPlan.UnmannedPlanState = _selectedUnmannedState
-					newPlan.BookingDate = day
+					newPlan.Day = day
 
 					' Shifts every time of the copy by the day offset from the source booking
 					' date. For example, a source on the 3rd copied to the 5th gives 2, so a shift
 					' at 08:00 on the 3rd becomes 08:00 on the 5th. `Days` counts whole days only.
-					Dim dayDiff = (newPlan.BookingDate - plan.Plan.BookingDate).Days
+					Dim dayDiff = (newPlan.Day - plan.Plan.Day).Days
 					SetPlanDayDifference(newPlan, dayDiff)
 
 					' Without kept staff, the copy is left unassigned: an empty Id and an empty

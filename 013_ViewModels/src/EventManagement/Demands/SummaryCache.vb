@@ -49,7 +49,7 @@ Friend Class SummaryCache
         AddToDaySummary(plan)
         ' Only plans booked on the selected day go into the half-hour slots. Worktimes are not
         ' filtered here, so the caller must filter them.
-        If (plan.BookingDate = selectedDay) Then
+        If (plan.Day = selectedDay) Then
             AddToHourlySummary(plan)
         End If
 
@@ -102,12 +102,12 @@ Friend Class SummaryCache
 
     Public Sub AddToDaySummary(plan As Plan)
         Dim day As DemandDaySummary = Nothing
-        If (_daysGrouped.TryGetValue(plan.BookingDate, day) = False) Then
+        If (_daysGrouped.TryGetValue(plan.Day, day) = False) Then
             day = New DemandDaySummary() With {
-                .Day = plan.BookingDate
+                .Day = plan.Day
             }
             Days.Add(day)
-            _daysGrouped.Add(plan.BookingDate, day)
+            _daysGrouped.Add(plan.Day, day)
         End If
 
         Dim hours = (plan.Hours - plan.Break)
@@ -213,7 +213,7 @@ Friend Class SummaryCache
     ''' Only days already collected get flags, so add all plans and worktimes first.
     ''' </summary>
     Private Sub SetDayInformation(ev As [Event])
-        For Each day In Me.Days
+        For Each day As DemandDaySummary In Me.Days
             ' The event range is inclusive at both ends.
             day.IsEventDay = (day.Day >= ev.EventStart AndAlso day.Day <= ev.EventEnd)
             ' Days from PreparationStart up to the day before EventStart.
