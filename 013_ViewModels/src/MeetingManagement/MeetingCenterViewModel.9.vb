@@ -8,6 +8,7 @@ Imports ViewModels.CollectionViewModel
 Imports ViewModels.DocumentManagement
 Imports System.Linq.Expressions
 Imports ViewModels.MeetingManagement
+Imports ParticipantType = Models.MeetingManagement.ParticipantType
 
 
 Namespace MeetingManagement
