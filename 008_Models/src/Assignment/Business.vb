@@ -7,6 +7,10 @@ Public Class Business
 
     Public Property Color As Integer
 
+    Public Property CompanyUID As Guid
+
+    Public Property RegionUID As Guid
+
     Public Property DayChangeTime As TimeSpan
 
     Public Property DayChangeType As Tageswechseltypen

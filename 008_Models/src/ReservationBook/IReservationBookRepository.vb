@@ -4,6 +4,7 @@ Imports Models.Repositories
 Namespace ReservationBook
     Public Enum ReservationTyp
         RoomReservation
+        Room = RoomReservation
 
         Device
     End Enum

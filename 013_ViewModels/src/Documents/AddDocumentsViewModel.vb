@@ -810,7 +810,7 @@ Namespace Documents
                                                              .CreatedAt = Date.Today,
                                                              .Data = file.Data,
                                                              .DocumentType = Dokumenttypen.None,
-                                                             .DocumentUID = Guid.NewGuid,
+                                                             .Id = Guid.NewGuid,
                                                              .Extension = file.Extension,
                                                              .Filename = file.Filename,
                                                              .GroupColor = If(defaultgroup?.Color, -1),

@@ -263,7 +263,7 @@ Namespace Documents.IO
             End Get
         End Property
 
-        Public ReadOnly Property Id As System.Guid
+        Public ReadOnly Property Id As System.Guid Implements IFile.Id
             Get
                 Return _Id
             End Get
@@ -322,7 +322,7 @@ Namespace Documents.IO
         ''' <value></value>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Property Id As Guid
+        Public Property Id As Guid Implements IFile.Id
         Public Property LinkType As AnhangLinkTypen
         ''' <summary>
         ''' ID der Verknüpften Entität

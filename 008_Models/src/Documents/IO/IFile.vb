@@ -1,5 +1,6 @@
 Namespace Documents.IO
 Public Interface IFile
+    ReadOnly Property Id() As Guid
     Property Name() As String
     Property Filename() As String
     Property Extension() As String
