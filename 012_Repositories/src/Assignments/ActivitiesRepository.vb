@@ -6,7 +6,7 @@ Namespace Assignments
     ''' </summary>
     <RepositoryComponent>
     Public Class ActivitiesRepository
-        Implements Models.Assignment.IActivitiesRepository
+        Implements Models.Assignment.IActivitiesRepository, Models.Repositories.IGenericReadOnlyRepository(Of Models.Assignment.Activity, Guid)
 
         Private _contextFactory As Func(Of Lorvator.DataModels.HumanResources.Entities)
 
@@ -90,7 +90,7 @@ Namespace Assignments
             Next
         End Sub
 
-        Public Function GetAllActivities(Optional deleted As Boolean = False) As IEnumerable(Of Models.Assignment.Activity)
+        Public Function GetAllActivities(Optional deleted As Boolean = False) As IEnumerable(Of Models.Assignment.Activity) Implements Models.Assignment.IActivitiesRepository.GetAllActivities
             Using context = _contextFactory.Invoke()
                 Return GetActivitites(context) _
                     .Where(Function(s) If(deleted, True, s.IsDeleted = False)) _

@@ -69,7 +69,7 @@ Public Class LocalMailServerRepository
 
     End Sub
 
-    Public Sub ClearChanges()
+    Public Sub ClearChanges() Implements Models.Mails.IMailServerRepository.ClearChanges
 
         _newServers.Clear()
         _deletedServers.Clear()
@@ -118,7 +118,7 @@ Public Class LocalMailServerRepository
 
     Private Sub SaveDeletedServers(servers As LiteCollection(Of MailServer))
 
-        servers.Delete(Function(s) _deletedServers.Contains(s.Id))
+        servers.DeleteMany(Function(s) _deletedServers.Contains(s.Id))
 
     End Sub
 

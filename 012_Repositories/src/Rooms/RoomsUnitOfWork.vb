@@ -17,7 +17,7 @@ Namespace Rooms
             End Get
         End Property
 
-        Public ReadOnly Property Categories As Models.Common.ICategoriesRepository Implements IRoomsUnitOfWork.Categories
+        Public ReadOnly Property Categories As Models.Common.ICategoriesRepository Implements IRoomsUnitOfWork.Categories, IFlatTaskUnitOfWork.Categories
             Get
                 Return _categories
             End Get
@@ -321,7 +321,7 @@ Namespace Rooms
         ''' clearing are the caller's job, as the parameterless overload shows. Use it to combine
         ''' these changes with other work in one context.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements Models.Rooms.IRoomsUnitOfWork.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             _categories.SaveChanges(context)
             _documents.SaveChanges(context)
             _events.SaveChanges(context)
