@@ -14,13 +14,6 @@ Namespace Roadmaps.Lists
         Inherits AutoSaveViewModelBase
         Implements INotifySelectedRoadmapChanged
 
-        Public Enum GroupType As Integer
-            None = 0
-            State = 1
-            Category = 2
-            Group = 3
-        End Enum
-
         ''' <summary>
         ''' Must be non-null. The constructor rejects a missing repository, while services and
         ''' commands may be Nothing.

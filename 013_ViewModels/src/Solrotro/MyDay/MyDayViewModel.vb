@@ -18,7 +18,7 @@ Namespace Solrotro.MyDay
 ''' tasks, meetings, trips, meeting alternatives and use requests. Edits are marked in the
 ''' repository and saved through the auto-save base.
 ''' </summary>
-Public Class MyDayViewModel
+Partial Public Class MyDayViewModel
     Inherits AutoSaveViewModelBase
 
 #Region "Fields"
@@ -67,13 +67,6 @@ Public Class MyDayViewModel
 #End Region
 
 #Region "GroupingTyp"
-    Public Enum GroupingTyp
-        Context
-        [Date]
-        Folder
-        [Type]
-        Project
-    End Enum
     ''' <summary>
     ''' Get a List of possible GroupingTypes
     ''' </summary>
@@ -100,13 +93,6 @@ Public Class MyDayViewModel
 #End Region
 
 #Region "ViewMode"
-    ''' <summary>
-    ''' The Mode of the MyDayViewModel
-    ''' </summary>
-    Public Enum ViewModes
-        Simple
-        Full
-    End Enum
 
     ''' <summary>
     ''' Event to Change the Mode of the MyDayViewModel
