@@ -99,19 +99,19 @@ Public Class GermanEnumNamesService
 	End Function
 
 	''' <summary>
-	''' Labels follow the member names, except Fehlgrund, which shows as "Fehlgrund-Kürzel".
+	''' The labels are German: AbsenceDays shows as "Fehltage", ReasonShortName as "Fehlgrund-Kürzel".
 	''' </summary>
 	Public Function GetName(field As GLExports.Absences.AbsenceFields) As String Implements IExportsEnumNamesService.GetName
 		Select Case field
-			Case GLExports.Absences.AbsenceFields.Fehltage
+			Case GLExports.Absences.AbsenceFields.AbsenceDays
 				Return "Fehltage"
-			Case GLExports.Absences.AbsenceFields.Fehlstunden
+			Case GLExports.Absences.AbsenceFields.AbsenceHours
 				Return "Fehlstunden"
-			Case GLExports.Absences.AbsenceFields.Datum
+			Case GLExports.Absences.AbsenceFields.Day
 				Return "Datum"
-			Case GLExports.Absences.AbsenceFields.Personalnummer
+			Case GLExports.Absences.AbsenceFields.EmployeeId
 				Return "Personalnummer"
-			Case GLExports.Absences.AbsenceFields.Fehlgrund
+			Case GLExports.Absences.AbsenceFields.ReasonShortName
 				Return "Fehlgrund-Kürzel"
 			Case Else
 				Return field.ToString
@@ -119,61 +119,60 @@ Public Class GermanEnumNamesService
 	End Function
 
 	''' <summary>
-	''' Several labels differ from the member names. Aktivität_Id and Aktivitätsname show as
-	''' Tätigkeit-Id and Tätigkeitsname, Startzeitpunkt and Endzeitpunkt as Arbeitsbeginn and
-	''' Arbeitsende, and Anfangsdatum and Endedatum as Arbeitsbeginn-Datum and Arbeitsende-Datum.
-	''' Underscores in Id members become hyphens. An unmapped field keeps its underscore in the
-	''' fallback.
+	''' The labels are German: ActivityId and ActivityName show as Tätigkeit-Id and Tätigkeitsname,
+	''' StampIn and StampOut as Arbeitsbeginn and Arbeitsende, and DayFromWorkStart and
+	''' DayFromWorkEnd as Arbeitsbeginn-Datum and Arbeitsende-Datum. An unmapped field shows its
+	''' member name.
 	''' </summary>
 	Public Function GetName([field] As GLExports.Times.TimeFields) As String Implements IExportsEnumNamesService.GetName
 		Select Case field
-			Case GLExports.Times.TimeFields.Aktivität_Id
+			Case GLExports.Times.TimeFields.ActivityId
 				Return "Tätigkeit-Id"
-			Case GLExports.Times.TimeFields.Aktivitätsname
+			Case GLExports.Times.TimeFields.ActivityName
 				Return "Tätigkeitsname"
-			Case GLExports.Times.TimeFields.Pause
+			Case GLExports.Times.TimeFields.[Break]
 				Return "Pause"
-			Case GLExports.Times.TimeFields.Betrieb_Id
+			Case GLExports.Times.TimeFields.BusinessId
 				Return "Betrieb-Id"
-			Case GLExports.Times.TimeFields.Betriebsname
+			Case GLExports.Times.TimeFields.BusinessName
 				Return "Betriebsname"
-			Case GLExports.Times.TimeFields.Kostenstelle_Id
+			Case GLExports.Times.TimeFields.CostCenterId
 				Return "Kostenstelle-Id"
-			Case GLExports.Times.TimeFields.Kostenstellenname
+			Case GLExports.Times.TimeFields.CostCenterName
 				Return "Kostenstellenname"
-			Case GLExports.Times.TimeFields.Tag
+			Case GLExports.Times.TimeFields.Day
 				Return "Tag"
-			Case GLExports.Times.TimeFields.Endedatum
+			Case GLExports.Times.TimeFields.DayFromWorkEnd
 				Return "Arbeitsende-Datum"
-			Case GLExports.Times.TimeFields.Anfangsdatum
+			Case GLExports.Times.TimeFields.DayFromWorkStart
 				Return "Arbeitsbeginn-Datum"
-			Case GLExports.Times.TimeFields.Abteilung_Id
+			Case GLExports.Times.TimeFields.DepartmentId
 				Return "Abteilung-Id"
-			Case GLExports.Times.TimeFields.Abteilungsname
+			Case GLExports.Times.TimeFields.DepartmentName
 				Return "Abteilungsname"
-			Case GLExports.Times.TimeFields.Mitarbeitervorname
+			Case GLExports.Times.TimeFields.EmployeeFirstName
 				Return "Mitarbeitervorname"
-			Case GLExports.Times.TimeFields.Mitarbeiter_Id
+			Case GLExports.Times.TimeFields.EmployeeId
 				Return "Mitarbeiter-Id"
-			Case GLExports.Times.TimeFields.Mitarbeiter_Id_Datev
+			Case GLExports.Times.TimeFields.EmployeeIdDatev
 				Return "Mitarbeiter-Id Datev"
-			Case GLExports.Times.TimeFields.Mitarbeiter_Id_Andere
+			Case GLExports.Times.TimeFields.EmployeeIdOthers
 				Return "Mitarbeiter-Id Andere"
-			Case GLExports.Times.TimeFields.Mitarbeiternachname
+			Case GLExports.Times.TimeFields.EmployeeLastName
 				Return "Mitarbeiternachname"
-			Case GLExports.Times.TimeFields.Mitarbeiterrufname
+			Case GLExports.Times.TimeFields.EmployeeNickname
 				Return "Mitarbeiterrufname"
-			Case GLExports.Times.TimeFields.Stunden_Brutto
+			Case GLExports.Times.TimeFields.HoursBrutto
 				Return "Stunden (Brutto)"
-			Case GLExports.Times.TimeFields.Stunden_Netto
+			Case GLExports.Times.TimeFields.HoursNetto
 				Return "Stunden (Netto)"
-			Case GLExports.Times.TimeFields.Startzeitpunkt
+			Case GLExports.Times.TimeFields.StampIn
 				Return "Arbeitsbeginn"
-			Case GLExports.Times.TimeFields.Endzeitpunkt
+			Case GLExports.Times.TimeFields.StampOut
 				Return "Arbeitsende"
-			Case GLExports.Times.TimeFields.Arbeitsplatz_Id
+			Case GLExports.Times.TimeFields.WorkplaceId
 				Return "Arbeitsplatz-Id"
-			Case GLExports.Times.TimeFields.Arbeitsplatzname
+			Case GLExports.Times.TimeFields.WorkplaceName
 				Return "Arbeitsplatzname"
 			Case Else
 				Return [field].ToString
@@ -496,13 +495,13 @@ Public Class GermanEnumNamesService
 	End Function
 	Public Function GetName(range As Models.Analysis.ArticleProgress.TimeRanges) As String Implements IEnumNamesService.GetName
 		Select Case range
-			Case Models.Analysis.ArticleProgress.TimeRanges.Monat
+			Case Models.Analysis.ArticleProgress.TimeRanges.Month
 				Return "Monat"
-			Case Models.Analysis.ArticleProgress.TimeRanges.Quartal
+			Case Models.Analysis.ArticleProgress.TimeRanges.Quarter
 				Return "Quartal"
-			Case Models.Analysis.ArticleProgress.TimeRanges.Halbjahr
+			Case Models.Analysis.ArticleProgress.TimeRanges.HalfYear
 				Return "Halbjahr"
-			Case Models.Analysis.ArticleProgress.TimeRanges.Jahr
+			Case Models.Analysis.ArticleProgress.TimeRanges.Year
 				Return "Jahr"
 			Case Else
 				Return range.ToString
@@ -1189,17 +1188,17 @@ Public Class GermanEnumNamesService
 	''' </summary>
 	Public Function GetName(grouping As Models.TaskManagement.TaskGroupings) As String Implements IEnumNamesService.GetName
 		Select Case grouping
-			Case Models.TaskManagement.TaskGroupings.Buckets
+			Case Models.TaskManagement.TaskGroupings.Bucket
 				Return "Buckets"
-			Case Models.TaskManagement.TaskGroupings.Projekt
+			Case Models.TaskManagement.TaskGroupings.CustomerProject
 				Return "Projekt"
-			Case Models.TaskManagement.TaskGroupings.Bearbeiter
+			Case Models.TaskManagement.TaskGroupings.Editor
 				Return "Bearbeiter"
 			Case Models.TaskManagement.TaskGroupings.Sprint
 				Return "Sprint"
-			Case Models.TaskManagement.TaskGroupings.Status
+			Case Models.TaskManagement.TaskGroupings.State
 				Return "Status"
-			Case Models.TaskManagement.TaskGroupings.Typ
+			Case Models.TaskManagement.TaskGroupings.Type
 				Return "Typ"
 			Case Models.TaskManagement.TaskGroupings.Goal
 				Return "Goal"
@@ -1210,19 +1209,19 @@ Public Class GermanEnumNamesService
 		End Select
 	End Function
 	''' <summary>
-	''' Alles shows as "Alle". MyDay keeps its member name unchanged.
+	''' All shows as "Alle". MyDay keeps its member name unchanged.
 	''' </summary>
 	Public Function GetName(selection As Models.TaskManagement.TaskSelectionListContents) As String Implements IEnumNamesService.GetName
 		Select Case selection
-			Case Models.TaskManagement.TaskSelectionListContents.Projekte
+			Case Models.TaskManagement.TaskSelectionListContents.Projects
 				Return "Projekte"
 			Case Models.TaskManagement.TaskSelectionListContents.Sprints
 				Return "Sprints"
 			Case Models.TaskManagement.TaskSelectionListContents.Teams
 				Return "Teams"
-			Case Models.TaskManagement.TaskSelectionListContents.Alles
+			Case Models.TaskManagement.TaskSelectionListContents.All
 				Return "Alle"
-			Case Models.TaskManagement.TaskSelectionListContents.Mitarbeiter
+			Case Models.TaskManagement.TaskSelectionListContents.Employment
 				Return "Mitarbeiter"
 			Case Models.TaskManagement.TaskSelectionListContents.MyDay
 				Return "MyDay"
@@ -1478,18 +1477,17 @@ Public Class GermanEnumNamesService
 		End Select
 	End Function
 	''' <summary>
-	''' Betriebseinstellung shows as "Betrieb" and Abteilungseigenschaft as "Abteilung". Two-word
-	''' members are split with a space.
+	''' Business shows as "Betrieb", Department as "Abteilung", CustomerProject as "Projekt Teilnehmer".
 	''' </summary>
 	Public Function GetName(typ As Models.Employees.EmploymentSourceTyp) As String Implements IEnumNamesService.GetName
 		Select Case typ
-			Case Models.Employees.EmploymentSourceTyp.Betriebseinstellung
+			Case Models.Employees.EmploymentSourceTyp.Business
 				Return "Betrieb"
-			Case Models.Employees.EmploymentSourceTyp.ProjektTeilnehmer
+			Case Models.Employees.EmploymentSourceTyp.CustomerProject
 				Return "Projekt Teilnehmer"
-			Case Models.Employees.EmploymentSourceTyp.Abteilungseigenschaft
+			Case Models.Employees.EmploymentSourceTyp.Department
 				Return "Abteilung"
-			Case Models.Employees.EmploymentSourceTyp.MeetingTeilnehmer
+			Case Models.Employees.EmploymentSourceTyp.Meeting
 				Return "Meeting Teilnehmer"
 			Case Models.Employees.EmploymentSourceTyp.Team
 				Return "Team"
@@ -2100,17 +2098,17 @@ Public Class GermanEnumNamesService
 	End Function
 	Public Function GetName(points As Models.TaskManagement.TaskPoints) As String Implements IEnumNamesService.GetName
 		Select Case points
-			Case Models.TaskManagement.TaskPoints.Eine
+			Case Models.TaskManagement.TaskPoints.P1
 				Return "1 Point"
-			Case Models.TaskManagement.TaskPoints.Eins
+			Case Models.TaskManagement.TaskPoints.P2
 				Return "2 Points"
-			Case Models.TaskManagement.TaskPoints.Fünf
+			Case Models.TaskManagement.TaskPoints.P13
 				Return "13 Points"
-			Case Models.TaskManagement.TaskPoints.Fünfzehn
+			Case Models.TaskManagement.TaskPoints.P5
 				Return "5 Points"
-			Case Models.TaskManagement.TaskPoints.Vier
+			Case Models.TaskManagement.TaskPoints.P8
 				Return "8 Points"
-			Case Models.TaskManagement.TaskPoints.Zwei
+			Case Models.TaskManagement.TaskPoints.P3
 				Return "3 Points"
 			Case Else
 				Return points.ToString
@@ -2120,7 +2118,7 @@ Public Class GermanEnumNamesService
 		Select Case mode
 			Case Models.TaskManagement.TaskSummaryMode.Points
 				Return "Taskpoints"
-			Case Models.TaskManagement.TaskSummaryMode.Anzahl
+			Case Models.TaskManagement.TaskSummaryMode.Count
 				Return "Anzahl"
 			Case Else
 				Return mode.ToString
@@ -2128,11 +2126,11 @@ Public Class GermanEnumNamesService
 	End Function
 	Public Function GetName(typ As Models.TaskManagement.TaskSummaryTyp) As String Implements IEnumNamesService.GetName
 		Select Case typ
-			Case Models.TaskManagement.TaskSummaryTyp.Bearbeiter
+			Case Models.TaskManagement.TaskSummaryTyp.Editor
 				Return "Bearbeiter"
-			Case Models.TaskManagement.TaskSummaryTyp.Ordner
+			Case Models.TaskManagement.TaskSummaryTyp.Folder
 				Return "Ordner"
-			Case Models.TaskManagement.TaskSummaryTyp.Projekt
+			Case Models.TaskManagement.TaskSummaryTyp.Project
 				Return "Projekt"
 			Case Else
 				Return typ.ToString
@@ -2150,19 +2148,19 @@ Public Class GermanEnumNamesService
 	End Function
 	Public Function GetName(state As CongaSupportModels.Setups.States) As String Implements IEnumNamesService.GetName
 		Select Case state
-			Case CongaSupportModels.Setups.States.Prototyp
+			Case CongaSupportModels.Setups.States.Prototype
 				Return "Prototyp"
-			Case CongaSupportModels.Setups.States.ErsterTest
+			Case CongaSupportModels.Setups.States.FirstTest
 				Return "Erster Test"
 			Case CongaSupportModels.Setups.States.Beta
 				Return "Beta"
 			Case CongaSupportModels.Setups.States.Preview
 				Return "Preview"
-			Case CongaSupportModels.Setups.States.Öffentlich
+			Case CongaSupportModels.Setups.States.Public
 				Return "Öffentlich"
-			Case CongaSupportModels.Setups.States.Auslaufen
+			Case CongaSupportModels.Setups.States.Dying
 				Return "Auslaufen"
-			Case CongaSupportModels.Setups.States.Archiv
+			Case CongaSupportModels.Setups.States.Archive
 				Return "Archiv"
 			Case Else
 				Return state.ToString
@@ -2170,7 +2168,7 @@ Public Class GermanEnumNamesService
 	End Function
 	Public Function GetName(userType As CongaSupportModels.Setups.UserTypes) As String Implements IEnumNamesService.GetName
 		Select Case userType
-			Case CongaSupportModels.Setups.UserTypes.Kunde
+			Case CongaSupportModels.Setups.UserTypes.Customer
 				Return "Kunde"
 			Case CongaSupportModels.Setups.UserTypes.Intern
 				Return "Intern"
@@ -2182,9 +2180,9 @@ Public Class GermanEnumNamesService
 	End Function
 	Public Function GetName(type As CongaSupportModels.Setups.Types) As String Implements IEnumNamesService.GetName
 		Select Case type
-			Case CongaSupportModels.Setups.Types.Produkt
+			Case CongaSupportModels.Setups.Types.Product
 				Return "Produkt"
-			Case CongaSupportModels.Setups.Types.Basiskomponente
+			Case CongaSupportModels.Setups.Types.BaseComponent
 				Return "Basiskomponente"
 			Case CongaSupportModels.Setups.Types.Update
 				Return "Update"
@@ -2194,9 +2192,9 @@ Public Class GermanEnumNamesService
 	End Function
 	Public Function GetName(method As CongaSupportModels.Setups.CheckMethods) As String Implements IEnumNamesService.GetName
 		Select Case method
-			Case CongaSupportModels.Setups.CheckMethods.NichtDefiniert
+			Case CongaSupportModels.Setups.CheckMethods.Undefined
 				Return "Nicht definiert"
-			Case CongaSupportModels.Setups.CheckMethods.Datei
+			Case CongaSupportModels.Setups.CheckMethods.File
 				Return "Datei"
 			Case CongaSupportModels.Setups.CheckMethods.Ini
 				Return "Ini"
@@ -2270,13 +2268,13 @@ Public Class GermanEnumNamesService
 	End Function
 
 	''' <summary>
-	''' The online member shows as "Team (online)", so the label does not match the member name.
+	''' TeamOnline shows as "Team (online)".
 	''' </summary>
 	Public Function GetName(product As CongaSupportModels.Protocol.ComponentProducts) As String Implements IEnumNamesService.GetName
 		Select Case product
 			Case CongaSupportModels.Protocol.ComponentProducts.Office
 				Return "Office"
-			Case CongaSupportModels.Protocol.ComponentProducts.online
+			Case CongaSupportModels.Protocol.ComponentProducts.TeamOnline
 				Return "Team (online)"
 			Case Else
 				Return product.ToString
@@ -2731,18 +2729,17 @@ Public Class GermanEnumNamesService
 		End Select
 	End Function
 	''' <summary>
-	''' The link types show shorter labels: EmployeePlan as "Plan", EmployeeAppointment as "Einsatz"
-	''' and UserTask as "Task".
+	''' The link types show shorter labels: Plans as "Plan", Times as "Einsatz" and Task as "Task".
 	''' </summary>
 	Public Function GetName(linkTyp As Models.Posts.PostLinkType) As String Implements IEnumNamesService.GetName
 		Select Case linkTyp
 			Case Models.Posts.PostLinkType.None
 				Return "Keine"
-			Case Models.Posts.PostLinkType.EmployeePlan
+			Case Models.Posts.PostLinkType.Plans
 				Return "Plan"
-			Case Models.Posts.PostLinkType.EmployeeAppointment
+			Case Models.Posts.PostLinkType.Times
 				Return "Einsatz"
-			Case Models.Posts.PostLinkType.UserTask
+			Case Models.Posts.PostLinkType.Task
 				Return "Task"
 			Case Models.Posts.PostLinkType.Meeting
 				Return "Meeting"
@@ -2752,13 +2749,13 @@ Public Class GermanEnumNamesService
 	End Function
 
 	''' <summary>
-	''' Open and Closed show as "Offen" and "Geschlossen".
+	''' Open and Closeds show as "Offen" and "Geschlossen".
 	''' </summary>
 	Public Function GetName(state As Models.PeriodEndClosing.PeriodEndClosingState) As String Implements IEnumNamesService.GetName
 		Select Case state
 			Case Models.PeriodEndClosing.PeriodEndClosingState.Open
 				Return "Offen"
-			Case Models.PeriodEndClosing.PeriodEndClosingState.Closed
+			Case Models.PeriodEndClosing.PeriodEndClosingState.Closeds
 				Return "Geschlossen"
 			Case Else
 				Return state.ToString
