@@ -289,7 +289,7 @@ Inherits ViewModelBase
 
     Public Async Function SaveDataAsync() As Task(Of Boolean)
         ' This method is called via Dispatch, we don't need to set IsBusy
-        Await _repository.SaveAsync()
+        Await Task.Run(AddressOf _repository.SaveChanges)
     End Function
 End Class
 
