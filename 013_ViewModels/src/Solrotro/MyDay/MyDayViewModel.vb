@@ -654,7 +654,7 @@ Partial Public Class MyDayViewModel
                     ' after IntervalStart.
                     If task.PlannedEnd Is Nothing OrElse task.PlannedEnd <= IntervalEnd Then
 
-                        Dim appointment = Me._appointments.FirstOrDefault(Function(s) s.Typ = Appointment.AppointmentTyp.Task AndAlso DirectCast(s.Task, ListTask).TaskUID = DirectCast(task, ListTask).TaskUID)
+                        Dim appointment = Me._appointments.FirstOrDefault(Function(s) s.Typ = Models.Solrotro.MyDay.Appointment.AppointmentTyp.Task AndAlso DirectCast(s.Task, ListTask).TaskUID = DirectCast(task, ListTask).TaskUID)
 
                         If appointment IsNot Nothing Then
                             appointment.Task = task

@@ -21,7 +21,7 @@ Partial Public Class EditUserStoryViewModel : Inherits AutoSaveViewModelBase : I
         ' Nothing for every value.
         Me.New(services?.GetEnumNamesService)
         _dataComponents = Me.ArgumentNull(dataComponentSystem, Nothing)
-        ServicesFactory = services
+        SetServices(services)
         _commands = commands
 
         _Participants = New EditParticipantsViewModel(dataComponentSystem, services, commands)
@@ -98,7 +98,7 @@ Partial Public Class EditUserStoryViewModel : Inherits AutoSaveViewModelBase : I
         Dim defaultMetaData = GetDefaultUserStoryMetaData()
         ' Nothing when no services are available. The name getters then fall back to
         ' NotAssignedText anyway.
-        Dim notAssigned As String = ServicesFactory?.GetLocalizationService?.NotAssigned
+        Dim notAssigned As String = ena?.GetLocalizationService?.NotAssigned
         Dim employmentData As Models.Employees.Employment = GetUserEmploymentData()
 
         Return New UserStory With {
@@ -111,7 +111,7 @@ Partial Public Class EditUserStoryViewModel : Inherits AutoSaveViewModelBase : I
             .GoalId = preset?.GoalId,
             .GoalName = If(preset?.GoalName, notAssigned),
             .Id = Guid.NewGuid(),
-            .Name = ServicesFactory?.GetLocalizationService?.NewUserStory,
+            .Name = ena?.GetLocalizationService?.NewUserStory,
             .ProjectName = notAssigned,
             .RoadmapId = preset?.RoadmapId,
             .RoadmapName = If(preset?.RoadmapName, notAssigned),
