@@ -3,6 +3,7 @@ Imports System.Reflection
 Imports Lorvator.DataModels.HumanResources
 Imports HumanResourcesEnums
 Imports Models.MeetingManagement
+Imports ParticipantType = Models.MeetingManagement.ParticipantType
 Imports ViewModels.MeetingManagement.Commands
 
 Namespace Meetings

@@ -213,15 +213,15 @@ Namespace Plans
 
       Public Property PlanId As Guid Implements IPlanValidationSource.PlanId
       Public Property EmploymentId As Guid Implements IPlanValidationSource.EmploymentId
-      Public Property Day As Date
+      Public Property Day As Date Implements IPlanValidationSource.Day
       Public Property From As Date? Implements IPlanValidationSource.From
       Public Property Until As Date? Implements IPlanValidationSource.Until
-      Public Property Hours As Double
-      Public Property Break As Double
-      Public Property ActivityId As Guid
-      Public Property BusinessId As Guid
-      Public Property DepartmentId As Guid
-      Public Property WorkplaceId As Guid
+      Public Property Hours As Double Implements IPlanValidationSource.Hours
+      Public Property Break As Double Implements IPlanValidationSource.Break
+      Public Property ActivityId As Guid Implements IPlanValidationSource.ActivityId
+      Public Property BusinessId As Guid Implements IPlanValidationSource.BusinessId
+      Public Property DepartmentId As Guid Implements IPlanValidationSource.DepartmentId
+      Public Property WorkplaceId As Guid Implements IPlanValidationSource.WorkplaceId
     End Class
 
 #End Region

@@ -3,6 +3,7 @@ Imports System.Linq.Expressions
 Imports Models.Worktimes
 Imports Lorvator.DataModels.HumanResources
 Imports ViewModels.Worktimes.SalesToPerformances
+Imports Worktime = ViewModels.Worktimes.SalesToPerformances.Worktime
 Imports HumanResourcesEnums
 
 Namespace Worktimes

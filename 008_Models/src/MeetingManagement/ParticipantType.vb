@@ -16,5 +16,6 @@ Namespace MeetingManagement
         CustomerParticipant = ContactPerson
         Contact = ContactPerson
         RegisterContact = ContactPerson
+        Customer = ContactPerson
     End Enum
 End Namespace

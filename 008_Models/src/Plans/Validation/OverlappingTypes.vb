@@ -18,5 +18,11 @@ Namespace Plans.Validation
         ''' Overlapping endtime
         ''' </summary>
         EndTime = 2
+
+        ''' <summary>
+        ''' The names the plan overlapping check uses for StartTime and EndTime
+        ''' </summary>
+        OverlappingAtStart = StartTime
+        OverlappingAtEnd = EndTime
     End Enum
 End Namespace
