@@ -1,5 +1,6 @@
 Imports DatabaseCommands.Plans
 Imports DatabaseCommands.Sales
+Imports DatabaseCommands.Worktimes
 Imports Lorvator.DataModels.HumanResources
 Imports Models.Plans.Validation
 Imports Xunit
@@ -109,5 +110,44 @@ Namespace DatabaseCommands
                 End Using
             End Try
         End Function
+
+        <Fact>
+        Public Sub PerformanceAdaptionGathersAnEmploymentsWorktimesWithTheirPerformances()
+            Dim employee = Guid.NewGuid(), employment = Guid.NewGuid(), workplace = Guid.NewGuid(), activity = Guid.NewGuid()
+            Dim business = Guid.NewGuid(), department = Guid.NewGuid(), time = Guid.NewGuid(), type = Guid.NewGuid()
+            Dim day = New Date(2026, 5, 4)
+            Using context = NewContext()
+                context.ADRSet.Add(New ADR With {.MitarbeiterUID = employee, .Rufname = "Anna", .Suchcode = 4711})
+                context.ADR_BeschäftigungenSet.Add(New ADR_Beschäftigungen With {.BeschäftigungUID = employment, .MitarbeiterUID = employee})
+                context.FST_ArbeitsplätzeSet.Add(New FST_Arbeitsplätze With {.ArbeitsplatzUID = workplace, .BetriebUID = business, .AbteilungUID = department, .Bezeichnung = "Bar"})
+                context.FST_TätigkeitenSet.Add(New FST_Tätigkeiten With {.TätigkeitUID = activity, .Bezeichnung = "Service"})
+                context.TypenSet.Add(New Typen With {.TypUID = type, .Bezeichnung = "Cocktails"})
+                context.ADR_ZeitenSet.Add(New ADR_Zeiten With {.ZeitUID = time, .BeschäftigungUID = employment, .Buchungsdatum = day,
+                    .ArbeitsplatzUID = workplace, .TätigkeitUID = activity, .GerundetVon = day.AddHours(8), .GerundetBis = day.AddHours(16),
+                    .GerundetStd = 8, .Pausendauer = 0.5})
+                context.ADR_Zeiten_LeistungenSet.Add(New ADR_Zeiten_Leistungen With {.LeistungUID = Guid.NewGuid(), .ZeitUID = time, .LeistungstypUID = type, .Anzahl = 3, .Faktor = 1})
+                context.SaveChanges()
+            End Using
+            Try
+                Dim result = New GetPerformanceAdaptionDataCommand(AddressOf NewContext).GetCalculationData({business}, {department}, day, day).Single()
+
+                Assert.Equal("Anna", result.Nickname)
+                Assert.Equal(8.0, result.WorkedHours)
+                Assert.Equal(1, result.Performances)
+                Assert.Equal(7.5, result.Worktimes.Single().NettoHours)
+                Assert.Equal("Cocktails", result.Worktimes.Single().Performances.Single().TypeName)
+            Finally
+                Using context = NewContext()
+                    context.ADR_Zeiten_LeistungenSet.RemoveRange(context.ADR_Zeiten_LeistungenSet.Where(Function(x) x.ZeitUID = time))
+                    context.ADR_ZeitenSet.RemoveRange(context.ADR_ZeitenSet.Where(Function(x) x.ZeitUID = time))
+                    context.TypenSet.RemoveRange(context.TypenSet.Where(Function(x) x.TypUID = type))
+                    context.FST_TätigkeitenSet.RemoveRange(context.FST_TätigkeitenSet.Where(Function(x) x.TätigkeitUID = activity))
+                    context.FST_ArbeitsplätzeSet.RemoveRange(context.FST_ArbeitsplätzeSet.Where(Function(x) x.ArbeitsplatzUID = workplace))
+                    context.ADR_BeschäftigungenSet.RemoveRange(context.ADR_BeschäftigungenSet.Where(Function(x) x.BeschäftigungUID = employment))
+                    context.ADRSet.RemoveRange(context.ADRSet.Where(Function(x) x.MitarbeiterUID = employee))
+                    context.SaveChanges()
+                End Using
+            End Try
+        End Sub
     End Class
 End Namespace
