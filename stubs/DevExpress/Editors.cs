@@ -227,9 +227,11 @@ namespace DevExpress.XtraEditors
     }
 
     /// <summary>A group box with a caption appearance.</summary>
-    public class GroupControl : GroupBox
+    public class GroupControl : GroupBox, ISupportInitialize
     {
         public AppearanceObject AppearanceCaption { get; } = new AppearanceObject();
+        public void BeginInit() { }
+        public void EndInit() { }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         protected override void OnHandleCreated(EventArgs e) { Appearance.ApplyTo(this); if (AppearanceCaption.Font != null) Font = AppearanceCaption.Font; base.OnHandleCreated(e); }
     }
