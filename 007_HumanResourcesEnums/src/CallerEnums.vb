@@ -297,7 +297,8 @@ Public Enum EPausenRunden
 End Enum
 
 ''' <summary>
-''' The stored number picks the break source: 009's FST_Stempelmodelle and 013's StampmodelsCalculator
+''' The stored number picks the break source: 009's FST_Stempelmodelle and 013's
+''' StampmodelsCalculator
 ''' read the same values under their own names. Alle to Übersteuerpausen are the break sources of a
 ''' single worktime.
 ''' </summary>
@@ -347,14 +348,15 @@ Public Enum EVonZeitenRunden
 End Enum
 
 ''' <summary>
-''' A bit combination: EnumNames lists one label per contained member.
+''' A bit combination: EnumNames lists one label per contained member, in value order, where
+''' Planzeile comes before Unterbeschäftigung.
 ''' </summary>
 <Flags>
 Public Enum EinsetzbarkeitTyp
-    Unterbeschäftigung = 1
-    AzubiAbteilungsplan = 2
-    EinarbeitungProbe = 4
-    Planzeile = 8
+    Planzeile = 1
+    Unterbeschäftigung = 2
+    AzubiAbteilungsplan = 4
+    EinarbeitungProbe = 8
     EinsetzbarkeitFähigkeit = 16
 End Enum
 
@@ -844,4 +846,492 @@ End Enum
 Public Enum NotizBearbeitbarDurch
     Jeder
     NurIch
+End Enum
+''' <summary>
+''' AufgabenStatus carries the number of StatuswerteTypen.Task, the status type of tasks.
+''' </summary>
+Public Enum SystemStatusTypen
+    AufgabenStatus = StatuswerteTypen.Task
+End Enum
+
+Public Enum ADREinsatztyp
+    Undefiniert
+    AdministrativeBuchung
+    UrlaubsAbgeltungBuchung
+End Enum
+
+Public Enum AbrechnungslaufStatuswerte
+    InArbeit
+    Berechnen
+    Abgeschlossen
+    Exportiert
+End Enum
+
+Public Enum AbrechnungsmodellWerteTypen
+    Zeiten
+    Stunden
+    Tage
+    Geld
+    Ueberstunden
+    Urlaub
+    UnbezahlterUrlaub
+    Maandau
+    Anzahl
+    Häufigkeit
+    Spesen
+    Fehlzeiten
+    SollStunden
+    Saldo
+    Wegzeiten
+    VermittlerProvision
+    Vorschuss
+    Fixum
+    EinfacherWert
+    Summe
+    Durchschnitt
+    Funktion
+    Zähler
+    UTageAbwesenheit
+    Fahrtwege_Summe
+    Beträge_Summe
+    Fehltage_Abrechnungszeitraum
+    Leistungswerte_Summe
+    Provisionen_Summe
+    Stunden_Summe
+    Vorschüsse_Summe
+    Zuschüsse_Summe
+End Enum
+
+Public Enum AdressLinkTypen
+    Keiner
+    Person
+    Mitarbeiter
+    Privatadresse
+    MitarbeiterTagesAdresse
+    Kunde
+    KundenAdresse
+    Termin
+    Location_
+    Zugewiesen
+End Enum
+
+Public Enum AnhangLinkTypen
+    Beschäftigungen
+    KundeProjekt
+    Organisationseinheit
+    Kundendatenblatt
+    [Event]
+    Termin
+    Meeting
+    Mitarbeiter = Beschäftigungen
+End Enum
+
+Public Enum AutoPräsenzTyp
+    Erreichbar
+    NichtErreichbar
+End Enum
+
+Public Enum BasisordnerFunktionen
+    defaultBasisordner
+    Vorlagen
+    Word_Excel_Vorlagen
+    SmartDocx
+    Bewerber
+    Kunden
+    Personalakte
+End Enum
+
+Public Enum BuchungLinkTypen
+    [Event]
+    Project
+    Team
+    Veranstaltung = [Event]
+End Enum
+
+Public Enum DienstfahrtInKalenderAnzeigen
+    NichtAnzeigen
+    Anzeigen
+End Enum
+
+Public Enum DienstfahrtLinkTypen
+    Meeting
+End Enum
+
+Public Enum DienstfahrtTeilnehmerStatus
+    Keiner
+End Enum
+
+Public Enum DienstfahrtenAbrechnungstypen
+    Keiner
+End Enum
+
+Public Enum Dokumenttypen
+    None
+End Enum
+
+Public Enum EinsatzAngebotPostTypen
+    Request
+    Info
+    Ok
+    Zusage
+    Angenommen
+    Abgelehnt
+End Enum
+
+Public Enum EinsatzübernahmeStatus
+    Anfrage
+End Enum
+
+Public Enum EinstellungenLinkTypen
+    Benutzer
+End Enum
+
+Public Enum EmpfängerLinkTypen
+    Feed
+End Enum
+
+Public Enum EmpfängerTypen
+    Employee
+    Team
+    Collegentreffen
+    Mitarbeiter = Employee
+End Enum
+
+Public Enum ErinnerungenLinkTypen
+    Aufgabe
+End Enum
+
+Public Enum EventTeilnehmerTyp
+    Mitarbeiter
+    Kunde
+    BrancheKontakt
+    Fremdanteil
+    FamilyMember
+    Fremd = Fremdanteil
+    Familie = FamilyMember
+End Enum
+
+Public Enum FeedAntwortenSichtbarkeiten
+    Alle
+End Enum
+
+Public Enum FehlzeitenStatus
+    Angefragt
+    InBearbeitung
+    Genehmigt
+    Abgelehnt
+    Storniert
+    Alle
+    Requested = Angefragt
+    Approved = Genehmigt
+    Declined = Abgelehnt
+End Enum
+
+''' <summary>
+''' The members of the FilterTimeSpans nested in 010's TimeRangeBoundViewModelBase, with the same
+''' numbers.
+''' </summary>
+Public Enum FilterTimeSpans
+    Week
+    Month
+    Year
+    None
+End Enum
+
+''' <summary>
+''' The members of the FilterTimeSpanActualities nested in 010's TimeRangeBoundViewModelBase, with
+''' the same numbers.
+''' </summary>
+Public Enum FilterTimeSpanActualities
+    PreviousToLast
+    Last
+    Current
+    [Next]
+    Selected
+    None
+    LastYet
+    PreLast = PreviousToLast
+    PreviousPrevious = PreviousToLast
+    Previous = Last
+    Actual = Current
+End Enum
+
+Public Enum KontaktLinkTypen
+    Mitarbeiter
+    Person
+    Mitarbeiterkontakt = Mitarbeiter
+End Enum
+
+Public Enum Kostenstellenquellen
+    Keine
+    Mitarbeiterstamm
+    Einsatz
+    Zuordnungen
+    Zeitdatensatz
+End Enum
+
+Public Enum Kostenträgerquellen
+    Keine
+    Stammfirma
+    Stammbetrieb
+    Einsatzfirma
+    Einsatzbetrieb
+    Firma
+    Sparte
+    Zeitdatensatz
+    ZeitdatensatzGeschäftsfall
+    Einsatz
+    Einsatzgeschäftsfall
+End Enum
+
+Public Enum Kundenprojektfunktionen
+    Verantwortlicher
+    Bearbeiter
+    Assistent
+    Beobachter
+End Enum
+
+Public Enum MailLinkTypen
+    NotSet
+    Employee
+    Customer
+    CustomerProject
+    Contact
+    Meeting
+    Kundenpartner
+    None = NotSet
+    Mitarbeiter = Employee
+    Kunde = Customer
+    KundenProjekt = CustomerProject
+    Ansprechpartner = Contact
+End Enum
+
+Public Enum MehrarbeitsVergleiche
+    Monatsstunden
+End Enum
+
+Public Enum Mitarbeiterrechte
+    Arbeitszeiten_einsehen
+    Arbeitszeiten_stempeln
+    Aufgaben_einsehen
+    Aufgaben_bearbeiten
+    Fehlzeiten_einsehen
+    Fehlzeiten_beantragen
+    Meetings_einsehen
+    Meetings_zuAbsagen
+    Mitarbeiterdaten_einsehen
+    Mitarbeiterdaten_bearbeiten
+    Nachrichten_einsehen
+    Pläne_einsehen
+    Tagesplan_einsehen
+    Wünsche_eintragen
+    Wünsche_einsehen
+    Zeitkonto_einsehen
+End Enum
+
+Public Enum MitarbeiterrechteTypen
+    TeamOnline
+    Teamdesk
+    myConga
+    TeamdeskRechte
+End Enum
+
+Public Enum NotificationLinkTyp
+    Task
+    Meeting
+    Feed
+    ReservationBook
+End Enum
+
+Public Enum NotizAnzeigenIn
+    Normal
+    MyDay
+End Enum
+
+Public Enum NotizStatus
+    Aktuell
+    Archiviert
+    NichtErledigt = Aktuell
+End Enum
+
+Public Enum SimpleListTyp
+    TaskChecklists
+End Enum
+
+''' <summary>
+''' List carries the number of TreeListTyp.SimpleList.
+''' </summary>
+Public Enum TreeTyp
+    List = TreeListTyp.SimpleList
+End Enum
+
+''' <summary>
+''' Aufgabe carries the number of TaskArten.Task.
+''' </summary>
+Public Enum TaskTypes
+    Aufgabe = TaskArten.Task
+End Enum
+''' <summary>
+''' 013 names the three filters after the date they read: Buchungsdatum, EinsatzStartdatum
+''' (ErfasstVon) and Stempeldatum (GerundetVon).
+''' </summary>
+Public Enum DateFilterTyp
+    Erfassungsdatum
+    Erfassungszeitraum
+    Zeiterfassungszeitraum
+    Buchungsdatum = Erfassungsdatum
+    EinsatzStartdatum = Erfassungszeitraum
+    Stempeldatum = Zeiterfassungszeitraum
+End Enum
+
+Public Enum DateAssignmentTyp
+    Öffnungstag
+    Vonzeit
+End Enum
+
+Public Enum GoalPlannedEffortInterval
+    Hour
+    Day
+    Week
+End Enum
+
+''' <summary>
+''' Same numbers as UserStoryPriority; Largest is the lowest priority, shown as "Niedrig".
+''' </summary>
+Public Enum GoalPriority
+    Largest = 0
+    Normal
+    Hoch
+    SehrHoch
+    Akut
+End Enum
+
+''' <summary>
+''' Same numbers as UserStoryPriority; Largest is the lowest priority, shown as "Niedrig".
+''' </summary>
+Public Enum ChapterPriority
+    Largest = 0
+    Normal
+    Hoch
+    SehrHoch
+    Akut
+End Enum
+
+''' <summary>
+''' Same numbers as UserStoryMarker.
+''' </summary>
+Public Enum ChapterMarker
+    Keiner
+    RoteFahne
+    BlaueFahne
+    GruneFahne
+End Enum
+
+Public Enum MailStatus
+    Aktuell
+    Archiv
+End Enum
+
+Public Enum MailDirections
+    Incomings
+    Outgoings
+    Outgoing = Outgoings
+End Enum
+
+Public Enum MailInboxSystems
+    POP
+    IMAP
+End Enum
+
+Public Enum MailOutboxSystems
+    SMTP
+End Enum
+
+Public Enum MailMarker
+    None
+    Important
+End Enum
+Public Enum BasefolderStoreType
+    LocalFileSytem
+End Enum
+
+Public Enum EmployeeWeekplanPlanReportTemplate
+    Einfach
+    Komplett
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum Einstellungstypen
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number (Kunden's Adresstyp) passes through unchanged.
+''' </summary>
+Public Enum KundenAdresstypen
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number (Lesevermerke's Anzeigestatus) passes through
+''' unchanged.
+''' </summary>
+Public Enum LesevermerkAnzeigestatus
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum LesevermerkLinkTypen
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number (ADR_Beschäftigungen's Erfassungsstatus) passes
+''' through unchanged.
+''' </summary>
+Public Enum ErfassungsstatusEnum
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member.
+''' </summary>
+Public Enum MailSources
+    Keine = 0
+End Enum
+''' <summary>
+''' How a notification was shown (NotificationsProtokolle's Hinweistyp): the delivery kinds that
+''' NotificationLevel's labels name, with its numbers.
+''' </summary>
+Public Enum NotificationType
+    NoNotification = NotificationLevel.NoNotification
+    Low = NotificationLevel.Low
+    Normal = NotificationLevel.Normal
+    High = NotificationLevel.High
+    VeryHigh = NotificationLevel.VeryHigh
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum EKachelAnimation
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum EKachelLinkTyp
+    Keine = 0
+End Enum
+
+''' <summary>
+''' No caller names a member: the stored number passes through unchanged.
+''' </summary>
+Public Enum Benutzerrollen
+    Keine = 0
 End Enum

@@ -6,10 +6,14 @@ Namespace Rooms
         Day
         Hour
         ThreeQuarterHour
+        Tag = Day
+        Stunde = Hour
     End Enum
 
     Public Enum SeatingPlanTypes
         Template
         SpecialRequest
+        Standard = 2
+        Backup = 3
     End Enum
 End Namespace

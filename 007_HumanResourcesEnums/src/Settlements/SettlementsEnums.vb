@@ -8,6 +8,12 @@ Namespace Settlements
         Hours
         Days
         Amount
+        HourValue = Hours
+        DayValue = Days
+        NonAbsence = 3
+        Betrag = Amount
+        Tage = Days
+        Stunden = Hours
     End Enum
 
     Public Enum CalculationValueTypes
@@ -17,12 +23,29 @@ Namespace Settlements
         WorkdaysInBatch
         AbsenceDaysInBatch
         WorkAndAbsenceDaysInBatch
+        Konstante = Fixed
+        Monatsfaktor = 6
+        Fehlzeiten = 7
+        Zeitabgleich = 8
+        ZeitabgleichAbValue = 9
+        MonatsfaktorPlusFehlzeiten = 10
+        FixerWert = Fixed
+        Arbeitstage_Quellzeitraum = WorkdaysInSourceSpan
+        Fehltage_Quellzeitraum = AbsenceDaysInSourceSpan
+        Arbeitstage_Abrechnungszeitraum = WorkdaysInBatch
+        Fehltage_Abrechnungszeitraum = AbsenceDaysInBatch
+        Fehltage__Arbeitstage__Abrechnungszeitraum = WorkAndAbsenceDaysInBatch
     End Enum
 
     Public Enum ModelTargets
         SettlementOnly
         BatchExport
         EmploymentAccount
+        PayrollProgram = BatchExport
+        Buchung = 3
+        Employee = EmploymentAccount
+        Export = BatchExport
+        NoPosting = SettlementOnly
     End Enum
 
     ''' <summary>
@@ -31,6 +54,9 @@ Namespace Settlements
     Public Enum ModelBookingDate
         FirstDayOfBatch
         LastDayOfBatch
+        ModelBerechnungStart = FirstDayOfBatch
+        First = FirstDayOfBatch
+        Last = LastDayOfBatch
     End Enum
 
     ''' <summary>
@@ -41,5 +67,13 @@ Namespace Settlements
         Minus
         Multiply
         Divide
+        Addieren = Plus
+        Subtrahieren = Minus
+        Multiplizieren = Multiply
+        Dividieren = Divide
+        Addition = Plus
+        Subtraction = Minus
+        Multiplication = Multiply
+        Division = Divide
     End Enum
 End Namespace

@@ -80,7 +80,7 @@ Namespace Events
         ''' Uses the caller's context as is. It does not mark the context read-only, open its
         ''' connection, or dispose it.
         ''' </summary>
-        Public Function GetEventMembers(context As Entities, eventId As Guid) As IEnumerable(Of EventMember) Implements IMembersRepository.GetEventMembers
+        Public Function GetEventMembers(context As Entities, eventId As Guid) As IEnumerable(Of EventMember)
             Dim ignoredIds = _changedMembers.Select(Function(x) x.EventMemberUID).Union(_deletedMembers)
 
             Dim members = GetDbMembers(context, Function(x) x.EventUID = eventId AndAlso Not ignoredIds.Contains(x.EventTeilnehmerUID))
@@ -225,7 +225,7 @@ Namespace Events
         ''' This only stages changes on the given context. It neither commits them nor clears the
         ''' pending sets; ClearChanges does the latter.
         ''' </summary>
-        Public Sub SaveChanges(context As Entities) Implements IMembersRepository.SaveChanges
+        Public Sub SaveChanges(context As Entities)
             If _changedMembers.Count > 0 Then
                 SaveChangedMembers(context)
             End If

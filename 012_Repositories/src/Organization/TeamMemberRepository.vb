@@ -139,7 +139,7 @@ Partial Public Class TeamMemberRepository
     ''' <remarks>
     ''' Der übergebene Context bleibt offen, die Verbindung wird nicht geöffnet.
     ''' </remarks>
-    Public Sub SaveChanges(context As HR.Entities) Implements ORGM.ITeamMemberRepository.SaveChanges
+    Public Sub SaveChanges(context As HR.Entities)
         ' Updates and removals are applied to loaded rows before the new rows are queued with
         ' AddRange.
         If _changedMembers.Count > 0 Then
@@ -211,7 +211,7 @@ Partial Public Class TeamMemberRepository
         Next
     End Sub
 
-    Public Function GetTeamMembers(teamId As Guid) As IList(Of ORGM.TeamMember)
+    Public Function GetTeamMembers(teamId As Guid) As IList(Of ORGM.TeamMember) Implements ORGM.ITeamMemberRepository.GetTeamMembers
         Using context As HR.Entities = _contextFactory.Invoke().SetAsReadOnly()
             context.Database.Connection.Open()
             ' ToList loads the rows before the context is disposed at End Using. A deferred query

@@ -27,15 +27,15 @@ Public Class MainGroupsRepository
     End Sub
 
 
-    Public Overrides Sub Add(group As MainGroup)
+    Public Overrides Sub Add(group As MainGroup) Implements IMainGroupsRepository.Add
         MyBase.Add(group)
     End Sub
 
-    Public Overrides Sub Delete(group As MainGroup)
+    Public Overrides Sub Delete(group As MainGroup) Implements IMainGroupsRepository.Delete
         MyBase.Delete(group)
     End Sub
 
-    Public Overrides Sub MarkAsChanged(group As MainGroup)
+    Public Overrides Sub MarkAsChanged(group As MainGroup) Implements IMainGroupsRepository.MarkAsChanged
         MyBase.MarkAsChanged(group)
     End Sub
 
@@ -84,7 +84,7 @@ Public Class MainGroupsRepository
     ''' This only stages inserts, updates and removals on the context. Nothing is written until the
     ''' caller calls context.SaveChanges. Empty lists are skipped, so no query is sent for them.
     ''' </summary>
-    Public Overloads Sub SaveChanges(context As Entities) Implements IMainGroupsRepository.SaveChanges
+    Public Overloads Sub SaveChanges(context As Entities)
         If _added.Count > 0 Then SaveAdded(context)
         If _changed.Count > 0 Then SaveChanged(context)
         If _deleted.Count > 0 Then SaveDeleted(context)

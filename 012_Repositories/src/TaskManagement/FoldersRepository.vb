@@ -59,7 +59,7 @@ Namespace TaskManagement
 
         End Sub
 
-        Public Function GetItem(id As Guid) As TaskFolder Implements IReadOnlyRepository(Of TaskFolder).GetItem
+        Public Function GetItem(id As Guid) As TaskFolder Implements IReadOnlyRepository(Of TaskFolder).GetItem, ITaskFoldersRepository.GetItem
 
             ' In-memory copies are looked up first, so a pending edit wins over the stored row.
             Dim folder = _changedProjects.FirstOrDefault(Function(x) x.ProjectUID = id)
@@ -130,7 +130,7 @@ Namespace TaskManagement
 
         End Function
 
-        Public Function GetEmploymentFolders(context As Entities, employmentId As Guid) As IList(Of TaskFolder) Implements ITaskFoldersRepository.GetEmploymentFolders
+        Public Function GetEmploymentFolders(context As Entities, employmentId As Guid) As IList(Of TaskFolder)
 
             ' The caller owns the context and disposes it.
             Return GetFoldersWithCache(context, GetEmploymentTaskFolderQuery.GetQuery(context, employmentId)).ToList

@@ -99,19 +99,19 @@ Public Class GermanEnumNamesService
 	End Function
 
 	''' <summary>
-	''' Labels follow the member names, except Fehlgrund, which shows as "Fehlgrund-Kürzel".
+	''' The labels are German: AbsenceDays shows as "Fehltage", ReasonShortName as "Fehlgrund-Kürzel".
 	''' </summary>
 	Public Function GetName(field As GLExports.Absences.AbsenceFields) As String Implements IExportsEnumNamesService.GetName
 		Select Case field
-			Case GLExports.Absences.AbsenceFields.Fehltage
+			Case GLExports.Absences.AbsenceFields.AbsenceDays
 				Return "Fehltage"
-			Case GLExports.Absences.AbsenceFields.Fehlstunden
+			Case GLExports.Absences.AbsenceFields.AbsenceHours
 				Return "Fehlstunden"
-			Case GLExports.Absences.AbsenceFields.Datum
+			Case GLExports.Absences.AbsenceFields.Day
 				Return "Datum"
-			Case GLExports.Absences.AbsenceFields.Personalnummer
+			Case GLExports.Absences.AbsenceFields.EmployeeId
 				Return "Personalnummer"
-			Case GLExports.Absences.AbsenceFields.Fehlgrund
+			Case GLExports.Absences.AbsenceFields.ReasonShortName
 				Return "Fehlgrund-Kürzel"
 			Case Else
 				Return field.ToString
@@ -119,61 +119,60 @@ Public Class GermanEnumNamesService
 	End Function
 
 	''' <summary>
-	''' Several labels differ from the member names. Aktivität_Id and Aktivitätsname show as
-	''' Tätigkeit-Id and Tätigkeitsname, Startzeitpunkt and Endzeitpunkt as Arbeitsbeginn and
-	''' Arbeitsende, and Anfangsdatum and Endedatum as Arbeitsbeginn-Datum and Arbeitsende-Datum.
-	''' Underscores in Id members become hyphens. An unmapped field keeps its underscore in the
-	''' fallback.
+	''' The labels are German: ActivityId and ActivityName show as Tätigkeit-Id and Tätigkeitsname,
+	''' StampIn and StampOut as Arbeitsbeginn and Arbeitsende, and DayFromWorkStart and
+	''' DayFromWorkEnd as Arbeitsbeginn-Datum and Arbeitsende-Datum. An unmapped field shows its
+	''' member name.
 	''' </summary>
 	Public Function GetName([field] As GLExports.Times.TimeFields) As String Implements IExportsEnumNamesService.GetName
 		Select Case field
-			Case GLExports.Times.TimeFields.Aktivität_Id
+			Case GLExports.Times.TimeFields.ActivityId
 				Return "Tätigkeit-Id"
-			Case GLExports.Times.TimeFields.Aktivitätsname
+			Case GLExports.Times.TimeFields.ActivityName
 				Return "Tätigkeitsname"
-			Case GLExports.Times.TimeFields.Pause
+			Case GLExports.Times.TimeFields.[Break]
 				Return "Pause"
-			Case GLExports.Times.TimeFields.Betrieb_Id
+			Case GLExports.Times.TimeFields.BusinessId
 				Return "Betrieb-Id"
-			Case GLExports.Times.TimeFields.Betriebsname
+			Case GLExports.Times.TimeFields.BusinessName
 				Return "Betriebsname"
-			Case GLExports.Times.TimeFields.Kostenstelle_Id
+			Case GLExports.Times.TimeFields.CostCenterId
 				Return "Kostenstelle-Id"
-			Case GLExports.Times.TimeFields.Kostenstellenname
+			Case GLExports.Times.TimeFields.CostCenterName
 				Return "Kostenstellenname"
-			Case GLExports.Times.TimeFields.Tag
+			Case GLExports.Times.TimeFields.Day
 				Return "Tag"
-			Case GLExports.Times.TimeFields.Endedatum
+			Case GLExports.Times.TimeFields.DayFromWorkEnd
 				Return "Arbeitsende-Datum"
-			Case GLExports.Times.TimeFields.Anfangsdatum
+			Case GLExports.Times.TimeFields.DayFromWorkStart
 				Return "Arbeitsbeginn-Datum"
-			Case GLExports.Times.TimeFields.Abteilung_Id
+			Case GLExports.Times.TimeFields.DepartmentId
 				Return "Abteilung-Id"
-			Case GLExports.Times.TimeFields.Abteilungsname
+			Case GLExports.Times.TimeFields.DepartmentName
 				Return "Abteilungsname"
-			Case GLExports.Times.TimeFields.Mitarbeitervorname
+			Case GLExports.Times.TimeFields.EmployeeFirstName
 				Return "Mitarbeitervorname"
-			Case GLExports.Times.TimeFields.Mitarbeiter_Id
+			Case GLExports.Times.TimeFields.EmployeeId
 				Return "Mitarbeiter-Id"
-			Case GLExports.Times.TimeFields.Mitarbeiter_Id_Datev
+			Case GLExports.Times.TimeFields.EmployeeIdDatev
 				Return "Mitarbeiter-Id Datev"
-			Case GLExports.Times.TimeFields.Mitarbeiter_Id_Andere
+			Case GLExports.Times.TimeFields.EmployeeIdOthers
 				Return "Mitarbeiter-Id Andere"
-			Case GLExports.Times.TimeFields.Mitarbeiternachname
+			Case GLExports.Times.TimeFields.EmployeeLastName
 				Return "Mitarbeiternachname"
-			Case GLExports.Times.TimeFields.Mitarbeiterrufname
+			Case GLExports.Times.TimeFields.EmployeeNickname
 				Return "Mitarbeiterrufname"
-			Case GLExports.Times.TimeFields.Stunden_Brutto
+			Case GLExports.Times.TimeFields.HoursBrutto
 				Return "Stunden (Brutto)"
-			Case GLExports.Times.TimeFields.Stunden_Netto
+			Case GLExports.Times.TimeFields.HoursNetto
 				Return "Stunden (Netto)"
-			Case GLExports.Times.TimeFields.Startzeitpunkt
+			Case GLExports.Times.TimeFields.StampIn
 				Return "Arbeitsbeginn"
-			Case GLExports.Times.TimeFields.Endzeitpunkt
+			Case GLExports.Times.TimeFields.StampOut
 				Return "Arbeitsende"
-			Case GLExports.Times.TimeFields.Arbeitsplatz_Id
+			Case GLExports.Times.TimeFields.WorkplaceId
 				Return "Arbeitsplatz-Id"
-			Case GLExports.Times.TimeFields.Arbeitsplatzname
+			Case GLExports.Times.TimeFields.WorkplaceName
 				Return "Arbeitsplatzname"
 			Case Else
 				Return [field].ToString
@@ -496,13 +495,13 @@ Public Class GermanEnumNamesService
 	End Function
 	Public Function GetName(range As Models.Analysis.ArticleProgress.TimeRanges) As String Implements IEnumNamesService.GetName
 		Select Case range
-			Case Models.Analysis.ArticleProgress.TimeRanges.Monat
+			Case Models.Analysis.ArticleProgress.TimeRanges.Month
 				Return "Monat"
-			Case Models.Analysis.ArticleProgress.TimeRanges.Quartal
+			Case Models.Analysis.ArticleProgress.TimeRanges.Quarter
 				Return "Quartal"
-			Case Models.Analysis.ArticleProgress.TimeRanges.Halbjahr
+			Case Models.Analysis.ArticleProgress.TimeRanges.HalfYear
 				Return "Halbjahr"
-			Case Models.Analysis.ArticleProgress.TimeRanges.Jahr
+			Case Models.Analysis.ArticleProgress.TimeRanges.Year
 				Return "Jahr"
 			Case Else
 				Return range.ToString
@@ -1189,17 +1188,17 @@ Public Class GermanEnumNamesService
 	''' </summary>
 	Public Function GetName(grouping As Models.TaskManagement.TaskGroupings) As String Implements IEnumNamesService.GetName
 		Select Case grouping
-			Case Models.TaskManagement.TaskGroupings.Buckets
+			Case Models.TaskManagement.TaskGroupings.Bucket
 				Return "Buckets"
-			Case Models.TaskManagement.TaskGroupings.Projekt
+			Case Models.TaskManagement.TaskGroupings.CustomerProject
 				Return "Projekt"
-			Case Models.TaskManagement.TaskGroupings.Bearbeiter
+			Case Models.TaskManagement.TaskGroupings.Editor
 				Return "Bearbeiter"
 			Case Models.TaskManagement.TaskGroupings.Sprint
 				Return "Sprint"
-			Case Models.TaskManagement.TaskGroupings.Status
+			Case Models.TaskManagement.TaskGroupings.State
 				Return "Status"
-			Case Models.TaskManagement.TaskGroupings.Typ
+			Case Models.TaskManagement.TaskGroupings.Type
 				Return "Typ"
 			Case Models.TaskManagement.TaskGroupings.Goal
 				Return "Goal"
@@ -1210,19 +1209,19 @@ Public Class GermanEnumNamesService
 		End Select
 	End Function
 	''' <summary>
-	''' Alles shows as "Alle". MyDay keeps its member name unchanged.
+	''' All shows as "Alle". MyDay keeps its member name unchanged.
 	''' </summary>
 	Public Function GetName(selection As Models.TaskManagement.TaskSelectionListContents) As String Implements IEnumNamesService.GetName
 		Select Case selection
-			Case Models.TaskManagement.TaskSelectionListContents.Projekte
+			Case Models.TaskManagement.TaskSelectionListContents.Projects
 				Return "Projekte"
 			Case Models.TaskManagement.TaskSelectionListContents.Sprints
 				Return "Sprints"
 			Case Models.TaskManagement.TaskSelectionListContents.Teams
 				Return "Teams"
-			Case Models.TaskManagement.TaskSelectionListContents.Alles
+			Case Models.TaskManagement.TaskSelectionListContents.All
 				Return "Alle"
-			Case Models.TaskManagement.TaskSelectionListContents.Mitarbeiter
+			Case Models.TaskManagement.TaskSelectionListContents.Employment
 				Return "Mitarbeiter"
 			Case Models.TaskManagement.TaskSelectionListContents.MyDay
 				Return "MyDay"
@@ -1290,13 +1289,13 @@ Public Class GermanEnumNamesService
 	''' <summary>
 	''' ThreeQuarterHour shows as "3/4 Stunde". Tag and Stunde keep their member names.
 	''' </summary>
-	Public Function GetName(interval As Rooms.PriceIntervals) As String Implements IEnumNamesService.GetName
+	Public Function GetName(interval As HumanResourcesEnums.Rooms.PriceIntervals) As String Implements IEnumNamesService.GetName
 		Select Case interval
-			Case Rooms.PriceIntervals.Tag
+			Case HumanResourcesEnums.Rooms.PriceIntervals.Tag
 				Return "Tag"
-			Case Rooms.PriceIntervals.Stunde
+			Case HumanResourcesEnums.Rooms.PriceIntervals.Stunde
 				Return "Stunde"
-			Case Rooms.PriceIntervals.ThreeQuarterHour
+			Case HumanResourcesEnums.Rooms.PriceIntervals.ThreeQuarterHour
 				Return "3/4 Stunde"
 			Case Else
 				Return interval.ToString
@@ -1478,18 +1477,17 @@ Public Class GermanEnumNamesService
 		End Select
 	End Function
 	''' <summary>
-	''' Betriebseinstellung shows as "Betrieb" and Abteilungseigenschaft as "Abteilung". Two-word
-	''' members are split with a space.
+	''' Business shows as "Betrieb", Department as "Abteilung", CustomerProject as "Projekt Teilnehmer".
 	''' </summary>
 	Public Function GetName(typ As Models.Employees.EmploymentSourceTyp) As String Implements IEnumNamesService.GetName
 		Select Case typ
-			Case Models.Employees.EmploymentSourceTyp.Betriebseinstellung
+			Case Models.Employees.EmploymentSourceTyp.Business
 				Return "Betrieb"
-			Case Models.Employees.EmploymentSourceTyp.ProjektTeilnehmer
+			Case Models.Employees.EmploymentSourceTyp.CustomerProject
 				Return "Projekt Teilnehmer"
-			Case Models.Employees.EmploymentSourceTyp.Abteilungseigenschaft
+			Case Models.Employees.EmploymentSourceTyp.Department
 				Return "Abteilung"
-			Case Models.Employees.EmploymentSourceTyp.MeetingTeilnehmer
+			Case Models.Employees.EmploymentSourceTyp.Meeting
 				Return "Meeting Teilnehmer"
 			Case Models.Employees.EmploymentSourceTyp.Team
 				Return "Team"
@@ -2100,17 +2098,17 @@ Public Class GermanEnumNamesService
 	End Function
 	Public Function GetName(points As Models.TaskManagement.TaskPoints) As String Implements IEnumNamesService.GetName
 		Select Case points
-			Case Models.TaskManagement.TaskPoints.Eine
+			Case Models.TaskManagement.TaskPoints.P1
 				Return "1 Point"
-			Case Models.TaskManagement.TaskPoints.Eins
+			Case Models.TaskManagement.TaskPoints.P2
 				Return "2 Points"
-			Case Models.TaskManagement.TaskPoints.Fünf
+			Case Models.TaskManagement.TaskPoints.P13
 				Return "13 Points"
-			Case Models.TaskManagement.TaskPoints.Fünfzehn
+			Case Models.TaskManagement.TaskPoints.P5
 				Return "5 Points"
-			Case Models.TaskManagement.TaskPoints.Vier
+			Case Models.TaskManagement.TaskPoints.P8
 				Return "8 Points"
-			Case Models.TaskManagement.TaskPoints.Zwei
+			Case Models.TaskManagement.TaskPoints.P3
 				Return "3 Points"
 			Case Else
 				Return points.ToString
@@ -2120,7 +2118,7 @@ Public Class GermanEnumNamesService
 		Select Case mode
 			Case Models.TaskManagement.TaskSummaryMode.Points
 				Return "Taskpoints"
-			Case Models.TaskManagement.TaskSummaryMode.Anzahl
+			Case Models.TaskManagement.TaskSummaryMode.Count
 				Return "Anzahl"
 			Case Else
 				Return mode.ToString
@@ -2128,11 +2126,11 @@ Public Class GermanEnumNamesService
 	End Function
 	Public Function GetName(typ As Models.TaskManagement.TaskSummaryTyp) As String Implements IEnumNamesService.GetName
 		Select Case typ
-			Case Models.TaskManagement.TaskSummaryTyp.Bearbeiter
+			Case Models.TaskManagement.TaskSummaryTyp.Editor
 				Return "Bearbeiter"
-			Case Models.TaskManagement.TaskSummaryTyp.Ordner
+			Case Models.TaskManagement.TaskSummaryTyp.Folder
 				Return "Ordner"
-			Case Models.TaskManagement.TaskSummaryTyp.Projekt
+			Case Models.TaskManagement.TaskSummaryTyp.Project
 				Return "Projekt"
 			Case Else
 				Return typ.ToString
@@ -2150,19 +2148,19 @@ Public Class GermanEnumNamesService
 	End Function
 	Public Function GetName(state As CongaSupportModels.Setups.States) As String Implements IEnumNamesService.GetName
 		Select Case state
-			Case CongaSupportModels.Setups.States.Prototyp
+			Case CongaSupportModels.Setups.States.Prototype
 				Return "Prototyp"
-			Case CongaSupportModels.Setups.States.ErsterTest
+			Case CongaSupportModels.Setups.States.FirstTest
 				Return "Erster Test"
 			Case CongaSupportModels.Setups.States.Beta
 				Return "Beta"
 			Case CongaSupportModels.Setups.States.Preview
 				Return "Preview"
-			Case CongaSupportModels.Setups.States.Öffentlich
+			Case CongaSupportModels.Setups.States.Public
 				Return "Öffentlich"
-			Case CongaSupportModels.Setups.States.Auslaufen
+			Case CongaSupportModels.Setups.States.Dying
 				Return "Auslaufen"
-			Case CongaSupportModels.Setups.States.Archiv
+			Case CongaSupportModels.Setups.States.Archive
 				Return "Archiv"
 			Case Else
 				Return state.ToString
@@ -2170,7 +2168,7 @@ Public Class GermanEnumNamesService
 	End Function
 	Public Function GetName(userType As CongaSupportModels.Setups.UserTypes) As String Implements IEnumNamesService.GetName
 		Select Case userType
-			Case CongaSupportModels.Setups.UserTypes.Kunde
+			Case CongaSupportModels.Setups.UserTypes.Customer
 				Return "Kunde"
 			Case CongaSupportModels.Setups.UserTypes.Intern
 				Return "Intern"
@@ -2182,9 +2180,9 @@ Public Class GermanEnumNamesService
 	End Function
 	Public Function GetName(type As CongaSupportModels.Setups.Types) As String Implements IEnumNamesService.GetName
 		Select Case type
-			Case CongaSupportModels.Setups.Types.Produkt
+			Case CongaSupportModels.Setups.Types.Product
 				Return "Produkt"
-			Case CongaSupportModels.Setups.Types.Basiskomponente
+			Case CongaSupportModels.Setups.Types.BaseComponent
 				Return "Basiskomponente"
 			Case CongaSupportModels.Setups.Types.Update
 				Return "Update"
@@ -2194,9 +2192,9 @@ Public Class GermanEnumNamesService
 	End Function
 	Public Function GetName(method As CongaSupportModels.Setups.CheckMethods) As String Implements IEnumNamesService.GetName
 		Select Case method
-			Case CongaSupportModels.Setups.CheckMethods.NichtDefiniert
+			Case CongaSupportModels.Setups.CheckMethods.Undefined
 				Return "Nicht definiert"
-			Case CongaSupportModels.Setups.CheckMethods.Datei
+			Case CongaSupportModels.Setups.CheckMethods.File
 				Return "Datei"
 			Case CongaSupportModels.Setups.CheckMethods.Ini
 				Return "Ini"
@@ -2270,13 +2268,13 @@ Public Class GermanEnumNamesService
 	End Function
 
 	''' <summary>
-	''' The online member shows as "Team (online)", so the label does not match the member name.
+	''' TeamOnline shows as "Team (online)".
 	''' </summary>
 	Public Function GetName(product As CongaSupportModels.Protocol.ComponentProducts) As String Implements IEnumNamesService.GetName
 		Select Case product
 			Case CongaSupportModels.Protocol.ComponentProducts.Office
 				Return "Office"
-			Case CongaSupportModels.Protocol.ComponentProducts.online
+			Case CongaSupportModels.Protocol.ComponentProducts.TeamOnline
 				Return "Team (online)"
 			Case Else
 				Return product.ToString
@@ -2509,15 +2507,15 @@ Public Class GermanEnumNamesService
 	''' <summary>
 	''' Calculation operators show as their arithmetic symbols, not as words.
 	''' </summary>
-	Public Function GetName(op As Settlements.CalculationOperators) As String Implements IEnumNamesService.GetName
+	Public Function GetName(op As HumanResourcesEnums.Settlements.CalculationOperators) As String Implements IEnumNamesService.GetName
 		Select Case op
-			Case Settlements.CalculationOperators.Division
+			Case HumanResourcesEnums.Settlements.CalculationOperators.Division
 				Return "/"
-			Case Settlements.CalculationOperators.Subtraction
+			Case HumanResourcesEnums.Settlements.CalculationOperators.Subtraction
 				Return "-"
-			Case Settlements.CalculationOperators.Multiplication
+			Case HumanResourcesEnums.Settlements.CalculationOperators.Multiplication
 				Return "*"
-			Case Settlements.CalculationOperators.Addition
+			Case HumanResourcesEnums.Settlements.CalculationOperators.Addition
 				Return "+"
 			Case Else
 				Return op.ToString
@@ -2527,19 +2525,19 @@ Public Class GermanEnumNamesService
 	''' The double underscore in Fehltage__Arbeitstage__Abrechnungszeitraum has no effect on the
 	''' label, which reads "Arbeits- + Fehltage (Abrechnungszeitraum)".
 	''' </summary>
-	Public Function GetName(type As Settlements.CalculationValueTypes) As String Implements IEnumNamesService.GetName
+	Public Function GetName(type As HumanResourcesEnums.Settlements.CalculationValueTypes) As String Implements IEnumNamesService.GetName
 		Select Case type
-			Case Settlements.CalculationValueTypes.Fehltage_Abrechnungszeitraum
+			Case HumanResourcesEnums.Settlements.CalculationValueTypes.Fehltage_Abrechnungszeitraum
 				Return "Fehltage (Abrechnungszeitraum)"
-			Case Settlements.CalculationValueTypes.Fehltage_Quellzeitraum
+			Case HumanResourcesEnums.Settlements.CalculationValueTypes.Fehltage_Quellzeitraum
 				Return "Fehltage (Quellzeitraum)"
-			Case Settlements.CalculationValueTypes.FixerWert
+			Case HumanResourcesEnums.Settlements.CalculationValueTypes.FixerWert
 				Return "Fixer Wert"
-			Case Settlements.CalculationValueTypes.Fehltage__Arbeitstage__Abrechnungszeitraum
+			Case HumanResourcesEnums.Settlements.CalculationValueTypes.Fehltage__Arbeitstage__Abrechnungszeitraum
 				Return "Arbeits- + Fehltage (Abrechnungszeitraum)"
-			Case Settlements.CalculationValueTypes.Arbeitstage_Abrechnungszeitraum
+			Case HumanResourcesEnums.Settlements.CalculationValueTypes.Arbeitstage_Abrechnungszeitraum
 				Return "Arbeitstage (Abrechnungszeitraum)"
-			Case Settlements.CalculationValueTypes.Arbeitstage_Quellzeitraum
+			Case HumanResourcesEnums.Settlements.CalculationValueTypes.Arbeitstage_Quellzeitraum
 				Return "Arbeitstage (Quellzeitraum)"
 			Case Else
 				Return type.ToString
@@ -2548,11 +2546,11 @@ Public Class GermanEnumNamesService
 	''' <summary>
 	''' First and Last are shown relative to the settlement period, as its first and last day.
 	''' </summary>
-	Public Function GetName(day As Settlements.ModelBookingDate) As String Implements IEnumNamesService.GetName
+	Public Function GetName(day As HumanResourcesEnums.Settlements.ModelBookingDate) As String Implements IEnumNamesService.GetName
 		Select Case day
-			Case Settlements.ModelBookingDate.First
+			Case HumanResourcesEnums.Settlements.ModelBookingDate.First
 				Return "Erster Abrechnungstag"
-			Case Settlements.ModelBookingDate.Last
+			Case HumanResourcesEnums.Settlements.ModelBookingDate.Last
 				Return "Letzter Abrechnungstag"
 			Case Else
 				Return day.ToString
@@ -2561,13 +2559,13 @@ Public Class GermanEnumNamesService
 	''' <summary>
 	''' Employee shows as "Mitarbeiterkonto" and NoPosting as "Nur abrechnen".
 	''' </summary>
-	Public Function GetName(target As Settlements.ModelTargets) As String Implements IEnumNamesService.GetName
+	Public Function GetName(target As HumanResourcesEnums.Settlements.ModelTargets) As String Implements IEnumNamesService.GetName
 		Select Case target
-			Case Settlements.ModelTargets.Employee
+			Case HumanResourcesEnums.Settlements.ModelTargets.Employee
 				Return "Mitarbeiterkonto"
-			Case Settlements.ModelTargets.Export
+			Case HumanResourcesEnums.Settlements.ModelTargets.Export
 				Return "Export"
-			Case Settlements.ModelTargets.NoPosting
+			Case HumanResourcesEnums.Settlements.ModelTargets.NoPosting
 				Return "Nur abrechnen"
 			Case Else
 				Return target.ToString
@@ -2620,13 +2618,13 @@ Public Class GermanEnumNamesService
 	''' Betrag, Tage and Stunden are shown exactly as their member names. Any other field type falls
 	''' back to its member name.
 	''' </summary>
-	Public Function GetName(type As Settlements.ModelExportFieldTypes) As String Implements IEnumNamesService.GetName
+	Public Function GetName(type As HumanResourcesEnums.Settlements.ModelExportFieldTypes) As String Implements IEnumNamesService.GetName
 		Select Case type
-			Case Settlements.ModelExportFieldTypes.Betrag
+			Case HumanResourcesEnums.Settlements.ModelExportFieldTypes.Betrag
 				Return "Betrag"
-			Case Settlements.ModelExportFieldTypes.Tage
+			Case HumanResourcesEnums.Settlements.ModelExportFieldTypes.Tage
 				Return "Tage"
-			Case Settlements.ModelExportFieldTypes.Stunden
+			Case HumanResourcesEnums.Settlements.ModelExportFieldTypes.Stunden
 				Return "Stunden"
 			Case Else
 				Return type.ToString
@@ -2636,19 +2634,19 @@ Public Class GermanEnumNamesService
 	''' <summary>
 	''' Only KeinSachbezug has a label. Every other benefit shows its member name.
 	''' </summary>
-	Public Function GetName(benefit As WageElements.EmployeeBenefits) As String Implements IEnumNamesService.GetName
+	Public Function GetName(benefit As HumanResourcesEnums.WageElements.EmployeeBenefits) As String Implements IEnumNamesService.GetName
 		Select Case benefit
-			Case WageElements.EmployeeBenefits.KeinSachbezug
+			Case HumanResourcesEnums.WageElements.EmployeeBenefits.KeinSachbezug
 				Return "Kein Sachbezug"
 			Case Else
 				Return benefit.ToString
 		End Select
 	End Function
-	Public Function GetName(insurance As WageElements.InsuranceFees) As String Implements IEnumNamesService.GetName
+	Public Function GetName(insurance As HumanResourcesEnums.WageElements.InsuranceFees) As String Implements IEnumNamesService.GetName
 		Select Case insurance
-			Case WageElements.InsuranceFees.SVFrei
+			Case HumanResourcesEnums.WageElements.InsuranceFees.SVFrei
 				Return "SV-Frei"
-			Case WageElements.InsuranceFees.SVPflichtig
+			Case HumanResourcesEnums.WageElements.InsuranceFees.SVPflichtig
 				Return "SV-Pflichtig"
 			Case Else
 				Return insurance.ToString
@@ -2658,15 +2656,15 @@ Public Class GermanEnumNamesService
 	''' NichtAuszahlen shows as "Keine Auszahlung". The other options spell out the day of the
 	''' month.
 	''' </summary>
-	Public Function GetName(opt As WageElements.PaymentDayOptions) As String Implements IEnumNamesService.GetName
+	Public Function GetName(opt As HumanResourcesEnums.WageElements.PaymentDayOptions) As String Implements IEnumNamesService.GetName
 		Select Case opt
-			Case WageElements.PaymentDayOptions.EsteTagMonat
+			Case HumanResourcesEnums.WageElements.PaymentDayOptions.EsteTagMonat
 				Return "Erster Tag des Monats"
-			Case WageElements.PaymentDayOptions.FesterTag
+			Case HumanResourcesEnums.WageElements.PaymentDayOptions.FesterTag
 				Return "Fester Tag"
-			Case WageElements.PaymentDayOptions.LetzterTagMonat
+			Case HumanResourcesEnums.WageElements.PaymentDayOptions.LetzterTagMonat
 				Return "Letzter Tag des Monats"
-			Case WageElements.PaymentDayOptions.NichtAuszahlen
+			Case HumanResourcesEnums.WageElements.PaymentDayOptions.NichtAuszahlen
 				Return "Keine Auszahlung"
 			Case Else
 				Return opt.ToString
@@ -2675,13 +2673,13 @@ Public Class GermanEnumNamesService
 	''' <summary>
 	''' Zusatzzahlung shows as "Freiwillige Leistung", so the label does not match the member name.
 	''' </summary>
-	Public Function GetName(tariff As WageElements.Tariffs) As String Implements IEnumNamesService.GetName
+	Public Function GetName(tariff As HumanResourcesEnums.WageElements.Tariffs) As String Implements IEnumNamesService.GetName
 		Select Case tariff
-			Case WageElements.Tariffs.Tarif
+			Case HumanResourcesEnums.WageElements.Tariffs.Tarif
 				Return "Tariflich"
-			Case WageElements.Tariffs.Übertarif
+			Case HumanResourcesEnums.WageElements.Tariffs.Übertarif
 				Return "Übertariflich"
-			Case WageElements.Tariffs.Zusatzzahlung
+			Case HumanResourcesEnums.WageElements.Tariffs.Zusatzzahlung
 				Return "Freiwillige Leistung"
 			Case Else
 				Return tariff.ToString
@@ -2691,13 +2689,13 @@ Public Class GermanEnumNamesService
 	''' Each tax option gets a short label that does not repeat the member name. For example,
 	''' SteuerkartePlusSoliPlusKirchensteuer shows as "Nach Steuerkarte".
 	''' </summary>
-	Public Function GetName(taxOption As WageElements.Tax) As String Implements IEnumNamesService.GetName
+	Public Function GetName(taxOption As HumanResourcesEnums.WageElements.Tax) As String Implements IEnumNamesService.GetName
 		Select Case taxOption
-			Case WageElements.Tax.Pausch
+			Case HumanResourcesEnums.WageElements.Tax.Pausch
 				Return "Pauschal"
-			Case WageElements.Tax.SteuerfreiProZeitraum
+			Case HumanResourcesEnums.WageElements.Tax.SteuerfreiProZeitraum
 				Return "Steuerfrei"
-			Case WageElements.Tax.SteuerkartePlusSoliPlusKirchensteuer
+			Case HumanResourcesEnums.WageElements.Tax.SteuerkartePlusSoliPlusKirchensteuer
 				Return "Nach Steuerkarte"
 			Case Else
 				Return taxOption.ToString
@@ -2707,11 +2705,11 @@ Public Class GermanEnumNamesService
 	''' The parameter is declared as [base] but used without brackets. Base is not a reserved word,
 	''' so both forms name the same parameter.
 	''' </summary>
-	Public Function GetName([base] As WageElements.TaxBase) As String Implements IEnumNamesService.GetName
+	Public Function GetName([base] As HumanResourcesEnums.WageElements.TaxBase) As String Implements IEnumNamesService.GetName
 		Select Case base
-			Case WageElements.TaxBase.Brutto
+			Case HumanResourcesEnums.WageElements.TaxBase.Brutto
 				Return "Brutto"
-			Case WageElements.TaxBase.Netto
+			Case HumanResourcesEnums.WageElements.TaxBase.Netto
 				Return "Netto"
 			Case Else
 				Return base.ToString
@@ -2731,18 +2729,17 @@ Public Class GermanEnumNamesService
 		End Select
 	End Function
 	''' <summary>
-	''' The link types show shorter labels: EmployeePlan as "Plan", EmployeeAppointment as "Einsatz"
-	''' and UserTask as "Task".
+	''' The link types show shorter labels: Plans as "Plan", Times as "Einsatz" and Task as "Task".
 	''' </summary>
 	Public Function GetName(linkTyp As Models.Posts.PostLinkType) As String Implements IEnumNamesService.GetName
 		Select Case linkTyp
 			Case Models.Posts.PostLinkType.None
 				Return "Keine"
-			Case Models.Posts.PostLinkType.EmployeePlan
+			Case Models.Posts.PostLinkType.Plans
 				Return "Plan"
-			Case Models.Posts.PostLinkType.EmployeeAppointment
+			Case Models.Posts.PostLinkType.Times
 				Return "Einsatz"
-			Case Models.Posts.PostLinkType.UserTask
+			Case Models.Posts.PostLinkType.Task
 				Return "Task"
 			Case Models.Posts.PostLinkType.Meeting
 				Return "Meeting"
@@ -2752,13 +2749,13 @@ Public Class GermanEnumNamesService
 	End Function
 
 	''' <summary>
-	''' Open and Closed show as "Offen" and "Geschlossen".
+	''' Open and Closeds show as "Offen" and "Geschlossen".
 	''' </summary>
 	Public Function GetName(state As Models.PeriodEndClosing.PeriodEndClosingState) As String Implements IEnumNamesService.GetName
 		Select Case state
 			Case Models.PeriodEndClosing.PeriodEndClosingState.Open
 				Return "Offen"
-			Case Models.PeriodEndClosing.PeriodEndClosingState.Closed
+			Case Models.PeriodEndClosing.PeriodEndClosingState.Closeds
 				Return "Geschlossen"
 			Case Else
 				Return state.ToString

@@ -250,6 +250,10 @@ Namespace Documents.IO
             _found = System.IO.File.Exists(_Path)
         End Sub
 
+        Public Sub New(ByVal [file] As LocalFile)
+            Me.New([file].Name, [file].Filename, [file].Extension, [file].Path, [file].Data)
+        End Sub
+
         Public Sub New()
         End Sub
 
@@ -259,7 +263,7 @@ Namespace Documents.IO
             End Get
         End Property
 
-        Public ReadOnly Property Id As System.Guid
+        Public ReadOnly Property Id As System.Guid Implements IFile.Id
             Get
                 Return _Id
             End Get
@@ -318,7 +322,7 @@ Namespace Documents.IO
         ''' <value></value>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Property Id As Guid
+        Public Property Id As Guid Implements IFile.Id
         Public Property LinkType As AnhangLinkTypen
         ''' <summary>
         ''' ID der Verknüpften Entität
