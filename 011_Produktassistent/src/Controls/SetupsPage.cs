@@ -11,7 +11,7 @@ using DevExpress.XtraSplashScreen;
 using DevExpress.XtraWaitForm;
 using DevExpressHelpers;
 using Lorvator;
-using LorvatorHelpers;
+using Fenmerel;
 using Models.Common;
 using Produktassistent.Setups;
 using System;
