@@ -214,9 +214,7 @@ namespace DevExpress.XtraGrid.Views.Base
             set
             {
                 if (focusedRowHandle == value) return;
-                focusedRowHandle = value;
-                OnFocusedRowChanged();
-                FocusedRowObjectChanged?.Invoke(this, new FocusedRowObjectChangedEventArgs(value, GetRow(value)));
+                SetFocus(value, GetFocusedRow());
             }
         }
 
@@ -264,10 +262,19 @@ namespace DevExpress.XtraGrid.Views.Base
             }
             Order = (ordered ?? indexes).ToList();
             ShowRows();
-            int handle = focused == null ? (Order.Count > 0 ? 0 : GridControl.InvalidRowHandle) : Order.FindIndex(i => Equals(Source[i], focused));
-            if (handle < 0 && Order.Count > 0) handle = 0;
-            focusedRowHandle = int.MaxValue;
-            FocusedRowHandle = handle;
+            int handle = focused == null ? 0 : Order.FindIndex(i => Equals(Source[i], focused));
+            if (handle < 0 || Order.Count == 0) handle = Order.Count > 0 ? 0 : GridControl.InvalidRowHandle;
+            SetFocus(handle, focused);
+        }
+
+        /// <summary>Focuses a row; FocusedRowObjectChanged is raised when the focused row object is another one.</summary>
+        private void SetFocus(int handle, object previousRow)
+        {
+            focusedRowHandle = handle;
+            OnFocusedRowChanged();
+            var row = GetRow(handle);
+            if (!Equals(row, previousRow))
+                FocusedRowObjectChanged?.Invoke(this, new FocusedRowObjectChangedEventArgs(handle, row));
         }
 
         /// <summary>Shows one row again with its current values.</summary>

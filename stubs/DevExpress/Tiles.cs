@@ -215,12 +215,13 @@ namespace DevExpress.XtraEditors
         public static void Paint(Graphics g, Rectangle bounds, AppearanceObject appearance, IList<TileItemElement> elements,
             IList<TableColumnDefinition> columns, IList<TableRowDefinition> rows, Font font, Padding padding = default)
         {
-            using (var back = new SolidBrush(appearance.BackColor.IsEmpty ? Color.FromArgb(0, 114, 198) : appearance.BackColor))
+            var backColor = appearance.BackColor.IsEmpty ? Color.FromArgb(0, 114, 198) : appearance.BackColor;
+            using (var back = new SolidBrush(backColor))
                 g.FillRectangle(back, bounds);
             var inner = new Rectangle(bounds.Left + padding.Left, bounds.Top + padding.Top, bounds.Width - padding.Horizontal, bounds.Height - padding.Vertical);
             var xs = Split(inner.Left, inner.Width, columns?.Select(c => c.Length.Value).ToList());
             var ys = Split(inner.Top, inner.Height, rows?.Select(r => r.Length.Value).ToList());
-            var foreDefault = appearance.ForeColor.IsEmpty ? Color.White : appearance.ForeColor;
+            var foreDefault = !appearance.ForeColor.IsEmpty ? appearance.ForeColor : backColor.GetBrightness() > 0.6f ? Color.Black : Color.White;
             foreach (var element in elements)
             {
                 int c = Math.Min(element.ColumnIndex, xs.Count - 2), r = Math.Min(element.RowIndex, ys.Count - 2);
