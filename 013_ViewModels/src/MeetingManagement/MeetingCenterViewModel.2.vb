@@ -17,15 +17,15 @@ Partial Public Class MeetingCenterViewModel
     Private Sub LoadEnums(enumNamesService As IEnumNamesService)
         ' The fields are assigned directly, so no PropertyChanged is raised here. Bindings only
         ' see these lists if this runs before they read them.
-        _locations = NameValuePair(Of TerminLocations).CreateList(AddressOf enumNamesService.GetLocationAsString, Function(x) CInt(x.Value))
-        _notifyLevels = NameValuePair(Of NotificationLevel).CreateList(AddressOf enumNamesService.GetNotificationLevelAsString, Function(x) CInt(x.Value))
-        _participantTypes = NameValuePair(Of TeilnehmerTypen).CreateList(AddressOf enumNamesService.GetParticipantTypeAsString, Function(x) CInt(x.Value))
-        _privacies = NameValuePair(Of TerminPrivatStati).CreateList(AddressOf enumNamesService.GetPrivacyAsString, Function(x) CInt(x.Value))
-        _visibilities = NameValuePair(Of Sichtbarkeitslevel).CreateList(AddressOf enumNamesService.GetVisibilityAsString, Function(x) CInt(x.Value))
-        _participantStates = NameValuePair(Of TerminTeilnahmeStatus).CreateList(AddressOf enumNamesService.GetParticipantStateAsString, Function(x) CInt(x.Value))
-        _votingTypes = NameValuePair(Of TerminAlternativeVoting).CreateList(AddressOf enumNamesService.GetVotingTypeAsString, Function(x) CInt(x.Value))
-        _alternativeStates = NameValuePair(Of TerminAlternativenStatus).CreateList(AddressOf enumNamesService.GetAlternativeStatesAsString, Function(x) CInt(x.Value))
-        _protocolLinkTyps = NameValuePair(Of ProtokollLinkTypen).CreateList(AddressOf enumNamesService.GetProtocolLinkTypeAsString, ProtokollLinkTypen.Terminal, ProtokollLinkTypen.ServiceTask)
+        _locations = NameValuePair(Of TerminLocations).CreateList(AddressOf enumNamesService.GetName, Function(x) CInt(x.Value))
+        _notifyLevels = NameValuePair(Of NotificationLevel).CreateList(AddressOf enumNamesService.GetName, Function(x) CInt(x.Value))
+        _participantTypes = NameValuePair(Of TeilnehmerTypen).CreateList(AddressOf enumNamesService.GetName, Function(x) CInt(x.Value))
+        _privacies = NameValuePair(Of TerminPrivatStati).CreateList(AddressOf enumNamesService.GetName, Function(x) CInt(x.Value))
+        _visibilities = NameValuePair(Of Sichtbarkeitslevel).CreateList(AddressOf enumNamesService.GetName, Function(x) CInt(x.Value))
+        _participantStates = NameValuePair(Of TerminTeilnahmeStatus).CreateList(AddressOf enumNamesService.GetName, Function(x) CInt(x.Value))
+        _votingTypes = NameValuePair(Of TerminAlternativeVoting).CreateList(AddressOf enumNamesService.GetName, Function(x) CInt(x.Value))
+        _alternativeStates = NameValuePair(Of TerminAlternativenStatus).CreateList(AddressOf enumNamesService.GetName, Function(x) CInt(x.Value))
+        _protocolLinkTyps = NameValuePair(Of ProtokollLinkTypen).CreateList(AddressOf enumNamesService.GetName, New ProtokollLinkTypen() {ProtokollLinkTypen.Terminal, ProtokollLinkTypen.ServiceTask})
     End Sub
 
 #Region "Headers"

@@ -14,7 +14,7 @@ Imports ParticipantType = Models.MeetingManagement.ParticipantType
 Namespace MeetingManagement
 
   Partial Public Class MeetingCenterViewModel
-    Inherits MVVM.AutoSaveViewModelBase
+    Inherits AutoSaveViewModelBase
     Implements MeetingAlternativesViewModel.IAlternativesMessages
 
 #Region "Load"

@@ -99,7 +99,7 @@ Public Class MailServerListViewModel
 
 	Public Async Function LoadMailServersAsync() As Task
 		BusyOperations += 1
-		VELNOREL_StartLoading(Function(s) s.ReportProgressLoadingMailServers)
+		LNS_StartLoading(Function(s) s.ReportProgressLoadingMailServers)
 
 		Dim t As Task(Of List(Of ListMailServer))
 		Try
@@ -113,7 +113,7 @@ Public Class MailServerListViewModel
 		Finally
 			' BusyOperations is a counter, so overlapping loads each add and remove exactly one.
 			BusyOperations -= 1
-			VELNOREL_EndLoading()
+			LNS_EndLoading()
 		End Try
 	End Function
 
