@@ -180,6 +180,7 @@ Public Class MeetingPollsViewModel
             OnPropertyChanged(NameOf(OptionInfo))
             OnPropertyChanged(NameOf(OptionName))
             OnPropertyChanged(NameOf(OptionSortId))
+            SetVotes()
         End Set
     End Property
 
