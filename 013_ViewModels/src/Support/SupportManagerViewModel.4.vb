@@ -51,7 +51,7 @@ Namespace Support
 
                                                          context.Database.Connection.Open()
 
-                                                         Return Me._humanResourcesService.GetMitarbeiterInfoByUserName()
+                                                         Return Me.UserEmploymentInfo
                                                      End Using
                                                  End Function)
 
@@ -80,25 +80,8 @@ Namespace Support
                 Me.IsBusy = True
 
                 ' Runs the query on a thread-pool thread so the screen stays responsive. The
-                ' filter selections go in as lazy Select sequences, so they are read on that
-                ' thread. Each date filter is read with .Value, so all four must be set before
-                ' this runs.
-                Me.SupportEntrys = Await Task.Factory.StartNew(Function()
-                                                                   Return _supportEntryUnitOfWork.SupportEntries.GetSupportEntries(
-                                                                    Me._userEmploymentUID,
-                                                                    Me._startFilterDateEnd.Value.ToDateTimeUnspecified,
-                                                                    Me._startFilterDateStart.Value.ToDateTimeUnspecified,
-                                                                    Me._endFilterDateEnd.Value.ToDateTimeUnspecified,
-                                                                    Me._endFilterDateStart.Value.ToDateTimeUnspecified,
-                                                                    Me.FilterProjectEntries.Select(Function(f) f.Value),
-                                                                    Me.FilterBusinessEntries.Select(Function(f) f.Value),
-                                                                    Me.FilterDepartmentEntries.Select(Function(f) f.Value),
-                                                                    Me.FilterPriorityEntries.Select(Function(f) f.Value),
-                                                                    Me.FilterUserEntries.Select(Function(f) f.Value),
-                                                                     Me.FilterCreatorEntries.Select(Function(f) f.Value),
-                                                                    Me.FilterStateEntries.Select(Function(f) f.Value)
-                                                                   )
-                                                               End Function)
+                ' filter selections and dates are read on that thread.
+                Me.SupportEntrys = Await Task.Factory.StartNew(Function() LoadedSupportEntrys)
 
             Catch ex As Exception
                 If handleExceptionWithExceptionHandler Then

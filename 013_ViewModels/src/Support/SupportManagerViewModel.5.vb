@@ -28,9 +28,9 @@ Partial Public Class SupportManagerViewModel
         Try
             Me.IsBusy = True
 
-            ' GetUserBaseSettings runs on a pool thread. The await resumes on the captured
+            ' DefaultNewEntryUIDs is read on a pool thread. The await resumes on the captured
             ' context, so the fields below are set there.
-            Dim baseSettings As Tuple(Of Guid, Guid, Guid) = Await Task.Factory.StartNew(Of Tuple(Of Guid, Guid, Guid))(AddressOf GetUserBaseSettings)
+            Dim baseSettings As Tuple(Of Guid, Guid, Guid) = Await Task.Factory.StartNew(Of Tuple(Of Guid, Guid, Guid))(Function() DefaultNewEntryUIDs)
 
             ' Item1 to Item3 are business, department and project IDs. Setting the fields directly
             ' raises no change notification.

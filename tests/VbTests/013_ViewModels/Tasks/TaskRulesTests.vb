@@ -86,6 +86,21 @@ Public Class TaskRulesTests
     End Sub
 
     <Fact>
+    Public Sub SupportEntrysQuery_KeepsTheEntriesCreatedFromTheStartToTheEndDayInTheFilters()
+        Dim business = Guid.NewGuid(), department = Guid.NewGuid(), project = Guid.NewGuid(), creator = Guid.NewGuid()
+        Dim query = New SupportEntrysQuery({business}, {department}, {project}, {TaskArten.Task}, {creator}, {Guid.Empty}, New Date(2026, 12, 1, 9, 0, 0), New Date(2026, 12, 14)).AsExpression().Compile()
+        Dim entry As New SupportEntry With {.BusinessUID = business, .DepartmentUID = department, .ProjectUID = project, .TaskTyp = TaskArten.Task, .CreatorUID = creator, .CreationDay = New Date(2026, 12, 14, 17, 30, 0)}
+        Assert.True(query(entry))
+        entry.CreationDay = New Date(2026, 12, 1, 7, 0, 0)
+        Assert.True(query(entry))
+        entry.CreationDay = New Date(2026, 12, 15)
+        Assert.False(query(entry))
+        entry.CreationDay = New Date(2026, 12, 5)
+        entry.EditorUID = Guid.NewGuid()
+        Assert.False(query(entry))
+    End Sub
+
+    <Fact>
     Public Sub BucketSetsQuery_LetsSetsWithoutBusinessOrDepartmentThrough()
         Dim business = Guid.NewGuid()
         Dim query = New BucketSetsQuery({business}, {}).AsExpression().Compile()
