@@ -1,0 +1,157 @@
+Imports Lorvator.DataModels.HumanResources
+Imports Repositories
+Imports ViewModels.Services
+
+''' <summary>
+''' Plays the program that 012's repositories and 013's view models were made for, on the suite's
+''' MariaDB: Entities comes from the connection string Entities in App.config, every repository
+''' gets the Func(Of Entities) of a DataComponentContextFactory, as 012's Kernel hands it on, and
+''' one view model runs over a repository. It loads and saves through one repository of each area,
+''' prints what it did and removes what it wrote.
+''' </summary>
+Module Program
+
+    Private ReadOnly Contexts As New DataComponentContextFactory(Function() New Entities(), Nothing)
+
+    Function Main() As Integer
+        Try
+            Customers()
+            States()
+            Documents()
+            Tasks()
+            Events()
+            Settlements()
+            Rooms()
+            Return 0
+        Catch ex As Exception
+            Console.Error.WriteLine(ex)
+            Return 1
+        End Try
+    End Function
+
+    ''' <summary>The base articles view model over its repository: load, create, rename, save.</summary>
+    Private Sub Customers()
+        Dim handler As New ConsoleExceptionHandler()
+        Dim viewModel As New ViewModels.CustomerManagement.EditBaseArticlesViewModel(New CustomerManagement.BaseArticlesRepository(Contexts.ContextFactory), handler)
+        viewModel.LoadBaseArticlesAsync().Wait()
+        Dim before = viewModel.Articles.Count
+        viewModel.CreateNewArticle()
+        viewModel.ArticleName = "Beispielartikel"
+        viewModel.SaveChangesAsync().Wait()
+        If handler.Failed Then Throw New InvalidOperationException("The base articles were not saved.")
+        Dim id = viewModel.SelectedArticle.ArticleUID
+        Dim saved = New CustomerManagement.BaseArticlesRepository(Contexts.ContextFactory).GetArticle(id)
+        Console.WriteLine($"Customers: the base articles view model loaded {before} articles and saved '{saved.Name}' (number {saved.ArticleId}).")
+        ' The repository deletes no articles; the example removes its own row.
+        Using context = Contexts.ContextFactory.Invoke()
+            context.BasisartikelSet.Remove(context.BasisartikelSet.Single(Function(x) x.BasisArtikelUID = id))
+            context.SaveChanges()
+        End Using
+    End Sub
+
+    Private Sub States()
+        Dim repository As New Common.StatesRepository(Contexts.ContextFactory)
+        Dim state As New Models.Common.State With {.StateUID = Guid.NewGuid(), .Name = "Beispiel", .ShortName = "BSP", .Type = HumanResourcesEnums.StatuswerteTypen.Task}
+        repository.Add(state)
+        repository.SaveChanges()
+        Dim loaded = New Common.StatesRepository(Contexts.ContextFactory).GetState(state.StateUID)
+        Console.WriteLine($"States: saved and loaded the task state '{loaded.Name}' ({loaded.ShortName}).")
+        Using context = Contexts.ContextFactory.Invoke()
+            context.StatuswerteSet.Remove(context.StatuswerteSet.Single(Function(x) x.StatusUID = state.StateUID))
+            context.SaveChanges()
+        End Using
+    End Sub
+
+    Private Sub Documents()
+        Dim repository As New Documents.BaseFoldersRepository(Contexts.ContextFactory)
+        Dim folder As New Models.Documents.BaseFolder With {.BaseFolderUID = Guid.NewGuid(), .Name = "Beispielordner", .Number = 901, .DefaultPath = "/tmp/beispiel",
+            .AssignedFunctions = New List(Of HumanResourcesEnums.BasisordnerFunktionen) From {HumanResourcesEnums.BasisordnerFunktionen.Vorlagen}}
+        repository.Add(folder)
+        repository.SaveChanges()
+        Dim again As New Documents.BaseFoldersRepository(Contexts.ContextFactory)
+        Dim loaded = again.GetFolders().Single(Function(x) x.BaseFolderUID = folder.BaseFolderUID)
+        Console.WriteLine($"Documents: saved and loaded the base folder '{loaded.Name}' with {loaded.AssignedFunctions.Count} default assignment(s).")
+        again.Delete(loaded)
+        again.SaveChanges()
+    End Sub
+
+    Private Sub Tasks()
+        Dim repository As New TaskManagement.VersionInfoRepository(Contexts.ContextFactory)
+        Dim taskId = Guid.NewGuid()
+        repository.Add(New Models.TaskManagement.VersionInfo With {.VersionInfoUID = Guid.NewGuid(), .TaskUID = taskId, .AvailableSinceVersion = "2.4", .CustomerInformation = "Neu im Export"})
+        repository.SaveChanges()
+        Dim again As New TaskManagement.VersionInfoRepository(Contexts.ContextFactory)
+        Dim loaded = again.GetTaskInfo(taskId).Single()
+        Console.WriteLine($"Tasks: saved and loaded the version info '{loaded.CustomerInformation}' since version {loaded.AvailableSinceVersion}.")
+        again.Delete(loaded)
+        again.SaveChanges()
+    End Sub
+
+    ''' <summary>The agenda repository stages into a context that the caller saves.</summary>
+    Private Sub Events()
+        Dim repository As New Repositories.Events.AgendaRepository(Contexts.ContextFactory)
+        Dim eventId = Guid.NewGuid()
+        Dim top As New Models.Events.AgendaTop With {.AgendaTopUID = Guid.NewGuid(), .EventUID = eventId, .Id = 1, .Name = "Begrüßung", .CreatedAt = Date.Now, .CreatorUID = Guid.NewGuid()}
+        repository.Add(top)
+        Save(AddressOf repository.SaveChanges)
+        Dim again As New Repositories.Events.AgendaRepository(Contexts.ContextFactory)
+        Dim loaded = again.GetEventTops(eventId).Single()
+        Console.WriteLine($"Events: saved and loaded the agenda item {loaded.Id} '{loaded.Name}'.")
+        again.Delete(loaded)
+        Save(AddressOf again.SaveChanges)
+    End Sub
+
+    Private Sub Settlements()
+        Dim repository As New Settlements.SettlementModelsRepository(Contexts.ContextFactory)
+        Dim model As New Models.Settlements.SettlementModel With {.SettlementModelUID = Guid.NewGuid(), .NameLong = "Beispielmodell", .NameShort = "BM"}
+        repository.Add(model)
+        Save(AddressOf repository.SaveChanges)
+        Dim again As New Settlements.SettlementModelsRepository(Contexts.ContextFactory)
+        Dim loaded = again.GetAll().Single(Function(x) x.SettlementModelUID = model.SettlementModelUID)
+        Console.WriteLine($"Settlements: saved and loaded the settlement model '{loaded.NameLong}'.")
+        ' The repository cancels a model (Storno); the example removes its own row.
+        Using context = Contexts.ContextFactory.Invoke()
+            context.FST_AbrechnungsmodelleSet.Remove(context.FST_AbrechnungsmodelleSet.Single(Function(x) x.AbrechnungsmodellUID = model.SettlementModelUID))
+            context.SaveChanges()
+        End Using
+    End Sub
+
+    ''' <summary>Rooms are a data component: they are staged into a context that the caller saves.</summary>
+    Private Sub Rooms()
+        Dim repository As New Repositories.Rooms.RoomsRepository(Contexts.ContextFactory)
+        Dim room As New Models.Rooms.Room With {.Id = Guid.NewGuid(), .BusinessId = Guid.NewGuid(), .Name = "Beispielraum", .Shortname = "BR"}
+        repository.Add(room)
+        Save(AddressOf repository.SaveChanges)
+        Dim again As New Repositories.Rooms.RoomsRepository(Contexts.ContextFactory)
+        Dim loaded = again.GetBusinessRooms(room.BusinessId).Single()
+        Console.WriteLine($"Rooms: saved and loaded the room '{loaded.Name}'.")
+        again.Delete(loaded)
+        Save(AddressOf again.SaveChanges)
+    End Sub
+
+    ''' <summary>Stages a repository's changes in one context and saves it, as the Kernel's data component systems do.</summary>
+    Private Sub Save(stage As Action(Of Entities))
+        Using context = Contexts.CreateContext()
+            stage(context.EntitiesContext)
+            context.EntitiesContext.SaveChanges()
+        End Using
+    End Sub
+
+    ''' <summary>The program's exception handler, which the view models report to.</summary>
+    Private Class ConsoleExceptionHandler
+        Implements IExceptionHandler
+
+        Public Property Failed As Boolean
+
+        Public Sub HandleException(title As String, ex As Exception, Optional callMethod As String = Nothing) Implements IExceptionHandler.HandleException
+            Failed = True
+            Console.Error.WriteLine($"{title} ({callMethod}): {ex}")
+        End Sub
+
+        Public Sub HandleException(ex As String) Implements IExceptionHandler.HandleException
+            Failed = True
+            Console.Error.WriteLine(ex)
+        End Sub
+    End Class
+
+End Module
