@@ -43,10 +43,7 @@ Module Program
         Dim saved = New CustomerManagement.BaseArticlesRepository(Contexts.ContextFactory).GetArticle(id)
         Console.WriteLine($"Customers: the base articles view model loaded {before} articles and saved '{saved.Name}' (number {saved.ArticleId}).")
         ' The repository deletes no articles; the example removes its own row.
-        Using context = Contexts.ContextFactory.Invoke()
-            context.BasisartikelSet.Remove(context.BasisartikelSet.Single(Function(x) x.BasisArtikelUID = id))
-            context.SaveChanges()
-        End Using
+        RemoveRow(Function(c) c.BasisartikelSet, Function(x) x.BasisArtikelUID = id)
     End Sub
 
     Private Sub States()
@@ -56,10 +53,7 @@ Module Program
         repository.SaveChanges()
         Dim loaded = New Common.StatesRepository(Contexts.ContextFactory).GetState(state.StateUID)
         Console.WriteLine($"States: saved and loaded the task state '{loaded.Name}' ({loaded.ShortName}).")
-        Using context = Contexts.ContextFactory.Invoke()
-            context.StatuswerteSet.Remove(context.StatuswerteSet.Single(Function(x) x.StatusUID = state.StateUID))
-            context.SaveChanges()
-        End Using
+        RemoveRow(Function(c) c.StatuswerteSet, Function(x) x.StatusUID = state.StateUID)
     End Sub
 
     Private Sub Documents()
@@ -110,10 +104,7 @@ Module Program
         Dim loaded = again.GetAll().Single(Function(x) x.SettlementModelUID = model.SettlementModelUID)
         Console.WriteLine($"Settlements: saved and loaded the settlement model '{loaded.NameLong}'.")
         ' The repository cancels a model (Storno); the example removes its own row.
-        Using context = Contexts.ContextFactory.Invoke()
-            context.FST_AbrechnungsmodelleSet.Remove(context.FST_AbrechnungsmodelleSet.Single(Function(x) x.AbrechnungsmodellUID = model.SettlementModelUID))
-            context.SaveChanges()
-        End Using
+        RemoveRow(Function(c) c.FST_AbrechnungsmodelleSet, Function(x) x.AbrechnungsmodellUID = model.SettlementModelUID)
     End Sub
 
     ''' <summary>Rooms are a data component: they are staged into a context that the caller saves.</summary>
@@ -134,6 +125,14 @@ Module Program
         Using context = Contexts.CreateContext()
             stage(context.EntitiesContext)
             context.EntitiesContext.SaveChanges()
+        End Using
+    End Sub
+
+    ''' <summary>Removes a row that the example wrote where its repository deletes none.</summary>
+    Private Sub RemoveRow(Of T As Class)(rows As Func(Of Entities, Data.Entity.DbSet(Of T)), match As Expressions.Expression(Of Func(Of T, Boolean)))
+        Using context = Contexts.ContextFactory.Invoke()
+            rows(context).RemoveRange(rows(context).Where(match))
+            context.SaveChanges()
         End Using
     End Sub
 
