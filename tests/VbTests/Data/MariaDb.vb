@@ -1,0 +1,55 @@
+Imports System.Data.Entity
+Imports System.Linq.Expressions
+Imports Lorvator.DataModels.HumanResources
+Imports Repositories
+Imports ViewModels.Services
+
+Namespace DataTests
+    ''' <summary>
+    ''' 012's and 013's parts joined as the program joins them, on the suite's MariaDB: every
+    ''' repository gets the Func(Of Entities) that the Kernel hands on, and a data component's
+    ''' changes are saved as its data component system saves them.
+    ''' </summary>
+    Friend Module MariaDb
+        Friend ReadOnly Contexts As New DataComponentContextFactory(Function() New Entities(DataModelsHumanResources.EntitiesTests.ConnectionString()), Nothing)
+
+        ''' <summary>Stages a repository's changes in one context and saves it.</summary>
+        Friend Sub Save(stage As Action(Of Entities))
+            Using context = Contexts.CreateContext()
+                stage(context.EntitiesContext)
+                context.EntitiesContext.SaveChanges()
+            End Using
+        End Sub
+
+        ''' <summary>Stores rows that the repository under test only reads.</summary>
+        Friend Sub Store(ParamArray rows As Object())
+            Using context = Contexts.ContextFactory.Invoke()
+                For Each row In rows
+                    context.Set(row.GetType()).Add(row)
+                Next
+                context.SaveChanges()
+            End Using
+        End Sub
+
+        ''' <summary>Removes a test's rows where its repository deletes none.</summary>
+        Friend Sub RemoveRows(Of T As Class)(rows As Func(Of Entities, DbSet(Of T)), match As Expression(Of Func(Of T, Boolean)))
+            Using context = Contexts.ContextFactory.Invoke()
+                rows(context).RemoveRange(rows(context).Where(match))
+                context.SaveChanges()
+            End Using
+        End Sub
+
+        ''' <summary>The program's exception handler: a view model's failure fails the test.</summary>
+        Friend Class Rethrowing
+            Implements IExceptionHandler
+
+            Public Sub HandleException(title As String, ex As Exception, Optional callMethod As String = Nothing) Implements IExceptionHandler.HandleException
+                Throw New InvalidOperationException($"{title} ({callMethod})", ex)
+            End Sub
+
+            Public Sub HandleException(ex As String) Implements IExceptionHandler.HandleException
+                Throw New InvalidOperationException(ex)
+            End Sub
+        End Class
+    End Module
+End Namespace
