@@ -1,0 +1,39 @@
+Imports Lorvator.DataModels.HumanResources
+Imports Models.Cashbook
+Imports Models.Repositories
+Imports Repositories.Cashbook
+Imports Xunit
+
+Namespace DataTests
+    ''' <summary>Cashbook bookings on MariaDB.</summary>
+    Public Class CashbookTests
+        <Fact>
+        Public Sub BookingTemplateCarriesItsAccountAndKeepsItsEdit()
+            Dim account As New Konten With {.BuchungskontoUID = Guid.NewGuid(), .KontoNr = 4711, .Bezeichnung = "Porto", .Kürzel = "PO"}
+            Store(account)
+            Dim setId = Guid.NewGuid()
+            Dim ofSet As New Query(Of BookingTemplate)(Function(t) t.SetUID = setId)
+            Dim templates As New BookingTemplatesRepository(Contexts.ContextFactory)
+            Dim template As New BookingTemplate With {.TemplateUID = Guid.NewGuid(), .SetUID = setId, .AccountUID = account.BuchungskontoUID, .BookingText = "Briefmarken", .Expenses = 8.5F}
+            templates.Add(template)
+            templates.SaveChanges()
+            Try
+                Dim again As New BookingTemplatesRepository(Contexts.ContextFactory)
+                Dim loaded = again.GetTemplates(ofSet).Single()
+                Assert.Equal("Porto", loaded.AccountName)
+                Assert.Equal(4711, loaded.AccountNumber)
+                loaded.BookingText = "Paketmarken"
+                again.MarkAsChanged(loaded)
+                again.SaveChanges()
+                Assert.Equal("Paketmarken", New BookingTemplatesRepository(Contexts.ContextFactory).GetTemplates(ofSet).Single().BookingText)
+
+                again.Delete(loaded)
+                again.SaveChanges()
+                Assert.Empty(New BookingTemplatesRepository(Contexts.ContextFactory).GetTemplates(ofSet))
+            Finally
+                RemoveRows(Function(c) c.BuchungsvorlagenElementeSet, Function(x) x.VorlageUID = setId)
+                RemoveRows(Function(c) c.KontenSet, Function(x) x.BuchungskontoUID = account.BuchungskontoUID)
+            End Try
+        End Sub
+    End Class
+End Namespace

@@ -1,0 +1,59 @@
+Imports HumanResourcesEnums
+Imports Lorvator.DataModels.HumanResources
+Imports Models.Repositories
+Imports Xunit
+
+Namespace DataTests
+    ''' <summary>Employees, employments and absences on MariaDB.</summary>
+    Public Class EmployeesTests
+        <Fact>
+        Public Sub EmployeeIsFoundByQueryChangedAndDeleted()
+            Dim employees As New Repositories.Employments.EmployeesRepository(Contexts.ContextFactory)
+            Dim employee As New Models.Employments.Employee With {.EmployeeUID = Guid.NewGuid(), .FirstName = "Hanne", .LastName = "Berg", .Nickname = "Hanne", .Gender = Geschlecht.Weiblich, .City = "Lindau"}
+            employees.Add(employee)
+            employees.SaveChanges()
+
+            Dim again As New Repositories.Employments.EmployeesRepository(Contexts.ContextFactory)
+            Dim loaded = again.GetItems(New Query(Of Models.Employments.Employee)(Function(e) e.EmployeeUID = employee.EmployeeUID)).Single()
+            Assert.Equal("Berg", loaded.LastName)
+            Assert.Equal(Geschlecht.Weiblich, loaded.Gender)
+            loaded.City = "Bregenz"
+            again.MarkAsChanged(loaded)
+            again.SaveChanges()
+            Assert.Equal("Bregenz", New Repositories.Employments.EmployeesRepository(Contexts.ContextFactory).GetItem(employee.EmployeeUID).City)
+
+            again.Delete(loaded)
+            again.SaveChanges()
+            Assert.Null(New Repositories.Employments.EmployeesRepository(Contexts.ContextFactory).GetItem(employee.EmployeeUID))
+        End Sub
+
+        <Fact>
+        Public Sub AbsenceOfAnEmploymentCarriesItsReason()
+            Dim reason As New FST_Fehlgründe With {.FehlgrundUID = Guid.NewGuid(), .Bezeichnung = "Urlaub", .Kürzel = "U", .Farbe = 255, .Typ = 1}
+            Store(reason)
+            Dim employmentId = Guid.NewGuid()
+            Dim absences As New Repositories.EmployeePortal.AbsencesRepository(Contexts.ContextFactory)
+            Dim absence As New Models.EmployeePortal.Absence With {.AbsenceUID = Guid.NewGuid(), .EmploymentUID = employmentId, .ReasonUID = reason.FehlgrundUID, .Day = #2030-07-01#, .RequestDay = #2030-06-01#, .GroupUID = Guid.NewGuid()}
+            absences.Add(absence)
+            absences.SaveChanges()
+            Try
+                Dim ofEmployment As New Query(Of Models.EmployeePortal.Absence)(Function(a) a.EmploymentUID = employmentId)
+                Dim again As New Repositories.EmployeePortal.AbsencesRepository(Contexts.ContextFactory)
+                Dim loaded = again.GetItems(ofEmployment).Single()
+                Assert.Equal("Urlaub", loaded.ReasonName)
+                Assert.Equal(255, loaded.ReasonColor)
+                Assert.Equal(#2030-07-01#, loaded.Day)
+                loaded.Day = #2030-07-02#
+                again.MarkAsChanged(loaded)
+                again.SaveChanges()
+                Assert.Equal(#2030-07-02#, New Repositories.EmployeePortal.AbsencesRepository(Contexts.ContextFactory).GetItem(absence.AbsenceUID).Day)
+
+                again.Delete(loaded)
+                again.SaveChanges()
+                Assert.Empty(New Repositories.EmployeePortal.AbsencesRepository(Contexts.ContextFactory).GetItems(ofEmployment))
+            Finally
+                RemoveRows(Function(c) c.FST_FehlgründeSet, Function(x) x.FehlgrundUID = reason.FehlgrundUID)
+            End Try
+        End Sub
+    End Class
+End Namespace
