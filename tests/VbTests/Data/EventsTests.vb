@@ -1,4 +1,6 @@
 Imports Models.Events
+Imports Models.MeetingManagement
+Imports Repositories.MeetingManagement
 Imports Repositories.Events
 Imports Xunit
 
@@ -28,6 +30,37 @@ Namespace DataTests
             afterwards.Delete(moved)
             Save(AddressOf afterwards.SaveChanges)
             Assert.Null(New AgendaRepository(Contexts.ContextFactory).GetTop(top.AgendaTopUID))
+        End Sub
+
+        <Fact>
+        Public Sub MeetingPollIsSavedWithItsOptionsInOneContext()
+            Dim meetingId = Guid.NewGuid()
+            Dim polls As New MeetingPollsRepository(Contexts.ContextFactory)
+            Dim options As New MeetingPollOptionsRepository(Contexts.ContextFactory)
+            Dim poll As New MeetingPoll With {.PollUID = Guid.NewGuid(), .MeetingUID = meetingId, .Name = "Termin für das Sommerfest", .SortId = 1}
+            polls.Add(poll)
+            options.Add(New PollOption With {.OptionUID = Guid.NewGuid(), .PollUID = poll.PollUID, .Name = "Freitag", .SortId = 1})
+            options.Add(New PollOption With {.OptionUID = Guid.NewGuid(), .PollUID = poll.PollUID, .Name = "Samstag", .SortId = 2})
+            Save(Sub(context)
+                     polls.SaveChanges(context)
+                     options.SaveChanges(context)
+                 End Sub)
+
+            Dim loaded = New MeetingPollsRepository(Contexts.ContextFactory).GetMeetingPolls(meetingId).Single()
+            Assert.Equal("Termin für das Sommerfest", loaded.Name)
+            Dim againOptions As New MeetingPollOptionsRepository(Contexts.ContextFactory)
+            Dim loadedOptions = againOptions.GetPollOptions({poll.PollUID}).OrderBy(Function(o) o.SortId).ToList()
+            Assert.Equal({"Freitag", "Samstag"}, loadedOptions.Select(Function(o) o.Name))
+
+            Dim againPolls As New MeetingPollsRepository(Contexts.ContextFactory)
+            againPolls.Delete(loaded)
+            loadedOptions.ForEach(AddressOf againOptions.Delete)
+            Save(Sub(context)
+                     againPolls.SaveChanges(context)
+                     againOptions.SaveChanges(context)
+                 End Sub)
+            Assert.Empty(New MeetingPollsRepository(Contexts.ContextFactory).GetMeetingPolls(meetingId))
+            Assert.Empty(New MeetingPollOptionsRepository(Contexts.ContextFactory).GetPollOptions({poll.PollUID}))
         End Sub
     End Class
 End Namespace
