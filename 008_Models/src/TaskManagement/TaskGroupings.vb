@@ -10,6 +10,8 @@ Namespace TaskManagement
         ''' Explicit values; the first five are 0 to 4, and Chapter follows Goal at 21.
         ''' </summary>
         Bucket = 10
+        Buckets = Bucket
+        Scrum = Bucket
         Goal = 20
         Chapter = 21
     End Enum
