@@ -132,7 +132,7 @@ Namespace Employees
                 Case EmploymentSourceTyp.Team
                     source = _teamSources
                     Exit Select
-                Case EmploymentSourceTyp.Project
+                Case EmploymentSourceTyp.CustomerProject
                     source = _projectSources
                     Exit Select
                 Case EmploymentSourceTyp.Meeting
@@ -379,7 +379,7 @@ Namespace Employees
             Dim result = Await Task.Factory.StartNew(Function() _repository.Employments.GetEmployments(sourceTyp, sourceId.Value, Nothing).OrderBy(Function(s) s.BusinessSortId).ThenBy(Function(s) s.DepartmentSortId))
             ' A new collection is assigned rather than filled, so the property change notifies
             ' bindings.
-            Employments = New SelectableCollection(Of Employment)(result, Nothing)
+            Employments = New SelectableCollection(Of Employment)(result, CType(Nothing, Func(Of Employment, Boolean)))
         End Function
 
     End Class

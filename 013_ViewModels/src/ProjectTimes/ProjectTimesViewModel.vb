@@ -285,11 +285,11 @@ Namespace ProjectTimes
 
         Public ReadOnly Property CanStampEnd() As Boolean
             Get
-                ' Ending work and starting a break share one condition: the entry must be in
-                ' WorkStarted.
+                ' Ending work and starting a break share one condition: the entry must be
+                ' Open.
                 Return Me.CanStampOrCreateManualTime AndAlso
                        Me.IsWorktimeSelected AndAlso
-                       Me._selectedWorktime.TypeState = WorktimeTypeState.WorkStarted
+                       Me._selectedWorktime.TypeState = WorktimeTypeState.Open
             End Get
         End Property
 
@@ -297,7 +297,7 @@ Namespace ProjectTimes
             Get
                 Return Me.CanStampOrCreateManualTime AndAlso
                        Me.IsWorktimeSelected AndAlso
-                       Me._selectedWorktime.TypeState = WorktimeTypeState.WorkStarted
+                       Me._selectedWorktime.TypeState = WorktimeTypeState.Open
             End Get
         End Property
 
@@ -305,7 +305,7 @@ Namespace ProjectTimes
             Get
                 Return Me.CanStampOrCreateManualTime AndAlso
                        Me.IsWorktimeSelected AndAlso
-                       Me._selectedWorktime.TypeState = WorktimeTypeState.BreakStarted
+                       Me._selectedWorktime.TypeState = WorktimeTypeState.OpenBreak
             End Get
         End Property
 
@@ -351,7 +351,7 @@ Namespace ProjectTimes
             ' This is Nothing when there are no services or no environment provider. Every id
             ' built from it then falls back to Guid.Empty.
             Dim userEmploymentId As Guid? = Me._services?.GetEnvironmentProvider()?.GetUserEmploymentId()
-            Dim userEmployment As Employees.Employment = Nothing
+            Dim userEmployment As Models.Employees.Employment = Nothing
             ' Bylo zadáno z čeho se vycházet (base), nebo se jedná o nový čas inicializovanný z načtených assignments
             ' zkus načíst výchozí assignment co nejvíce zkráceneho assignmentu
             If Not hasBase AndAlso userEmploymentId.HasValue Then

@@ -149,7 +149,7 @@ Namespace Stamping
                 ' AndAlso short-circuits, so the TimeUID check is reached only when StampInfo is
                 ' set. Break end, break start and work end all need an existing TimeUID; work
                 ' start below does not.
-                Return If(Me._stampInfo?.HasAction(StampingActions.StampBreakEnd), False) AndAlso If(Me._stampInfo?.TimeUID.HasValue, False)
+                Return If(Me._stampInfo?.HasAction(StampingActions.BreakEnd), False) AndAlso If(Me._stampInfo?.TimeUID.HasValue, False)
             End Get
         End Property
 
@@ -157,13 +157,13 @@ Namespace Stamping
             Get
                 ' The unguarded _stampInfo access is reached only when the first operand is True,
                 ' which requires a non-null StampInfo.
-                Return If(Me._stampInfo?.HasAction(StampingActions.StampBreakstart), False) AndAlso Me._stampInfo.TimeUID.HasValue
+                Return If(Me._stampInfo?.HasAction(StampingActions.BreakStart), False) AndAlso Me._stampInfo.TimeUID.HasValue
             End Get
         End Property
 
         Public ReadOnly Property CanStampWorkEnd As Boolean
             Get
-                Return If(Me._stampInfo?.HasAction(StampingActions.StampWorkEnd), False) AndAlso Me._stampInfo.TimeUID.HasValue
+                Return If(Me._stampInfo?.HasAction(StampingActions.WorkEnd), False) AndAlso Me._stampInfo.TimeUID.HasValue
             End Get
         End Property
 
@@ -171,7 +171,7 @@ Namespace Stamping
             Get
                 ' Unlike the other three actions, work start does not depend on an existing
                 ' TimeUID.
-                Return If(Me._stampInfo?.HasAction(StampingActions.StampWorkstart), False)
+                Return If(Me._stampInfo?.HasAction(StampingActions.WorkStart), False)
             End Get
         End Property
 
@@ -232,7 +232,7 @@ Namespace Stamping
                 .Action = action,
                 .ActivityUID = If(Me._stampInfo.Activity?.ActivityUID, Guid.Empty),
                 .EmploymentUID = Me._stampInfo.EmploymentUID,
-                .ParentTimeUID = If(action = StampingActions.StampBreakstart, Me._stampInfo.TimeUID, Nothing),
+                .ParentTimeUID = If(action = StampingActions.BreakStart, Me._stampInfo.TimeUID, Nothing),
                 .PlanUID = Me._stampInfo.PlanUID,
                 .State = 99,
                 .TerminalUID = Me._terminalUID,
@@ -304,7 +304,7 @@ Namespace Stamping
                     ' Repository work runs on a pool thread. Await resumes on the captured
                     ' context, so StampInfo and its notifications are set back on the caller's
                     ' thread.
-                    Me.StampInfo = Await Task.Factory.StartNew(Function() Me.PerformStampingAction(StampingActions.StampBreakEnd))
+                    Me.StampInfo = Await Task.Factory.StartNew(Function() Me.PerformStampingAction(StampingActions.BreakEnd))
                     ' Reached only when the action and reload succeeded; an exception skips the
                     ' notification.
                     Me._notifyService.ShowNotification(Operations.StampingDone, "Pause beendet.", "Pause beendet")
@@ -321,7 +321,7 @@ Namespace Stamping
             If Me.CanStampBreakStart Then
                 Try
                     Me.IsBusy = True
-                    Me.StampInfo = Await Task.Factory.StartNew(Function() Me.PerformStampingAction(StampingActions.StampBreakstart))
+                    Me.StampInfo = Await Task.Factory.StartNew(Function() Me.PerformStampingAction(StampingActions.BreakStart))
                     Me._notifyService.ShowNotification(Operations.StampingDone, "Pause begonnen.", "Pause begonnen")
                 Catch ex As Exception
                     Me._exceptionHandler?.HandleException("Fehler beim Beginnen der Pause", ex, "StampBreakStart")
@@ -335,7 +335,7 @@ Namespace Stamping
             If Me.CanStampWorkEnd Then
                 Try
                     Me.IsBusy = True
-                    Me.StampInfo = Await Task.Factory.StartNew(Function() Me.PerformStampingAction(StampingActions.StampWorkEnd))
+                    Me.StampInfo = Await Task.Factory.StartNew(Function() Me.PerformStampingAction(StampingActions.WorkEnd))
                     Me._notifyService.ShowNotification(Operations.StampingDone, "Erfolgreich ausgestempelt.", "Erfolgreich ausgestempelt")
                 Catch ex As Exception
                     Me._exceptionHandler?.HandleException("Fehler beim Beenden der Arbeitszeit", ex, "StampWorkEnd")
@@ -349,7 +349,7 @@ Namespace Stamping
             If Me.CanStampWorkStart Then
                 Try
                     Me.IsBusy = True
-                    Me.StampInfo = Await Task.Factory.StartNew(Function() Me.PerformStampingAction(StampingActions.StampWorkstart))
+                    Me.StampInfo = Await Task.Factory.StartNew(Function() Me.PerformStampingAction(StampingActions.WorkStart))
                     Me._notifyService.ShowNotification(Operations.StampingDone, "Erfolgreich eingestempelt.", "Erfolgreich eingestempelt")
                 Catch ex As Exception
                     Me._exceptionHandler?.HandleException("Fehler beim Beginnen der Arbeitszeit", ex, "StampWorkStart")

@@ -7,7 +7,7 @@ Namespace Absences.Commands
         ''' <summary>
         ''' Ids in excluded name absence types the caller wants left out.
         ''' </summary>
-        Function GetAbsenceTypes(ByVal excluded As IEnumerable(Of Guid)) As IEnumerable(Of AbsenceType)
+        Function GetAbsenceTypes(ByVal excluded As IEnumerable(Of Guid)) As IEnumerable(Of Models.Employees.AbsenceReason)
 
     End Interface
 End Namespace

@@ -27,11 +27,11 @@ Public Class DisplayData
     ''' Must be set before any employment-derived property is read, since each one dereferences this
     ''' field without a null check.
     ''' </summary>
-    Private _employment As Employees.Employment
+    Private _employment As Models.Employees.Employment
     ''' <summary>
     ''' The employment for this display
     ''' </summary>
-    Public Property Employment As Employees.Employment
+    Public Property Employment As Models.Employees.Employment
         Get
             Return _employment
         End Get
@@ -45,7 +45,7 @@ Public Class DisplayData
     ''' <summary>
     ''' loginCode the member is logged in with
     ''' </summary>
-    Public Property LoginCode As Employees.LoginCode
+    Public Property LoginCode As Models.Employees.LoginCode
 
     Public ReadOnly Property Birthday() As Date?
         Get
