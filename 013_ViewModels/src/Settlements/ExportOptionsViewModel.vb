@@ -138,7 +138,7 @@ Namespace Settlements
     Public Property ExportFormat As ExportParameter.ExportFormatEnum
       Get
         ' Without a loaded parameter this default is shown and the setter ignores changes.
-        Return If(_exportParameter?.ExportFormat, ExportParameter.ExportFormatEnum.LohnUndGehaltFAPV51DatenExportFormat)
+        Return If(_exportParameter?.ExportFormat, ExportParameter.ExportFormatEnum.LohnUndGehalt)
       End Get
       Set(ByVal value As ExportParameter.ExportFormatEnum)
         ' The value is written to the current object before the rebuild, because
@@ -259,7 +259,7 @@ Namespace Settlements
           Function(x) ExportParameter.GetUseEnumName(x))
       If supported Then
         ' A format that supports the ID does not offer No.
-        source.Remove(source.Where(Function(x) x.Value = ExportParameter.UseEnum.No).First)
+        source.Remove(source.Where(Function(x) x.Value = ExportParameter.UseEnum.NotSupported).First)
       End If
       Return New BindingList(Of NameValuePair(Of ExportParameter.UseEnum))(source)
     End Function
@@ -272,7 +272,7 @@ Namespace Settlements
 
     Public Property UseCostCenterId As ExportParameter.UseEnum
       Get
-        Return If(_exportParameter?.UseCostCenterId, ExportParameter.UseEnum.No)
+        Return If(_exportParameter?.UseCostCenterId, ExportParameter.UseEnum.NotSupported)
       End Get
       Set(ByVal value As ExportParameter.UseEnum)
         If _exportParameter IsNot Nothing AndAlso Not Equals(UseCostCenterId, value) Then
@@ -286,13 +286,13 @@ Namespace Settlements
     Public ReadOnly Property CostCenterIdEnabled As Boolean
       Get
         ' The ID inputs are enabled whenever the choice is anything other than No.
-        Return (UseCostCenterId <> ExportParameter.UseEnum.No)
+        Return (UseCostCenterId <> ExportParameter.UseEnum.NotSupported)
       End Get
     End Property
 
     Public ReadOnly Property CostUnitIdEnabled As Boolean
       Get
-        Return (UseCostUnitId <> ExportParameter.UseEnum.No)
+        Return (UseCostUnitId <> ExportParameter.UseEnum.NotSupported)
       End Get
     End Property
 
@@ -304,7 +304,7 @@ Namespace Settlements
 
     Public Property UseCostUnitId As ExportParameter.UseEnum
       Get
-        Return If(_exportParameter?.UseCostUnitId, ExportParameter.UseEnum.No)
+        Return If(_exportParameter?.UseCostUnitId, ExportParameter.UseEnum.NotSupported)
       End Get
       Set(ByVal value As ExportParameter.UseEnum)
         If _exportParameter IsNot Nothing AndAlso Not Equals(UseCostUnitId, value) Then
@@ -369,15 +369,15 @@ Namespace Settlements
           ' throws. The catch below handles it, and _exportParameter keeps its previous instance.
           Select Case ExportFormat
 
-            Case ExportParameter.ExportFormatEnum.DatevLodasExtfActDat
+            Case ExportParameter.ExportFormatEnum.Addison
               newExportParameter = New ExportParameterAddison
-            Case ExportParameter.ExportFormatEnum.Lexware_Bewegungsdaten
+            Case ExportParameter.ExportFormatEnum.Lexware
               newExportParameter = New ExportParameterLexware
-            Case ExportParameter.ExportFormatEnum.LodasDatenaustauschFormat
+            Case ExportParameter.ExportFormatEnum.LODAS
               newExportParameter = New ExportParameterLODAS
-            Case ExportParameter.ExportFormatEnum.LohnUndGehaltFAPV51DatenExportFormat
+            Case ExportParameter.ExportFormatEnum.LohnUndGehalt
               newExportParameter = New ExportParameterLohnUndGehalt
-            Case ExportParameter.ExportFormatEnum.SageFibudExportFormat
+            Case ExportParameter.ExportFormatEnum.Sage
               newExportParameter = New ExportParameterSage
           End Select
 
@@ -412,23 +412,23 @@ Namespace Settlements
           newExportParameter.RemoveApostrophe = RemoveApostrophe
 
           'Check whether cost center or cost unit properties shall be supported. If not they will be forced to No.
-          If newExportParameter.CostCenterIdSupported AndAlso UseCostCenterId = ExportParameter.UseEnum.No Then
+          If newExportParameter.CostCenterIdSupported AndAlso UseCostCenterId = ExportParameter.UseEnum.NotSupported Then
             'If the new export format supports cost centers but the current value is NO switch to Constant as default.
-            UseCostCenterId = ExportParameter.UseEnum.Constant
+            UseCostCenterId = ExportParameter.UseEnum.SupportedUse
           ElseIf Not newExportParameter.CostCenterIdSupported Then
             'If the new export format does not support cost centers set to default NO.
-            UseCostCenterId = ExportParameter.UseEnum.No
+            UseCostCenterId = ExportParameter.UseEnum.NotSupported
           End If
 
           ' Setting UseCostCenterId above or UseCostUnitId here goes through the property setter,
           ' which runs this method again on the old instance. The nested pass finds the value
           ' already adjusted and changes nothing more. The outer pass then overwrites its result.
-          If newExportParameter.CostUnitIdSupported AndAlso UseCostUnitId = ExportParameter.UseEnum.No Then
+          If newExportParameter.CostUnitIdSupported AndAlso UseCostUnitId = ExportParameter.UseEnum.NotSupported Then
             'If the new export format supports cost units but the current value is NO switch to Constant as default.
-            UseCostUnitId = ExportParameter.UseEnum.Constant
+            UseCostUnitId = ExportParameter.UseEnum.SupportedUse
           ElseIf Not newExportParameter.CostUnitIdSupported Then
             'If the new export format does not support cost units set to default NO.
-            UseCostUnitId = ExportParameter.UseEnum.No
+            UseCostUnitId = ExportParameter.UseEnum.NotSupported
           End If
 
           newExportParameter.UseCostCenterId = UseCostCenterId
