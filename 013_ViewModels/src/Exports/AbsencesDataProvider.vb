@@ -39,7 +39,7 @@ Namespace Exports
                 ' through 10.
                 If absence IsNot Nothing Then data.Add(labor.GetValues(definition, absence))
                 count += 1
-                progressListener?.Invoke(Exporters.ExportSteps.ReadingData, count, total)
+                progressListener?.Invoke(Exporters.ExportSteps.CreatingExportData, count, total)
             Next
             Return data
         End Function

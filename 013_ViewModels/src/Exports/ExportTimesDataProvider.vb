@@ -39,7 +39,7 @@ Namespace Exports
                 ' through 5.
                 If time IsNot Nothing Then data.Add(labor.GetValues(definition, time))
                 count += 1
-                progressListener?.Invoke(Exporters.ExportSteps.ReadingData, count, total)
+                progressListener?.Invoke(Exporters.ExportSteps.CreatingExportData, count, total)
             Next
             Return data
         End Function

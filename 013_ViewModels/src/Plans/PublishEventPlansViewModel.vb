@@ -162,7 +162,7 @@ Namespace Plans
         Public Sub SetSelectedDays(days As IEnumerable(Of Date))
             _selectedDays.Clear()
             If days IsNot Nothing Then
-                For Each day In days
+                For Each day As Date In days
                     _selectedDays.Add(day)
                 Next
             End If
@@ -261,15 +261,15 @@ Namespace Plans
                 ' All three filters must match, so an empty day, state or department selection
                 ' changes no plan. Days are compared by Date equality, so a time part must match
                 ' too.
-                If settingDates.Contains(plan.BookingDate) AndAlso fromStates.Contains(plan.State) AndAlso departments.Any(Function(x) x.BusinessId = plan.BusinessId AndAlso x.DepartmentId = plan.DepartmentId) Then
+                If settingDates.Contains(plan.Day) AndAlso fromStates.Contains(plan.State) AndAlso departments.Any(Function(x) x.BusinessId = plan.BusinessId AndAlso x.DepartmentId = plan.DepartmentId) Then
                     plan.State = toState
                     _repository.Plans.MarkAsChanged(plan)
                     ' Only matched plans get an entry. Entries stay across runs, and a later run
                     ' overwrites the state.
-                    If _setStates.ContainsKey(plan.Id) Then
-                        _setStates(plan.Id) = toState
+                    If _setStates.ContainsKey(plan.PlanId) Then
+                        _setStates(plan.PlanId) = toState
                     Else
-                        _setStates.Add(plan.Id, toState)
+                        _setStates.Add(plan.PlanId, toState)
                     End If
                     ' Plans without an employment still change state but produce no notification.
                     If plan.EmploymentId <> Guid.Empty Then
@@ -289,7 +289,7 @@ Namespace Plans
                     BusyOperations += 1
                     ' Copy required information from MainThread to Workerthread
                     ' IQueryables can not be passed to other threads
-                    Dim fromStates = New HashSet(Of PlanStatus)(From state In FromStates Where state.IsSelected Select state.Value)
+                    Dim fromStates = New HashSet(Of PlanStatus)(From state In Me.FromStates Where state.IsSelected Select state.Value)
                     Dim toState = _stateToSet.Value
                     Dim eventId = _event.EventUID
                     ' Departments are copied into structures so the worker never reads the filter

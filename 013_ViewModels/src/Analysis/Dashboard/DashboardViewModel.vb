@@ -445,7 +445,7 @@ Namespace Analysis.Dashboard
             Dim sPHThresholds = GetBusinessSalesPerHourThresholds(businessId)
             Dim dayDetailList = new List(Of BusinessDayDetails)
             Dim intervalSummaryList = GetIntervalSummaries(_selectedMode, start, [end])
-            For Each day In _daySummaries
+            For Each day As BusinessDaySummary In _daySummaries
                 If day.Day < start OrElse day.Day > [end] OrElse day.BusinessId <> businessId Then
                     Continue For
                 End If

@@ -590,13 +590,13 @@ Namespace Employments.Roles
         End Property
 
         Private Sub AddSubrightHandlers(rights As IEnumerable(Of SelectableSubright))
-            For Each right In rights
+            For Each right As SelectableSubright In rights
                 AddHandler right.PropertyChanged, AddressOf SubrightPropertyChanged
             Next
         End Sub
 
         Private Sub RemoveSubrightHandlers(rights As IEnumerable(Of SelectableSubright))
-            For Each right In rights
+            For Each right As SelectableSubright In rights
                 RemoveHandler right.PropertyChanged, AddressOf SubrightPropertyChanged
             Next
         End Sub
