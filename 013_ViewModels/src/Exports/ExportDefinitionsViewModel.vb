@@ -260,7 +260,7 @@ Namespace Exports
 						(CType(x, Times.TimeFields)), _selectedExport.Fields)
 				Case GLExports.ExportTypes.Absences
 					exportFields = NameValuePair(Of Integer).CreateList(Function(x) _enumNamesService?.GetName _
-						(CType(x, Absences.AbsenceFields)), _selectedExport.Fields)
+						(CType(x, GLExports.Absences.AbsenceFields)), _selectedExport.Fields)
 			End Select
 
 			Return New ObservableCollection(Of NameValuePair(Of Integer))(exportFields)
@@ -382,11 +382,11 @@ Namespace Exports
 						Function(x) x.Name, fieldValues)
 					Exit Select
 				Case GLExports.ExportTypes.Absences
-					Dim fieldValues = From absenceField In [Enum].GetValues(GetType(Absences.AbsenceFields))
+					Dim fieldValues = From absenceField In [Enum].GetValues(GetType(GLExports.Absences.AbsenceFields))
 					                  Select CInt(absenceField)
 
 					selectableFields = NameValuePair(Of Integer).CreateList(Of String)(
-						Function(x) _enumNamesService?.GetName(CType(x, Absences.AbsenceFields)),
+						Function(x) _enumNamesService?.GetName(CType(x, GLExports.Absences.AbsenceFields)),
 						Function(x) x.Name, fieldValues)
 			End Select
 
@@ -416,7 +416,7 @@ Namespace Exports
 			' New exports start as Times with the text exporter and no definition file.
 			Dim newExport = New Export With {.Type = GLExports.ExportTypes.Times}
 			newExport.Name = "Neuer Export"
-			newExport.Exporter = ExporterFactory.GetExporterForType(GLExports.Exporters.ExporterTypes.TextExport)
+			newExport.Exporter = ExporterFactory.GetExporterForType(GLExports.Exporters.ExporterTypes.CSV)
 			_exports.Add(newExport)
 			SelectedExport = newExport
 		End Sub

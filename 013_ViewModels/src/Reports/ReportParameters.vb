@@ -346,10 +346,10 @@ Namespace Reports
 		End Property
 
 		''' <summary>
-		''' DisplayPlans belongs to IShowPlanShortsResolver and maps to the PlanShorts option, not
+		''' DisplayPlans belongs to IShowEventSettings and maps to the EventSettings option, not
 		''' to PlanStates.
 		''' </summary>
-		Public ReadOnly Property DisplayPlans As Boolean Implements IShowPlanShortsResolver.DisplayPlans
+		Public ReadOnly Property DisplayPlans As Boolean Implements Dayplan.IShowEventSettings.DisplayPlans
 			Get
 				Return Me._DisplayPlans
 			End Get
@@ -374,10 +374,9 @@ Namespace Reports
 		End Property
 
 		''' <summary>
-		''' Code that reads this through ISelectedEmploymentResolver sees it as EmploymentId. It
-		''' only narrows to one employment together with UseSelectedEmployment.
+		''' It only narrows to one employment together with UseSelectedEmployment.
 		''' </summary>
-		Public ReadOnly Property SelectedEmploymentId As System.Guid Implements ISelectedEmploymentResolver.EmploymentId
+		Public ReadOnly Property SelectedEmploymentId As System.Guid Implements ISelectedEmploymentResolver.SelectedEmploymentId
 			Get
 				Return Me._SelectedEmploymentId
 			End Get
@@ -418,25 +417,25 @@ Namespace Reports
 			End Get
 		End Property
 
-		Public ReadOnly Property ShowBusinessShort As Boolean Implements EmployeeWeekplan.IEmployeeWeekplanFilterOptionsResolver.ShowBusinessShort
+		Public ReadOnly Property ShowBusinessShort As Boolean Implements IShowPlanShortsResolver.ShowBusinessShort
 			Get
 				Return Me._ShowBusinessShort
 			End Get
 		End Property
 
-		Public ReadOnly Property ShowWorkplaceShort As Boolean Implements EmployeeWeekplan.IEmployeeWeekplanFilterOptionsResolver.ShowWorkplaceShort
+		Public ReadOnly Property ShowWorkplaceShort As Boolean Implements IShowPlanShortsResolver.ShowWorkplaceShort
 			Get
 				Return Me._ShowWorkplaceShort
 			End Get
 		End Property
 
-		Public ReadOnly Property ShowActivityShort As Boolean Implements EmployeeWeekplan.IEmployeeWeekplanFilterOptionsResolver.ShowActivityShort
+		Public ReadOnly Property ShowActivityShort As Boolean Implements IShowPlanShortsResolver.ShowActivityShort
 			Get
 				Return Me._ShowActivityShort
 			End Get
 		End Property
 
-		Public ReadOnly Property ShowUntilTime As Boolean Implements EmployeeWeekplan.IEmployeeWeekplanFilterOptionsResolver.ShowUntilTime
+		Public ReadOnly Property ShowUntilTime As Boolean Implements IShowUntilResolver.ShowUntilTime
 			Get
 				Return Me._ShowUntilTime
 			End Get
@@ -476,13 +475,13 @@ Namespace Reports
 			End Get
 		End Property
 
-		Public ReadOnly Property FilterSpan As HumanResourcesEnums.FilterTimeSpans Implements ViewModels.Reports.EmployeeWeekplan.IEmployeeWeekplanFilterOptionsResolver.FilterSpan
+		Public ReadOnly Property FilterSpan As HumanResourcesEnums.FilterTimeSpans Implements ITimeRangeResolver.FilterSpan
 			Get
 				Return Me._FilterSpan
 			End Get
 		End Property
 
-		Public ReadOnly Property FilterTimes As HumanResourcesEnums.FilterTimeSpanActualities Implements EmployeeWeekplan.IEmployeeWeekplanFilterOptionsResolver.FilterTimes
+		Public ReadOnly Property FilterTimes As HumanResourcesEnums.FilterTimeSpanActualities Implements ITimeRangeResolver.FilterTimes
 			Get
 				Return Me._FilterTimes
 			End Get
@@ -493,7 +492,7 @@ Namespace Reports
 		''' SimpleListLinkId, TaskId and WorktimeId all implement ITimeRangeResolver. Any of them
 		''' may be Nothing.
 		''' </summary>
-		Public ReadOnly Property ReservationId As Guid? Implements ITimeRangeResolver.ReservationId
+		Public ReadOnly Property ReservationId As Guid? Implements Reservations.ISelectReservationResolver.ReservationId
 			Get
 				Return Me._ReservationId
 			End Get
@@ -511,7 +510,7 @@ Namespace Reports
 			End Get
 		End Property
 
-		Public ReadOnly Property EventId As Guid? Implements ITimeRangeResolver.EventId
+		Public ReadOnly Property EventId As Guid? Implements ISelectedEventResolver.EventId
 			Get
 				Return Me._EventId
 			End Get
@@ -529,31 +528,31 @@ Namespace Reports
 			End Get
 		End Property
 
-		Public ReadOnly Property MeetingId As Guid? Implements ITimeRangeResolver.MeetingId
+		Public ReadOnly Property MeetingId As Guid? Implements ISelectedMeetingResolver.MeetingId
 			Get
 				Return Me._MeetingId
 			End Get
 		End Property
 
-		Public ReadOnly Property NoteLinkId As Guid? Implements ITimeRangeResolver.NoteLinkId
+		Public ReadOnly Property NoteLinkId As Guid? Implements Common.INotesLinkResolver.NoteLinkId
 			Get
 				Return Me._NoteLinkId
 			End Get
 		End Property
 
-		Public ReadOnly Property NoteLinkTyp As Nullable(Of HumanResourcesEnums.NotizenLinkTypen) Implements ITimeRangeResolver.NoteLinkTyp
+		Public ReadOnly Property NoteLinkTyp As Nullable(Of HumanResourcesEnums.NotizenLinkTypen) Implements Common.INotesLinkResolver.NoteLinkTyp
 			Get
 				Return Me._NoteLinkTyp
 			End Get
 		End Property
 
-		Public ReadOnly Property SimpleListLinkTyp As HumanResourcesEnums.SimpleListItemLinkTypen? Implements ITimeRangeResolver.SimpleListLinkTyp
+		Public ReadOnly Property SimpleListLinkTyp As HumanResourcesEnums.SimpleListItemLinkTypen? Implements Tasks.ISimpleListLinkResolver.SimpleListLinkTyp
 			Get
 				Return Me._SimpleListLinkTyp
 			End Get
 		End Property
 
-		Public ReadOnly Property SimpleListLinkId As Guid? Implements ITimeRangeResolver.SimpleListLinkId
+		Public ReadOnly Property SimpleListLinkId As Guid? Implements Tasks.ISimpleListLinkResolver.SimpleListLinkId
 			Get
 				Return Me._SimpleListLinkId
 			End Get
@@ -569,7 +568,7 @@ Namespace Reports
 			End Get
 		End Property
 
-		Public ReadOnly Property TaskId As Guid? Implements ITimeRangeResolver.TaskId
+		Public ReadOnly Property TaskId As Guid? Implements ISelectedTaskResolver.TaskId
 			Get
 				Return Me._TaskId
 			End Get
@@ -585,7 +584,7 @@ Namespace Reports
 			End Get
 		End Property
 
-		Public ReadOnly Property WorktimeId As Guid? Implements ITimeRangeResolver.WorktimeId
+		Public ReadOnly Property WorktimeId As Guid? Implements ISelectedWorktimeResolver.WorktimeId
 			Get
 				Return Me._WorktimeId
 			End Get
