@@ -43,7 +43,7 @@ Partial Public Class TasksRepository
         _changedTasks.Remove(item)
     End Sub
 
-    Public Sub MarkAsChanged(item As Task)
+    Public Sub MarkAsChanged(item As Task) Implements IGenericRepository(Of Task).MarkAsChanged
         If item Is Nothing OrElse _changedTasks.Contains(item) Then Exit Sub
 
         _changedTasks.Add(item)
@@ -107,7 +107,7 @@ Partial Public Class TasksRepository
     ''' Only stages changes in the given context; the caller must save the context and then call
     ''' ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(context As Entities) Implements IGenericRepository(Of Task).SaveChanges
+    Public Sub SaveChanges(context As Entities)
         ' Updates run first, then deletions, then inserts.
         If _changedTasks.Count > 0 Then SaveChangedTasks(context)
         If _deletedTasks.Count > 0 Then SaveDeletedTasks(context)
