@@ -257,7 +257,7 @@ Namespace Exports
 			Select Case _selectedExport.Type
 				Case GLExports.ExportTypes.Times
 					exportFields = NameValuePair(Of Integer).CreateList(Function(x) _enumNamesService?.GetName _
-						(CType(x, Times.TimeFields)), _selectedExport.Fields)
+						(CType(x, GLExports.Times.TimeFields)), _selectedExport.Fields)
 				Case GLExports.ExportTypes.Absences
 					exportFields = NameValuePair(Of Integer).CreateList(Function(x) _enumNamesService?.GetName _
 						(CType(x, GLExports.Absences.AbsenceFields)), _selectedExport.Fields)
@@ -374,11 +374,11 @@ Namespace Exports
 
 			Select Case _selectedExport.Type
 				Case GLExports.ExportTypes.Times
-					Dim fieldValues = From timeField In [Enum].GetValues(GetType(Times.TimeFields))
+					Dim fieldValues = From timeField In [Enum].GetValues(GetType(GLExports.Times.TimeFields))
 					                  Select CInt(timeField)
 
 					selectableFields = NameValuePair(Of Integer).CreateList(Of String)(
-						Function(x) _enumNamesService?.GetName(CType(x, Times.TimeFields)),
+						Function(x) _enumNamesService?.GetName(CType(x, GLExports.Times.TimeFields)),
 						Function(x) x.Name, fieldValues)
 					Exit Select
 				Case GLExports.ExportTypes.Absences
