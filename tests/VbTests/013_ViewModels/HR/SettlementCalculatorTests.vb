@@ -17,9 +17,15 @@ Namespace ViewModelsHR
         End Function
 
         Private Shared Function Calculate(employment As Employment, ParamArray models As SettlementModel()) As IList(Of ModelResult)
+            Return Calculate(Nothing, employment, models)
+        End Function
+
+        Private Shared Function Calculate(surchargeGroup As SurchargeGroup, employment As Employment, ParamArray models As SettlementModel()) As IList(Of ModelResult)
             employment.Id = Guid.NewGuid
+            employment.SettlementSources = Nothing
             employment.AssignedModels = models.Select(Function(m) New ModelAssignment With {.Model = m, .EmploymentId = employment.Id}).ToList()
-            Return SettlementCalculator.CalculateResult(Batch, employment, Nothing, Nothing, Nothing)
+            Dim groups = If(surchargeGroup Is Nothing, Nothing, New Dictionary(Of Guid, SurchargeGroup) From {{surchargeGroup.Id, surchargeGroup}})
+            Return SettlementCalculator.CalculateResult(Batch, employment, Nothing, Nothing, groups)
         End Function
 
         Private Shared Function NewWorktime(start As Date, [end] As Date) As Worktime
@@ -37,6 +43,28 @@ Namespace ViewModelsHR
             Assert.Equal(9D, result.FactoredValue)
             Assert.Equal(1, result.UsedWorktimes.Count)
             Assert.Equal(9D, employment.SettlementSources.Single(Function(s) s.ModelId = model.SettlementModelUID).Value)
+        End Sub
+
+        <Fact>
+        Public Sub SurchargeGroup_PaysALaterModelOnlyTheDifferenceToTheEarlierOnes_UnlessEachIsPaidAlone()
+            Dim group As New SurchargeGroup With {.Id = Guid.NewGuid, .Selection = ZuschlagsgruppenAuswahl.Differenzbetrachtung}
+            Dim night = NewModel(AbrechnungsmodellDatenquellen.Arbeitszeiten, AbrechnungsmodellWerteTypen.Stunden, 1)
+            Dim sunday = NewModel(AbrechnungsmodellDatenquellen.Arbeitszeiten, AbrechnungsmodellWerteTypen.Stunden, 1.5F)
+            For Each m In {night, sunday}
+                m.SurchargeGroupId = group.Id
+                m.SortId = If(m Is night, 1, 2)
+                m.DependencyPrio = m.SortId
+            Next
+            Dim time = NewWorktime(#2024-03-10 08:00#, #2024-03-10 16:00#)
+            time.Id = Guid.NewGuid
+            Dim employment As New Employment With {.Worktimes = New List(Of Worktime) From {time}}
+
+            Dim results = Calculate(group, employment, night, sunday)
+            Assert.Equal({8D, 4.01D}, results.Select(Function(r) r.FactoredValue))
+            Assert.Equal(2.67D, results(1).Value)
+
+            group.Selection = ZuschlagsgruppenAuswahl.Einzeln
+            Assert.Equal({8D, 12D}, Calculate(group, employment, night, sunday).Select(Function(r) r.FactoredValue))
         End Sub
 
         <Fact>
