@@ -192,7 +192,7 @@ Namespace Solrotro.Tasks
                                       With {.Color = -1, .ContextUID = Guid.Empty,
                                             .Name = _services?.GetLocalizationService()?.NoContext}})
             result.AddRange(
-                _repository.TaskContext.GetItems(Function(s) contexts.Contains(s.ContextUID)) _
+                _repository.TaskContext.GetItems(New Models.Repositories.Query(Of TaskContext)(Function(s) contexts.Contains(s.ContextUID))) _
                     .Select(Function(context) New Selectable(Of TaskContext)(context)))
             Return result
         End Function

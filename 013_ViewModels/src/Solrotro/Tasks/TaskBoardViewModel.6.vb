@@ -23,10 +23,7 @@ Namespace Solrotro.Tasks
         End Sub
 
         Private Async Sub TrySetDetailTask()
-            DetailTask = Await Task.Factory.StartNew(Function() _
-                                                       ConvertItem(Of ListTask, TaskData)(_services?.GetEnvironmentProvider()?.GetUserEmploymentId(),
-                                                           _repository?.TaskRepository.GetTaskData(_repository.ListTaskRepository.GetTaskBoardView(_services?.GetEnvironmentProvider()?.GetUserEmploymentId() _
-                                                               , ViewType.TaskView, DetailTask?.TaskUID, Nothing), DetailTask.TaskUID)))
+            DetailTask = Await Task.Factory.StartNew(Function() _repository?.Tasks.GetTask(DetailTask.TaskUID))
         End Sub
 
         Private Async Sub TrySetTaskDetail()
@@ -92,7 +89,7 @@ Namespace Solrotro.Tasks
                         copy.TeamUID = _newTaskData.TeamUID
                     End If
                 Else
-                    Dim sourceData = Await Task.Factory.StartNew(Function() ConvertItem(Of ListTask, TaskData)(user, _repository?.TaskRepository.GetTaskData(_repository.ListTaskRepository.GetTaskBoardView(user, ViewType.MainBoard, Nothing, Nothing), CType(_selectedTask, ListTask).TaskUID)))
+                    Dim sourceData = Await Task.Factory.StartNew(Function() _repository?.Tasks.GetTask(CType(_selectedTask, ListTask).TaskUID))
                     ' If no employment id is available, the creator is Guid.Empty.
                     copy = New NewTaskData(sourceData, If(user, Guid.Empty))
 

@@ -545,7 +545,7 @@ Namespace Solrotro.Tasks
         Private Function StateContainedInCurrentBucketSet(state As Guid) As Boolean
             Dim bucketSetTasks As New HashSet(Of Guid)
             If _selectedBucketSet IsNot Nothing AndAlso _bucketAssignments.TryGetValue(_selectedBucketSet.BucketSetUID, bucketSetTasks) Then
-                Return _allBuckets.Where(Function(s) bucketSetTasks.Contains(s.BucketSetUID)).Select(Function(s) s.LinkUID).Contains(state)
+                Return _allBuckets.Where(Function(s) bucketSetTasks.Contains(s.LinkUID)).Select(Function(s) s.LinkUID).Contains(state)
             End If
             Return False
         End Function
