@@ -8,12 +8,13 @@ Imports ViewModels.CollectionViewModel
 Imports ViewModels.DocumentManagement
 Imports System.Linq.Expressions
 Imports ViewModels.MeetingManagement
+Imports ParticipantType = Models.MeetingManagement.ParticipantType
 
 
 Namespace MeetingManagement
 
   Partial Public Class MeetingCenterViewModel
-    Inherits MVVM.AutoSaveViewModelBase
+    Inherits AutoSaveViewModelBase
     Implements MeetingAlternativesViewModel.IAlternativesMessages
 
 #Region "Load"

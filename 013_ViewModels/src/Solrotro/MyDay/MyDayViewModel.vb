@@ -18,7 +18,7 @@ Namespace Solrotro.MyDay
 ''' tasks, meetings, trips, meeting alternatives and use requests. Edits are marked in the
 ''' repository and saved through the auto-save base.
 ''' </summary>
-Public Class MyDayViewModel
+Partial Public Class MyDayViewModel
     Inherits AutoSaveViewModelBase
 
 #Region "Fields"
@@ -67,13 +67,6 @@ Public Class MyDayViewModel
 #End Region
 
 #Region "GroupingTyp"
-    Public Enum GroupingTyp
-        Context
-        [Date]
-        Folder
-        [Type]
-        Project
-    End Enum
     ''' <summary>
     ''' Get a List of possible GroupingTypes
     ''' </summary>
@@ -100,13 +93,6 @@ Public Class MyDayViewModel
 #End Region
 
 #Region "ViewMode"
-    ''' <summary>
-    ''' The Mode of the MyDayViewModel
-    ''' </summary>
-    Public Enum ViewModes
-        Simple
-        Full
-    End Enum
 
     ''' <summary>
     ''' Event to Change the Mode of the MyDayViewModel
@@ -668,7 +654,7 @@ Public Class MyDayViewModel
                     ' after IntervalStart.
                     If task.PlannedEnd Is Nothing OrElse task.PlannedEnd <= IntervalEnd Then
 
-                        Dim appointment = Me._appointments.FirstOrDefault(Function(s) s.Typ = Appointment.AppointmentTyp.Task AndAlso DirectCast(s.Task, ListTask).TaskUID = DirectCast(task, ListTask).TaskUID)
+                        Dim appointment = Me._appointments.FirstOrDefault(Function(s) s.Typ = Models.Solrotro.MyDay.Appointment.AppointmentTyp.Task AndAlso DirectCast(s.Task, ListTask).TaskUID = DirectCast(task, ListTask).TaskUID)
 
                         If appointment IsNot Nothing Then
                             appointment.Task = task
