@@ -113,6 +113,30 @@ Namespace Employees
                 ToList
         End Function
 
+        ''' <summary>
+        ''' Each absence day with its reason; the query runs when the caller enumerates it.
+        ''' </summary>
+        Private Shared Function GetAbsences(context As HumanResources.Entities) As IQueryable(Of Absence)
+            Return context.ADR_FehlzeitenSet.Select(Function(x) New Absence With {
+                .AbsenceUID = x.FehlzeitUID,
+                .EmploymentUID = x.BeschäftigungUID,
+                .EmploymentName = x.ADR_Beschäftigungen.ADR.Rufname,
+                .Day = x.StartDatum,
+                .State = CType(x.Status, FehlzeitenStatus),
+                .ReasonUID = x.FehlgrundUID,
+                .ReasonAbsenceDays = x.FST_Fehlgründe.Fehltag,
+                .ReasonColor = x.FST_Fehlgründe.Farbe,
+                .ReasonShortname = x.FST_Fehlgründe.Kürzel,
+                .ReasonName = x.FST_Fehlgründe.Bezeichnung,
+                .ReasonTimeAccountsFactor = x.ZeitkontofaktorStart,
+                .ReasonType = CType(x.FST_Fehlgründe.Typ, FehlgrundTyp),
+                .RequestAt = x.Angefragt,
+                .RequestNote = x.AngefragtNotiz,
+                .StateSetAt = x.AbgelehntGenehmigt,
+                .StateNote = x.Statusnotiz,
+                .GroupUID = x.FehlzeitGruppeUID})
+        End Function
+
         Public Function GetReasons(types As IEnumerable(Of FehlgrundTyp)) As IEnumerable(Of AbsenceReason) Implements IAbsencesRepository.GetReasons
             Using context = _contextFactory().SetAsReadOnly()
                 context.Database.Connection.Open()

@@ -134,5 +134,22 @@ Namespace RepositoriesTests
             Assert.Equal(3, loaded.Groupable_Color)
             Assert.Equal("Entwicklung", loaded.ParentFolderName)
         End Sub
+
+        <Fact>
+        Public Sub AnAbsenceRequestedForAWeekGivesItsWorkingDaysWithTheReason()
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Vorname = "Tim", .Name = "Nord", .Rufname = "Tim"}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = Guid.NewGuid(), .Status = 2}
+            Dim reason As New FST_Fehlgründe With {.FehlgrundUID = Guid.NewGuid(), .Bezeichnung = "Urlaub", .Kürzel = "U", .Farbe = 9, .Fehltag = 1}
+            Store(employee, employment, reason)
+
+            Dim absences As New Employees.AbsencesRepository(ContextFactory)
+            absences.Request(New Models.Employees.AbsenceRequest With {.EmploymentId = employment.BeschäftigungUID, .AbsenceReasonId = reason.FehlgrundUID, .From = #2031-03-03#, .Until = #2031-03-09#, .Note = "Sommer"})
+
+            Dim days = absences.GetAbsences({employment.BeschäftigungUID}, #2031-03-01#, #2031-03-31#).OrderBy(Function(a) a.Day).ToList()
+            Assert.Equal({3, 4, 5, 6, 7}, days.Select(Function(a) a.Day.Day).ToArray())
+            Assert.All(days, Sub(a) Assert.Equal("Urlaub", a.ReasonName))
+            Assert.Equal("Tim", days(0).EmploymentName)
+            Assert.Single(days.Select(Function(a) a.GroupUID).Distinct())
+        End Sub
     End Class
 End Namespace
