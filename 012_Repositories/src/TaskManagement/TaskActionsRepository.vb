@@ -160,6 +160,27 @@ Namespace TaskManagement
             context.TaskActionsSet.AddRange(newEntities)
         End Sub
 
+        ''' <summary>
+        ''' The stored rows as TaskActionData items; the query runs when the caller enumerates it.
+        ''' </summary>
+        Private Function GetActions(context As Entities) As IQueryable(Of TaskActionData)
+            Return context.TaskActionsSet.Select(Function(x) New TaskActionData With {
+                .EditorUID = x.BearbeiterUID,
+                .WorkStart = x.Bearbeitungsbeginn,
+                .WorkEnd = x.Bearbeitungsende,
+                .Duration = x.Dauer,
+                .ReminderAt = x.Erinnerung,
+                .ReminderType = x.Erinnerungstyp,
+                .Day = x.Fälligkeit,
+                .State = x.Status,
+                .Step = x.Step,
+                .TaskActionUID = x.TaskActionUID,
+                .TaskUID = x.TaskUID,
+                .Text = x.Text,
+                .Title = x.Titel,
+                .TypeUID = x.TypeUID})
+        End Function
+
     End Class
 
 End Namespace
