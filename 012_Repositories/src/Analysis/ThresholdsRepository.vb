@@ -34,7 +34,7 @@ Public Class ThresholdsRepository : Implements IThresholdsRepository
             Dim entities As List(Of FST_Zielschwellen) =
                 (From threshold In ctx.FST_ZielschwellenSet
                  Where businesses.Contains(threshold.BetriebUID)).ToList()
-            For Each entity In entities
+            For Each entity As FST_Zielschwellen In entities
                 Dim city = New Threshold
                 city.BusinessId = entity.BetriebUID
                 city.Type = entity.Schwellentyp

@@ -2,6 +2,7 @@ Imports System.Data.Entity
 Imports Lorvator.DataModels.HumanResources
 Imports HumanResourcesEnums
 Imports Models.Common
+Imports Sticker = Models.Common.Sticker
 
 Namespace Common
 
