@@ -9,22 +9,22 @@ Public Class CompanyCostCenterRepository
     ''' <summary>
     ''' Membership in these sets uses the CostCenter type's own Equals and GetHashCode.
     ''' </summary>
-    Private _changed As New HashSet(Of EmployeesAdministration.Company.CostCenter)
+    Private _changed As New HashSet(Of Models.EmployeesAdministration.Company.CostCenter)
     ''' <summary>
     ''' Deletions keep only the UID, since the key is all the delete needs.
     ''' </summary>
     Private _deleted As New HashSet(Of Guid)
-    Private _added As New HashSet(Of EmployeesAdministration.Company.CostCenter)
+    Private _added As New HashSet(Of Models.EmployeesAdministration.Company.CostCenter)
 
     Public Sub New(contextFactory As Func(Of Lorvator.DataModels.HumanResources.Entities))
         If (contextFactory Is Nothing) Then Throw New ArgumentNullException(NameOf(contextFactory))
         _contextFactory = contextFactory
     End Sub
-    Public Sub Add(costCenter As EmployeesAdministration.Company.CostCenter) Implements ICompanyCostCenterRepository.Add
+    Public Sub Add(costCenter As Models.EmployeesAdministration.Company.CostCenter) Implements ICompanyCostCenterRepository.Add
         If costCenter Is Nothing OrElse _added.Contains(costCenter) Then Exit Sub
         _added.Add(costCenter)
     End Sub
-    Public Sub Delete(costCenter As EmployeesAdministration.Company.CostCenter) Implements ICompanyCostCenterRepository.Delete
+    Public Sub Delete(costCenter As Models.EmployeesAdministration.Company.CostCenter) Implements ICompanyCostCenterRepository.Delete
         If costCenter Is Nothing Then Exit Sub
         ' Removing an unsaved addition simply drops it, so no delete is sent for a row that
         ' was never stored.
@@ -37,7 +37,7 @@ Public Class CompanyCostCenterRepository
         _changed.Remove(costCenter)
     End Sub
 
-    Public Sub MarkAsChanged(costCenter As EmployeesAdministration.Company.CostCenter) Implements ICompanyCostCenterRepository.MarkAsChanged
+    Public Sub MarkAsChanged(costCenter As Models.EmployeesAdministration.Company.CostCenter) Implements ICompanyCostCenterRepository.MarkAsChanged
         If costCenter Is Nothing OrElse _changed.Contains(costCenter) Then Exit Sub
         _changed.Add(costCenter)
     End Sub
@@ -73,7 +73,7 @@ Public Class CompanyCostCenterRepository
 
     Private Sub SaveChangedCompanyCostCenters(context As Lorvator.DataModels.HumanResources.Entities)
 
-        Dim guids As IEnumerable(Of Guid) = _changed.Select(Function(x As EmployeesAdministration.Company.CostCenter) x.CostCenterUID)
+        Dim guids As IEnumerable(Of Guid) = _changed.Select(Function(x As Models.EmployeesAdministration.Company.CostCenter) x.CostCenterUID)
         ' Only rows that already exist are loaded. Changed items with no stored row are
         ' skipped below.
         Dim costCenterDictionary As Dictionary(Of Guid, FST_Kostenstellen) = context.FST_KostenstellenSet.
@@ -106,7 +106,7 @@ Public Class CompanyCostCenterRepository
     End Sub
 
     Private Sub SaveNewCompanyCostCenters(context As Lorvator.DataModels.HumanResources.Entities)
-        Dim addedCostCenters As IEnumerable(Of FST_Kostenstellen) = _added.Select(Function(a As EmployeesAdministration.Company.CostCenter) New FST_Kostenstellen With {
+        Dim addedCostCenters As IEnumerable(Of FST_Kostenstellen) = _added.Select(Function(a As Models.EmployeesAdministration.Company.CostCenter) New FST_Kostenstellen With {
                                                                                                         .KostenstelleUID = a.CostCenterUID,
                                                                                                         .KostenstelleId = a.Id,
                                                                                                         .Bezeichnung = a.Title,
@@ -119,18 +119,18 @@ Public Class CompanyCostCenterRepository
         context.FST_KostenstellenSet.AddRange(addedCostCenters)
     End Sub
 
-    Public Function GetCostCenters() As IEnumerable(Of EmployeesAdministration.Company.CostCenter) Implements ICompanyCostCenterRepository.GetCostCenters
+    Public Function GetCostCenters() As IEnumerable(Of Models.EmployeesAdministration.Company.CostCenter) Implements ICompanyCostCenterRepository.GetCostCenters
         Using context As Entities = _contextFactory().SetAsReadOnly
 
-            Dim allChanged As IEnumerable(Of EmployeesAdministration.Company.CostCenter) =
+            Dim allChanged As IEnumerable(Of Models.EmployeesAdministration.Company.CostCenter) =
                 _changed.Union(_added)
             ' Stored rows whose UID is changed, added or deleted are left out. Unsaved
             ' versions then take their place, and deleted ones disappear.
-            Dim allChangedIds As List(Of Guid) = allChanged.Select(Function(c As EmployeesAdministration.Company.CostCenter) c.CostCenterUID).Union(_deleted).ToList
-            Dim persitedCostCenter As List(Of EmployeesAdministration.Company.CostCenter) =
+            Dim allChangedIds As List(Of Guid) = allChanged.Select(Function(c As Models.EmployeesAdministration.Company.CostCenter) c.CostCenterUID).Union(_deleted).ToList
+            Dim persitedCostCenter As List(Of Models.EmployeesAdministration.Company.CostCenter) =
                (From c In context.FST_KostenstellenSet
                 Where Not allChangedIds.Contains(c.KostenstelleUID)
-                Select New EmployeesAdministration.Company.CostCenter With {
+                Select New Models.EmployeesAdministration.Company.CostCenter With {
                             .CostCenterUID = c.KostenstelleUID,
                             .Id = c.KostenstelleId,
                             .Title = c.Bezeichnung,

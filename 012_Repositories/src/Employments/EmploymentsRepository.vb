@@ -96,7 +96,7 @@ Partial Public Class EmploymentsRepository
 
     End Function
 
-    Public Function GetItems(query As IQuery(Of Employment)) As IEnumerable(Of Employment) Implements IEmploymentsRepository.GetItems
+    Public Function GetItems(query As IQuery(Of Employment)) As IEnumerable(Of Employment) Implements IGenericRepository(Of Employment).GetItems
 
         If query Is Nothing Then Throw New ArgumentNullException("query")
 
@@ -290,6 +290,46 @@ Partial Public Class EmploymentsRepository
         context.ADR_BeschäftigungenSet.AddRange(employmentEntities)
 
     End Sub
+
+    ''' <summary>
+    ''' The stored employments with their limits; the query runs when the caller enumerates it.
+    ''' </summary>
+    Private Function GetEmployments(context As Entities) As IQueryable(Of Employment)
+        Return context.ADR_BeschäftigungenSet.Select(Function(x) New Employment With {
+            .EmploymentUID = x.BeschäftigungUID,
+            .EmploymentNumber = x.BeschäftigungId,
+            .Name = x.Bezeichnung,
+            .EmploymentEnd = x.Bis,
+            .CompanyUID = x.FirmaUID,
+            .CostCenterUID = x.KostenstelleUID,
+            .EmployeeGroupUID = x.MitarbeitergruppeUID,
+            .Category = x.Mitarbeiterkategorie,
+            .Type = x.Mitarbeitertyp,
+            .EmployeeUID = x.MitarbeiterUID,
+            .Note = x.Notiz,
+            .EmploymentTestEnd = x.ProbeBis,
+            .EmploymentTestStart = x.ProbeVon,
+            .DepartmentUID = x.StammabteilungUID,
+            .WorkplaceUID = x.StammarbeitsplatzUID,
+            .BusinessUID = x.StammbetriebUID,
+            .ActivityUID = x.StammtätigkeitUID,
+            .State = x.Status,
+            .EmploymentStart = x.Von,
+            .Limits = New EmploymentLimits With {
+                .YearlyHoursMaximum = x.JahresstundenMax,
+                .YearlyHoursMinimum = x.JahresstundenMin,
+                .YearlyDaysMaximum = x.JahrestageMax,
+                .YearlyDaysMinimum = x.JahrestageMin,
+                .MonthlyHoursMaximum = x.MonatsstundenMax,
+                .MonthlyHoursMinimum = x.MonatsstundenMin,
+                .MonthlyDaysMaximum = x.MonatstageMax,
+                .MonthlyDaysMinimum = x.MonatstageMin,
+                .MonthlySalaryMaximum = x.MonatsverdienstMax,
+                .MonthlySalaryMinimum = x.MonatsverdienstMin,
+                .WeeklyHoursMaximum = x.WochenstundenMax,
+                .WeeklyHoursMinimum = x.WochenstundenMin,
+                .WeeklyDaysMaximum = x.WochentageMax}})
+    End Function
 
 #End Region
 
