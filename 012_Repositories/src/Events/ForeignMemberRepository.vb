@@ -68,7 +68,7 @@ Namespace Events
     ''' Only stages the pending changes on the given context. The caller must call
     ''' Context.SaveChanges and then ClearChanges, because the pending sets are not cleared here.
     ''' </summary>
-    Public Sub SaveChanges(Context As Lorvator.DataModels.HumanResources.Entities) Implements Models.IRepository.SaveChanges
+    Public Sub SaveChanges(Context As Lorvator.DataModels.HumanResources.Entities)
       ' Changed members that were also added since the last save have no row yet, so the update
       ' step skips them and the insert step writes their current values.
       If _changedForeignMembers.Count > 0 Then SaveChangedForeignMembers(Context)

@@ -186,8 +186,8 @@ Namespace MeetingManagement
 		''' Diese Methode löscht die vom Repository bisher vorgehaltenen
 		''' Änderungsinformationen.
 		''' </summary>
-		Public Sub ClearChanges() Implements ITopsRepository.ClearChanges,, Models.IRepository.ClearChanges
-			IRepository.ClearChanges
+		Public Sub ClearChanges() Implements ITopsRepository.ClearChanges,
+			Models.IRepository.ClearChanges
 			_changedTops.Clear()
 			_deletedTops.Clear()
 			_newTops.Clear()
@@ -196,8 +196,8 @@ Namespace MeetingManagement
 		''' <summary>
 		''' Methode, um Datenbankänderungen zu speichern.
 		''' </summary>
-		Public Sub SaveChanges() Implements ITopsRepository.SaveChanges,, Models.IRepository.SaveChanges
-			IRepository.SaveChanges
+		Public Sub SaveChanges() Implements ITopsRepository.SaveChanges,
+			Models.IRepository.SaveChanges
 			' The change lists are cleared only after context.SaveChanges succeeds. If saving
 			' throws, they are kept and the save can be repeated.
 			Using context = _contextFactory()
