@@ -45,13 +45,13 @@ Namespace Events
 #End Region
 
 #Region "Interface IRepository"
-    Public Sub ClearChanges() Implements Models.IRepository.ClearChanges, IForeignMemberRepository.ClearChanges
+    Public Sub ClearChanges() Implements IForeignMemberRepository.ClearChanges
       _changedForeignMembers.Clear()
       _deletedForeignMembers.Clear()
       _newForeignMembers.Clear()
     End Sub
 
-    Public Sub SaveChanges() Implements Models.IRepository.SaveChanges, IForeignMemberRepository.SaveChanges
+    Public Sub SaveChanges() Implements IForeignMemberRepository.SaveChanges
       Using Context As Lorvator.DataModels.HumanResources.Entities = _contextFactory.Invoke()
         ' The connection is opened by hand so that the context keeps it open through the lookups
         ' and the final save, and closes it only when disposed.
