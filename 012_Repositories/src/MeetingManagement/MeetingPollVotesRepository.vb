@@ -129,6 +129,22 @@ Namespace MeetingManagement
       Return result
     End Function
 
+    Private Function GetEmploymentVotes(context As HumanResources.Entities) As IQueryable(Of PollVote)
+      Dim result =
+        From x In context.TerminabstimmungStimmenSet
+        Join e In context.ADR_BeschäftigungenSet On x.TeilnehmerUID Equals e.BeschäftigungUID
+        Join y In context.ADRSet On e.MitarbeiterUID Equals y.MitarbeiterUID
+        Where x.TeilnehmerTyp = HumanResourcesEnums.TerminTeilnehmerarten.Beschäftigung
+        Select New PollVote With
+          { .OptionUID = x.OptionUID,
+            .ParticipantName = y.Rufname,
+            .ParticipantType = HumanResourcesEnums.TerminTeilnehmerarten.Beschäftigung,
+            .ParticipantUID = x.TeilnehmerUID,
+            .VoteUID = x.StimmeUID }
+
+      Return result
+    End Function
+
     Public Sub ClearChanges() Implements IMeetingPollVotesRepository.ClearChanges, IRepository.ClearChanges
       _changedVotes.Clear()
       _deletedVotes.Clear()
