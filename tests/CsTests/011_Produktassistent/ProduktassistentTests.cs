@@ -47,6 +47,89 @@ namespace CsTests.Produktassistent
         private static T Field<T>(object owner, string name) =>
             (T)owner.GetType().GetField(name, BindingFlags.Instance | BindingFlags.NonPublic).GetValue(owner);
 
+        /// <summary>
+        /// Runs Program.Main on its own UI thread until its main window has shown, then closes that
+        /// window and any message box, so Main returns. Tells whether the main window opened.
+        /// </summary>
+        private static bool RunProgram()
+        {
+            var main = typeof(MainWindow).Assembly.GetType("Produktassistent.Program").GetMethod("Main", BindingFlags.Static | BindingFlags.NonPublic);
+            Exception error = null;
+            var thread = new Thread(() => { try { main.Invoke(null, null); } catch (Exception e) { error = e; } });
+            thread.SetApartmentState(ApartmentState.STA);
+            thread.Start();
+            bool mainWindowShown = false;
+            var deadline = DateTime.Now.AddSeconds(60);
+            while (thread.IsAlive && DateTime.Now < deadline)
+            {
+                Thread.Sleep(500);
+                foreach (var form in Application.OpenForms.Cast<Form>().ToList())
+                {
+                    mainWindowShown |= form is MainWindow && form.Visible;
+                    if (mainWindowShown && form.IsHandleCreated)
+                        form.BeginInvoke((Action)form.Close);
+                }
+            }
+            Assert.False(thread.IsAlive, "Main did not return");
+            Assert.Null(error);
+            return mainWindowShown;
+        }
+
+        [Fact]
+        public void FirstStartSavesTheDefaultSettingsAndOpensTheMainWindow()
+        {
+            Assert.False(File.Exists(SettingsFile));
+
+            Assert.True(RunProgram());
+
+            var saved = JObject.Parse(File.ReadAllText(SettingsFile));
+            Assert.Equal(EditSettingsViewModel.GetNewSettings().ApiBaseUrl, (string)saved["ApiBaseUrl"]);
+            Assert.Equal(EditSettingsViewModel.GetNewSettings().DownloadsFolder, (string)saved["DownloadsFolder"]);
+        }
+
+        [Fact]
+        public void StartReadsTheSettingsAndRewritesTheOldApiBaseUrlOnce()
+        {
+            SettingsSerializer.SaveSettingsToDefaultPath(new Settings { ApiBaseUrl = LegacyApiBaseUrl, DownloadsFolder = directory });
+
+            Assert.True(RunProgram());
+
+            Assert.Equal(directory, Globals.Settings.DownloadsFolder);
+            Assert.Equal("https://support-portal.example/support/", SettingsSerializer.GetSettingsFromDefaultPath().ApiBaseUrl);
+
+            // Another address, even the old one spelt otherwise, stays as it is.
+            SettingsSerializer.SaveSettingsToDefaultPath(new Settings { ApiBaseUrl = LegacyApiBaseUrl.ToUpperInvariant(), DownloadsFolder = directory });
+            Assert.True(RunProgram());
+            Assert.Equal(LegacyApiBaseUrl.ToUpperInvariant(), SettingsSerializer.GetSettingsFromDefaultPath().ApiBaseUrl);
+        }
+
+        [Fact]
+        public void MainWindowMenuSwitchesPagesAndShowsProductsOnlyForCustomerIdsBelow1000()
+        {
+            Globals.Settings = EditSettingsViewModel.GetNewSettings();
+            foreach (var (customerId, productsShown) in new[] { (0, false), (1, true), (999, true), (1000, false) })
+            {
+                Globals.CustomerSettings = new CustomerInformation { CustomerId = customerId };
+                using (var window = new MainWindow())
+                    Assert.Equal(productsShown, Field<AccordionControlElement>(window, "accNavProducts").Visible);
+            }
+
+            using (var window = new MainWindow())
+            {
+                var frame = Field<NavigationFrame>(window, "navFrameContent");
+                Assert.Same(Field<NavigationPage>(window, "navPageStart"), frame.SelectedPage);
+
+                Field<AccordionControlElement>(window, "accNavSettings").PerformClick();
+                var settingsPage = Field<NavigationPage>(window, "navPageSettings");
+                Assert.Same(settingsPage, frame.SelectedPage);
+                Assert.IsType<EditSettingsControl>(Assert.Single(settingsPage.Controls.Cast<Control>()));
+
+                Field<AccordionControlElement>(window, "accNavUserInformation").PerformClick();
+                Assert.Same(Field<NavigationPage>(window, "navPageUserInformation"), frame.SelectedPage);
+                Assert.IsType<CustomerInformationControl>(Assert.Single(Field<NavigationPage>(window, "navPageUserInformation").Controls.Cast<Control>()));
+            }
+        }
+
         [Fact]
         public void UserDataPageChecksTheRequiredFieldsAndSaves()
         {
