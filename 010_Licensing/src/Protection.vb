@@ -2297,7 +2297,7 @@ Public Class Protection
 
             If (showMessage Or (Now.Date.AddDays(TageVorLizenzZwangsupdate) > w.NutzercodeAblauf.Date)) Then
                 Dim advance As Boolean = True
-                Dim domain As String = "www.lorvator.example"
+                Dim domain As String = My.Settings.LicenseServer
                 Dim GLSysUseLizAddress As String = String.Empty
                 Dim URL As String = $"http://{domain}/download/files/GLSysUse.Liz"
                 Dim DownLoadTo As String = My.Computer.FileSystem.CombinePath(SpecialFolders.CommonFolders.CommonAppDataPath(), "Lorvator\Downloads\GLSysUse.liz")
@@ -2386,7 +2386,7 @@ Public Class Protection
                                   ControlWithTextProperty As Control)
         Dim Advanced As Boolean = True
 
-        Dim Domain As String = "www.lorvator.example"
+        Dim Domain As String = My.Settings.LicenseServer
         Dim GLSysUseLizAddress As String = String.Empty
         Dim URL As String = $"http://{Domain}/download/files/GLSysUse.Liz"
         Dim DownLoadTo As String = My.Computer.FileSystem.CombinePath(SpecialFolders.CommonFolders.CommonAppDataPath(), "Lorvator\Downloads\GLSysUse.liz")
@@ -2407,7 +2407,7 @@ Public Class Protection
     Public Shared Sub ManualLizenzUpdate(UsePing As Boolean, Silent As Boolean, ForceUpdate As Boolean)
         Dim Advanced As Boolean = True
 
-        Dim Domain As String = "www.lorvator.example"
+        Dim Domain As String = My.Settings.LicenseServer
         Dim GLSysUseLizAddress As String = String.Empty
         Dim URL As String = $"http://{Domain}/download/files/GLSysUse.Liz"
         Dim DownLoadTo As String = My.Computer.FileSystem.CombinePath(SpecialFolders.CommonFolders.CommonAppDataPath(), "Lorvator\Downloads\GLSysUse.liz")
@@ -2435,7 +2435,7 @@ Public Class Protection
                                          FolderPassword As String)
         Dim Advanced As Boolean = True
 
-        Dim Domain As String = "www.lorvator.example"
+        Dim Domain As String = My.Settings.LicenseServer
         Dim GLSysUseLizAddress As String = String.Empty
         Dim URL As String = $"http://{Domain}/download/files/GLSysUse.Liz"
         Dim DownLoadTo As String = My.Computer.FileSystem.CombinePath(SpecialFolders.CommonFolders.CommonAppDataPath(), "Lorvator\Downloads\GLSysUse.liz")
