@@ -42,22 +42,22 @@ Namespace EmployeesAdministration
 
 #Region " Add/Update/Delete "
 
-        Public Overrides Sub Add(element As WageElement)
+        Public Overrides Sub Add(element As WageElement) Implements IWageElementsRepository.Add
 
             MyBase.Add(element)
         End Sub
 
-        Public Overrides Sub Delete(element As WageElement)
+        Public Overrides Sub Delete(element As WageElement) Implements IWageElementsRepository.Delete
 
             MyBase.Delete(element)
         End Sub
 
-        Public Overrides Sub MarkAsChanged(element As WageElement)
+        Public Overrides Sub MarkAsChanged(element As WageElement) Implements IWageElementsRepository.MarkAsChanged
 
             MyBase.MarkAsChanged(element)
         End Sub
 
-        Public Overrides Sub ClearChanges()
+        Public Overrides Sub ClearChanges() Implements IWageElementsRepository.ClearChanges
 
             MyBase.ClearChanges()
         End Sub
@@ -66,7 +66,7 @@ Namespace EmployeesAdministration
 
 #Region " Save Changes "
 
-        Public Overloads Sub SaveChanges(ByVal context As HumanResources.Entities) Implements IWageElementsRepository.SaveChanges
+        Public Overloads Sub SaveChanges(ByVal context As HumanResources.Entities)
 
             ' These only stage changes on the given context and never call context.SaveChanges, so
             ' the caller must commit. The local lists are not cleared here.

@@ -74,7 +74,7 @@ Namespace Events
       End Using
     End Function
 
-    Public Function GetEventTops(context As Lorvator.DataModels.HumanResources.Entities, eventId As Guid) As IList(Of AgendaTop) Implements IAgendaRepository.GetEventTops
+    Public Function GetEventTops(context As Lorvator.DataModels.HumanResources.Entities, eventId As Guid) As IList(Of AgendaTop)
       ' Changed items are excluded from the stored rows too, so their in-memory version replaces
       ' them. Example: an item moved from event A to event B drops out of A's list and appears in
       ' B's.
@@ -120,7 +120,7 @@ Namespace Events
     ''' Only stages work on the caller's context. Nothing is written until that context is saved,
     ''' and the pending sets stay filled until ClearChanges.
     ''' </summary>
-    Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities) Implements IAgendaRepository.SaveChanges
+    Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities)
       If _changedTops.Count > 0 Then SaveChangedTops(context)
       If _deletedTops.Count > 0 Then SaveDeletedTops(context)
       If _newTops.Count > 0 Then SaveNewTops(context)

@@ -45,7 +45,7 @@ Partial Public Class SprintParticipantRepository
 		_deletedParticipants.Clear()
 	End Sub
 
-	Public Sub SaveChanges()
+	Public Sub SaveChanges() Implements ISprintParticipantsRepository.SaveChanges
 		Using context = _contextFactory.Invoke
 			' Opening the connection here keeps one connection open for every query and the save
 			' in this context.
@@ -61,7 +61,7 @@ Partial Public Class SprintParticipantRepository
 		End Using
 	End Sub
 
-	Public Sub SaveChanges(context As Source.Entities) Implements ISprintParticipantsRepository.SaveChanges
+	Public Sub SaveChanges(context As Source.Entities)
 		' Changes are applied before deletions so a participant that was edited and then deleted
 		' is never left modified, because Delete removes it from the changed set. Inserts come
 		' last.
