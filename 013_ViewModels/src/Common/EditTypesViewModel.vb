@@ -136,7 +136,7 @@ Public Class EditTypesViewModel
     ''' changed before OnSaveChanges, or the save may miss the edit.
     ''' </summary>
     Private Sub OnTypeChanged(<CallerMemberName> Optional ByVal propertyName As String = Nothing)
-        _repository.MarkAsChanged(Of Type)(_selectedType)
+        _repository.MarkAsChanged(_selectedType)
         HasChanges = True
         OnSaveChanges()
         OnPropertyChanged(propertyName)
@@ -153,7 +153,7 @@ Public Class EditTypesViewModel
             .Color = -1,
             .Shortname = "NT",
             .SortId = sortId,
-            .Type = _type,
+            .pk = _type,
             .TypeUID = Guid.NewGuid
         }
         ' The type goes to the repository and is saved before it is shown and selected.
@@ -166,7 +166,7 @@ Public Class EditTypesViewModel
 
     Public Sub DeleteSelectedType()
         Dim temp As Type = _selectedType
-        _repository.Delete(Of Type)(temp)
+        _repository.Delete(temp)
         HasChanges = True
         _types.Remove(temp)
         OnSaveChanges()
