@@ -7,7 +7,7 @@ Imports System.Reflection
 ''' </summary>
 Public MustInherit Class AutoSaveViewModelBase
   Inherits ViewModelBase
-  Implements IAutoSaveListener
+  Implements IAutoSaveListener, IDisposable
 
   Private ReadOnly _listeners As New List(Of IAutoSaveListener)
 
@@ -47,6 +47,14 @@ Public MustInherit Class AutoSaveViewModelBase
   ''' </summary>
   Public Overridable Sub SaveChanges() Implements IAutoSaveListener.SaveChanges
     OnSaveChanges()
+  End Sub
+
+  ''' <summary>
+  ''' Drops the listeners, so no save is passed on any more; derived view models detach their own
+  ''' handlers after calling this.
+  ''' </summary>
+  Public Overridable Sub Dispose() Implements IDisposable.Dispose
+    _listeners.Clear()
   End Sub
 
 End Class

@@ -13,7 +13,7 @@ Namespace Grouping
 			Me.EmptyGroupCaption = emptyGroupCaption
 		End Sub
 
-		Protected Sub ClearGroupings(items As IEnumerable(Of IGroupable))
+		Public Shared Sub ClearGroupings(items As IEnumerable(Of IGroupable))
 			For Each item In items
 				item.Groupable_Id = Nothing
 				item.Groupable_ParentId = Nothing
