@@ -94,5 +94,62 @@ Namespace RepositoriesTests
             book.SaveChanges()
             Assert.Empty(New ReservationBook.ReservationBookRepository(ContextFactory).GetReservations(#2031-03-01#, #2031-03-31#).Where(Function(r) r.RoomId = room.Id))
         End Sub
+
+        <Fact>
+        Public Sub EmploymentsOfABusinessOnADayWithTheirEmployee()
+            Dim businessId = Guid.NewGuid()
+            Dim departmentId = Guid.NewGuid()
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Vorname = "Jana", .Name = "Ost", .Rufname = "Jana", .Kürzel = "JO"}
+            Dim active As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = businessId, .StammabteilungUID = departmentId, .Status = 2, .Von = #2030-01-01#, .Farbe = 5}
+            Dim ended As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = businessId, .StammabteilungUID = departmentId, .Status = 2, .Von = Date.Today.AddYears(-2), .Bis = Date.Today.AddDays(-1)}
+            Store(New FST_Betriebe With {.BetriebUID = businessId, .Bezeichnung = "Werk Süd", .Kürzel = "WS"}, employee, active, ended)
+
+            Dim employments As New Employees.EmploymentsRepository(ContextFactory)
+            Dim onDay = employments.GetEmployments({businessId}, {departmentId}, #2030-06-01#, Nothing)
+            Assert.Equal({active.BeschäftigungUID}, onDay.Select(Function(e) e.EmploymentUID).ToArray())
+            Assert.Equal("Ost", onDay(0).EmployeeLastName)
+            Assert.Equal("Werk Süd", onDay(0).BusinessName)
+
+            Dim current = New Feeds.EmploymentsRepository(ContextFactory).GetCurrentEmployments().Select(Function(e) e.EmploymentUID).ToList()
+            Assert.Contains(active.BeschäftigungUID, current)
+            Assert.DoesNotContain(ended.BeschäftigungUID, current)
+        End Sub
+
+        <Fact>
+        Public Sub TaskFoldersAreSavedAsADataComponentAndLoadedWithTheirParent()
+            Dim businessId = Guid.NewGuid()
+            Store(New FST_Betriebe With {.BetriebUID = businessId, .Bezeichnung = "Zentrale", .Kürzel = "ZE"})
+            Dim parent As New Models.TaskManagement.TaskFolder With {.ProjectUID = Guid.NewGuid(), .Groupable_Name = "Entwicklung", .Shortname = "EN", .FactoryUID = businessId}
+            Dim child As New Models.TaskManagement.TaskFolder With {.ProjectUID = Guid.NewGuid(), .ParentUID = parent.ProjectUID, .Groupable_Name = "Oberfläche", .Shortname = "OF", .FactoryUID = businessId, .Groupable_Color = 3}
+            Dim folders As New TaskManagement.FoldersRepository(ContextFactory)
+            folders.Add(parent)
+            folders.Add(child)
+            Using context = New DataComponentContextFactory(ContextFactory, Nothing).CreateContext()
+                folders.SaveChanges(context)
+                context.EntitiesContext.SaveChanges()
+            End Using
+
+            Dim loaded = New TaskManagement.FoldersRepository(ContextFactory).GetItem(child.ProjectUID)
+            Assert.Equal("Oberfläche", loaded.Groupable_Name)
+            Assert.Equal(3, loaded.Groupable_Color)
+            Assert.Equal("Entwicklung", loaded.ParentFolderName)
+        End Sub
+
+        <Fact>
+        Public Sub AnAbsenceRequestedForAWeekGivesItsWorkingDaysWithTheReason()
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Vorname = "Tim", .Name = "Nord", .Rufname = "Tim"}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = Guid.NewGuid(), .Status = 2}
+            Dim reason As New FST_Fehlgründe With {.FehlgrundUID = Guid.NewGuid(), .Bezeichnung = "Urlaub", .Kürzel = "U", .Farbe = 9, .Fehltag = 1}
+            Store(employee, employment, reason)
+
+            Dim absences As New Employees.AbsencesRepository(ContextFactory)
+            absences.Request(New Models.Employees.AbsenceRequest With {.EmploymentId = employment.BeschäftigungUID, .AbsenceReasonId = reason.FehlgrundUID, .From = #2031-03-03#, .Until = #2031-03-09#, .Note = "Sommer"})
+
+            Dim days = absences.GetAbsences({employment.BeschäftigungUID}, #2031-03-01#, #2031-03-31#).OrderBy(Function(a) a.Day).ToList()
+            Assert.Equal({3, 4, 5, 6, 7}, days.Select(Function(a) a.Day.Day).ToArray())
+            Assert.All(days, Sub(a) Assert.Equal("Urlaub", a.ReasonName))
+            Assert.Equal("Tim", days(0).EmploymentName)
+            Assert.Single(days.Select(Function(a) a.GroupUID).Distinct())
+        End Sub
     End Class
 End Namespace
