@@ -9,22 +9,26 @@ Namespace DataTests
         <Fact>
         Public Sub EmployeeIsFoundByQueryChangedAndDeleted()
             Dim employees As New Repositories.Employments.EmployeesRepository(Contexts.ContextFactory)
-            Dim employee As New Models.Employments.Employee With {.EmployeeUID = Guid.NewGuid(), .FirstName = "Hanne", .LastName = "Berg", .Nickname = "Hanne", .Gender = Geschlecht.Weiblich, .City = "Lindau"}
+            Dim employee As New Models.Employments.Employee With {.EmployeeUID = Guid.NewGuid(), .FirstName = "Hanne", .LastName = "Berg " & Guid.NewGuid().ToString("N"), .Gender = Geschlecht.Weiblich, .City = "Lindau"}
             employees.Add(employee)
             employees.SaveChanges()
+            Try
+                Dim again As New Repositories.Employments.EmployeesRepository(Contexts.ContextFactory)
+                Dim loaded = again.GetItems(New Query(Of Models.Employments.Employee)(Function(e) e.EmployeeUID = employee.EmployeeUID)).Single()
+                Assert.Equal(employee.LastName, loaded.LastName)
+                Assert.Equal(Geschlecht.Weiblich, loaded.Gender)
+                loaded.City = "Bregenz"
+                again.MarkAsChanged(loaded)
+                again.SaveChanges()
+                Assert.Equal("Bregenz", New Repositories.Employments.EmployeesRepository(Contexts.ContextFactory).GetItem(employee.EmployeeUID).City)
 
-            Dim again As New Repositories.Employments.EmployeesRepository(Contexts.ContextFactory)
-            Dim loaded = again.GetItems(New Query(Of Models.Employments.Employee)(Function(e) e.EmployeeUID = employee.EmployeeUID)).Single()
-            Assert.Equal("Berg", loaded.LastName)
-            Assert.Equal(Geschlecht.Weiblich, loaded.Gender)
-            loaded.City = "Bregenz"
-            again.MarkAsChanged(loaded)
-            again.SaveChanges()
-            Assert.Equal("Bregenz", New Repositories.Employments.EmployeesRepository(Contexts.ContextFactory).GetItem(employee.EmployeeUID).City)
-
-            again.Delete(loaded)
-            again.SaveChanges()
-            Assert.Null(New Repositories.Employments.EmployeesRepository(Contexts.ContextFactory).GetItem(employee.EmployeeUID))
+                again.Delete(loaded)
+                again.SaveChanges()
+                Assert.Null(New Repositories.Employments.EmployeesRepository(Contexts.ContextFactory).GetItem(employee.EmployeeUID))
+            Finally
+                ' By name, so a row saved under another key goes too.
+                RemoveRows(Function(c) c.ADRSet, Function(x) x.Name = employee.LastName)
+            End Try
         End Sub
 
         <Fact>
