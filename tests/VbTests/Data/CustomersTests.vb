@@ -1,3 +1,6 @@
+Imports HumanResourcesEnums
+Imports Lorvator.DataModels.HumanResources
+Imports Models.CustomerManagement
 Imports Repositories.CustomerManagement
 Imports ViewModels.CustomerManagement
 Imports Xunit
@@ -26,6 +29,32 @@ Namespace DataTests
                 Assert.Equal(4711, New BaseArticlesRepository(Contexts.ContextFactory).GetArticle(id).DongleUserCode)
             Finally
                 RemoveRows(Function(c) c.BasisartikelSet, Function(x) x.BasisArtikelUID = id)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub ContactWaysOfAContactShowTheirState()
+            Dim state As New Statuswerte With {.StatusUID = Guid.NewGuid(), .Bezeichnung = "Bevorzugt", .Kürzel = "BV", .Farbe = 65280}
+            Store(state)
+            Dim contactId = Guid.NewGuid()
+            Dim ways As New CustomerContactWaysRepository(Contexts.ContextFactory)
+            ways.Add(New ContactWay With {.ContactWayUID = Guid.NewGuid(), .ContactUID = contactId, .ContactAddress = "0831 4711", .Type = KontaktTypen.FestGeschäftlich, .StateUID = state.StatusUID, .SortId = 1})
+            ways.Add(New ContactWay With {.ContactWayUID = Guid.NewGuid(), .ContactUID = contactId, .ContactAddress = "info@sommer.de", .Type = KontaktTypen.Mail, .SortId = 2})
+            ways.SaveChanges()
+            Try
+                Dim again As New CustomerContactWaysRepository(Contexts.ContextFactory)
+                Dim loaded = again.GetContactWays({contactId}).OrderBy(Function(w) w.SortId).ToList()
+                Assert.Equal({"0831 4711", "info@sommer.de"}, loaded.Select(Function(w) w.ContactAddress))
+                Assert.Equal("Bevorzugt", loaded(0).StateName)
+                Assert.Equal(65280, loaded(0).StateColor)
+                Assert.Equal(-1, loaded(1).StateColor)
+
+                again.Delete(loaded(1))
+                again.SaveChanges()
+                Assert.Equal({"0831 4711"}, New CustomerContactWaysRepository(Contexts.ContextFactory).GetContactWays({contactId}).Select(Function(w) w.ContactAddress))
+            Finally
+                RemoveRows(Function(c) c.AnsprechpartnerKontakteSet, Function(x) x.AnsprechpartnerUID = contactId)
+                RemoveRows(Function(c) c.StatuswerteSet, Function(x) x.StatusUID = state.StatusUID)
             End Try
         End Sub
     End Class
