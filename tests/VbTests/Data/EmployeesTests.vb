@@ -1,6 +1,8 @@
 Imports HumanResourcesEnums
 Imports Lorvator.DataModels.HumanResources
 Imports Models.Repositories
+Imports Repositories.Solrotro.Me
+Imports ViewModels.Solrotro.Me
 Imports Xunit
 
 Namespace DataTests
@@ -57,6 +59,34 @@ Namespace DataTests
                 Assert.Empty(New Repositories.EmployeePortal.AbsencesRepository(Contexts.ContextFactory).GetItems(ofEmployment))
             Finally
                 RemoveRows(Function(c) c.FST_FehlgründeSet, Function(x) x.FehlgrundUID = reason.FehlgrundUID)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub OwnContactAndAddressAreSavedThroughTheViewModelAndLoadedAgain()
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Name = "Sommer", .Vorname = "Jana", .Rufname = "Jana"}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID}
+            Store(employee, employment)
+            Try
+                Dim viewModel As New EditAddressesAndContactsViewModel(New AddressesAndContactsUnitOfWork(Contexts.ContextFactory))
+                viewModel.LoadEmploymentData(employment.BeschäftigungUID).Wait()
+                Assert.Equal("Sommer", viewModel.FamilyName)
+                viewModel.CreateContact()
+                viewModel.ContactValue = "0831 5522"
+                viewModel.CreateAddress()
+                viewModel.AddressStreet = "Seestraße 3"
+                viewModel.SaveData()
+                Assert.False(viewModel.ChangesMade)
+
+                Dim again As New EditAddressesAndContactsViewModel(New AddressesAndContactsUnitOfWork(Contexts.ContextFactory))
+                again.LoadEmploymentData(employment.BeschäftigungUID).Wait()
+                Assert.Equal({"0831 5522"}, again.Contacts.Select(Function(c) c.Value))
+                Assert.Equal({"Seestraße 3"}, again.Addresses.Select(Function(a) a.Street))
+            Finally
+                RemoveRows(Function(c) c.KontaktwegeSet, Function(x) x.LinkUID = employee.MitarbeiterUID)
+                RemoveRows(Function(c) c.AdressenSet, Function(x) x.LinkUID = employee.MitarbeiterUID)
+                RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID = employment.BeschäftigungUID)
+                RemoveRows(Function(c) c.ADRSet, Function(x) x.MitarbeiterUID = employee.MitarbeiterUID)
             End Try
         End Sub
     End Class
