@@ -1,4 +1,7 @@
+Imports HumanResourcesEnums
 Imports Models.TaskManagement
+Imports Repositories.Common
+Imports ViewModels.Common
 Imports Repositories.TaskManagement
 Imports Xunit
 
@@ -24,6 +27,33 @@ Namespace DataTests
             again.Delete(loaded)
             again.SaveChanges()
             Assert.Empty(New VersionInfoRepository(Contexts.ContextFactory).GetTaskInfo(taskId))
+        End Sub
+
+        <Fact>
+        Public Sub ReminderOfATaskIsSetAndClearedThroughItsViewModel()
+            Dim taskId = Guid.NewGuid(), employmentId = Guid.NewGuid()
+            Dim reminders As New RemindersRepository(Contexts.ContextFactory)
+            Dim viewModel As New EditReminderViewModel(reminders, exceptionHandler:=New Rethrowing())
+            viewModel.LoadReminderAsync(ErinnerungenLinkTypen.Aufgabe, taskId, employmentId).Wait()
+            Assert.False(viewModel.IsReminderSet)
+            viewModel.IsReminderSet = True
+            viewModel.RemindAt = #2030-03-04 08:30:00#
+            viewModel.NotifyLevel = NotificationLevel.High
+            Assert.True(viewModel.HasUnsavedChanges)
+            reminders.SaveChanges()
+
+            Dim againReminders As New RemindersRepository(Contexts.ContextFactory)
+            Dim again As New EditReminderViewModel(againReminders, exceptionHandler:=New Rethrowing())
+            again.LoadReminderAsync(ErinnerungenLinkTypen.Aufgabe, taskId, employmentId).Wait()
+            Assert.True(again.IsReminderSet)
+            Assert.Equal(#2030-03-04 08:30:00#, again.RemindAt)
+            Assert.Equal(NotificationLevel.High, again.NotifyLevel)
+            again.IsReminderSet = False
+            againReminders.SaveChanges()
+
+            Dim afterwards As New EditReminderViewModel(New RemindersRepository(Contexts.ContextFactory), exceptionHandler:=New Rethrowing())
+            afterwards.LoadReminderAsync(ErinnerungenLinkTypen.Aufgabe, taskId, employmentId).Wait()
+            Assert.False(afterwards.IsReminderSet)
         End Sub
     End Class
 End Namespace
