@@ -57,5 +57,33 @@ Namespace DataTests
                 RemoveRows(Function(c) c.StatuswerteSet, Function(x) x.StatusUID = state.StatusUID)
             End Try
         End Sub
+
+        <Fact>
+        Public Sub ContractItemBuiltByItsViewModelFromAValidArticleIsSaved()
+            Dim valid As New FST_Vertragsartikel With {.ArtikelUID = Guid.NewGuid(), .Bezeichnung = "Wartung " & Guid.NewGuid().ToString("N"), .Kürzel = "WA", .StandardBetragBrutto = 15, .GültigAb = Date.Today.AddDays(-1)}
+            Dim expired As New FST_Vertragsartikel With {.ArtikelUID = Guid.NewGuid(), .Bezeichnung = "Altvertrag", .Kürzel = "AV", .GültigAb = #2020-01-01#, .GültigBis = Date.Today.AddDays(-1)}
+            Store(valid, expired)
+            Dim contractId = Guid.NewGuid()
+            Try
+                Dim viewModel As New AddContractItemViewModel(Contexts.ContextFactory)
+                viewModel.LoadArticlesAsync().Wait()
+                Assert.DoesNotContain(viewModel.Articles, Function(a) a.ArtikelUID = expired.ArtikelUID)
+                viewModel.SelectedArticle = viewModel.Articles.Single(Function(a) a.ArtikelUID = valid.ArtikelUID)
+                viewModel.Amount = 3
+                viewModel.PriceBrutto = 12.5F
+                Dim item = viewModel.GetContractItem()
+                item.ContractUID = contractId
+                Dim items As New ContractItemsRepository(Contexts.ContextFactory)
+                items.Add(item)
+                items.SaveChanges()
+
+                Dim saved = New ContractItemsRepository(Contexts.ContextFactory).GetItemsInContracts({contractId}).Single()
+                Assert.Equal(valid.Bezeichnung, saved.ArticleName)
+                Assert.Equal(37.5F, saved.PriceTotal)
+            Finally
+                RemoveRows(Function(c) c.VertragsobjekteSet, Function(x) x.VertragUID = contractId)
+                RemoveRows(Function(c) c.FST_VertragsartikelSet, Function(x) x.ArtikelUID = valid.ArtikelUID OrElse x.ArtikelUID = expired.ArtikelUID)
+            End Try
+        End Sub
     End Class
 End Namespace
