@@ -22,6 +22,10 @@ Module Program
             Events()
             Settlements()
             Rooms()
+            Employees()
+            Cashbook()
+            Worktimes()
+            PlansAndFeeds()
             Return 0
         Catch ex As Exception
             Console.Error.WriteLine(ex)
@@ -118,6 +122,69 @@ Module Program
         Console.WriteLine($"Rooms: saved and loaded the room '{loaded.Name}'.")
         again.Delete(loaded)
         Save(AddressOf again.SaveChanges)
+    End Sub
+
+    ''' <summary>An absence needs its reason, which the example writes through Entities.</summary>
+    Private Sub Employees()
+        Dim reason As New FST_Fehlgründe With {.FehlgrundUID = Guid.NewGuid(), .Bezeichnung = "Urlaub", .Kürzel = "U"}
+        StoreRow(Function(c) c.FST_FehlgründeSet, reason)
+        Dim repository As New EmployeePortal.AbsencesRepository(Contexts.ContextFactory)
+        Dim absence As New Models.EmployeePortal.Absence With {.AbsenceUID = Guid.NewGuid(), .EmploymentUID = Guid.NewGuid(), .ReasonUID = reason.FehlgrundUID, .Day = Date.Today, .RequestDay = Date.Today}
+        repository.Add(absence)
+        repository.SaveChanges()
+        Dim again As New EmployeePortal.AbsencesRepository(Contexts.ContextFactory)
+        Dim loaded = again.GetItem(absence.AbsenceUID)
+        Console.WriteLine($"Employees: saved and loaded an absence '{loaded.ReasonName}' on {loaded.Day:d}.")
+        again.Delete(loaded)
+        again.SaveChanges()
+        RemoveRow(Function(c) c.FST_FehlgründeSet, Function(x) x.FehlgrundUID = reason.FehlgrundUID)
+    End Sub
+
+    ''' <summary>A booking template needs its account, which the example writes through Entities.</summary>
+    Private Sub Cashbook()
+        Dim account As New Konten With {.BuchungskontoUID = Guid.NewGuid(), .KontoNr = 4910, .Bezeichnung = "Porto"}
+        StoreRow(Function(c) c.KontenSet, account)
+        Dim repository As New Cashbook.BookingTemplatesRepository(Contexts.ContextFactory)
+        Dim template As New Models.Cashbook.BookingTemplate With {.TemplateUID = Guid.NewGuid(), .SetUID = Guid.NewGuid(), .AccountUID = account.BuchungskontoUID, .BookingText = "Briefmarken", .Expenses = 8.5F}
+        repository.Add(template)
+        repository.SaveChanges()
+        Dim again As New Cashbook.BookingTemplatesRepository(Contexts.ContextFactory)
+        Dim loaded = again.GetTemplates(New Models.Repositories.Query(Of Models.Cashbook.BookingTemplate)(Function(t) t.SetUID = template.SetUID)).Single()
+        Console.WriteLine($"Cashbook: saved and loaded the booking template '{loaded.BookingText}' on account {loaded.AccountNumber} {loaded.AccountName}.")
+        again.Delete(loaded)
+        again.SaveChanges()
+        RemoveRow(Function(c) c.KontenSet, Function(x) x.BuchungskontoUID = account.BuchungskontoUID)
+    End Sub
+
+    ''' <summary>A worktime's performance needs its type, which the example writes through Entities.</summary>
+    Private Sub Worktimes()
+        Dim type As New Typen With {.TypUID = Guid.NewGuid(), .Bezeichnung = "Reinigung", .Kürzel = "RE"}
+        StoreRow(Function(c) c.TypenSet, type)
+        Dim repository As New Worktimes.PerformancesRepository(Contexts.ContextFactory)
+        Dim performance As New Models.Worktimes.WorktimePerformance With {.Id = Guid.NewGuid(), .TimeId = Guid.NewGuid(), .TypeId = type.TypUID, .Amount = 2}
+        repository.Add(performance)
+        Save(AddressOf repository.SaveChanges)
+        Dim again As New Worktimes.PerformancesRepository(Contexts.ContextFactory)
+        Dim loaded = again.GetWorktimeEfforts(performance.TimeId).Single()
+        Console.WriteLine($"Worktimes: saved and loaded {loaded.Amount} x '{loaded.TypeName}'.")
+        again.Delete(loaded)
+        Save(AddressOf again.SaveChanges)
+        RemoveRow(Function(c) c.TypenSet, Function(x) x.TypUID = type.TypUID)
+    End Sub
+
+    ''' <summary>The shifts and the feeds' customers are only read.</summary>
+    Private Sub PlansAndFeeds()
+        Dim shifts = New Plans.ShiftsRepository(Contexts.ContextFactory).GetCurrentShifts({Guid.Empty}, {Guid.Empty})
+        Dim customers = New Feeds.CustomersRepository(Contexts.ContextFactory).GetItems(New Models.Repositories.Query(Of Models.Feeds.Customer)(Function(c) True))
+        Console.WriteLine($"Plans: loaded {shifts.Count} shift(s) for every business. Feeds: loaded {customers.Count()} customer(s).")
+    End Sub
+
+    ''' <summary>Writes a row that a repository only reads.</summary>
+    Private Sub StoreRow(Of T As Class)(rows As Func(Of Entities, Data.Entity.DbSet(Of T)), row As T)
+        Using context = Contexts.ContextFactory.Invoke()
+            rows(context).Add(row)
+            context.SaveChanges()
+        End Using
     End Sub
 
     ''' <summary>Stages a repository's changes in one context and saves it, as the Kernel's data component systems do.</summary>
