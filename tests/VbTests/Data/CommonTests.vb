@@ -50,5 +50,28 @@ Namespace DataTests
                 RemoveRows(Function(c) c.GruppenSet, Function(x) x.GruppeUID = group.GroupUID)
             End Try
         End Sub
+
+        <Fact>
+        Public Sub DefaultTypeIsTheFirstOfItsKindThatIsNotCancelled()
+            Dim first As New Models.Common.Type With {.TypeUID = Guid.NewGuid(), .Type = TypTypen.Versandinfo, .Name = "Paket", .Shortname = "PA", .SortId = -1000}
+            Dim second As New Models.Common.Type With {.TypeUID = Guid.NewGuid(), .Type = TypTypen.Versandinfo, .Name = "Brief", .Shortname = "BR", .SortId = -999}
+            Dim types As New TypesRepository(Contexts.ContextFactory)
+            types.Add(first)
+            types.Add(second)
+            types.SaveChanges()
+            Try
+                Dim again As New TypesRepository(Contexts.ContextFactory)
+                Assert.Equal(first.TypeUID, again.GetDefaultType(TypTypen.Versandinfo).TypeUID)
+                again.Delete(again.GetTypes({first.TypeUID}).Single())
+                again.SaveChanges()
+
+                Dim afterwards As New TypesRepository(Contexts.ContextFactory)
+                Assert.Equal(second.TypeUID, afterwards.GetDefaultType(TypTypen.Versandinfo).TypeUID)
+                Assert.DoesNotContain(afterwards.GetTypes(TypTypen.Versandinfo), Function(t) t.TypeUID = first.TypeUID)
+                Assert.Contains(afterwards.GetTypes(TypTypen.Versandinfo, getDeleted:=True), Function(t) t.TypeUID = first.TypeUID)
+            Finally
+                RemoveRows(Function(c) c.TypenSet, Function(x) x.TypUID = first.TypeUID OrElse x.TypUID = second.TypeUID)
+            End Try
+        End Sub
     End Class
 End Namespace

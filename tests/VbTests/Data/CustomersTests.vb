@@ -33,6 +33,31 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub ContactsOfACustomerAreSavedChangedAndDeleted()
+            Dim customerId = Guid.NewGuid()
+            Dim contacts As New ContactsRepository(Contexts.ContextFactory)
+            Dim first As New Contact With {.ContactUID = Guid.NewGuid(), .CustomerUID = customerId, .Firstname = "Eva", .Lastname = "Sommer", .City = "Lindau", .SortId = 1}
+            contacts.Add(first)
+            contacts.Add(New Contact With {.ContactUID = Guid.NewGuid(), .CustomerUID = customerId, .Firstname = "Paul", .Lastname = "Sommer", .SortId = 2})
+            contacts.SaveChanges()
+            Try
+                Dim again As New ContactsRepository(Contexts.ContextFactory)
+                Dim loaded = again.GetCustomerContacts({customerId}).OrderBy(Function(c) c.SortId).ToList()
+                Assert.Equal({"Eva", "Paul"}, loaded.Select(Function(c) c.Firstname))
+                loaded(0).City = "Bregenz"
+                again.MarkAsChanged(loaded(0))
+                again.Delete(loaded(1))
+                again.SaveChanges()
+
+                Dim afterwards As New ContactsRepository(Contexts.ContextFactory)
+                Assert.Equal("Bregenz", afterwards.GetContact(first.ContactUID).City)
+                Assert.Equal({first.ContactUID}, afterwards.GetCustomerContacts({customerId}).Select(Function(c) c.ContactUID))
+            Finally
+                RemoveRows(Function(c) c.AnsprechpartnerSet, Function(x) x.KundeUID = customerId)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub ContactWaysOfAContactShowTheirState()
             Dim state As New Statuswerte With {.StatusUID = Guid.NewGuid(), .Bezeichnung = "Bevorzugt", .Kürzel = "BV", .Farbe = 65280}
             Store(state)
