@@ -16,7 +16,7 @@ Namespace Participants
 			' stored.
 			MyClass.New(services?.GetEnumNamesService)
 			_repository = ArgumentNull(repository)
-			_services = services
+			SetServices(services)
 			_selectEmploymentCommand = selectEmploymentCommand
 			_selectTeamCommand = selectTeamCommand
 		End Sub

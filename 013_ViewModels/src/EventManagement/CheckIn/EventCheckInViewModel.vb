@@ -18,7 +18,7 @@ Public Class EventCheckInViewModel : Inherits AutoSaveViewModelBase
     ''' </summary>
     Sub New(repository As IEventsUnitOfWork, Optional printCommand As IPrintReportCommand = Nothing, Optional services As IServicesFactory = Nothing)
         _repository = ArgumentNull(repository)
-        Me.services = services
+        SetServices(services)
         Me._printCommand = printCommand
     End Sub
 
