@@ -33,7 +33,7 @@ Namespace Mails
                        Optional commands As IMailsCommandsFactory = Nothing)
             ' Only the repository is checked here; services and commands may stay Nothing.
             _repository = ArgumentNull(repository)
-            _services = services
+            SetServices(services)
             _commands = commands
 
             ' viewmodelsFactory is not checked, so passing Nothing throws a NullReferenceException
@@ -53,7 +53,7 @@ Namespace Mails
             Await Mails.LoadMailsAsync(linkTyp, linkId)
         End Function
 
-        Public Async Function TryReloadMailsAsync() As Tasks.Task
+        Public Async Function TryReloadMailsAsync() As Task
             Await Mails.LoadMailsAsync()
         End Function
 
