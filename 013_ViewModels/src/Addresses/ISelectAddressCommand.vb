@@ -1,4 +1,5 @@
 Imports Models.Addresses
+Imports Address = Models.EmployeesAdministration.Employee.Address
 
 Namespace Addresses
     Public Interface ISelectAddressCommand

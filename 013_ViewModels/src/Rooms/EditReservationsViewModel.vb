@@ -151,16 +151,3 @@ Namespace Rooms
     End Class
 
 End Namespace
-
-Namespace Rooms.Commands
-
-#Region "Support Classes"
-    Public Class ReservationLinkNames
-        Public CustomerName As String
-        Public ContactName As String
-        Public EventName As String
-        Public MeetingName As String
-    End Class
-#End Region ' Support Classes
-
-End Namespace
