@@ -31,5 +31,6 @@ Namespace Posts
         ExpenseClaim = 8
         EmployeeNumber = 9
         WorkItem = 10
+        TourPlan = Plans
     End Enum
 End Namespace

@@ -398,7 +398,7 @@ Namespace MeetingManagement
         End Function
 
         Private Function GetTypes() As List(Of NameValuePair(Of TerminArten))
-            Return NameValuePair(Of TerminArten).CreateList(Function(x) x.GetGermanName())
+            Return NameValuePair(Of TerminArten).CreateList(Function(x) EnumNames.GetGermanName(x))
         End Function
 
         Private Function GetCompanies() As List(Of Company)
@@ -471,7 +471,7 @@ Namespace MeetingManagement
         End Function
 
         Private Function GetAgendaStates() As List(Of NameValuePair(Of TerminAgendaStatus))
-            Return NameValuePair(Of TerminAgendaStatus).CreateList(Function(x) x.GetGermanName(),
+            Return NameValuePair(Of TerminAgendaStatus).CreateList(Function(x) EnumNames.GetGermanName(x),
                                                                    Function(x) CInt(x.Value))
         End Function
 
