@@ -6,7 +6,7 @@ Imports Models.TaskManagement
 ''' creation; created without one, it offers no command and the view models leave those actions off.
 ''' </summary>
 Public Class CommandComponentSystem
-    Implements Roadmaps.Commands.ICreateGoalCommandComponent, Roadmaps.Commands.ICreateChapterCommandComponent, Roadmaps.Commands.ICreateRoadmapCommandComponent, Roadmaps.Commands.IOpenGoalCommandComponent, Roadmaps.Commands.IOpenRoadmapCommandComponent, Roadmaps.Commands.ISelectGoalCommandComponent, Roadmaps.Commands.ISelectChapterCommandComponent, Roadmaps.Commands.ISelectRoadmapCommandComponent, Common.Commands.ISelectCategoryGroupCommandCommandComponent, CustomerManagement.ISelectCustomerCommandComponent, Organization.Commands.ISelectTeamCommandComponent, Employees.Command.ISelectEmploymentCommandComponent, TaskManagement.UserStories.IEditUserStoryCommandComponent, Tasks.ICreateTaskCommandComponent, Tasks.IEditTaskCommandComponent
+    Implements Roadmaps.Commands.ICreateGoalCommandComponent, Roadmaps.Commands.ICreateChapterCommandComponent, Roadmaps.Commands.ICreateRoadmapCommandComponent, Roadmaps.Commands.IOpenGoalCommandComponent, Roadmaps.Commands.IOpenRoadmapCommandComponent, Roadmaps.Commands.ISelectGoalCommandComponent, Roadmaps.Commands.ISelectChapterCommandComponent, Roadmaps.Commands.ISelectRoadmapCommandComponent, Roadmaps.Commands.IOpenChapterCommandComponent, TaskManagement.ISelectProjectCommandComponent, CustomerManagement.ISelectCustomerProjectCommandComponent, Common.Commands.ISelectCategoryGroupCommandCommandComponent, CustomerManagement.ISelectCustomerCommandComponent, Organization.Commands.ISelectTeamCommandComponent, Employees.Command.ISelectEmploymentCommandComponent, TaskManagement.UserStories.IEditUserStoryCommandComponent, Tasks.ICreateTaskCommandComponent, Tasks.IEditTaskCommandComponent
 
     Private ReadOnly _components As Object
 
@@ -44,6 +44,18 @@ Public Class CommandComponentSystem
 
     Public Function GetSelectRoadmapCommand() As Roadmaps.Commands.ISelectRoadmapCommand Implements Roadmaps.Commands.ISelectRoadmapCommandComponent.GetSelectRoadmapCommand
         Return TryCast(_components, Roadmaps.Commands.ISelectRoadmapCommandComponent)?.GetSelectRoadmapCommand()
+    End Function
+
+    Public Function GetOpenChapterCommand() As Roadmaps.Commands.IOpenChapterCommand Implements Roadmaps.Commands.IOpenChapterCommandComponent.GetOpenChapterCommand
+        Return TryCast(_components, Roadmaps.Commands.IOpenChapterCommandComponent)?.GetOpenChapterCommand()
+    End Function
+
+    Public Function GetSelectProjectCommand() As TaskManagement.ISelectProjectCommand Implements TaskManagement.ISelectProjectCommandComponent.GetSelectProjectCommand
+        Return TryCast(_components, TaskManagement.ISelectProjectCommandComponent)?.GetSelectProjectCommand()
+    End Function
+
+    Public Function GetSelectCustomerProjectCommand() As CustomerManagement.ISelectCustomerProjectCommand Implements CustomerManagement.ISelectCustomerProjectCommandComponent.GetSelectCustomerProjectCommand
+        Return TryCast(_components, CustomerManagement.ISelectCustomerProjectCommandComponent)?.GetSelectCustomerProjectCommand()
     End Function
 
     Public Function GetSelectCategoryAndGroupCommand() As Common.Commands.ISelectCategoryGroupCommand Implements Common.Commands.ISelectCategoryGroupCommandCommandComponent.GetSelectCategoryAndGroupCommand
