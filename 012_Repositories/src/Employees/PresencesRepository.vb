@@ -109,7 +109,7 @@ Namespace Employees
 		''' Only stages the pending work in the given context; it neither writes it nor clears the
 		''' pending sets.
 		''' </summary>
-		Public Sub SaveChanges(context As Entities) Implements IPresencesRepository.SaveChanges
+		Public Sub SaveChanges(context As Entities)
 			If Me._changedPresences.Count > 0 Then Me.SaveChangedPresences(context)
 			If Me._deletedPresences.Count > 0 Then Me.SaveDeletedPresences(context)
 			If Me._newPresences.Count > 0 Then Me.SaveNewPresences(context)

@@ -98,7 +98,7 @@ Public Class TaskContextsRepository
                 }
     End Function
 
-    Public Sub ClearChanges() Implements ITaskContextsRepository.ClearChanges
+    Public Sub ClearChanges()
         _changedContexts.Clear()
         _deletedContexts.Clear()
         _newContexts.Clear()
