@@ -165,6 +165,22 @@ Namespace Employments
                 })
             context.FST_MitarbeiterrollenSet.AddRange(newEntities)
         End Sub
+
+        ''' <summary>
+        ''' The stored rows as EmployeeRole items; the query runs when the caller enumerates it.
+        ''' </summary>
+        Private Function GetRoles(context As Entities) As IQueryable(Of EmployeeRole)
+            Return context.FST_MitarbeiterrollenSet.Select(Function(x) New EmployeeRole With {
+                .Name = x.Bezeichnung,
+                .Color = x.Farbe,
+                .GroupUID = x.GruppeUID,
+                .CategoryUID = x.KategorieUID,
+                .Shortname = x.Kürzel,
+                .RoleUID = x.RolleUID,
+                .SortId = x.SortId,
+                .IsDeleted = x.Storno,
+                .TypeUID = x.TypUID})
+        End Function
 #End Region ' Methods
     End Class
 End Namespace

@@ -176,6 +176,23 @@ Namespace TaskManagement
             context.TaskVorlagenActionsSet.AddRange(newDbActions)
         End Sub
 
+        ''' <summary>
+        ''' The stored rows as TaskTemplateAction items; the query runs when the caller enumerates it.
+        ''' </summary>
+        Private Function GetActions(context As Entities) As IQueryable(Of TaskTemplateAction)
+            Return context.TaskVorlagenActionsSet.Select(Function(x) New TaskTemplateAction With {
+                .ActionUID = x.ActionUID,
+                .EditorUID = x.BearbeiterUID,
+                .ReminderDelta = x.ErinnerungDelta,
+                .DeadlineDelta = x.FälligkeitDelta,
+                .State = x.Status,
+                .Step = x.Step,
+                .TemplateUID = x.TaskVorlageUID,
+                .Text = x.Text,
+                .Title = x.Titel,
+                .TypeUID = x.TypeUID})
+        End Function
+
         Private _changedActions As New HashSet(Of TaskTemplateAction)
         Private _deletedActions As New HashSet(Of Guid)
         Private _newActions As New HashSet(Of TaskTemplateAction)
