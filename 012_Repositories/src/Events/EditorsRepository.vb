@@ -104,8 +104,7 @@ Partial Public Class EditorsRepository : Implements IEditorsRepository
     ''' <returns>
     ''' Betroffene Bearbeitende.
     ''' </returns>
-    Public Function GetEventEditors(context As Entities, eventId As Guid) As IList(Of EventEditor) _
-        Implements IEditorsRepository.GetEventEditors
+    Public Function GetEventEditors(context As Entities, eventId As Guid) As IList(Of EventEditor)
         ' The caller owns this context, and it is not disposed here.
         Dim updatedAndDeletedIds = _changedEditors.Select(Function(x) x.AssignmentUID). _
                                                    Union(_deletedEditors)
@@ -184,5 +183,18 @@ Partial Public Class EditorsRepository : Implements IEditorsRepository
                                           })
         context.EventbearbeiterSet.AddRange(newEntities)
     End Sub
+
+    ''' <summary>
+    ''' The stored editor assignments as EventEditor items; the query runs when the caller
+    ''' enumerates it.
+    ''' </summary>
+    Private Function GetEditors(context As Entities) As IQueryable(Of EventEditor)
+        Return context.EventbearbeiterSet.Select(Function(x) New EventEditor With {
+            .EmploymentUID = x.BeschäftigungUID,
+            .EventUID = x.EventUID,
+            .Function = CType(x.Funktion, HumanResourcesEnums.Events.Bearbeiterfunktionen),
+            .Note = x.Notiz,
+            .AssignmentUID = x.ZuweisungUID})
+    End Function
 End Class
 End Namespace
