@@ -136,6 +136,17 @@ Partial Public Class DefaultRoleAssignmentsRepository
 		Return allAssignments
 	End Function
 
+	Private Shared Function GetAssignments(context As Entities, query As System.Linq.Expressions.Expression(Of Func(Of FST_Mitarbeiterrollen_Standardzuweisungen, Boolean))) As List(Of DefaultAssignment)
+		Return context.FST_Mitarbeiterrollen_StandardzuweisungenSet.Where(query).Select(Function(x) New DefaultAssignment With {
+			.Id = x.ZuweisungUID,
+			.RoleId = x.RolleUID,
+			.EmploymentCategory = CType(x.Mitarbeiterkategorie, HumanResourcesEnums.MitarbeiterKategorie?),
+			.BusinessId = x.BetriebUID,
+			.CompanyId = x.FirmaUID,
+			.DepartmentId = x.AbteilungUID,
+			.EmploymentGroupId = x.MitarbeitergruppeUID}).ToList
+	End Function
+
 	Public Sub ClearChanges() Implements IDefaultAssignmentsRepository.ClearChanges
 		_changed.Clear()
 		_deleted.Clear()
