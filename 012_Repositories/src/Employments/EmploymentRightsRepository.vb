@@ -162,7 +162,7 @@ Public Class EmploymentRightsRepository
 		Dim changedValues = context.ADR_RechteSet.Where(Function(x) changedIds.Contains(x.RechtUID)).ToDictionary(Function(x) x.RechtUID, Function(x) x)
 		Dim entity As ADR_Rechte = Nothing
 
-		For Each right In rights
+		For Each right As EmploymentRight In rights
 			' Rights whose stored row no longer exists are skipped.
 			If Not changedValues.TryGetValue(right.Id, entity) Then Continue For
 
@@ -181,7 +181,7 @@ Public Class EmploymentRightsRepository
 	Private Shared Sub SaveNew(context As Entities, rights As IEnumerable(Of EmploymentRight))
 		Dim entities As New List(Of ADR_Rechte)
 
-		For Each right In rights
+		For Each right As EmploymentRight In rights
 			entities.Add(New ADR_Rechte With {.BeschäftigungUID = right.EmploymentId,
 											  .MitarbeiterrolleUID = right.RoleId,
 											  .RechtUID = right.Id,
