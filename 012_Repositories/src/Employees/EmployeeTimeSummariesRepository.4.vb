@@ -69,7 +69,7 @@ Namespace Employees
             'Actual day loop for building the summary
             Dim balanceHours As Double = 0
             ' Everything is loaded once and then filtered in memory for each day.
-            For Each day In dayList
+            For Each day As Date In dayList
                 Dim dayWorktimeTimes = worktimeEntries1.Where(Function(x) x.Bookingdate = day)
                 Dim dayAbsencePeriods = absenceEntries.Where(Function(x) x.StartDatum = day)
                 ' Only the first target row per day is used. With no row, the target is 0.
