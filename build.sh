@@ -35,7 +35,12 @@ case "${1:-build}" in
   build) build ;;
   test) build; services; run_tests ;;
   start) build; services
-         exe=011_Produktassistent/src/bin/Debug/net48/Produktassistent.exe
+         exe="$ROOT/011_Produktassistent/src/bin/Debug/net48/Produktassistent.exe"
+         # Under Mono the program keeps its settings and customer data below the working folder;
+         # on a first start its portal address points at the support portal stand-in.
+         home=.build/produktassistent; mkdir -p "$home/Conga/Produktassistent"; cd "$home"
+         [ -f Conga/Produktassistent/Einstellungen.json ] ||
+           echo "{\"ApiBaseUrl\":\"http://127.0.0.1:${SUPPORT_PORTAL_PORT:-5080}/support/\"}" > Conga/Produktassistent/Einstellungen.json
          if [ -n "${DISPLAY:-}" ]; then mono "$exe"; else xvfb-run -a mono "$exe"; fi ;;
   *) echo "usage: $0 [build|test|start]"; exit 2 ;;
 esac
