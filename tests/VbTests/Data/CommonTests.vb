@@ -1,6 +1,7 @@
 Imports HumanResourcesEnums
 Imports Models.Common
 Imports Repositories.Common
+Imports ViewModels.Common
 Imports Xunit
 
 Namespace DataTests
@@ -52,18 +53,24 @@ Namespace DataTests
         End Sub
 
         <Fact>
-        Public Sub DefaultTypeIsTheFirstOfItsKindThatIsNotCancelled()
-            Dim first As New Models.Common.Type With {.TypeUID = Guid.NewGuid(), .Type = TypTypen.Versandinfo, .Name = "Paket", .Shortname = "PA", .SortId = -1000}
-            Dim second As New Models.Common.Type With {.TypeUID = Guid.NewGuid(), .Type = TypTypen.Versandinfo, .Name = "Brief", .Shortname = "BR", .SortId = -999}
-            Dim types As New TypesRepository(Contexts.ContextFactory)
-            types.Add(first)
-            types.Add(second)
-            types.SaveChanges()
+        Public Sub TypesEditedInTheirViewModelGiveTheDefaultOfTheirKind()
+            Dim viewModel As New EditTypesViewModel(New TypesRepository(Contexts.ContextFactory), TypTypen.Versandinfo, New Rethrowing())
+            viewModel.LoadDataAsync(Nothing).Wait()
+            viewModel.CreateNewType()
+            Dim first = viewModel.SelectedType
+            viewModel.TypeName = "Paket"
+            viewModel.TypeSortId = -1000
+            viewModel.CreateNewType()
+            Dim second = viewModel.SelectedType
+            viewModel.TypeName = "Brief"
+            viewModel.TypeSortId = -999
+            viewModel.SaveDataAsync().Wait()
             Try
-                Dim again As New TypesRepository(Contexts.ContextFactory)
-                Assert.Equal(first.TypeUID, again.GetDefaultType(TypTypen.Versandinfo).TypeUID)
-                again.Delete(again.GetTypes({first.TypeUID}).Single())
-                again.SaveChanges()
+                Assert.Equal("Paket", New TypesRepository(Contexts.ContextFactory).GetDefaultType(TypTypen.Versandinfo).Name)
+                Dim again As New EditTypesViewModel(New TypesRepository(Contexts.ContextFactory), TypTypen.Versandinfo, New Rethrowing())
+                again.LoadDataAsync(first.TypeUID).Wait()
+                again.DeleteSelectedType()
+                again.SaveDataAsync().Wait()
 
                 Dim afterwards As New TypesRepository(Contexts.ContextFactory)
                 Assert.Equal(second.TypeUID, afterwards.GetDefaultType(TypTypen.Versandinfo).TypeUID)
