@@ -30,26 +30,47 @@ Namespace DataTests
         End Sub
 
         <Fact>
-        Public Sub GroupKeepsOnlyTheCategoriesItIsGiven()
-            Dim first = Guid.NewGuid(), second = Guid.NewGuid(), third = Guid.NewGuid()
-            Dim groups As New GroupsRepository(Contexts.ContextFactory)
-            Dim group As New Group With {.GroupUID = Guid.NewGuid(), .Name = "Technik", .ShortName = "TE", .Type = CType(1, GruppeTypen), .OnlyForDefinedCategories = True, .Categories = New List(Of Guid) From {first, second}}
-            groups.Add(group)
-            groups.SaveChanges()
+        Public Sub GroupKeepsOnlyTheCategoriesPickedInItsViewModel()
+            Dim categories As New CategoriesRepository(Contexts.ContextFactory)
+            Dim picked = {"Eins", "Zwei", "Drei"}.Select(Function(name) New Category With {.CategoryUID = Guid.NewGuid(), .Name = name, .Type = KategorieTypen.Konfessionen}).ToList()
+            picked.ForEach(AddressOf categories.Add)
+            categories.SaveChanges()
+            Dim viewModel = LoadedGroups()
+            viewModel.CreateNewGroup()
+            Dim group = viewModel.SelectedGroup
             Try
-                Dim again As New GroupsRepository(Contexts.ContextFactory)
-                Dim loaded = again.GetGroup(group.GroupUID)
-                Assert.Equal({first, second}.OrderBy(Function(x) x), loaded.Categories.OrderBy(Function(x) x))
-                loaded.Categories = New List(Of Guid) From {second, third}
-                again.MarkAsChanged(loaded)
-                again.SaveChanges()
+                viewModel.GroupName = "Technik"
+                viewModel.GroupIsOnlyForDefinedCategories = True
+                Pick(viewModel, picked(0), True)
+                Pick(viewModel, picked(1), True)
+                viewModel.SaveDataAsync().Wait()
 
-                Dim afterwards = New GroupsRepository(Contexts.ContextFactory).GetGroups(group.Type)
-                Assert.Equal({second, third}.OrderBy(Function(x) x), afterwards.Single(Function(g) g.GroupUID = group.GroupUID).Categories.OrderBy(Function(x) x))
+                Dim again = LoadedGroups()
+                again.SelectedGroup = again.Groups.Single(Function(g) g.GroupUID = group.GroupUID)
+                Pick(again, picked(0), False)
+                Pick(again, picked(2), True)
+                again.SaveDataAsync().Wait()
+
+                Dim afterwards = LoadedGroups()
+                afterwards.SelectedGroup = afterwards.Groups.Single(Function(g) g.GroupUID = group.GroupUID)
+                Assert.Equal("Technik", afterwards.GroupName)
+                Assert.Equal({"Drei", "Zwei"}, afterwards.Categories.Where(Function(c) c.IsSelected).Select(Function(c) c.SelectableObject.Name).OrderBy(Function(x) x))
             Finally
                 RemoveRows(Function(c) c.GruppenKategorienSet, Function(x) x.GruppeUID = group.GroupUID)
                 RemoveRows(Function(c) c.GruppenSet, Function(x) x.GruppeUID = group.GroupUID)
+                Dim ids = picked.Select(Function(c) c.CategoryUID).ToList()
+                RemoveRows(Function(c) c.KategorienSet, Function(x) ids.Contains(x.KategorieUID))
             End Try
+        End Sub
+
+        Private Shared Function LoadedGroups() As EditGroupsViewModel
+            Dim viewModel As New EditGroupsViewModel(New GroupsRepository(Contexts.ContextFactory), New CategoriesRepository(Contexts.ContextFactory), GruppeTypen.Konfessionen, New Rethrowing())
+            viewModel.LoadDataAsync().Wait()
+            Return viewModel
+        End Function
+
+        Private Shared Sub Pick(viewModel As EditGroupsViewModel, category As Category, picked As Boolean)
+            viewModel.Categories.Single(Function(c) c.SelectableObject.CategoryUID = category.CategoryUID).IsSelected = picked
         End Sub
 
         <Fact>
