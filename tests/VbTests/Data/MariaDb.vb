@@ -51,5 +51,73 @@ Namespace DataTests
                 Throw New InvalidOperationException(ex)
             End Sub
         End Class
+
+        ''' <summary>
+        ''' The program's services as a view model asks for them: the signed-in employment and
+        ''' the exception handler; nothing else is asked for.
+        ''' </summary>
+        Friend Class SignedIn
+            Implements IServicesFactory, IEnvironmentInfoProvider
+            Public ReadOnly Employment As Guid = Guid.NewGuid()
+            Public Function GetEnvironmentProvider() As IEnvironmentInfoProvider Implements IServicesFactory.GetEnvironmentProvider
+                Return Me
+            End Function
+            Public Function GetUserEmploymentId() As Guid? Implements IEnvironmentInfoProvider.GetUserEmploymentId
+                Return Employment
+            End Function
+            Public Function GetExceptionHandler() As IExceptionHandler Implements IServicesFactory.GetExceptionHandler
+                Return New Rethrowing()
+            End Function
+            Public Function GetSelectedDate() As Date Implements IEnvironmentInfoProvider.GetSelectedDate
+                Return Date.Today
+            End Function
+#Region "Not asked for"
+            Public Function GetEnumNamesService() As IEnumNamesService Implements IServicesFactory.GetEnumNamesService
+                Return Nothing
+            End Function
+            Public Function GetFilterResolver() As IFilterResolver Implements IServicesFactory.GetFilterResolver
+                Return Nothing
+            End Function
+            Public Function GetLocalizationService() As IViewModelStringsService Implements IServicesFactory.GetLocalizationService
+                Return Nothing
+            End Function
+            Public Function GetLoadingNotificationService() As ILoadingNotificationService Implements IServicesFactory.GetLoadingNotificationService
+                Return Nothing
+            End Function
+            Public Function GetGroupingServiceFactory() As ViewModels.Grouping.IGroupServiceFactory Implements IServicesFactory.GetGroupingServiceFactory
+                Return Nothing
+            End Function
+            Public Function GetLazyLoadingService() As ILazyLoadingService Implements IServicesFactory.GetLazyLoadingService
+                Return Nothing
+            End Function
+            Public Function GetLoggingService() As Logging.ILoggingService Implements IServicesFactory.GetLoggingService
+                Return Nothing
+            End Function
+            Public Function GetDispatcher() As IDispatcher Implements IServicesFactory.GetDispatcher
+                Return Nothing
+            End Function
+            Public Function GetProgramId() As HumanResourcesEnums.ProgrammIds Implements IEnvironmentInfoProvider.GetProgramId
+                Return Nothing
+            End Function
+            Public Function GetUserEmploymentData() As Models.Employees.Employment Implements IEnvironmentInfoProvider.GetUserEmploymentData
+                Return Nothing
+            End Function
+            Public Function GetUserId() As Guid Implements IEnvironmentInfoProvider.GetUserId
+                Return Guid.Empty
+            End Function
+            Public Function GetUserName() As String Implements IEnvironmentInfoProvider.GetUserName
+                Return Nothing
+            End Function
+            Public Function GetVisibilityLevel() As HumanResourcesEnums.Sichtbarkeitslevel Implements IEnvironmentInfoProvider.GetVisibilityLevel
+                Return Nothing
+            End Function
+            Public Function GetUserEmploymentRightsResolver() As IGetUserEmploymentRightsResolver Implements IEnvironmentInfoProvider.GetUserEmploymentRightsResolver
+                Return Nothing
+            End Function
+            Public Function GetAllowPreviewFunctions() As Boolean Implements IEnvironmentInfoProvider.GetAllowPreviewFunctions
+                Return False
+            End Function
+#End Region
+        End Class
     End Module
 End Namespace

@@ -1,6 +1,8 @@
 Imports HumanResourcesEnums
 Imports Models.TaskManagement
+Imports Lorvator.DataModels.HumanResources
 Imports Repositories.Common
+Imports ViewModels.TaskManagement.Folders
 Imports ViewModels.Common
 Imports Repositories.TaskManagement
 Imports Xunit
@@ -54,6 +56,27 @@ Namespace DataTests
             Dim afterwards As New EditReminderViewModel(New RemindersRepository(Contexts.ContextFactory), exceptionHandler:=New Rethrowing())
             afterwards.LoadReminderAsync(ErinnerungenLinkTypen.Aufgabe, taskId, employmentId).Wait()
             Assert.False(afterwards.IsReminderSet)
+        End Sub
+
+        <Fact>
+        Public Sub FolderListShowsTheSignedInEmploymentsFoldersThatAreValid()
+            Dim services As New SignedIn()
+            Dim folders As New FoldersRepository(Contexts.ContextFactory)
+            Dim owned As New TaskFolder With {.ProjectUID = Guid.NewGuid(), .Groupable_Name = "Eigene Aufgaben", .OwnerUID = services.Employment}
+            Dim expired As New TaskFolder With {.ProjectUID = Guid.NewGuid(), .Groupable_Name = "Abgelaufen", .OwnerUID = services.Employment, .ValidUntil = Date.Today.AddDays(-1)}
+            Dim ids = {owned.ProjectUID, expired.ProjectUID}
+            folders.Add(owned)
+            folders.Add(expired)
+            Store(New ADR_Beschäftigungen With {.BeschäftigungUID = services.Employment, .MitarbeiterUID = Guid.NewGuid()})
+            Save(AddressOf folders.SaveChanges)
+            Try
+                Dim viewModel As New FoldersListViewModel(New FoldersRepository(Contexts.ContextFactory), services)
+                viewModel.LoadFoldersAsync().Wait()
+                Assert.Equal({"Eigene Aufgaben"}, viewModel.Folders.Where(Function(f) ids.Contains(f.ProjectUID)).Select(Function(f) f.Groupable_Name))
+            Finally
+                RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID = services.Employment)
+                RemoveRows(Function(c) c.FST_ProjekteSet, Function(x) ids.Contains(x.ProjektUID))
+            End Try
         End Sub
     End Class
 End Namespace
