@@ -35,5 +35,30 @@ Namespace DataTests
                 RemoveRows(Function(c) c.KontenSet, Function(x) x.BuchungskontoUID = account.BuchungskontoUID)
             End Try
         End Sub
+
+        <Fact>
+        Public Sub BookingsOfADayAndAccountAreSavedChangedAndCancelled()
+            Dim moneyAccount = Guid.NewGuid()
+            Dim bookings As New BookingsRepository(Contexts.ContextFactory)
+            Dim booking As New Booking With {.BookingUID = Guid.NewGuid(), .MoneyAccountUID = moneyAccount, .Day = #2030-02-03#, .BookingText = "Porto", .Expenses = 8.5F, .AccountUID = Guid.NewGuid()}
+            bookings.Add(booking)
+            bookings.SaveChanges()
+            Try
+                Dim again As New BookingsRepository(Contexts.ContextFactory)
+                Dim loaded = again.GetDayBookings(#2030-02-03#, {moneyAccount}).Single()
+                Assert.Equal(8.5F, loaded.Expenses)
+                loaded.BookingText = "Paketporto"
+                again.MarkAsChanged(loaded)
+                again.SaveChanges()
+                Assert.Equal("Paketporto", New BookingsRepository(Contexts.ContextFactory).GetBooking(booking.BookingUID).BookingText)
+
+                loaded.IsDeleted = True
+                again.MarkAsChanged(loaded)
+                again.SaveChanges()
+                Assert.Empty(New BookingsRepository(Contexts.ContextFactory).GetDayBookings(#2030-02-03#, {moneyAccount}))
+            Finally
+                RemoveRows(Function(c) c.BuchungenSet, Function(x) x.GeldKontoUID = moneyAccount)
+            End Try
+        End Sub
     End Class
 End Namespace
