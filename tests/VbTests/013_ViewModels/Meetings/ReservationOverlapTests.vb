@@ -1,0 +1,31 @@
+Imports Models.Rooms
+Imports ViewModels.Rooms
+Imports Xunit
+
+Public Class ReservationOverlapTests
+
+    <Fact>
+    Public Sub EditReservation_IsInvalidWhileAnotherReservationOfItsRoomOverlaps()
+        Dim hall = Guid.NewGuid()
+        Dim day As New Date(2026, 5, 4)
+        Dim seminar As New RoomReservation With {.Id = Guid.NewGuid(), .RoomId = hall, .From = day.AddHours(9), .Until = day.AddHours(12), .PostProcessingUntil = day.AddHours(13)}
+        Dim lunch As New RoomReservation With {.Id = Guid.NewGuid(), .RoomId = hall, .From = day.AddHours(12.5), .Until = day.AddHours(14)}
+        Dim stored = {seminar, lunch}
+        Dim reservations = New InterfaceFake(Of IRoomReservationsRepository)().Answer("GetRoomReservations",
+            Function(args) stored.Where(Function(r) DirectCast(args(0), IEnumerable(Of Guid)).Contains(r.RoomId)).ToList())
+        Dim repository = New InterfaceFake(Of IRoomsUnitOfWork)().Answer("get_RoomReservations", Function(a) reservations.Instance)
+        Dim viewModel As New EditReservationViewModel(repository.Instance, Nothing, Nothing)
+
+        viewModel.SelectedReservation = lunch
+        Assert.True(viewModel.HasInvalidReservations)
+
+        lunch.From = day.AddHours(13)
+        viewModel.OnReservationPropertiesChanged()
+        Assert.False(viewModel.HasInvalidReservations)
+
+        lunch.Until = day.AddHours(12.9)
+        viewModel.OnReservationPropertiesChanged()
+        Assert.True(viewModel.HasInvalidReservations)
+    End Sub
+
+End Class
