@@ -583,4 +583,12 @@ Public MustInherit Class ViewModelBase
 
 #End Region
 
+  ''' <summary>
+  ''' Loads what a view model needs before its first data (pick lists, options); the owners await it
+  ''' once when they set up the view model. A view model with such data overrides it.
+  ''' </summary>
+  Public Overridable Function LoadMetadataAsync() As Task
+    Return Task.CompletedTask
+  End Function
+
 End Class

@@ -16,6 +16,8 @@ Namespace Grouping
 	''' Grouping by editor.
 	''' </summary>
 	Public Interface IEditorGroupable : Inherits IGroupable
+		ReadOnly Property Groupable_EditorId() As Guid?
+		ReadOnly Property Groupable_EditorName() As String
 	End Interface
 
 End Namespace

@@ -276,6 +276,21 @@ Namespace Grouping
 		''' </summary>
 		ReadOnly Property Groupable_TaskFolderSort() As Integer
 
+		''' <summary>
+		''' Id of the folder that is never Nothing; Guid.Empty where the plain id is to be taken.
+		''' </summary>
+		ReadOnly Property Groupable_TaskFolderNotNullId() As Guid
+
+		''' <summary>
+		''' Color of the folder.
+		''' </summary>
+		ReadOnly Property Groupable_TaskFolderColor() As Integer
+
+		''' <summary>
+		''' Icon of the folder.
+		''' </summary>
+		ReadOnly Property Groupable_TaskFolderIcon() As Byte()
+
 	End Interface
 
 

@@ -466,7 +466,7 @@ Namespace TaskManagement
     ''' The task-folder grouping keys are stored in the project fields, and Groupable_TaskFolderId
     ''' returns ProjectUID. Folder and project are therefore the same grouping.
     ''' </summary>
-    Public Property Groupable_TaskFolderColor As Int32
+    Public Property Groupable_TaskFolderColor As Int32 Implements ITaskFolderGroupable.Groupable_TaskFolderColor
 
       Get
         Return Me._ProjectColor
@@ -476,7 +476,7 @@ Namespace TaskManagement
       End Set
     End Property
 
-    Public Property Groupable_TaskFolderIcon As Byte()
+    Public Property Groupable_TaskFolderIcon As Byte() Implements ITaskFolderGroupable.Groupable_TaskFolderIcon
       Get
         Return Me._ProjectIcon
       End Get
@@ -1097,7 +1097,7 @@ Namespace TaskManagement
     ''' <summary>
     ''' This is always Guid.Empty, whatever ProjectUID holds.
     ''' </summary>
-    Public ReadOnly Property Groupable_TaskFolderNotNullId() As Guid
+    Public ReadOnly Property Groupable_TaskFolderNotNullId() As Guid Implements ITaskFolderGroupable.Groupable_TaskFolderNotNullId
       Get
         Return Guid.Empty
       End Get
