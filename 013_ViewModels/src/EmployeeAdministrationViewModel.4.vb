@@ -731,7 +731,7 @@ Partial Public Class EmployeeAdministrationViewModel : Inherits ViewModelBase
                 _familyMember.TypeUID = newTypeUID
                 ' The type is looked up in the full type list on every change. An unknown UID
                 ' leaves TypeIcon and TypeName as Nothing.
-                Dim foundType As Models.Common.Type = _typesRepository.GetTypes(TypTypen.Familienangehörige, False, Nothing).Where(Function(t) t.UID = value).FirstOrDefault
+                Dim foundType As Models.Common.Type = _typesRepository.GetTypes(TypTypen.Familienangehörige, False, Nothing).Where(Function(t) t.TypeUID = value).FirstOrDefault
                 _familyMember.TypeIcon = foundType?.Icon
                 _familyMember.TypeName = foundType?.Name
 

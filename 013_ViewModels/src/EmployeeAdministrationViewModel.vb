@@ -147,7 +147,7 @@ Partial Public Class EmployeeAdministrationViewModel
 
     Public ReadOnly Property AttributeSkillTypeAsString As String
         Get
-            Return _enumNameService.GetName(If(_employeeAttributeSkill?.CompanyAttributeSkillType, Nothing))
+            Return _enumNameService.GetName(If(_employeeAttributeSkill?.CompanyAttributeSkillType, CType(0, PropertyTyp)))
         End Get
     End Property
 
