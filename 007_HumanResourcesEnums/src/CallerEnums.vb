@@ -912,7 +912,7 @@ Public Enum AdressLinkTypen
     KundenAdresse
     Termin
     Location_
-    Zugewiesen
+    Zugewiesen = Person
 End Enum
 
 Public Enum AnhangLinkTypen
@@ -1058,7 +1058,7 @@ End Enum
 
 Public Enum KontaktLinkTypen
     Mitarbeiter
-    Person
+    Person = Mitarbeiter
     Mitarbeiterkontakt = Mitarbeiter
 End Enum
 

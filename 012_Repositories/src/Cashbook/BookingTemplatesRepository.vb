@@ -106,7 +106,7 @@ Namespace Cashbook
                     _newTemplates.Count = 0 Then Exit Sub
 
             Using context As Entities = _contextFactory.Invoke()
-                context.SetAsReadOnly()
+                context.Database.Connection.Open()
                 SaveChanges(context)
                 context.SaveChanges()
                 ' This runs only after context.SaveChanges returns, so a failed save keeps every

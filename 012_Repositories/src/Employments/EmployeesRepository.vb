@@ -224,6 +224,7 @@ Namespace Employments
       Dim employees = _newEmployees.Select(
           Function(employee) _
               New ADR() With {
+                  .MitarbeiterUID = employee.EmployeeUID,
                   .ADRZU = employee.AddressAddition,
                   .Email = employee.Email,
                   .Email2 = employee.Email2,

@@ -84,6 +84,7 @@ Namespace TaskManagement
                                       .IsDefaultForSupport = project.StandardFürSupport,
                                       .Groupable_Name = project.Bezeichnung,
                                       .ParentUID = If(project.ParentProjektUID, Guid.Empty),
+                                      .OwnerUID = project.BesitzerUID,
                                       .ProjectUID = project.ProjektUID,
                                       .Groupable_Sort = project.SortId,
                                       .StateUID = project.StatusUID,

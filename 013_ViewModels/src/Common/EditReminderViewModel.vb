@@ -160,7 +160,7 @@ Namespace Common
             End Set
         End Property
 
-        Private Sub OnReminderChanged(Optional propertyName As String = Nothing)
+        Private Sub OnReminderChanged(<Runtime.CompilerServices.CallerMemberName> Optional propertyName As String = Nothing)
             ' The repository is told which reminder changed before the unsaved flag is raised.
             _repository.MarkAsChanged(_selectedReminder)
 
