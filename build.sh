@@ -15,10 +15,12 @@ services() {
   true
 }
 
+# Tests run one at a time: Mono's WinForms and GDI+ crash when windows are made on several
+# threads at once.
 run_tests() {
   local out=.build/test-results; mkdir -p "$out"; local rc=0
   for dll in tests/VbTests/bin/Debug/net48/VbTests.dll tests/CsTests/bin/Debug/net48/CsTests.dll; do
-    xvfb-run -a mono "$RUNNER" "$dll" -noappdomain -nologo -xml "$out/$(basename "$dll" .dll).xml" || rc=1
+    xvfb-run -a mono "$RUNNER" "$dll" -noappdomain -nologo -parallel none -xml "$out/$(basename "$dll" .dll).xml" || rc=1
   done
   python3 - "$out" <<'PY'
 import sys, glob, xml.etree.ElementTree as ET
