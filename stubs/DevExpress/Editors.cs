@@ -148,6 +148,7 @@ namespace DevExpress.XtraEditors
             Controls.Add(Box);
             Box.TextChanged += (s, e) => OnTextChanged(e);
             Box.Click += (s, e) => OnClick(e);
+            Box.KeyDown += (s, e) => OnKeyDown(e);
         }
 
         internal RepositoryItemTextEdit PropertiesBase { get; }

@@ -1,0 +1,245 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Runtime.ExceptionServices;
+using System.Threading;
+using System.Threading.Tasks;
+using System.Windows.Forms;
+using DevExpress.Utils.VisualEffects;
+using DevExpress.XtraGrid.Views.Tile;
+using Produktassistent;
+using Produktassistent.Controls;
+using Produktassistent.Factories;
+using Produktassistent.Products;
+using Produktassistent.Services;
+using Produktassistent.Settings;
+using Produktassistent.Setups;
+using Xunit;
+
+namespace CsTests.Produktassistent.Portal
+{
+  /// <summary>
+  /// The start page, the setups page and the products page through their view models and the
+  /// program's client (DataClientFactory) against the portal stand-in (stubs/SupportPortal/start.sh,
+  /// port SUPPORT_PORTAL_PORT, 5080 if unset). Downloads go to a fresh folder.
+  /// </summary>
+  [Collection("Produktassistent")]
+  public class PortalPagesTests : IDisposable
+  {
+    private readonly string downloads = Path.Combine(Path.GetTempPath(), "portalpages-" + Guid.NewGuid().ToString("N"));
+
+    public PortalPagesTests()
+    {
+      Globals.Settings = new Settings
+      {
+        ApiBaseUrl = $"http://127.0.0.1:{Environment.GetEnvironmentVariable("SUPPORT_PORTAL_PORT") ?? "5080"}/support/",
+        DownloadsFolder = downloads
+      };
+      Globals.CustomerSettings = new CustomerInformation { CustomerId = 4711, UserEmail = "it@muster-hotel.example" };
+      Globals.AccessToken = null;
+    }
+
+    public void Dispose()
+    {
+      Globals.Settings = null;
+      Globals.CustomerSettings = null;
+      Globals.AccessToken = null;
+      if (Directory.Exists(downloads)) Directory.Delete(downloads, true);
+    }
+
+    private static T Field<T>(object owner, string name) =>
+      (T)owner.GetType().GetField(name, BindingFlags.Instance | BindingFlags.NonPublic).GetValue(owner);
+
+    /// <summary>
+    /// Runs a page's job on its own UI thread with a message loop, as in the program, so the
+    /// view model's continuations and the pages' overlays come back to the thread of the page.
+    /// </summary>
+    private static void OnUiThread(Func<Task> job)
+    {
+      Exception error = null;
+      var thread = new Thread(() =>
+      {
+        using (var host = new Form { ShowInTaskbar = false })
+        {
+          host.Shown += async (s, e) =>
+          {
+            try { await job(); }
+            catch (Exception exception) { error = exception; }
+            finally { host.Close(); }
+          };
+          Application.Run(host);
+        }
+      });
+      thread.SetApartmentState(ApartmentState.STA);
+      thread.Start();
+      Assert.True(thread.Join(TimeSpan.FromSeconds(90)), "The page's job did not end");
+      if (error != null) ExceptionDispatchInfo.Capture(error).Throw();
+    }
+
+    private static async Task Until(Func<bool> condition)
+    {
+      for (var waited = 0; !condition() && waited < 15000; waited += 100) await Task.Delay(100);
+      Assert.True(condition());
+    }
+
+    /// <summary>Closes each message box the program's exception handler shows, counting them.</summary>
+    private sealed class MessageBoxCloser : IDisposable
+    {
+      private readonly System.Threading.Timer timer;
+      public int Closed;
+
+      public MessageBoxCloser()
+      {
+        timer = new System.Threading.Timer(_ =>
+        {
+          foreach (var form in Application.OpenForms.Cast<Form>().Where(f => f.GetType().DeclaringType == typeof(MessageBox)).ToList())
+          {
+            form.BeginInvoke(new Action(form.Close));
+            Closed++;
+          }
+        }, null, 300, 300);
+      }
+
+      public void Dispose() => timer.Dispose();
+    }
+
+    [Fact]
+    public void StartpageLogsInAndShowsTheNewsWithTheirCountOnTheBadge() => OnUiThread(async () =>
+    {
+      using (var form = new Form())
+      {
+        var page = new Startpage { Dock = DockStyle.Fill };
+        form.Controls.Add(page);
+        var adorner = new AdornerUIManager();
+        var vm = new StartpageViewModel(DataClientFactory.GetClient(), new ServiceFactory());
+        page.SetBindings(vm);
+        page.SetAdornerManager(adorner);
+        form.Show();
+
+        await vm.InitializeAsync();
+        await vm.LoadDataAsync();
+
+        Assert.Equal(StartpageViewModel.CustomerAccessStates.Valid, vm.AccessState);
+        Assert.False(string.IsNullOrWhiteSpace(Globals.AccessToken));
+        var badge = Assert.Single(adorner.Elements);
+        Assert.True(badge.Visible);
+        Assert.Equal("2", badge.Properties.Text);
+
+        Field<DevExpress.XtraEditors.SimpleButton>(page, "cmdOpenFlyoutNews").PerformClick();
+        Assert.True(Field<DevExpress.Utils.FlyoutPanel>(page, "flyoutPanelNews").Visible);
+        Assert.Same(vm.News, Field<DevExpress.XtraGrid.GridControl>(page, "grdNews").DataSource);
+        // Newest first.
+        Assert.Equal(new[] { "Wartung des Support-Portals", "Lohn-Manager 12.4 erschienen" }, vm.News.Select(entry => entry.Title));
+        form.Close();
+      }
+    });
+
+    /// <summary>
+    /// The portal refuses a wrong e-mail without an error, so the view model turns the missing
+    /// token into Invalid; NotVerified follows only a call that throws (here: no portal at the
+    /// address), after the error box.
+    /// </summary>
+    [Fact]
+    public async Task WrongEmailIsInvalidAndAnUnreachablePortalLeavesTheAccessNotVerified()
+    {
+      Globals.CustomerSettings.UserEmail = "verwaltung@beispiel-klinik.example";
+      var vm = new StartpageViewModel(DataClientFactory.GetClient(), new ServiceFactory());
+      await vm.InitializeAsync();
+      Assert.Equal(StartpageViewModel.CustomerAccessStates.Invalid, vm.AccessState);
+      Assert.Null(Globals.AccessToken);
+
+      Globals.Settings.ApiBaseUrl = "http://127.0.0.1:9/support/";
+      vm = new StartpageViewModel(DataClientFactory.GetClient(), new ServiceFactory());
+      using (var boxes = new MessageBoxCloser())
+      {
+        await vm.InitializeAsync();
+        Assert.Equal(1, boxes.Closed);
+      }
+      Assert.Equal(StartpageViewModel.CustomerAccessStates.NotVerified, vm.AccessState);
+    }
+
+    [Fact]
+    public void SetupsPageListsFiltersGroupsAndDownloadsASetupWithProgress() => OnUiThread(async () =>
+    {
+      var vm = new SetupsViewModel(DataClientFactory.GetClient(), new ServiceFactory());
+      using (var form = new Form())
+      {
+        var page = new SetupsPage(vm) { Dock = DockStyle.Fill };
+        form.Controls.Add(page);
+        form.Show();
+        await vm.LoadSetupsAsync();
+
+        // Only the states selected by default are listed: the beta update is left out.
+        Assert.Equal(new[] { "Lohn-Manager 12.4", "Zeiten-Manager 8.1" }, vm.Setups.Select(setup => setup.Name));
+        var groupings = Field<ComboBox>(page, "cmbGroupings");
+        groupings.SelectedIndex = 1;
+        vm.FilterStates.Single(filter => filter.Name == "Beta").IsSelected = true;
+        Assert.Equal(3, vm.Setups.Count());
+        Assert.Equal(new[] { "Öffentlich", "Beta" }, Field<TileView>(page, "tvSetups").GroupHeaders.Select(header => header.Split(':', '(')[1].Trim()));
+
+        // Details and the installed version, as the check file does not exist here.
+        await Until(() => vm.Setups.All(setup => setup.InstallationState != InstallationStates.NoInformation || setup.CheckMethod == global::CongaSupportModels.Setups.CheckMethods.Undefined));
+        vm.SelectedSetup = vm.Setups.First();
+        Assert.Equal("Lohn-Manager 12.4", vm.SetupName);
+        Assert.EndsWith("/support/files/setups/LohnManager-12.4-Setup.txt", vm.SetupSourceUri);
+        Assert.Equal(InstallationStates.NotInstalled, vm.SelectedSetup.InstallationState);
+        Assert.Null(vm.SelectedSetup.InstalledVersion);
+        Assert.False(vm.CanRunSetup);
+
+        var progress = 0;
+        vm.SetupDownloadProgress += setup => progress = Math.Max(progress, setup.DownloadPercent);
+        vm.DownloadSelectedSetup();
+        Assert.True(vm.IsSetupDownloading);
+        await Until(() => !vm.IsSetupDownloading);
+
+        var file = Path.Combine(downloads, "LohnManager-12.4-Setup.txt");
+        Assert.Equal(file, vm.SetupLocalFile);
+        Assert.StartsWith("Setup file LohnManager-12.4-Setup", File.ReadAllText(file));
+        Assert.Equal(100, progress);
+        Assert.True(vm.CanRunSetup);
+        // Mono starts no non-executable file (it refuses with "Access denied"), and RunSetup keeps
+        // that to itself.
+        vm.RunSetup();
+        form.Close();
+      }
+    });
+
+    [Fact]
+    public void ProductsPageFollowsTheStartDiagramToAProductsDocumentsAndDownloadsOne() => OnUiThread(async () =>
+    {
+      var vm = new ProductsViewModel(DataClientFactory.GetClient(), new ServiceFactory());
+      using (var form = new Form())
+      {
+        var page = new ProductsControl { Dock = DockStyle.Fill };
+        form.Controls.Add(page);
+        page.SetBindings(vm);
+        form.Show();
+        await vm.LoadDataAsync();
+
+        Assert.True(vm.CurrentDiagram.IsStartDiagram);
+        var diagram = Field<DevExpress.XtraDiagram.DiagramControl>(page, "diagramProducts");
+        var item = diagram.Items.First(shape => (shape.Tag as global::CongaSupportModels.Products.DiagramItem)?.NextDiagram != null);
+        diagram.SelectItems(item);
+        await Until(() => vm.CurrentDiagram.Name == "Lohn-Manager" && vm.ProductDocuments?.Count() == 2);
+        Assert.Equal("Lohn-Manager", vm.ProductName);
+
+        var document = vm.ProductDocuments.First();
+        Assert.Equal("Handbuch Lohn-Manager", document.Name);
+        Assert.Null(document.LocalPath);
+        vm.SelectedDocument = document;
+        using (var boxes = new MessageBoxCloser())
+          await vm.OpenSelectedDocumentAsync();
+
+        var file = Path.Combine(downloads, "Lohn-Manager-Handbuch.txt");
+        Assert.Equal(file, document.LocalPath);
+        Assert.Contains("Lohn-Manager", File.ReadAllText(file));
+        Assert.True(vm.CanShowDocumentInExplorer);
+
+        vm.NavigateBackToStartDiagramm();
+        Assert.True(vm.CurrentDiagram.IsStartDiagram);
+        form.Close();
+      }
+    });
+  }
+}
