@@ -129,7 +129,7 @@ Namespace CustomerManagement
         ''' An empty or missing id list returns an empty list without a query. ids is enumerated
         ''' more than once.
         ''' </summary>
-        Public Function GetProjects(ids As IEnumerable(Of Guid)) As IList(Of CustomerProject)
+        Public Function GetProjects(ids As IEnumerable(Of Guid)) As IList(Of CustomerProject) Implements ICustomerProjectRepository.GetProjects
             If ids Is Nothing OrElse ids.Count = 0 Then Return New List(Of CustomerProject)
             Dim projects = GetProjects(Function(x) ids.Contains(x.KundenprojektUID))
             If _changedProjects.Count > 0 OrElse _deletedProjects.Count > 0 Then

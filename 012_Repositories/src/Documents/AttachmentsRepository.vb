@@ -44,7 +44,7 @@ Partial Public Class AttachmentsRepository
         Else
             ' A document still pending as new was never stored, so deleting it only drops the
             ' pending add. Any other document is queued by id for removal from the database.
-            _deletedAttachments.Add(attachment.DocumentUID)
+            _deletedAttachments.Add(attachment.Id)
         End If
         ' Drop any pending edit so a deleted document is not written back on save.
         _changedAttachments.Remove(attachment)
@@ -58,10 +58,10 @@ Partial Public Class AttachmentsRepository
     Public Function GetAttachment(id As Guid) As Models.Documents.Document Implements IAttachmentsRepository.GetAttachment
         ' Pending edited or new copies take precedence over the stored row. The database is only
         ' read when no pending copy has this id.
-        Dim foo = _changedAttachments.Union(_newAttachments).Where(Function(x) x.DocumentUID = id).FirstOrDefault()
+        Dim foo = _changedAttachments.Union(_newAttachments).Where(Function(x) x.Id = id).FirstOrDefault()
         If foo Is Nothing Then
             Using entities = _contextFactory()
-                foo = GetAttachments(entities).FirstOrDefault(Function(x) x.DocumentUID = id)
+                foo = GetAttachments(entities).FirstOrDefault(Function(x) x.Id = id)
             End Using
         End If
         Return foo
@@ -75,13 +75,13 @@ Partial Public Class AttachmentsRepository
             entities.SetAsReadOnly()
             ' Stored rows with a pending edit or deletion are left out. The in-memory copy of an
             ' edited document takes their place, and deleted ones disappear.
-            Dim excludedIds = _changedAttachments.Select(Function(y) y.DocumentUID).Union(_deletedAttachments)
+            Dim excludedIds = _changedAttachments.Select(Function(y) y.Id).Union(_deletedAttachments)
             ' ToList runs the query while the context is still open. The in-memory part below
             ' stays lazy and reads the pending sets only when the result is enumerated.
             unchanged = GetAttachments(entities).Where(Function(x) Not excludedIds.Contains(
-                x.DocumentUID) AndAlso CInt(x.LinkType) = linkType AndAlso x.LinkUID = linkUID).ToList()
+                x.Id) AndAlso CInt(x.LinkType) = linkType AndAlso x.LinkUID = linkUID).ToList()
             added = _changedAttachments.Union(_newAttachments).Where(Function(x) _
-                x.LinkType = linkType AndAlso x.LinkUID = linkUID AndAlso Not _deletedAttachments.Contains(x.DocumentUID))
+                x.LinkType = linkType AndAlso x.LinkUID = linkUID AndAlso Not _deletedAttachments.Contains(x.Id))
         End Using
         Return unchanged.Union(added)
     End Function
@@ -91,11 +91,11 @@ Partial Public Class AttachmentsRepository
         Dim added As IEnumerable(Of Models.Documents.Document) = Nothing
         Using entities = _contextFactory()
             entities.SetAsReadOnly()
-            Dim excludedIds = _changedAttachments.Select(Function(y) y.DocumentUID).Union(_deletedAttachments)
+            Dim excludedIds = _changedAttachments.Select(Function(y) y.Id).Union(_deletedAttachments)
             unchanged = GetAttachments(entities).Where(Function(x) Not excludedIds.Contains(
-                x.DocumentUID) AndAlso ids.Contains(x.DocumentUID)).ToList()
+                x.Id) AndAlso ids.Contains(x.Id)).ToList()
             added = _changedAttachments.Union(_newAttachments).Where(Function(x) _
-                ids.Contains(x.DocumentUID) AndAlso Not _deletedAttachments.Contains(x.DocumentUID))
+                ids.Contains(x.Id) AndAlso Not _deletedAttachments.Contains(x.Id))
         End Using
         Return unchanged.Union(added)
     End Function
@@ -134,14 +134,14 @@ Partial Public Class AttachmentsRepository
     End Sub
 
     Private Sub SaveChangedAttachments(context As Entities)
-        Dim changedIds = _changedAttachments.Select(Function(x) x.DocumentUID)
+        Dim changedIds = _changedAttachments.Select(Function(x) x.Id)
         ' All edited rows are loaded in one query and indexed by id for the copy below.
         Dim changedEntries = (From entry In context.AnhängeSet
             Where changedIds.Contains(entry.AnhangUID)).ToDictionary(Function(x) x.AnhangUID, Function(x) x)
         Dim foo As Anhänge = Nothing
         For Each attachment In _changedAttachments
             ' An edited document with no stored row is skipped without error.
-            If changedEntries.TryGetValue(attachment.DocumentUID, foo) Then
+            If changedEntries.TryGetValue(attachment.Id, foo) Then
                 foo.BasisordnerUID = attachment.BasefolderUID
                 foo.Bemerkung = attachment.Comment
                 foo.Datei = attachment.Filename
@@ -172,7 +172,7 @@ Partial Public Class AttachmentsRepository
     Private Sub SaveNewAttachments(context As Entities)
         ' The projection is lazy and is only enumerated by AddRange.
         Dim newEntries = _newAttachments.Select(Function(x) New Anhänge With {
-                                                    .AnhangUID = x.DocumentUID,
+                                                    .AnhangUID = x.Id,
                                                     .BasisordnerUID = x.BasefolderUID,
                                                     .Bemerkung = x.Comment,
                                                     .Datei = x.Filename,

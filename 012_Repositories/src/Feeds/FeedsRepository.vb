@@ -104,7 +104,7 @@ Namespace Feeds
             Return GetFeeds(employmentUID, filter)
         End Function
 
-        Public Function GetFeeds(employmentUID As Guid, expression As Expression(Of Func(Of Feed, Boolean))) As IEnumerable(Of Feed) Implements IFeedsRepository.GetFeeds
+        Public Function GetFeeds(employmentUID As Guid, expression As Expression(Of Func(Of Feed, Boolean))) As IEnumerable(Of Feed)
             Using context As Entities = _contextFactory()
                 Dim feeds As List(Of Feed)
 

@@ -91,7 +91,7 @@ Partial Class HistoryEntriesRepository ' ITaskHistoryEntriesRepository
             Return GetEntries(context).Where(Function(x) x.TaskUID = taskUID).ToList
         End Using
     End Function
-    Public Function GetEntries(taskIds As IEnumerable(Of Guid)) As IList(Of TaskHistoryEntry)
+    Public Function GetEntries(taskIds As IEnumerable(Of Guid)) As IList(Of TaskHistoryEntry) Implements ITaskHistoryEntriesRepository.GetEntries
         ' A null or empty ID list returns an empty array without touching the database.
         If taskIds Is Nothing OrElse taskIds.Count = 0 Then Return New TaskHistoryEntry() {}
 
@@ -101,7 +101,7 @@ Partial Class HistoryEntriesRepository ' ITaskHistoryEntriesRepository
     End Function
 
 
-    Public Function GetItems(query As IQuery(Of TaskHistoryEntry)) As IEnumerable(Of TaskHistoryEntry)
+    Public Function GetItems(query As IQuery(Of TaskHistoryEntry)) As IEnumerable(Of TaskHistoryEntry) Implements IGenericRepository(Of TaskHistoryEntry).GetItems
         If query Is Nothing Then Throw New ArgumentNullException("query")
 
         Using context as Entities = _contextFactory()

@@ -156,7 +156,7 @@ Namespace TreeLists
             Dim ids = _changedLists.Select(Function(x) x.TreeListUID)
             ' Only lists already stored are updated; a changed list with no stored row is silently
             ' skipped.
-            Dim lists = context.SimpleListsSet.Where(Function(s) ids.Contains(s.ListenUID)).ToDictionary(Function(s) s.ListenUID, Function(s) s)
+            Dim lists = context.SimpleListsSet.AsEnumerable().Where(Function(s) ids.Contains(s.ListenUID)).ToDictionary(Function(s) s.ListenUID, Function(s) s)
 
             Dim list As SimpleLists = Nothing
             For Each changedList In _changedLists
@@ -191,7 +191,7 @@ Namespace TreeLists
             ' A deleted list's items are removed along with the list itself. Items with no
             ' SimpleListUID are never matched.
             context.SimpleListItemsSet.RemoveRange(
-                context.SimpleListItemsSet.Where(
+                context.SimpleListItemsSet.AsEnumerable().Where(
                     Function(s)
                         ' A multi-line lambda cannot become an expression tree, so this filter
                         ' runs in memory over every row read from the set.
@@ -199,7 +199,7 @@ Namespace TreeLists
                                _deletedLists.Contains(s.SimpleListUID.Value)
                     End Function))
             context.SimpleListsSet.RemoveRange(
-                context.SimpleListsSet.Where(
+                context.SimpleListsSet.AsEnumerable().Where(
                     Function(s)
                         Return _deletedLists.Contains(s.ListenUID)
                     End Function))
