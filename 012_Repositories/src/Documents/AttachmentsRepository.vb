@@ -100,6 +100,22 @@ Partial Public Class AttachmentsRepository
         Return unchanged.Union(added)
     End Function
 
+    ''' <summary>
+    ''' The stored attachments as documents, the reverse of SaveNewAttachments; the query runs when
+    ''' the caller enumerates it.
+    ''' </summary>
+    Private Shared Function GetAttachments(context As Entities) As IQueryable(Of Models.Documents.Document)
+        Return context.AnhängeSet.Select(Function(x) New Models.Documents.Document With {
+                                             .Id = x.AnhangUID, .BasefolderUID = x.BasisordnerUID, .Comment = x.Bemerkung,
+                                             .Filename = x.Datei, .DocumentType = CType(x.DokumentTyp, Dokumenttypen),
+                                             .CreatorUID = x.ErstellerUID, .CreatedAt = x.ErstelltAm, .GroupUID = x.GruppeUID,
+                                             .ValidTo = x.GültigBis, .ValidFrom = x.GültigVon, .CategoryUID = x.KategorieUID,
+                                             .LinkType = CType(x.LinkTyp, AnhangLinkTypen), .LinkUID = x.LinkUID, .Note = x.Notiz,
+                                             .ObjectUID = x.ObjektUID, .Password = x.Passwort,
+                                             .Visibility = CType(x.SichtbarkeitsLevel, Sichtbarkeitslevel), .Name = x.Titel,
+                                             .Subfolder = x.Unterordner})
+    End Function
+
     Public Sub ClearChanges() Implements IAttachmentsRepository.ClearChanges
         _changedAttachments.Clear()
         _deletedAttachments.Clear()
