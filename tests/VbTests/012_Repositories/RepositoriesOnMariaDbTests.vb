@@ -13,9 +13,14 @@ Namespace RepositoriesTests
 
         ''' <summary>Writes rows straight through Entities, for what the repository under test only reads.</summary>
         Private Shared Sub Store(ParamArray rows As Object())
+            Write(Data.Entity.EntityState.Added, rows)
+        End Sub
+
+        ''' <summary>Adds or removes rows straight through Entities.</summary>
+        Private Shared Sub Write(state As Data.Entity.EntityState, rows As Object())
             Using context = ContextFactory()
                 For Each row In rows
-                    context.Set(row.GetType()).Add(row)
+                    context.Entry(row).State = state
                 Next
                 context.SaveChanges()
             End Using
@@ -150,6 +155,47 @@ Namespace RepositoriesTests
             Assert.All(days, Sub(a) Assert.Equal("Urlaub", a.ReasonName))
             Assert.Equal("Tim", days(0).EmploymentName)
             Assert.Single(days.Select(Function(a) a.GroupUID).Distinct())
+        End Sub
+
+        <Fact>
+        Public Sub AnAttachmentIsSavedFoundByItsLinkAndDeleted()
+            Dim linkId = Guid.NewGuid()
+            Dim attachments As New Documents.AttachmentsRepository(ContextFactory)
+            Dim document As New Models.Documents.Document With {.Id = Guid.NewGuid(), .LinkType = AnhangLinkTypen.KundeProjekt, .LinkUID = linkId, .Name = "Angebot", .Filename = "angebot.pdf", .CreatedAt = #2031-03-03#}
+            attachments.Add(document)
+            attachments.SaveChanges()
+
+            Dim again As New Documents.AttachmentsRepository(ContextFactory)
+            Dim found = again.GetAttachments(AnhangLinkTypen.KundeProjekt, linkId, Sichtbarkeitslevel.Jeder).Single()
+            Assert.Equal("Angebot", found.Name)
+            Assert.Equal("angebot.pdf", again.GetAttachment(document.Id).Filename)
+            Assert.Empty(again.GetAttachments(AnhangLinkTypen.Beschäftigungen, linkId, Sichtbarkeitslevel.Jeder))
+
+            again.Delete(found)
+            ' A pending deletion already hides the stored row before it is saved.
+            Assert.Empty(again.GetAttachments({document.Id}))
+            again.SaveChanges()
+            Assert.Empty(New Documents.AttachmentsRepository(ContextFactory).GetAttachments({document.Id}))
+        End Sub
+
+        <Fact>
+        Public Sub AMeetingListsTheResourcesOfItsReservationsButNotOfCancelledOnes()
+            Dim meetingId = Guid.NewGuid()
+            Dim beamer As New Ressourcen With {.RessourceUID = Guid.NewGuid(), .Bezeichnung = "Beamer", .TypUID = Guid.NewGuid(), .BetriebUID = Guid.NewGuid()}
+            Dim kept As New Reservierungen With {.ReservierungUID = Guid.NewGuid(), .TerminUID = meetingId, .Bezeichnung = "Runde", .Start = #2031-03-03 9:00#, .Ende = #2031-03-03 10:00#}
+            Dim cancelled As New Reservierungen With {.ReservierungUID = Guid.NewGuid(), .TerminUID = meetingId, .Bezeichnung = "Alt", .Start = #2031-03-03 9:00#, .Ende = #2031-03-03 10:00#, .Storniert = True}
+            Dim rows As Object() = {beamer, kept, cancelled,
+                New ReservierteRessourcen With {.EntleihungsUID = Guid.NewGuid(), .ReservierungUID = kept.ReservierungUID, .RessourceUID = beamer.RessourceUID, .Anzahl = 2},
+                New ReservierteRessourcen With {.EntleihungsUID = Guid.NewGuid(), .ReservierungUID = cancelled.ReservierungUID, .RessourceUID = beamer.RessourceUID, .Anzahl = 5}}
+            Store(rows)
+            Try
+                Dim reserved = New MeetingManagement.MeetingReservationsRepository(ContextFactory).GetReservations(meetingId).Single()
+                Assert.Equal("Beamer", reserved.Name)
+                Assert.Equal(2, reserved.ReservedObjects)
+                Assert.Equal(beamer.RessourceUID, reserved.ResourceUID)
+            Finally
+                Write(Data.Entity.EntityState.Deleted, rows)
+            End Try
         End Sub
     End Class
 End Namespace
