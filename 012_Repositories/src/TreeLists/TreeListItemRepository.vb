@@ -178,6 +178,21 @@ Namespace TreeLists
 			context.SimpleListItemsSet.RemoveRange(context.SimpleListItemsSet.Where(Function(s) _deletedItems.Contains(s.EintragUID)))
 		End Sub
 
+		''' <summary>
+		''' The stored items, the reverse of SaveNewItems; the query runs when the caller enumerates it.
+		''' </summary>
+		Private Shared Function GetItems(context As Entities) As IQueryable(Of TreeListItem)
+			Return context.SimpleListItemsSet.Select(Function(x) New TreeListItem With {
+				.ItemUID = x.EintragUID, .TreeListUID = x.SimpleListUID, .RootItemUID = x.RootUID, .ParentItemUID = x.ParentUID,
+				.SortId = x.Sort, .Titel = x.Bezeichnung, .Color = x.Farbe, .Note = x.Notiz, .Count = x.Anzahl, .CountPlan = x.AnzahlPlan,
+				.Price = x.PreisIst, .PricePlan = x.PreisPlan, .EditorUID = x.BearbeiterUID, .AssistentUID = x.AssistentUID,
+				.CreatorUID = x.ErstelltVonUID, .CreationDate = x.ErstelltAm, .TypeUID = x.TypUID,
+				.Priority = CType(x.Priorität, HumanResourcesEnums.TreeListItemPrioritäten), .Mark = CType(x.Markierung, HumanResourcesEnums.TreeListMarkierungen),
+				.Template = CType(x.IstVorlage, HumanResourcesEnums.TreeListVorlage), .Favorite = CType(x.IstFavorit, HumanResourcesEnums.TreeListItemFavorit),
+				.State = CType(x.Status, HumanResourcesEnums.TreeListItemState), .LinkTyp = CType(x.LinkTyp, HumanResourcesEnums.TreeListLinkTyp), .LinkUID = x.LinkUID,
+				.PartnerUID = x.PartnerUID, .CategoryUID = x.KategorieUID, .GroupUID = x.GruppeUID})
+		End Function
+
 		Public Function GetListItems(listId As Guid) As IEnumerable(Of TreeListItem) Implements ITreeListItemRepository.GetListItems
 			Using entitiesContext As Entities = _contextFactory.Invoke()
 				entitiesContext.SetAsReadOnly()

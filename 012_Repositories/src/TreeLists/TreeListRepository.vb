@@ -205,6 +205,19 @@ Namespace TreeLists
                     End Function))
         End Sub
 
+        ''' <summary>
+        ''' The stored lists, the reverse of SaveNewLists; callers filter the result in memory.
+        ''' </summary>
+        Private Shared Function GetLists(context As Entities) As List(Of TreeList)
+            Return context.SimpleListsSet.Select(Function(x) New TreeList With {
+                .TreeListUID = x.ListenUID, .Titel = x.Bezeichnung, .ShortName = x.Kürzel, .SortId = x.Sort, .Color = x.Farbe, .Note = x.Notiz,
+                .EditorUID = x.BearbeiterUID, .ObserverUID = x.BeobachterUID, .CreatorUID = x.ErstellerUID, .CreationDate = x.ErstelltAm,
+                .TypeUID = x.TypUID, .CategoryUID = x.KategorieUID, .GroupUID = x.GruppeUID,
+                .TreeTyp = CType(x.TreeTyp, TreeListTyp), .State = CType(x.Status, TreeListStatus), .MyDay = CType(x.MyDay, TreeListMyDay),
+                .Template = CType(x.IstVorlage, TreeListVorlage), .Visibility = CType(x.Sichtbarkeit, Sichtbarkeitslevel),
+                .LinkTyp = CType(x.LinkTyp, TreeListLinkTyp), .LinkUID = x.LinkUID}).ToList()
+        End Function
+
         Public Function GetEmploymentLists(employmentId As Guid) As IEnumerable(Of TreeList) Implements ITreeListRepository.GetEmploymentLists
             Dim result As List(Of TreeList) = Nothing
 

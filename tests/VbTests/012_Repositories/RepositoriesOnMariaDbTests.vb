@@ -197,5 +197,28 @@ Namespace RepositoriesTests
                 Write(Data.Entity.EntityState.Deleted, rows)
             End Try
         End Sub
+
+        <Fact>
+        Public Sub ATreeListIsSavedWithItsItemsFoundByItsEditorAndDeletedWithThem()
+            Dim editorId = Guid.NewGuid()
+            Dim unit As New TreeLists.TreeListUnitOfWork(ContextFactory)
+            Dim list As New Models.TreeLists.TreeList With {.TreeListUID = Guid.NewGuid(), .Titel = "Einkauf", .ShortName = "EK", .EditorUID = editorId}
+            unit.Lists.Add(list)
+            unit.Items.Add(New Models.TreeLists.TreeListItem With {.ItemUID = Guid.NewGuid(), .TreeListUID = list.TreeListUID, .Titel = "Papier", .CountPlan = 3})
+            unit.SaveChanges()
+
+            Dim again As New TreeLists.TreeListUnitOfWork(ContextFactory)
+            Dim found = again.Lists.GetEmploymentLists(editorId).Single()
+            Assert.Equal("Einkauf", found.Titel)
+            Dim item = again.Items.GetListItems(list.TreeListUID).Single()
+            Assert.Equal("Papier", item.Titel)
+            Assert.Equal(3, item.CountPlan)
+
+            again.Lists.Delete(found)
+            again.SaveChanges()
+            Dim afterwards As New TreeLists.TreeListUnitOfWork(ContextFactory)
+            Assert.Empty(afterwards.Lists.GetEmploymentLists(editorId))
+            Assert.Empty(afterwards.Items.GetListItems(list.TreeListUID))
+        End Sub
     End Class
 End Namespace
