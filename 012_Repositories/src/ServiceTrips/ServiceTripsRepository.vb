@@ -210,6 +210,26 @@ Namespace ServiceTrips
             context.DienstfahrtenSet.RemoveRange(From s In context.DienstfahrtenSet Where _deletedTrips.Contains(s.FahrtUID))
         End Sub
 
+        ''' <summary>
+        ''' The stored trips, the reverse of SaveNewTrips without the coordinates; the query runs
+        ''' when the caller enumerates it.
+        ''' </summary>
+        Private Shared Function GetServiceTrips(context As EntitiesModel) As IQueryable(Of ServiceTrip)
+            Return context.DienstfahrtenSet.Select(Function(x) New ServiceTrip With {
+                .SettlementTyp = CType(x.Abrechnungstyp, HumanResourcesEnums.DienstfahrtenAbrechnungstypen), .DestinationInfo = x.AnkunftInfo, .DestinationLinkTyp = CType(x.AnkunftLinkTyp, HumanResourcesEnums.AdressLinkTypen),
+                .DestinationLinkUID = x.AnkunftLinkUID, .DestinationPlace = x.AnkunftOrt, .DestinationPostCode = x.AnkunftPLZ,
+                .DestinationStreet = x.AnkunftStrasse, .DestinationTime = x.AnkunftzeitIst,
+                .DestinationTimePlan = x.AnkunftzeitPlan, .CarPresenceStateUID = x.AutopräsenzStatusUID,
+                .CarPresenceTyp = CType(x.AutopräsenzTyp, HumanResourcesEnums.AutoPräsenzTyp), .Name = x.Bezeichnung, .Duration = x.DauerIst,
+                .PlannedDuration = x.DauerPlan, .Distance = x.EntfernungIst, .PlannedDistance = x.EntfernungPlan,
+                .TripUID = x.FahrtUID, .Color = x.Farbe, .GroupUID = x.GruppeUID, .DisplayInCalendar = CType(x.InKalendarAnzeigen, HumanResourcesEnums.DienstfahrtInKalenderAnzeigen),
+                .CategoryUID = x.KategorieUID, .CostsDuration = x.KostenDauer, .CostsDistance = x.KostenEntfernung,
+                .ShortName = x.Kürzel, .LinkTyp = CType(x.LinkTyp, HumanResourcesEnums.DienstfahrtLinkTypen), .LinkUID = x.LinkUID, .WageDuration = x.LohnDauer,
+                .WageDistance = x.LohnEntfernung, .StartInfo = x.StartInfo, .StartLinkTyp = CType(x.StartLinkTyp, HumanResourcesEnums.AdressLinkTypen),
+                .StartLinkUID = x.StartLinkUID, .StartPlace = x.StartOrt, .StartPostCode = x.StartPLZ,
+                .StartStreet = x.StartStrasse, .StartTime = x.StartzeitIst, .StartTimePlan = x.StartzeitPlan})
+        End Function
+
         Public Function GetServiceTrips(linkTyp As HumanResourcesEnums.DienstfahrtLinkTypen, linkId As Guid) As IEnumerable(Of ServiceTrip) Implements IServiceTripsRepository.GetServiceTrips
             Using Context = _contextFactory()
                 Context.SetAsReadOnly

@@ -220,5 +220,23 @@ Namespace RepositoriesTests
             Assert.Empty(afterwards.Lists.GetEmploymentLists(editorId))
             Assert.Empty(afterwards.Items.GetListItems(list.TreeListUID))
         End Sub
+
+        <Fact>
+        Public Sub AServiceTripIsSavedFoundByItsLinkAndDeleted()
+            Dim meetingId = Guid.NewGuid()
+            Dim trips As New ServiceTrips.ServiceTripsRepository(ContextFactory)
+            Dim trip As New Models.ServiceTrips.ServiceTrip With {.TripUID = Guid.NewGuid(), .Name = "Kunde Kiel", .LinkTyp = DienstfahrtLinkTypen.Meeting, .LinkUID = meetingId, .StartPlace = "Hamburg", .DestinationPlace = "Kiel", .PlannedDistance = 98}
+            trips.Add(trip)
+            trips.SaveChanges()
+
+            Dim again As New ServiceTrips.ServiceTripsRepository(ContextFactory)
+            Dim found = again.GetServiceTrips(DienstfahrtLinkTypen.Meeting, meetingId).Single()
+            Assert.Equal("Kiel", found.DestinationPlace)
+            Assert.Equal(98, CInt(found.PlannedDistance))
+
+            again.Delete(found)
+            again.SaveChanges()
+            Assert.Empty(New ServiceTrips.ServiceTripsRepository(ContextFactory).GetServiceTrips(DienstfahrtLinkTypen.Meeting, meetingId))
+        End Sub
     End Class
 End Namespace
