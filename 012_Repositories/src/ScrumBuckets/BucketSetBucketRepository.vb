@@ -75,7 +75,7 @@ Namespace ScrumBuckets
         Public Function GetBucketSetBuckets(BucketSetUID As System.Guid) As System.Collections.Generic.IEnumerable(Of BucketSetBucket) Implements IBucketSetBucketRepository.GetBucketSetBuckets
             Return GetBucketSetBucketUIDs(BucketSetUID)
         End Function
-        Public Function GetBucketSetBuckets(setIds As IEnumerable(Of Guid)) As IEnumerable(Of BucketSetBucket)
+        Public Function GetBucketSetBuckets(setIds As IEnumerable(Of Guid)) As IEnumerable(Of BucketSetBucket) Implements IBucketSetBucketRepository.GetBucketSetBuckets
             ' An empty setIds matches no rows and gives an empty list.
             Return GetAssignments(Function(x) setIds.Contains(x.SetUID))
         End Function

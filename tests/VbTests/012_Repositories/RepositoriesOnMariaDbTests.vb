@@ -238,5 +238,26 @@ Namespace RepositoriesTests
             again.SaveChanges()
             Assert.Empty(New ServiceTrips.ServiceTripsRepository(ContextFactory).GetServiceTrips(DienstfahrtLinkTypen.Meeting, meetingId))
         End Sub
+
+        <Fact>
+        Public Sub BucketsAreAssignedToSetsFoundBySetAndUnassigned()
+            Dim setId = Guid.NewGuid()
+            Dim otherSetId = Guid.NewGuid()
+            Dim assignments As New ScrumBuckets.BucketSetBucketRepository(ContextFactory)
+            Dim first As New Models.ScrumBuckets.BucketSetBucket With {.BucketSetBucketUID = Guid.NewGuid(), .BucketSetUID = setId, .BucketUID = Guid.NewGuid()}
+            Dim other As New Models.ScrumBuckets.BucketSetBucket With {.BucketSetBucketUID = Guid.NewGuid(), .BucketSetUID = otherSetId, .BucketUID = Guid.NewGuid()}
+            assignments.Add(first)
+            assignments.Add(other)
+            assignments.SaveChanges()
+
+            Dim again As New ScrumBuckets.BucketSetBucketRepository(ContextFactory)
+            Assert.Equal({first.BucketUID}, again.GetBucketSetBuckets(setId).Select(Function(b) b.BucketUID).ToArray())
+            Assert.Equal(2, again.GetBucketSetBuckets({setId, otherSetId}).Count())
+
+            again.Delete(first)
+            again.Delete(other)
+            again.SaveChanges()
+            Assert.Empty(New ScrumBuckets.BucketSetBucketRepository(ContextFactory).GetBucketSetBuckets({setId, otherSetId}))
+        End Sub
     End Class
 End Namespace
