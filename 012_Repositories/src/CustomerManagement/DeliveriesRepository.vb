@@ -97,6 +97,20 @@ Namespace CustomerManagement
             Return items
         End Function
 
+        ''' <summary>
+        ''' The stored rows as models, the reverse of the save mapping; the query runs when the caller
+        ''' enumerates it.
+        ''' </summary>
+        Private Shared Function GetDeliveries(context As Entities) As IQueryable(Of DeliveryInfo)
+            Return context.VersandinfosSet.Select(Function(x) New DeliveryInfo With {
+                .DepartmentUID = x.AbteilungUID, .AddressUID = x.AdresseUID, .EditorUID = x.BearbeiterUID,
+                .OrderDate = x.Bestelldatum, .BusinessUID = x.BetriebUID, .Receiver = x.Empfänger, .Content = x.Inhalt,
+                .CustomerUID = x.KundeUID, .Tax = x.MwSt, .Note = x.Notiz, .City = x.Ort, .PostCode = x.PLZ,
+                .PriceBrutto = x.PreisBrutto, .PriceNetto = x.PreisNetto, .Street = x.Strasse, .Title = x.Titel,
+                .TrackingId = x.TrackingId, .TypeUID = x.TypUID, .DeliveryUID = x.VersandinfoUID,
+                .SentDate = x.Versendedatum, .ProcessUID = x.VorgangUID, .AdditionalInfo = x.Zusatz})
+        End Function
+
         Public Sub ClearChanges() Implements IGenericRepository(Of DeliveryInfo).ClearChanges
             _changedDeliveries.Clear()
             _deletedDeliveries.Clear()

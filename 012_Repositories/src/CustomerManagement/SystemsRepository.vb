@@ -91,6 +91,18 @@ Public Class SystemsRepository
         End Using
     End Function
 
+    ''' <summary>
+    ''' The stored rows as models, the reverse of the save mapping; the query runs when the caller
+    ''' enumerates it.
+    ''' </summary>
+    Private Shared Function GetSystems(context As Entities) As IQueryable(Of CustomerSystem)
+        Return context.SystemInfosSet.Select(Function(x) New CustomerSystem With {
+            .AddressUID = x.BetriebUID, .Name = x.Bezeichnung, .ValidTo = x.Ende, .SysId = x.GLSysId,
+            .CustomerUID = x.KundeUID, .Note = x.Notiz, .SortId = x.SortId, .ValidFrom = x.Start,
+            .StateUID = x.StatusUID, .Info = x.SystemInfoNotiz, .SystemUID = x.SystemUID, .Type = x.Art,
+            .OS = x.OS, .TerminalServerType = x.TerminalServerTyp})
+    End Function
+
     Public Sub ClearChanges() Implements ISystemsRepository.ClearChanges
         _changedSystems.Clear()
         _deletedSystems.Clear()
@@ -132,7 +144,7 @@ Public Class SystemsRepository
                          Function(x) x)
 
         Dim systemInfo As SystemInfo = Nothing
-        For Each system In _changedSystems
+        For Each system As CustomerSystem In _changedSystems
             ' A changed system without a stored record is skipped silently and is not inserted.
             If Not systemInfos.TryGetValue(system.SystemUID, systemInfo) Then Continue For
 

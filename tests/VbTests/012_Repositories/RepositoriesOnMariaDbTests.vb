@@ -259,5 +259,41 @@ Namespace RepositoriesTests
             again.SaveChanges()
             Assert.Empty(New ScrumBuckets.BucketSetBucketRepository(ContextFactory).GetBucketSetBuckets({setId, otherSetId}))
         End Sub
+
+        <Fact>
+        Public Sub ACustomersDeliveryIsSavedFoundByQueryAndDeleted()
+            Dim customerId = Guid.NewGuid()
+            Dim deliveries As New CustomerManagement.DeliveriesRepository(ContextFactory)
+            deliveries.Add(New Models.CustomerManagement.DeliveryInfo With {.DeliveryUID = Guid.NewGuid(), .CustomerUID = customerId, .Title = "Ersatzteile", .City = "Kiel", .PriceNetto = 40})
+            deliveries.SaveChanges()
+
+            Dim again As New CustomerManagement.DeliveriesRepository(ContextFactory)
+            Dim found = again.GetItems(New Models.Repositories.Query(Of Models.CustomerManagement.DeliveryInfo)(Function(d) d.CustomerUID = customerId)).Single()
+            Assert.Equal("Ersatzteile", found.Title)
+            Assert.Equal(40D, found.PriceNetto)
+
+            again.Delete(found)
+            again.SaveChanges()
+            Assert.Null(New CustomerManagement.DeliveriesRepository(ContextFactory).GetItem(found.DeliveryUID))
+        End Sub
+
+        <Fact>
+        Public Sub ACustomersSystemIsSavedRenamedAndDeleted()
+            Dim customerId = Guid.NewGuid()
+            Dim systems As New CustomerManagement.SystemsRepository(ContextFactory)
+            systems.Add(New Models.CustomerManagement.CustomerSystem With {.SystemUID = Guid.NewGuid(), .CustomerUID = customerId, .Name = "Kasse 1", .SortId = 1})
+            systems.SaveChanges()
+
+            Dim again As New CustomerManagement.SystemsRepository(ContextFactory)
+            Dim found = again.GetCustomerSystems({customerId}).Single()
+            found.Name = "Kasse Nord"
+            again.MarkAsChanged(found)
+            again.SaveChanges()
+            Assert.Equal("Kasse Nord", New CustomerManagement.SystemsRepository(ContextFactory).GetSystem(found.SystemUID).Name)
+
+            again.Delete(found)
+            again.SaveChanges()
+            Assert.Empty(New CustomerManagement.SystemsRepository(ContextFactory).GetCustomerSystems({customerId}))
+        End Sub
     End Class
 End Namespace
