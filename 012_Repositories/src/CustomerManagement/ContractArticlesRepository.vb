@@ -90,6 +90,21 @@ Namespace CustomerManagement
 
         End Function
 
+        ''' <summary>
+        ''' The stored rows as models, the reverse of the save mapping; the query runs when the caller
+        ''' enumerates it.
+        ''' </summary>
+        Private Shared Function GetArticles(context As Entities) As IQueryable(Of ContractArticle)
+            Return context.FST_VertragsartikelSet.Select(Function(x) New ContractArticle With {
+                .Id = x.ArtikelNr, .ArticleUID = x.ArtikelUID, .Name = x.Bezeichnung, .SalesAccount = x.Erlöskonto,
+                .ExportAccount = x.Exportkonto, .Color = x.Farbe, .BookingAccount = x.FibuKonto,
+                .MoneyAccountUID = x.GeldkontoUID, .LorvatorAccountUID = x.GLKontoUID, .GroupUID = x.GruppeUID,
+                .ValidFrom = x.GültigAb, .ValidTo = x.GültigBis, .CategoryUID = x.KategorieUID, .Shortname = x.Kürzel,
+                .Note = x.Notiz, .SortId = x.SortId, .DefaultAmountBrutto = x.StandardBetragBrutto,
+                .DefaultAmountTax = x.StandardBetragMwSt, .DefaultAmountNetto = x.StandardBetragNetto,
+                .IsDeleted = x.Storno})
+        End Function
+
         Public Sub ClearChanges() Implements IContractArticlesRepository.ClearChanges
             _changedArticles.Clear()
             _newArticles.Clear()

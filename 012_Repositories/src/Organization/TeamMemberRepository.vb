@@ -126,7 +126,8 @@ Partial Public Class TeamMemberRepository
             ' connection.
             context.Database.Connection.Open()
             SaveChanges(context)
-            ' Runs only if SaveChanges(context) returns without an exception. If it throws, the
+            context.SaveChanges()
+            ' Runs only if the save returns without an exception. If it throws, the
             ' pending changes stay queued for another attempt.
             ClearChanges()
         End Using
@@ -210,6 +211,17 @@ Partial Public Class TeamMemberRepository
                              s.BeschäftigungUID = member.EmploymentId))
         Next
     End Sub
+
+    ''' <summary>
+    ''' The stored team assignments with the employee's name, the reverse of SaveNewMembers; the
+    ''' query runs when the caller enumerates it.
+    ''' </summary>
+    Private Shared Function GetTeamMembers(context As HR.Entities) As IQueryable(Of ORGM.TeamMember)
+        Return context.ADR_TeamZuordnungenSet.Select(Function(x) New ORGM.TeamMember With {
+            .TeamId = x.TeamUID, .EmploymentId = x.BeschäftigungUID, .EmploymentName = x.ADR_Beschäftigungen.ADR.Rufname,
+            .IsLimited = x.Befristet, .ValidFrom = x.Start, .ValidUntil = x.Ende, .Function = x.Funktion,
+            .SortId = x.SortId, .SortPrefix = x.SortPräfix})
+    End Function
 
     Public Function GetTeamMembers(teamId As Guid) As IList(Of ORGM.TeamMember) Implements ORGM.ITeamMemberRepository.GetTeamMembers
         Using context As HR.Entities = _contextFactory.Invoke().SetAsReadOnly()

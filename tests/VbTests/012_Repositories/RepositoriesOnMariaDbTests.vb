@@ -295,5 +295,53 @@ Namespace RepositoriesTests
             again.SaveChanges()
             Assert.Empty(New CustomerManagement.SystemsRepository(ContextFactory).GetCustomerSystems({customerId}))
         End Sub
+
+        <Fact>
+        Public Sub ContractArticlesOfADayLeaveExpiredAndCancelledOnesOutUnlessAsked()
+            Dim current As New Models.CustomerManagement.ContractArticle With {.ArticleUID = Guid.NewGuid(), .Name = "Wartung", .ValidFrom = #2031-01-01#}
+            Dim expired As New Models.CustomerManagement.ContractArticle With {.ArticleUID = Guid.NewGuid(), .Name = "Altvertrag", .ValidFrom = #2030-01-01#, .ValidTo = #2030-12-31#}
+            Dim articles As New CustomerManagement.ContractArticlesRepository(ContextFactory)
+            articles.Add(current)
+            articles.Add(expired)
+            articles.SaveChanges()
+            Dim ids = {current.ArticleUID, expired.ArticleUID}
+            Try
+                Dim again As New CustomerManagement.ContractArticlesRepository(ContextFactory)
+                Dim ofDay = Function(filter As Models.CustomerManagement.ContractArticlesFilter) again.GetArticles(filter).Where(Function(a) ids.Contains(a.ArticleUID)).Select(Function(a) a.Name).OrderBy(Function(n) n).ToArray()
+                Assert.Equal({"Wartung"}, ofDay(New Models.CustomerManagement.ContractArticlesFilter With {.ForDay = #2031-06-01#}))
+                Assert.Equal({"Altvertrag", "Wartung"}, ofDay(New Models.CustomerManagement.ContractArticlesFilter With {.ForDay = #2031-06-01#, .GetOld = True}))
+
+                ' A stored article is cancelled, not removed.
+                again.Delete(again.GetArticles(New Models.CustomerManagement.ContractArticlesFilter With {.ForDay = #2031-06-01#}).Single(Function(a) a.ArticleUID = current.ArticleUID))
+                again.SaveChanges()
+                Assert.Empty(New CustomerManagement.ContractArticlesRepository(ContextFactory).GetArticles(New Models.CustomerManagement.ContractArticlesFilter With {.ForDay = #2031-06-01#}).Where(Function(a) ids.Contains(a.ArticleUID)))
+            Finally
+                Write(Data.Entity.EntityState.Deleted, ids.Select(Function(id) New FST_Vertragsartikel With {.ArtikelUID = id}).ToArray())
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub TeamMembersAreSavedWithTheirNameAndRemoved()
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Vorname = "Ida", .Name = "Berg", .Rufname = "Ida"}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = Guid.NewGuid()}
+            Store(employee, employment)
+            Dim teamId = Guid.NewGuid()
+            Try
+                Dim members As New Organization.TeamMemberRepository(ContextFactory)
+                members.Add(New Models.Organization.TeamMember With {.TeamId = teamId, .EmploymentId = employment.BeschäftigungUID, .Function = "Leitung", .SortId = 1})
+                members.SaveChanges()
+
+                Dim again As New Organization.TeamMemberRepository(ContextFactory)
+                Dim member = again.GetTeamMembers(teamId).Single()
+                Assert.Equal("Ida", member.EmploymentName)
+                Assert.Equal("Leitung", member.Function)
+
+                again.Delete(member)
+                again.SaveChanges()
+                Assert.Empty(New Organization.TeamMemberRepository(ContextFactory).GetTeamMembers(teamId))
+            Finally
+                Write(Data.Entity.EntityState.Deleted, {employee, employment})
+            End Try
+        End Sub
     End Class
 End Namespace
