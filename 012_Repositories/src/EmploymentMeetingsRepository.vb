@@ -27,6 +27,21 @@ Partial Public Class EmploymentMeetingsRepository
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The employments' participations in meetings that are not cancelled and overlap the interval;
+    ''' the query runs when the caller enumerates it.
+    ''' </summary>
+    Private Shared Function GetEmploymentMeetingParticipations(context As Entities, startDate As Date, endDate As Date) As IQueryable(Of Models.Solrotro.EmploymentMeetingParticipations)
+        Return context.TerminTeilnehmerSet.Where(Function(x) Not x.Termine.Storno AndAlso x.Termine.Von <= endDate AndAlso x.Termine.Bis >= startDate).
+            Select(Function(x) New Models.Solrotro.EmploymentMeetingParticipations With {
+                .ParticipantUID = x.TerminTeilnehmerUID, .Function = x.Funktion, .EmploymentUID = x.BeschäftigungUID,
+                .EmploymentName = x.ADR_Beschäftigungen.ADR.Rufname, .MeetingUID = x.TerminUID, .MeetingName = x.Termine.Titel,
+                .ParticipationState = CType(x.TeilnahmeStatus, TerminTeilnahmeStatus), .MeetingStart = x.Termine.Von, .MeetingEnd = x.Termine.Bis,
+                .IsMeetingDateSet = Not x.Termine.TerminIstNochOffen, .MeetingPostCode = x.Termine.PLZ, .MeetingPlace = x.Termine.Ort,
+                .MeetingStreet = x.Termine.Strasse, .GroupName = x.Termine.Gruppen.Bezeichnung, .CategoryName = x.Termine.Kategorien.Bezeichnung,
+                .CategoryColor = If(x.Termine.Kategorien Is Nothing, 0, x.Termine.Kategorien.Farbe)})
+    End Function
+
     Public Function GetEmploymentMeetingParticipations(employmentUID As Guid, startDate As Date, endDate As Date) As IEnumerable(Of Models.Solrotro.EmploymentMeetingParticipations) Implements Models.Solrotro.IEmploymentMeetingsRepository.GetEmploymentMeetingParticipations
         Using context = _contextFactory.Invoke()
             context.SetAsReadOnly()

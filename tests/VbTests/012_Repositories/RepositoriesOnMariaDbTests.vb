@@ -343,5 +343,29 @@ Namespace RepositoriesTests
                 Write(Data.Entity.EntityState.Deleted, {employee, employment})
             End Try
         End Sub
+
+        <Fact>
+        Public Sub AnEmploymentsMeetingsWithinAPeriodAndItsAnswer()
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Vorname = "Eva", .Name = "Ost", .Rufname = "Eva"}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = Guid.NewGuid()}
+            Dim meeting As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Planung", .Von = #2031-03-03 9:00#, .Bis = #2031-03-03 10:00#, .Ort = "Kiel"}
+            Dim cancelled As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Abgesagt", .Von = #2031-03-04 9:00#, .Bis = #2031-03-04 10:00#, .Storno = True}
+            Dim invited As New TerminTeilnehmer With {.TerminTeilnehmerUID = Guid.NewGuid(), .TerminUID = meeting.TerminUID, .BeschäftigungUID = employment.BeschäftigungUID, .TeilnahmeStatus = TerminTeilnahmeStatus.Eingeladen}
+            Dim rows As Object() = {employee, employment, meeting, cancelled, invited,
+                New TerminTeilnehmer With {.TerminTeilnehmerUID = Guid.NewGuid(), .TerminUID = cancelled.TerminUID, .BeschäftigungUID = employment.BeschäftigungUID}}
+            Store(rows)
+            Try
+                Dim meetings As New EmploymentMeetingsRepository(ContextFactory)
+                Dim participation = meetings.GetEmploymentMeetingParticipations(employment.BeschäftigungUID, #2031-03-01#, #2031-03-31#).Single()
+                Assert.Equal("Planung", participation.MeetingName)
+                Assert.Equal("Eva", participation.EmploymentName)
+                Assert.Empty(meetings.GetEmploymentMeetingParticipations(employment.BeschäftigungUID, #2031-04-01#, #2031-04-30#))
+
+                meetings.SetParticipationState(invited.TerminTeilnehmerUID, TerminTeilnahmeStatus.Zugesagt)
+                Assert.Equal(TerminTeilnahmeStatus.Zugesagt, meetings.GetEmploymentMeetingParticipations(employment.BeschäftigungUID, #2031-03-01#, #2031-03-31#).Single().ParticipationState)
+            Finally
+                Write(Data.Entity.EntityState.Deleted, rows)
+            End Try
+        End Sub
     End Class
 End Namespace
