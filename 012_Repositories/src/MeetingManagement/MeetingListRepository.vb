@@ -51,7 +51,7 @@ Namespace MeetingManagement
 
         Public Function GetCustomerContactMeetings(contactId As Guid) As IList(Of ListMeeting) Implements IMeetingListRepository.GetCustomerContactMeetings
             ' Matches meetings where at least one customer participant is the given contact.
-            Return GetListMeetings(Function(x) x.TerminKundenTeilnehmer.Count(Function(part) part.AnsprechpartnerUID = contactId) > 0)
+            Return GetListMeetings(Function(x) x.TerminKundenTeilnehmer.Where(Function(part) part.AnsprechpartnerUID = contactId).Count() > 0)
         End Function
 
         Public Function GetMeeting(meetingId As Guid) As ListMeeting Implements IMeetingListRepository.GetMeeting
@@ -69,6 +69,30 @@ Namespace MeetingManagement
                 context.SetAsReadOnly()
                 meetings = GetListMeetings(context, query).ToList()
             End Using
+            Return meetings
+        End Function
+
+        ''' <summary>
+        ''' The meetings the query selects, with the names and colors of their factory, department,
+        ''' category, group and state; the day is cut from the start in memory, as the database's
+        ''' provider knows no TruncateTime.
+        ''' </summary>
+        Private Shared Function GetListMeetings(context As Entities, query As Expression(Of Func(Of Termine, Boolean))) As List(Of ListMeeting)
+            Dim meetings = (From m In context.TermineSet.Where(query)
+                   Let state = context.StatuswerteSet.FirstOrDefault(Function(st) st.StatusUID = m.StatusUID)
+                   Select New ListMeeting With {
+                       .MeetingUID = m.TerminUID, .Title = m.Titel, .Day = m.Von, .IsDayNotFix = m.TerminIstNochOffen,
+                       .StartTime = m.Von, .EndTime = m.Bis, .PostCode = m.PLZ, .Street = m.Strasse, .City = m.Ort,
+                       .FactoryShortName = m.FST_Betriebe.Kürzel, .FactoryColor = If(m.FST_Betriebe Is Nothing, 0, m.FST_Betriebe.Farbe),
+                       .DepartmentShortName = m.FST_Abteilungen.Kürzel, .DepartmentColor = If(m.FST_Abteilungen Is Nothing, 0, m.FST_Abteilungen.Farbe),
+                       .CategoryUID = m.KategorieUID, .CategoryName = m.Kategorien.Bezeichnung, .CategoryShortName = m.Kategorien.Kürzel,
+                       .CategoryColor = If(m.Kategorien Is Nothing, 0, m.Kategorien.Farbe), .CategorySortId = If(m.Kategorien Is Nothing, 0, m.Kategorien.SortId),
+                       .GroupUID = m.GruppeUID, .GroupName = m.Gruppen.Bezeichnung, .GroupShortName = m.Gruppen.Kürzel,
+                       .GroupColor = If(m.Gruppen Is Nothing, 0, m.Gruppen.Farbe), .GroupSortId = If(m.Gruppen Is Nothing, 0, m.Gruppen.SortId),
+                       .StateUID = m.StatusUID, .StateShortName = state.Kürzel, .StateColor = If(state Is Nothing, 0, state.Farbe),
+                       .StateInternal = CType(If(state Is Nothing, 0, state.InternerWert), HumanResourcesEnums.TerminStatusInternals),
+                       .NumberOfParticipants = m.TerminTeilnehmer.Count(), .NumberOfTasks = m.TerminTasks.Count()}).ToList()
+            meetings.ForEach(Sub(l) l.Day = l.Day.Date)
             Return meetings
         End Function
 

@@ -367,5 +367,28 @@ Namespace RepositoriesTests
                 Write(Data.Entity.EntityState.Deleted, rows)
             End Try
         End Sub
+
+        <Fact>
+        Public Sub TheMeetingListFiltersByEmploymentAndPeriodAndNamesTheCategory()
+            Dim employmentId = Guid.NewGuid()
+            Dim category As New Kategorien With {.KategorieUID = Guid.NewGuid(), .Bezeichnung = "Jour fixe", .Kürzel = "JF", .Farbe = 4}
+            Dim inside As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Planung", .Von = #2031-05-05 9:00#, .Bis = #2031-05-05 10:00#, .KategorieUID = category.KategorieUID}
+            Dim later As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Später", .Von = #2031-07-05 9:00#, .Bis = #2031-07-05 10:00#}
+            Dim rows As Object() = {category, inside, later,
+                New TerminTeilnehmer With {.TerminTeilnehmerUID = Guid.NewGuid(), .TerminUID = inside.TerminUID, .BeschäftigungUID = employmentId},
+                New TerminTeilnehmer With {.TerminTeilnehmerUID = Guid.NewGuid(), .TerminUID = later.TerminUID, .BeschäftigungUID = employmentId}}
+            Store(rows)
+            Try
+                Dim list As New MeetingManagement.MeetingListRepository(ContextFactory)
+                Dim found = list.GetMeetings(New Models.MeetingManagement.MeetingListFilter With {.EmploymentID = employmentId, .StartDate = #2031-05-01#, .EndDate = #2031-05-31#}).Single()
+                Assert.Equal("Planung", found.Title)
+                Assert.Equal("Jour fixe", found.CategoryName)
+                Assert.Equal(1, found.NumberOfParticipants)
+                Assert.Equal(#2031-05-05#, found.Day)
+                Assert.Equal(2, list.GetMeetings(New Models.MeetingManagement.MeetingListFilter With {.EmploymentID = employmentId}).Count())
+            Finally
+                Write(Data.Entity.EntityState.Deleted, rows)
+            End Try
+        End Sub
     End Class
 End Namespace
