@@ -32,6 +32,24 @@ Partial Public Class ReservedResourcesRepository
             Return GetReservations(entities).Where(query.AsExpression).ToList
         End Using
     End Function
+
+    ''' <summary>
+    ''' The reserved resources with their reservation, customer and resource type; the query runs
+    ''' when the caller enumerates it.
+    ''' </summary>
+    Private Shared Function GetReservations(context As Entities) As IQueryable(Of ReservedResources)
+        Return context.ReservierteRessourcenSet.Select(Function(x) New ReservedResources With {
+            .ReservedResourceUID = x.EntleihungsUID, .ReservationUID = x.ReservierungUID, .ReservationNote = x.Reservierungen.Notiz,
+            .CustomerUID = x.Reservierungen.KundeUID, .CustomerCompanyName = x.Reservierungen.Kunden.Firma,
+            .CustomerName = x.Reservierungen.Kunden.Name, .CustomerTelefone = x.Reservierungen.Kunden.Telefon1,
+            .BusinessUID = x.Reservierungen.BetriebUID, .DepartmentUID = x.Reservierungen.AbteilungUID,
+            .CheckIn = x.Reservierungen.CheckIn, .CheckOut = x.Reservierungen.CheckOut, .IsDeleted = x.Reservierungen.Storniert,
+            .From = x.Reservierungen.Start, .Until = x.Reservierungen.Ende, .Guests = x.Reservierungen.AnzahlPersonen,
+            .NoShow = x.Reservierungen.NoShow, .Title = x.Reservierungen.Bezeichnung,
+            .ResourceUID = x.RessourceUID, .ResourceColor = x.Ressourcen.Farbe, .ResourceName = x.Ressourcen.Bezeichnung,
+            .ResourceTypeUID = x.Ressourcen.TypUID, .ResourceTypeColor = If(x.Ressourcen.RessourceTypen Is Nothing, 0, x.Ressourcen.RessourceTypen.Farbe),
+            .ResourceTypeName = x.Ressourcen.RessourceTypen.Bezeichnung})
+    End Function
 End Class
 
 End Namespace

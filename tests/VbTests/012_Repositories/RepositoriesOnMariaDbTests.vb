@@ -390,5 +390,24 @@ Namespace RepositoriesTests
                 Write(Data.Entity.EntityState.Deleted, rows)
             End Try
         End Sub
+
+        <Fact>
+        Public Sub TheInfoboardFindsReservedResourcesByQuery()
+            Dim businessId = Guid.NewGuid()
+            Dim boat As New Ressourcen With {.RessourceUID = Guid.NewGuid(), .Bezeichnung = "Boot", .Farbe = 6, .TypUID = Guid.NewGuid(), .BetriebUID = businessId}
+            Dim reservation As New Reservierungen With {.ReservierungUID = Guid.NewGuid(), .BetriebUID = businessId, .Bezeichnung = "Ausfahrt", .AnzahlPersonen = 4, .Start = #2031-06-01 10:00#, .Ende = #2031-06-01 12:00#}
+            Dim reserved As New ReservierteRessourcen With {.EntleihungsUID = Guid.NewGuid(), .ReservierungUID = reservation.ReservierungUID, .RessourceUID = boat.RessourceUID, .Anzahl = 1}
+            Store(boat, reservation, reserved)
+            Try
+                Dim resources As New Infoboard.ReservedResourcesRepository(ContextFactory)
+                Dim found = resources.GetItems(New Models.Repositories.Query(Of Models.Infoboard.ReservedResources)(Function(r) r.BusinessUID = businessId)).Single()
+                Assert.Equal("Boot", found.ResourceName)
+                Assert.Equal("Ausfahrt", found.Title)
+                Assert.Equal(4, found.Guests)
+                Assert.Equal(reservation.ReservierungUID, resources.GetItem(reserved.EntleihungsUID).ReservationUID)
+            Finally
+                Write(Data.Entity.EntityState.Deleted, {boat, reservation, reserved})
+            End Try
+        End Sub
     End Class
 End Namespace
