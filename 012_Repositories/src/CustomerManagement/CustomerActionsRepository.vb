@@ -40,6 +40,23 @@ Namespace CustomerManagement
             _changedActions.Add(action)
         End Sub
 
+        ''' <summary>
+        ''' The stored actions with their category and group, where pending edits replace the stored
+        ''' rows, deleted ones are left out and new ones are added.
+        ''' </summary>
+        Public Function GetActions() As IEnumerable(Of CustomerAction) Implements ICustomerActionsRepository.GetActions
+            Dim excluded = _changedActions.Select(Function(x) x.ActionUID).Union(_deletedActions).ToList()
+            Using context = _contextFactory()
+                context.SetAsReadOnly()
+                Dim actions = context.KundenaktionenSet.Where(Function(x) Not excluded.Contains(x.AktionUID)).Select(Function(x) New CustomerAction With {
+                    .ActionUID = x.AktionUID, .Name = x.Bezeichnung, .Day = x.Datum, .CategoryUID = x.KategorieUID, .GroupUID = x.GruppeUID,
+                    .CategoryName = x.Kategorien.Bezeichnung, .CategoryShortname = x.Kategorien.Kürzel, .CategoryColor = If(x.Kategorien Is Nothing, 0, x.Kategorien.Farbe),
+                    .GroupName = x.Gruppen.Bezeichnung, .GroupColor = If(x.Gruppen Is Nothing, 0, x.Gruppen.Farbe)}).ToList()
+                actions.AddRange(_changedActions.Union(_newActions))
+                Return actions
+            End Using
+        End Function
+
         Public Sub ClearChanges() Implements ICustomerActionsRepository.ClearChanges
             _changedActions.Clear()
             _deletedActions.Clear()

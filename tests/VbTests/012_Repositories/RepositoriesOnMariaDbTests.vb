@@ -409,5 +409,27 @@ Namespace RepositoriesTests
                 Write(Data.Entity.EntityState.Deleted, {boat, reservation, reserved})
             End Try
         End Sub
+
+        <Fact>
+        Public Sub CustomerActionsAreSavedListedWithTheirCategoryAndDeleted()
+            Dim category As New Kategorien With {.KategorieUID = Guid.NewGuid(), .Bezeichnung = "Messe", .Kürzel = "ME", .Farbe = 2}
+            Store(category)
+            Try
+                Dim actions As New CustomerManagement.CustomerActionsRepository(ContextFactory)
+                Dim action As New Models.CustomerManagement.CustomerAction With {.ActionUID = Guid.NewGuid(), .Name = "Frühjahrsmesse", .Day = #2031-04-01#, .CategoryUID = category.KategorieUID}
+                actions.Add(action)
+                actions.SaveChanges()
+
+                Dim again As New CustomerManagement.CustomerActionsRepository(ContextFactory)
+                Dim found = again.GetActions().Single(Function(a) a.ActionUID = action.ActionUID)
+                Assert.Equal("Messe", found.CategoryName)
+                again.Delete(found)
+                Assert.DoesNotContain(again.GetActions(), Function(a) a.ActionUID = action.ActionUID)
+                again.SaveChanges()
+                Assert.DoesNotContain(New CustomerManagement.CustomerActionsRepository(ContextFactory).GetActions(), Function(a) a.ActionUID = action.ActionUID)
+            Finally
+                Write(Data.Entity.EntityState.Deleted, {category})
+            End Try
+        End Sub
     End Class
 End Namespace
