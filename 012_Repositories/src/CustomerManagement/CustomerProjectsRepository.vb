@@ -187,6 +187,30 @@ Namespace CustomerManagement
         End Function
 
         ''' <summary>
+        ''' All stored projects with their details, as a query that runs in memory.
+        ''' </summary>
+        Private Function GetProjects(context As Entities) As IQueryable(Of CustomerProject)
+            Return GetProjects(context, Function(x) True).AsQueryable()
+        End Function
+
+        ''' <summary>
+        ''' Counts each project's visible tasks: all of them, those whose state is done, the rest,
+        ''' and those with a deadline.
+        ''' </summary>
+        Private Shared Sub SetTasks(context As Entities, info As LinkInfo)
+            Dim doneStates = context.StatuswerteSet.Where(Function(st) st.InternerWert = HumanResourcesEnums.TaskActionStatus.Erledigt).Select(Function(st) st.StatusUID)
+            Dim tasks = context.TasksSet.Where(Function(t) t.KundenprojektUID.HasValue AndAlso info.ProjectIds.Contains(t.KundenprojektUID.Value) AndAlso t.Anzeigestatus = HumanResourcesEnums.TaskAnzeigeStatus.NichtStorniert).
+                Select(Function(t) New With {.ProjectId = t.KundenprojektUID.Value, .Done = t.StatusUID.HasValue AndAlso doneStates.Contains(t.StatusUID.Value), .HasDeadline = t.Fälligkeit.HasValue}).ToList()
+            For Each projectTasks In tasks.GroupBy(Function(t) t.ProjectId)
+                Dim project = info.ProjectsById(projectTasks.Key)
+                project.Tasks = projectTasks.Count()
+                project.ClosedTasks = projectTasks.Count(Function(t) t.Done)
+                project.OpenTasks = project.Tasks - project.ClosedTasks
+                project.TasksWithDeadline = projectTasks.Count(Function(t) t.HasDeadline)
+            Next
+        End Sub
+
+        ''' <summary>
         ''' The projection runs in the database. The related details are added afterwards with
         ''' separate queries on the same context, which must still be open.
         ''' </summary>
