@@ -431,5 +431,29 @@ Namespace RepositoriesTests
                 Write(Data.Entity.EntityState.Deleted, {category})
             End Try
         End Sub
+
+        <Fact>
+        Public Sub AGoalIsSavedAndReadWithTheNameOfItsCustomerProject()
+            Dim project As New Kundenprojekte With {.KundenprojektUID = Guid.NewGuid(), .Bezeichnung = "Umbau", .Farbe = 5}
+            Store(project)
+            Try
+                Dim goals As New Global.Repositories.Roadmaps.Goals.GoalsRepository(ContextFactory)
+                Dim goal As New Models.Roadmaps.Goals.Goal With {.Id = Guid.NewGuid(), .Name = "Rohbau fertig", .ProjectId = project.KundenprojektUID}
+                goals.Add(goal)
+                goals.SaveChanges()
+
+                Dim again As New Global.Repositories.Roadmaps.Goals.GoalsRepository(ContextFactory)
+                Dim found = again.GetGoal(goal.Id)
+                Assert.Equal("Rohbau fertig", found.Name)
+                Assert.Equal("Umbau", found.ProjectName)
+                Assert.Equal(5, found.ProjectColor)
+
+                again.Delete(found)
+                again.SaveChanges()
+                Assert.Null(New Global.Repositories.Roadmaps.Goals.GoalsRepository(ContextFactory).GetGoal(goal.Id))
+            Finally
+                Write(Data.Entity.EntityState.Deleted, {project})
+            End Try
+        End Sub
     End Class
 End Namespace
