@@ -129,7 +129,7 @@ Namespace CustomerManagement
         ''' An empty or missing id list returns an empty list without a query. ids is enumerated
         ''' more than once.
         ''' </summary>
-        Public Function GetProjects(ids As IEnumerable(Of Guid)) As IList(Of CustomerProject)
+        Public Function GetProjects(ids As IEnumerable(Of Guid)) As IList(Of CustomerProject) Implements ICustomerProjectRepository.GetProjects
             If ids Is Nothing OrElse ids.Count = 0 Then Return New List(Of CustomerProject)
             Dim projects = GetProjects(Function(x) ids.Contains(x.KundenprojektUID))
             If _changedProjects.Count > 0 OrElse _deletedProjects.Count > 0 Then
@@ -185,6 +185,30 @@ Namespace CustomerManagement
             End Using
             Return projects
         End Function
+
+        ''' <summary>
+        ''' All stored projects with their details, as a query that runs in memory.
+        ''' </summary>
+        Private Function GetProjects(context As Entities) As IQueryable(Of CustomerProject)
+            Return GetProjects(context, Function(x) True).AsQueryable()
+        End Function
+
+        ''' <summary>
+        ''' Counts each project's visible tasks: all of them, those whose state is done, the rest,
+        ''' and those with a deadline.
+        ''' </summary>
+        Private Shared Sub SetTasks(context As Entities, info As LinkInfo)
+            Dim doneStates = context.StatuswerteSet.Where(Function(st) st.InternerWert = HumanResourcesEnums.TaskActionStatus.Erledigt).Select(Function(st) st.StatusUID)
+            Dim tasks = context.TasksSet.Where(Function(t) t.KundenprojektUID.HasValue AndAlso info.ProjectIds.Contains(t.KundenprojektUID.Value) AndAlso t.Anzeigestatus = HumanResourcesEnums.TaskAnzeigeStatus.NichtStorniert).
+                Select(Function(t) New With {.ProjectId = t.KundenprojektUID.Value, .Done = t.StatusUID.HasValue AndAlso doneStates.Contains(t.StatusUID.Value), .HasDeadline = t.Fälligkeit.HasValue}).ToList()
+            For Each projectTasks In tasks.GroupBy(Function(t) t.ProjectId)
+                Dim project = info.ProjectsById(projectTasks.Key)
+                project.Tasks = projectTasks.Count()
+                project.ClosedTasks = projectTasks.Count(Function(t) t.Done)
+                project.OpenTasks = project.Tasks - project.ClosedTasks
+                project.TasksWithDeadline = projectTasks.Count(Function(t) t.HasDeadline)
+            Next
+        End Sub
 
         ''' <summary>
         ''' The projection runs in the database. The related details are added afterwards with

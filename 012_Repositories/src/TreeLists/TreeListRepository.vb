@@ -156,7 +156,7 @@ Namespace TreeLists
             Dim ids = _changedLists.Select(Function(x) x.TreeListUID)
             ' Only lists already stored are updated; a changed list with no stored row is silently
             ' skipped.
-            Dim lists = context.SimpleListsSet.Where(Function(s) ids.Contains(s.ListenUID)).ToDictionary(Function(s) s.ListenUID, Function(s) s)
+            Dim lists = context.SimpleListsSet.AsEnumerable().Where(Function(s) ids.Contains(s.ListenUID)).ToDictionary(Function(s) s.ListenUID, Function(s) s)
 
             Dim list As SimpleLists = Nothing
             For Each changedList In _changedLists
@@ -191,7 +191,7 @@ Namespace TreeLists
             ' A deleted list's items are removed along with the list itself. Items with no
             ' SimpleListUID are never matched.
             context.SimpleListItemsSet.RemoveRange(
-                context.SimpleListItemsSet.Where(
+                context.SimpleListItemsSet.AsEnumerable().Where(
                     Function(s)
                         ' A multi-line lambda cannot become an expression tree, so this filter
                         ' runs in memory over every row read from the set.
@@ -199,11 +199,24 @@ Namespace TreeLists
                                _deletedLists.Contains(s.SimpleListUID.Value)
                     End Function))
             context.SimpleListsSet.RemoveRange(
-                context.SimpleListsSet.Where(
+                context.SimpleListsSet.AsEnumerable().Where(
                     Function(s)
                         Return _deletedLists.Contains(s.ListenUID)
                     End Function))
         End Sub
+
+        ''' <summary>
+        ''' The stored lists, the reverse of SaveNewLists; callers filter the result in memory.
+        ''' </summary>
+        Private Shared Function GetLists(context As Entities) As List(Of TreeList)
+            Return context.SimpleListsSet.Select(Function(x) New TreeList With {
+                .TreeListUID = x.ListenUID, .Titel = x.Bezeichnung, .ShortName = x.Kürzel, .SortId = x.Sort, .Color = x.Farbe, .Note = x.Notiz,
+                .EditorUID = x.BearbeiterUID, .ObserverUID = x.BeobachterUID, .CreatorUID = x.ErstellerUID, .CreationDate = x.ErstelltAm,
+                .TypeUID = x.TypUID, .CategoryUID = x.KategorieUID, .GroupUID = x.GruppeUID,
+                .TreeTyp = CType(x.TreeTyp, TreeListTyp), .State = CType(x.Status, TreeListStatus), .MyDay = CType(x.MyDay, TreeListMyDay),
+                .Template = CType(x.IstVorlage, TreeListVorlage), .Visibility = CType(x.Sichtbarkeit, Sichtbarkeitslevel),
+                .LinkTyp = CType(x.LinkTyp, TreeListLinkTyp), .LinkUID = x.LinkUID}).ToList()
+        End Function
 
         Public Function GetEmploymentLists(employmentId As Guid) As IEnumerable(Of TreeList) Implements ITreeListRepository.GetEmploymentLists
             Dim result As List(Of TreeList) = Nothing

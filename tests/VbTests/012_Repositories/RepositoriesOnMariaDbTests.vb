@@ -13,9 +13,14 @@ Namespace RepositoriesTests
 
         ''' <summary>Writes rows straight through Entities, for what the repository under test only reads.</summary>
         Private Shared Sub Store(ParamArray rows As Object())
+            Write(Data.Entity.EntityState.Added, rows)
+        End Sub
+
+        ''' <summary>Adds or removes rows straight through Entities.</summary>
+        Private Shared Sub Write(state As Data.Entity.EntityState, rows As Object())
             Using context = ContextFactory()
                 For Each row In rows
-                    context.Set(row.GetType()).Add(row)
+                    context.Entry(row).State = state
                 Next
                 context.SaveChanges()
             End Using
@@ -150,6 +155,305 @@ Namespace RepositoriesTests
             Assert.All(days, Sub(a) Assert.Equal("Urlaub", a.ReasonName))
             Assert.Equal("Tim", days(0).EmploymentName)
             Assert.Single(days.Select(Function(a) a.GroupUID).Distinct())
+        End Sub
+
+        <Fact>
+        Public Sub AnAttachmentIsSavedFoundByItsLinkAndDeleted()
+            Dim linkId = Guid.NewGuid()
+            Dim attachments As New Documents.AttachmentsRepository(ContextFactory)
+            Dim document As New Models.Documents.Document With {.Id = Guid.NewGuid(), .LinkType = AnhangLinkTypen.KundeProjekt, .LinkUID = linkId, .Name = "Angebot", .Filename = "angebot.pdf", .CreatedAt = #2031-03-03#}
+            attachments.Add(document)
+            attachments.SaveChanges()
+
+            Dim again As New Documents.AttachmentsRepository(ContextFactory)
+            Dim found = again.GetAttachments(AnhangLinkTypen.KundeProjekt, linkId, Sichtbarkeitslevel.Jeder).Single()
+            Assert.Equal("Angebot", found.Name)
+            Assert.Equal("angebot.pdf", again.GetAttachment(document.Id).Filename)
+            Assert.Empty(again.GetAttachments(AnhangLinkTypen.Beschäftigungen, linkId, Sichtbarkeitslevel.Jeder))
+
+            again.Delete(found)
+            ' A pending deletion already hides the stored row before it is saved.
+            Assert.Empty(again.GetAttachments({document.Id}))
+            again.SaveChanges()
+            Assert.Empty(New Documents.AttachmentsRepository(ContextFactory).GetAttachments({document.Id}))
+        End Sub
+
+        <Fact>
+        Public Sub AMeetingListsTheResourcesOfItsReservationsButNotOfCancelledOnes()
+            Dim meetingId = Guid.NewGuid()
+            Dim beamer As New Ressourcen With {.RessourceUID = Guid.NewGuid(), .Bezeichnung = "Beamer", .TypUID = Guid.NewGuid(), .BetriebUID = Guid.NewGuid()}
+            Dim kept As New Reservierungen With {.ReservierungUID = Guid.NewGuid(), .TerminUID = meetingId, .Bezeichnung = "Runde", .Start = #2031-03-03 9:00#, .Ende = #2031-03-03 10:00#}
+            Dim cancelled As New Reservierungen With {.ReservierungUID = Guid.NewGuid(), .TerminUID = meetingId, .Bezeichnung = "Alt", .Start = #2031-03-03 9:00#, .Ende = #2031-03-03 10:00#, .Storniert = True}
+            Dim rows As Object() = {beamer, kept, cancelled,
+                New ReservierteRessourcen With {.EntleihungsUID = Guid.NewGuid(), .ReservierungUID = kept.ReservierungUID, .RessourceUID = beamer.RessourceUID, .Anzahl = 2},
+                New ReservierteRessourcen With {.EntleihungsUID = Guid.NewGuid(), .ReservierungUID = cancelled.ReservierungUID, .RessourceUID = beamer.RessourceUID, .Anzahl = 5}}
+            Store(rows)
+            Try
+                Dim reserved = New MeetingManagement.MeetingReservationsRepository(ContextFactory).GetReservations(meetingId).Single()
+                Assert.Equal("Beamer", reserved.Name)
+                Assert.Equal(2, reserved.ReservedObjects)
+                Assert.Equal(beamer.RessourceUID, reserved.ResourceUID)
+            Finally
+                Write(Data.Entity.EntityState.Deleted, rows)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub ATreeListIsSavedWithItsItemsFoundByItsEditorAndDeletedWithThem()
+            Dim editorId = Guid.NewGuid()
+            Dim unit As New TreeLists.TreeListUnitOfWork(ContextFactory)
+            Dim list As New Models.TreeLists.TreeList With {.TreeListUID = Guid.NewGuid(), .Titel = "Einkauf", .ShortName = "EK", .EditorUID = editorId}
+            unit.Lists.Add(list)
+            unit.Items.Add(New Models.TreeLists.TreeListItem With {.ItemUID = Guid.NewGuid(), .TreeListUID = list.TreeListUID, .Titel = "Papier", .CountPlan = 3})
+            unit.SaveChanges()
+
+            Dim again As New TreeLists.TreeListUnitOfWork(ContextFactory)
+            Dim found = again.Lists.GetEmploymentLists(editorId).Single()
+            Assert.Equal("Einkauf", found.Titel)
+            Dim item = again.Items.GetListItems(list.TreeListUID).Single()
+            Assert.Equal("Papier", item.Titel)
+            Assert.Equal(3, item.CountPlan)
+
+            again.Lists.Delete(found)
+            again.SaveChanges()
+            Dim afterwards As New TreeLists.TreeListUnitOfWork(ContextFactory)
+            Assert.Empty(afterwards.Lists.GetEmploymentLists(editorId))
+            Assert.Empty(afterwards.Items.GetListItems(list.TreeListUID))
+        End Sub
+
+        <Fact>
+        Public Sub AServiceTripIsSavedFoundByItsLinkAndDeleted()
+            Dim meetingId = Guid.NewGuid()
+            Dim trips As New ServiceTrips.ServiceTripsRepository(ContextFactory)
+            Dim trip As New Models.ServiceTrips.ServiceTrip With {.TripUID = Guid.NewGuid(), .Name = "Kunde Kiel", .LinkTyp = DienstfahrtLinkTypen.Meeting, .LinkUID = meetingId, .StartPlace = "Hamburg", .DestinationPlace = "Kiel", .PlannedDistance = 98}
+            trips.Add(trip)
+            trips.SaveChanges()
+
+            Dim again As New ServiceTrips.ServiceTripsRepository(ContextFactory)
+            Dim found = again.GetServiceTrips(DienstfahrtLinkTypen.Meeting, meetingId).Single()
+            Assert.Equal("Kiel", found.DestinationPlace)
+            Assert.Equal(98, CInt(found.PlannedDistance))
+
+            again.Delete(found)
+            again.SaveChanges()
+            Assert.Empty(New ServiceTrips.ServiceTripsRepository(ContextFactory).GetServiceTrips(DienstfahrtLinkTypen.Meeting, meetingId))
+        End Sub
+
+        <Fact>
+        Public Sub BucketsAreAssignedToSetsFoundBySetAndUnassigned()
+            Dim setId = Guid.NewGuid()
+            Dim otherSetId = Guid.NewGuid()
+            Dim assignments As New ScrumBuckets.BucketSetBucketRepository(ContextFactory)
+            Dim first As New Models.ScrumBuckets.BucketSetBucket With {.BucketSetBucketUID = Guid.NewGuid(), .BucketSetUID = setId, .BucketUID = Guid.NewGuid()}
+            Dim other As New Models.ScrumBuckets.BucketSetBucket With {.BucketSetBucketUID = Guid.NewGuid(), .BucketSetUID = otherSetId, .BucketUID = Guid.NewGuid()}
+            assignments.Add(first)
+            assignments.Add(other)
+            assignments.SaveChanges()
+
+            Dim again As New ScrumBuckets.BucketSetBucketRepository(ContextFactory)
+            Assert.Equal({first.BucketUID}, again.GetBucketSetBuckets(setId).Select(Function(b) b.BucketUID).ToArray())
+            Assert.Equal(2, again.GetBucketSetBuckets({setId, otherSetId}).Count())
+
+            again.Delete(first)
+            again.Delete(other)
+            again.SaveChanges()
+            Assert.Empty(New ScrumBuckets.BucketSetBucketRepository(ContextFactory).GetBucketSetBuckets({setId, otherSetId}))
+        End Sub
+
+        <Fact>
+        Public Sub ACustomersDeliveryIsSavedFoundByQueryAndDeleted()
+            Dim customerId = Guid.NewGuid()
+            Dim deliveries As New CustomerManagement.DeliveriesRepository(ContextFactory)
+            deliveries.Add(New Models.CustomerManagement.DeliveryInfo With {.DeliveryUID = Guid.NewGuid(), .CustomerUID = customerId, .Title = "Ersatzteile", .City = "Kiel", .PriceNetto = 40})
+            deliveries.SaveChanges()
+
+            Dim again As New CustomerManagement.DeliveriesRepository(ContextFactory)
+            Dim found = again.GetItems(New Models.Repositories.Query(Of Models.CustomerManagement.DeliveryInfo)(Function(d) d.CustomerUID = customerId)).Single()
+            Assert.Equal("Ersatzteile", found.Title)
+            Assert.Equal(40D, found.PriceNetto)
+
+            again.Delete(found)
+            again.SaveChanges()
+            Assert.Null(New CustomerManagement.DeliveriesRepository(ContextFactory).GetItem(found.DeliveryUID))
+        End Sub
+
+        <Fact>
+        Public Sub ACustomersSystemIsSavedRenamedAndDeleted()
+            Dim customerId = Guid.NewGuid()
+            Dim systems As New CustomerManagement.SystemsRepository(ContextFactory)
+            systems.Add(New Models.CustomerManagement.CustomerSystem With {.SystemUID = Guid.NewGuid(), .CustomerUID = customerId, .Name = "Kasse 1", .SortId = 1})
+            systems.SaveChanges()
+
+            Dim again As New CustomerManagement.SystemsRepository(ContextFactory)
+            Dim found = again.GetCustomerSystems({customerId}).Single()
+            found.Name = "Kasse Nord"
+            again.MarkAsChanged(found)
+            again.SaveChanges()
+            Assert.Equal("Kasse Nord", New CustomerManagement.SystemsRepository(ContextFactory).GetSystem(found.SystemUID).Name)
+
+            again.Delete(found)
+            again.SaveChanges()
+            Assert.Empty(New CustomerManagement.SystemsRepository(ContextFactory).GetCustomerSystems({customerId}))
+        End Sub
+
+        <Fact>
+        Public Sub ContractArticlesOfADayLeaveExpiredAndCancelledOnesOutUnlessAsked()
+            Dim current As New Models.CustomerManagement.ContractArticle With {.ArticleUID = Guid.NewGuid(), .Name = "Wartung", .ValidFrom = #2031-01-01#}
+            Dim expired As New Models.CustomerManagement.ContractArticle With {.ArticleUID = Guid.NewGuid(), .Name = "Altvertrag", .ValidFrom = #2030-01-01#, .ValidTo = #2030-12-31#}
+            Dim articles As New CustomerManagement.ContractArticlesRepository(ContextFactory)
+            articles.Add(current)
+            articles.Add(expired)
+            articles.SaveChanges()
+            Dim ids = {current.ArticleUID, expired.ArticleUID}
+            Try
+                Dim again As New CustomerManagement.ContractArticlesRepository(ContextFactory)
+                Dim ofDay = Function(filter As Models.CustomerManagement.ContractArticlesFilter) again.GetArticles(filter).Where(Function(a) ids.Contains(a.ArticleUID)).Select(Function(a) a.Name).OrderBy(Function(n) n).ToArray()
+                Assert.Equal({"Wartung"}, ofDay(New Models.CustomerManagement.ContractArticlesFilter With {.ForDay = #2031-06-01#}))
+                Assert.Equal({"Altvertrag", "Wartung"}, ofDay(New Models.CustomerManagement.ContractArticlesFilter With {.ForDay = #2031-06-01#, .GetOld = True}))
+
+                ' A stored article is cancelled, not removed.
+                again.Delete(again.GetArticles(New Models.CustomerManagement.ContractArticlesFilter With {.ForDay = #2031-06-01#}).Single(Function(a) a.ArticleUID = current.ArticleUID))
+                again.SaveChanges()
+                Assert.Empty(New CustomerManagement.ContractArticlesRepository(ContextFactory).GetArticles(New Models.CustomerManagement.ContractArticlesFilter With {.ForDay = #2031-06-01#}).Where(Function(a) ids.Contains(a.ArticleUID)))
+            Finally
+                Write(Data.Entity.EntityState.Deleted, ids.Select(Function(id) New FST_Vertragsartikel With {.ArtikelUID = id}).ToArray())
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub TeamMembersAreSavedWithTheirNameAndRemoved()
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Vorname = "Ida", .Name = "Berg", .Rufname = "Ida"}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = Guid.NewGuid()}
+            Store(employee, employment)
+            Dim teamId = Guid.NewGuid()
+            Try
+                Dim members As New Organization.TeamMemberRepository(ContextFactory)
+                members.Add(New Models.Organization.TeamMember With {.TeamId = teamId, .EmploymentId = employment.BeschäftigungUID, .Function = "Leitung", .SortId = 1})
+                members.SaveChanges()
+
+                Dim again As New Organization.TeamMemberRepository(ContextFactory)
+                Dim member = again.GetTeamMembers(teamId).Single()
+                Assert.Equal("Ida", member.EmploymentName)
+                Assert.Equal("Leitung", member.Function)
+
+                again.Delete(member)
+                again.SaveChanges()
+                Assert.Empty(New Organization.TeamMemberRepository(ContextFactory).GetTeamMembers(teamId))
+            Finally
+                Write(Data.Entity.EntityState.Deleted, {employee, employment})
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub AnEmploymentsMeetingsWithinAPeriodAndItsAnswer()
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Vorname = "Eva", .Name = "Ost", .Rufname = "Eva"}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = Guid.NewGuid()}
+            Dim meeting As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Planung", .Von = #2031-03-03 9:00#, .Bis = #2031-03-03 10:00#, .Ort = "Kiel"}
+            Dim cancelled As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Abgesagt", .Von = #2031-03-04 9:00#, .Bis = #2031-03-04 10:00#, .Storno = True}
+            Dim invited As New TerminTeilnehmer With {.TerminTeilnehmerUID = Guid.NewGuid(), .TerminUID = meeting.TerminUID, .BeschäftigungUID = employment.BeschäftigungUID, .TeilnahmeStatus = TerminTeilnahmeStatus.Eingeladen}
+            Dim rows As Object() = {employee, employment, meeting, cancelled, invited,
+                New TerminTeilnehmer With {.TerminTeilnehmerUID = Guid.NewGuid(), .TerminUID = cancelled.TerminUID, .BeschäftigungUID = employment.BeschäftigungUID}}
+            Store(rows)
+            Try
+                Dim meetings As New EmploymentMeetingsRepository(ContextFactory)
+                Dim participation = meetings.GetEmploymentMeetingParticipations(employment.BeschäftigungUID, #2031-03-01#, #2031-03-31#).Single()
+                Assert.Equal("Planung", participation.MeetingName)
+                Assert.Equal("Eva", participation.EmploymentName)
+                Assert.Empty(meetings.GetEmploymentMeetingParticipations(employment.BeschäftigungUID, #2031-04-01#, #2031-04-30#))
+
+                meetings.SetParticipationState(invited.TerminTeilnehmerUID, TerminTeilnahmeStatus.Zugesagt)
+                Assert.Equal(TerminTeilnahmeStatus.Zugesagt, meetings.GetEmploymentMeetingParticipations(employment.BeschäftigungUID, #2031-03-01#, #2031-03-31#).Single().ParticipationState)
+            Finally
+                Write(Data.Entity.EntityState.Deleted, rows)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub TheMeetingListFiltersByEmploymentAndPeriodAndNamesTheCategory()
+            Dim employmentId = Guid.NewGuid()
+            Dim category As New Kategorien With {.KategorieUID = Guid.NewGuid(), .Bezeichnung = "Jour fixe", .Kürzel = "JF", .Farbe = 4}
+            Dim inside As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Planung", .Von = #2031-05-05 9:00#, .Bis = #2031-05-05 10:00#, .KategorieUID = category.KategorieUID}
+            Dim later As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Später", .Von = #2031-07-05 9:00#, .Bis = #2031-07-05 10:00#}
+            Dim rows As Object() = {category, inside, later,
+                New TerminTeilnehmer With {.TerminTeilnehmerUID = Guid.NewGuid(), .TerminUID = inside.TerminUID, .BeschäftigungUID = employmentId},
+                New TerminTeilnehmer With {.TerminTeilnehmerUID = Guid.NewGuid(), .TerminUID = later.TerminUID, .BeschäftigungUID = employmentId}}
+            Store(rows)
+            Try
+                Dim list As New MeetingManagement.MeetingListRepository(ContextFactory)
+                Dim found = list.GetMeetings(New Models.MeetingManagement.MeetingListFilter With {.EmploymentID = employmentId, .StartDate = #2031-05-01#, .EndDate = #2031-05-31#}).Single()
+                Assert.Equal("Planung", found.Title)
+                Assert.Equal("Jour fixe", found.CategoryName)
+                Assert.Equal(1, found.NumberOfParticipants)
+                Assert.Equal(#2031-05-05#, found.Day)
+                Assert.Equal(2, list.GetMeetings(New Models.MeetingManagement.MeetingListFilter With {.EmploymentID = employmentId}).Count())
+            Finally
+                Write(Data.Entity.EntityState.Deleted, rows)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub TheInfoboardFindsReservedResourcesByQuery()
+            Dim businessId = Guid.NewGuid()
+            Dim boat As New Ressourcen With {.RessourceUID = Guid.NewGuid(), .Bezeichnung = "Boot", .Farbe = 6, .TypUID = Guid.NewGuid(), .BetriebUID = businessId}
+            Dim reservation As New Reservierungen With {.ReservierungUID = Guid.NewGuid(), .BetriebUID = businessId, .Bezeichnung = "Ausfahrt", .AnzahlPersonen = 4, .Start = #2031-06-01 10:00#, .Ende = #2031-06-01 12:00#}
+            Dim reserved As New ReservierteRessourcen With {.EntleihungsUID = Guid.NewGuid(), .ReservierungUID = reservation.ReservierungUID, .RessourceUID = boat.RessourceUID, .Anzahl = 1}
+            Store(boat, reservation, reserved)
+            Try
+                Dim resources As New Infoboard.ReservedResourcesRepository(ContextFactory)
+                Dim found = resources.GetItems(New Models.Repositories.Query(Of Models.Infoboard.ReservedResources)(Function(r) r.BusinessUID = businessId)).Single()
+                Assert.Equal("Boot", found.ResourceName)
+                Assert.Equal("Ausfahrt", found.Title)
+                Assert.Equal(4, found.Guests)
+                Assert.Equal(reservation.ReservierungUID, resources.GetItem(reserved.EntleihungsUID).ReservationUID)
+            Finally
+                Write(Data.Entity.EntityState.Deleted, {boat, reservation, reserved})
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub CustomerActionsAreSavedListedWithTheirCategoryAndDeleted()
+            Dim category As New Kategorien With {.KategorieUID = Guid.NewGuid(), .Bezeichnung = "Messe", .Kürzel = "ME", .Farbe = 2}
+            Store(category)
+            Try
+                Dim actions As New CustomerManagement.CustomerActionsRepository(ContextFactory)
+                Dim action As New Models.CustomerManagement.CustomerAction With {.ActionUID = Guid.NewGuid(), .Name = "Frühjahrsmesse", .Day = #2031-04-01#, .CategoryUID = category.KategorieUID}
+                actions.Add(action)
+                actions.SaveChanges()
+
+                Dim again As New CustomerManagement.CustomerActionsRepository(ContextFactory)
+                Dim found = again.GetActions().Single(Function(a) a.ActionUID = action.ActionUID)
+                Assert.Equal("Messe", found.CategoryName)
+                again.Delete(found)
+                Assert.DoesNotContain(again.GetActions(), Function(a) a.ActionUID = action.ActionUID)
+                again.SaveChanges()
+                Assert.DoesNotContain(New CustomerManagement.CustomerActionsRepository(ContextFactory).GetActions(), Function(a) a.ActionUID = action.ActionUID)
+            Finally
+                Write(Data.Entity.EntityState.Deleted, {category})
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub AGoalIsSavedAndReadWithTheNameOfItsCustomerProject()
+            Dim project As New Kundenprojekte With {.KundenprojektUID = Guid.NewGuid(), .Bezeichnung = "Umbau", .Farbe = 5}
+            Store(project)
+            Try
+                Dim goals As New Global.Repositories.Roadmaps.Goals.GoalsRepository(ContextFactory)
+                Dim goal As New Models.Roadmaps.Goals.Goal With {.Id = Guid.NewGuid(), .Name = "Rohbau fertig", .ProjectId = project.KundenprojektUID}
+                goals.Add(goal)
+                goals.SaveChanges()
+
+                Dim again As New Global.Repositories.Roadmaps.Goals.GoalsRepository(ContextFactory)
+                Dim found = again.GetGoal(goal.Id)
+                Assert.Equal("Rohbau fertig", found.Name)
+                Assert.Equal("Umbau", found.ProjectName)
+                Assert.Equal(5, found.ProjectColor)
+
+                again.Delete(found)
+                again.SaveChanges()
+                Assert.Null(New Global.Repositories.Roadmaps.Goals.GoalsRepository(ContextFactory).GetGoal(goal.Id))
+            Finally
+                Write(Data.Entity.EntityState.Deleted, {project})
+            End Try
         End Sub
     End Class
 End Namespace
