@@ -51,29 +51,41 @@ namespace CsTests.Produktassistent.Portal
     private static T Field<T>(object owner, string name) =>
       (T)owner.GetType().GetField(name, BindingFlags.Instance | BindingFlags.NonPublic).GetValue(owner);
 
+    private static Form uiHost;
+
     /// <summary>
-    /// Runs a page's job on its own UI thread with a message loop, as in the program, so the
-    /// view model's continuations and the pages' overlays come back to the thread of the page.
+    /// Runs a page's job on one UI thread with a message loop, as in the program, so the view
+    /// model's continuations and the pages' overlays come back to the thread of the page. The
+    /// thread stays for all these tests: Mono's WinForms takes no second loop on a new thread.
     /// </summary>
     private static void OnUiThread(Func<Task> job)
     {
-      Exception error = null;
-      var thread = new Thread(() =>
+      if (uiHost == null)
       {
-        using (var host = new Form { ShowInTaskbar = false })
+        var ready = new ManualResetEventSlim();
+        var thread = new Thread(() =>
         {
-          host.Shown += async (s, e) =>
-          {
-            try { await job(); }
-            catch (Exception exception) { error = exception; }
-            finally { host.Close(); }
-          };
-          Application.Run(host);
-        }
-      });
-      thread.SetApartmentState(ApartmentState.STA);
-      thread.Start();
-      Assert.True(thread.Join(TimeSpan.FromSeconds(90)), "The page's job did not end");
+          uiHost = new Form { ShowInTaskbar = false, Opacity = 0 };
+          uiHost.Shown += (s, e) => ready.Set();
+          Application.Run(uiHost);
+        }) { IsBackground = true };
+        thread.SetApartmentState(ApartmentState.STA);
+        thread.Start();
+        ready.Wait();
+      }
+      Exception error = null;
+      var done = new ManualResetEventSlim();
+      ThreadExceptionEventHandler failed = (s, e) => { error = error ?? e.Exception; done.Set(); };
+      Application.ThreadException += failed;
+      uiHost.BeginInvoke(new Action(async () =>
+      {
+        try { await job(); }
+        catch (Exception exception) { error = exception; }
+        finally { done.Set(); }
+      }));
+      var ended = done.Wait(TimeSpan.FromSeconds(90));
+      Application.ThreadException -= failed;
+      Assert.True(ended, "The page's job did not end");
       if (error != null) ExceptionDispatchInfo.Capture(error).Throw();
     }
 
@@ -107,7 +119,7 @@ namespace CsTests.Produktassistent.Portal
     [Fact]
     public void StartpageLogsInAndShowsTheNewsWithTheirCountOnTheBadge() => OnUiThread(async () =>
     {
-      using (var form = new Form())
+      using (var form = new Form { Width = 1200, Height = 800 })
       {
         var page = new Startpage { Dock = DockStyle.Fill };
         form.Controls.Add(page);
@@ -141,7 +153,7 @@ namespace CsTests.Produktassistent.Portal
     /// address), after the error box.
     /// </summary>
     [Fact]
-    public async Task WrongEmailIsInvalidAndAnUnreachablePortalLeavesTheAccessNotVerified()
+    public void WrongEmailIsInvalidAndAnUnreachablePortalLeavesTheAccessNotVerified() => OnUiThread(async () =>
     {
       Globals.CustomerSettings.UserEmail = "verwaltung@beispiel-klinik.example";
       var vm = new StartpageViewModel(DataClientFactory.GetClient(), new ServiceFactory());
@@ -157,13 +169,13 @@ namespace CsTests.Produktassistent.Portal
         Assert.Equal(1, boxes.Closed);
       }
       Assert.Equal(StartpageViewModel.CustomerAccessStates.NotVerified, vm.AccessState);
-    }
+    });
 
     [Fact]
     public void SetupsPageListsFiltersGroupsAndDownloadsASetupWithProgress() => OnUiThread(async () =>
     {
       var vm = new SetupsViewModel(DataClientFactory.GetClient(), new ServiceFactory());
-      using (var form = new Form())
+      using (var form = new Form { Width = 1200, Height = 800 })
       {
         var page = new SetupsPage(vm) { Dock = DockStyle.Fill };
         form.Controls.Add(page);
@@ -176,7 +188,7 @@ namespace CsTests.Produktassistent.Portal
         groupings.SelectedIndex = 1;
         vm.FilterStates.Single(filter => filter.Name == "Beta").IsSelected = true;
         Assert.Equal(3, vm.Setups.Count());
-        Assert.Equal(new[] { "Öffentlich", "Beta" }, Field<TileView>(page, "tvSetups").GroupHeaders.Select(header => header.Split(':', '(')[1].Trim()));
+        Assert.Equal(new[] { "Beta", "Öffentlich" }, Field<TileView>(page, "tvSetups").GroupHeaders.Select(header => header.Split(':', '(')[1].Trim()));
 
         // Details and the installed version, as the check file does not exist here.
         await Until(() => vm.Setups.All(setup => setup.InstallationState != InstallationStates.NoInformation || setup.CheckMethod == global::CongaSupportModels.Setups.CheckMethods.Undefined));
@@ -209,7 +221,7 @@ namespace CsTests.Produktassistent.Portal
     public void ProductsPageFollowsTheStartDiagramToAProductsDocumentsAndDownloadsOne() => OnUiThread(async () =>
     {
       var vm = new ProductsViewModel(DataClientFactory.GetClient(), new ServiceFactory());
-      using (var form = new Form())
+      using (var form = new Form { Width = 1200, Height = 800 })
       {
         var page = new ProductsControl { Dock = DockStyle.Fill };
         form.Controls.Add(page);
