@@ -18,10 +18,14 @@ services() {
 # Tests run one at a time: Mono's WinForms and GDI+ crash when windows are made on several
 # threads at once.
 run_tests() {
-  local out=.build/test-results; mkdir -p "$out"; local rc=0
-  for dll in tests/VbTests/bin/Debug/net48/VbTests.dll tests/CsTests/bin/Debug/net48/CsTests.dll; do
-    xvfb-run -a mono "$RUNNER" "$dll" -noappdomain -nologo -parallel none -xml "$out/$(basename "$dll" .dll).xml" || rc=1
-  done
+  local out=.build/test-results; mkdir -p "$out"; rm -f "$out"/*.xml; local rc=0
+  local portal=CsTests.Produktassistent.Portal.PortalPagesTests
+  run() { local name=$1; shift; xvfb-run -a mono "$RUNNER" "$@" -noappdomain -nologo -parallel none -xml "$out/$name.xml" || rc=1; }
+  run VbTests tests/VbTests/bin/Debug/net48/VbTests.dll
+  # The portal page tests run in a pass of their own: once the program's message loop has ended
+  # in a process, Mono's WinForms processes no messages on a new UI thread.
+  run CsTests tests/CsTests/bin/Debug/net48/CsTests.dll -noclass $portal
+  run PortalPagesTests tests/CsTests/bin/Debug/net48/CsTests.dll -class $portal
   python3 - "$out" <<'PY'
 import sys, glob, xml.etree.ElementTree as ET
 p = f = 0
