@@ -6,6 +6,7 @@ Namespace Messages
     ''' Das Repository für Anstellungs-Nachrichten.
     ''' </summary>
     Public Interface IQuickMessagesRepository
+        Inherits BaseRepository(Of QuickMessage)
         ''' <summary>
         ''' Only adding is declared. There is no save, delete or lookup here.
         ''' </summary>

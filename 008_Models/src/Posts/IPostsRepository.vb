@@ -32,5 +32,12 @@ Namespace Posts
         EmployeeNumber = 9
         WorkItem = 10
         TourPlan = Plans
+        SmartPost = 11
+        ''' <summary>
+        ''' A time entry's posts hang on one root, seen by the entry's creator and its receiver alike.
+        ''' </summary>
+        TimeCreator = Times
+        TimeReceiver = Times
+        Schedule = Plans
     End Enum
 End Namespace
