@@ -125,7 +125,7 @@ Namespace Feeds
                 ' A changed sticker whose row no longer exists is skipped without error.
                 If dbStickersByAssignmentUIDs.TryGetValue(sticker.AssignmentUID, dbSticker) Then
                     dbSticker.BeschäftigungUID = sticker.EmploymentUID
-                    dbSticker.LinkTyp = PostingType.Feed
+                    dbSticker.LinkTyp = HumanResourcesEnums.StickerLinktypen.Feed
                     dbSticker.LinkUID = sticker.FeedUID
                     dbSticker.Notiz = sticker.Note
                     dbSticker.StickerUID = sticker.StickerUID
@@ -145,7 +145,7 @@ Namespace Feeds
             Dim newDbStickers As IEnumerable(Of StickerLinks) = _newStickers.Select(
             Function(x) New StickerLinks With {
                 .BeschäftigungUID = x.EmploymentUID,
-                .LinkTyp = PostingType.Feed,
+                .LinkTyp = HumanResourcesEnums.StickerLinktypen.Feed,
                 .LinkUID = x.FeedUID,
                 .Notiz = x.Note,
                 .StickerUID = x.StickerUID,
@@ -158,7 +158,7 @@ Namespace Feeds
         ''' The stored feed sticker links as FeedSticker items; the query runs when the caller enumerates it.
         ''' </summary>
         Private Function GetStickers(context As Lorvator.DataModels.HumanResources.Entities) As IQueryable(Of FeedSticker)
-            Return context.StickerLinksSet.Where(Function(x) x.LinkTyp = PostingType.Feed).Select(Function(x) New FeedSticker With {
+            Return context.StickerLinksSet.Where(Function(x) x.LinkTyp = HumanResourcesEnums.StickerLinktypen.Feed).Select(Function(x) New FeedSticker With {
                 .EmploymentUID = x.BeschäftigungUID,
                 .FeedUID = x.LinkUID,
                 .Note = x.Notiz,

@@ -97,7 +97,7 @@ Namespace Rooms
       Dim plans = GetPlans(Function(x) (x.RaumUID Is Nothing OrElse
                                         x.RaumUID.Value = roomId) AndAlso
                                         Not changedAndDeleted.Contains(x.TischplanUID) AndAlso
-                                        x.Typ = SeatingPlanType.Master)
+                                        x.Typ = HumanResourcesEnums.Rooms.SeatingPlanTypes.Template)
       ' Pending plans are appended after the query, so they do not get room names or colours from
       ' SetAdditionalInformation.
       plans.AddRange(_newPlans.Where(Function(x) x.RoomId Is Nothing OrElse x.RoomId.Value = roomId))
@@ -116,7 +116,7 @@ Namespace Rooms
       Dim plans = GetPlans(Function(x) (x.RaumUID Is Nothing OrElse
                                         roomIds.Contains(x.RaumUID.Value)) AndAlso
                                         Not changedAndDeleted.Contains(x.TischplanUID) AndAlso
-                                        x.Typ = SeatingPlanType.Master)
+                                        x.Typ = HumanResourcesEnums.Rooms.SeatingPlanTypes.Template)
       plans.AddRange(_newPlans.Where(Function(x) x.RoomId Is Nothing OrElse roomIds.Contains(x.RoomId.Value)))
       plans.AddRange(_changedPlans.Where(Function(x) x.RoomId Is Nothing OrElse roomIds.Contains(x.RoomId.Value)))
 
