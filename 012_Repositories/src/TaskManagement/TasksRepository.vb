@@ -164,27 +164,7 @@ Namespace TaskManagement
         End Function
 
         Public Function GetTasks(view As SmartView, userEmploymentId As Guid) As IList(Of TaskData) Implements ITasksRepository.GetTasks
-            ' Without chosen employments or teams the view shows the user's own tasks.
-            Dim editors = If(view.Employments, New HashSet(Of Guid)).Union(If(view.FilterEditors, New HashSet(Of Guid))).ToList
-            Dim teams = If(view.Teams, New HashSet(Of Guid)).Union(If(view.FilterTeams, New HashSet(Of Guid))).ToList
-            If editors.Count = 0 AndAlso teams.Count = 0 Then editors.Add(userEmploymentId)
-            Dim contexts = If(view.FilterContexts, New HashSet(Of Guid)).ToList
-            Dim creators = If(view.FilterCreators, New HashSet(Of Guid)).ToList
-            Dim observers = If(view.FilterObservers, New HashSet(Of Guid)).ToList
-            Dim projects = If(view.FilterProjects, New HashSet(Of Guid)).ToList
-            Dim states = If(view.FilterStates, New HashSet(Of Guid)).ToList
-            Dim sprints = If(view.FilterSprints, New HashSet(Of Guid)).ToList
-            Dim types = If(view.FilterTypes, New HashSet(Of Guid)).ToList
-            Dim customerProjects = If(view.FilterCustomerProjects, New HashSet(Of Guid)).ToList
-            Return ReadTasks(Function(x) (editors.Contains(x.BearbeiterUID.Value) OrElse teams.Contains(x.BearbeiterTeamUID.Value)) AndAlso
-                                         (contexts.Count = 0 OrElse contexts.Contains(x.KontextUID.Value)) AndAlso
-                                         (creators.Count = 0 OrElse creators.Contains(x.ErstellerUID)) AndAlso
-                                         (observers.Count = 0 OrElse observers.Contains(x.BeobachterUID.Value)) AndAlso
-                                         (projects.Count = 0 OrElse projects.Contains(x.ProjektUID)) AndAlso
-                                         (states.Count = 0 OrElse states.Contains(x.StatusUID.Value)) AndAlso
-                                         (sprints.Count = 0 OrElse sprints.Contains(x.SprintUID.Value)) AndAlso
-                                         (types.Count = 0 OrElse types.Contains(x.TypUID.Value)) AndAlso
-                                         (customerProjects.Count = 0 OrElse customerProjects.Contains(x.KundenprojektUID.Value)), Nothing)
+            Return ReadTasks(ListTaskRepository.ViewFilter(view, userEmploymentId), Nothing)
         End Function
 
         Public Function SearchTasks(searchText As String) As IList(Of TaskData) Implements ITasksRepository.SearchTasks
@@ -192,19 +172,7 @@ Namespace TaskManagement
         End Function
 
         Public Function SearchTasks(params As SearchTaskParameters) As IList(Of TaskData) Implements ITasksRepository.SearchTasks
-            ' Each list that is set narrows the result; a list left Nothing does not.
-            Dim text = If(params.SearchText, String.Empty)
-            Dim project = params.FilterProject
-            Dim businesses = params.Businesses?.ToList
-            Dim departments = params.Departments?.ToList
-            Dim excluded = If(params.ExcludedTasks, {}).ToList
-            Dim onlyTasks = params.FilterTasks?.ToList
-            Return ReadTasks(Function(x) (x.Titel.Contains(text) OrElse x.Text.Contains(text)) AndAlso
-                                         (Not project.HasValue OrElse x.ProjektUID = project.Value) AndAlso
-                                         (businesses Is Nothing OrElse businesses.Contains(x.BetriebUID)) AndAlso
-                                         (departments Is Nothing OrElse departments.Contains(x.AbteilungUID)) AndAlso
-                                         (onlyTasks Is Nothing OrElse onlyTasks.Contains(x.TaskUID)) AndAlso
-                                         Not excluded.Contains(x.TaskUID), Nothing)
+            Return ReadTasks(ListTaskRepository.SearchFilter(params), Nothing)
         End Function
 
         Public Function GetMeetingTasks(meetingId As Guid) As IList(Of TaskData) Implements ITasksRepository.GetMeetingTasks
@@ -270,22 +238,16 @@ Namespace TaskManagement
         End Function
 
         Private Shared Function ToModel(x As Tasks) As TaskData
-            Return New TaskData With {
-                .TaskUID = x.TaskUID, .ProjectUID = x.ProjektUID, .FactoryUID = x.BetriebUID, .DepartmentUID = x.AbteilungUID,
-                .CreatorUID = x.ErstellerUID, .ContextUID = x.KontextUID, .EditorUID = x.BearbeiterUID, .TeamUID = x.BearbeiterTeamUID,
-                .ParentUID = If(x.ParentTaskUID, Guid.Empty), .RootUID = x.StammTaskUID, .StoryId = x.EpicUID, .GoalId = x.GoalUID,
-                .ChapterId = x.SetUID, .EventUID = x.EventUID, .CustomerId = x.KundeUID, .SprintUID = x.SprintUID, .RepeatUID = x.RepeatUID,
-                .StateUID = x.StatusUID, .TypeUID = x.TypUID, .Name = x.Titel, .IdPrefix = x.IdPrefix, .Id = x.Id, .Stars = x.Stars,
-                .Marker = x.Markierung, .Step = x.Step, .Priority = x.Prio, .CreationDay = x.ErstelltAm, .Privacy = x.Privat,
-                .Day = x.Fälligkeit, .Reminder = x.ErinnerungAm, .SprintSortId = x.SprintSortId,
-                .PlannedDuration = x.PlanDauerStd, .PlannedDurationDays = x.PlanDauerTage, .Duration = x.IstDauerStd,
-                .DurationDays = x.IstDauerTage, .PlannedCosts = x.Plankosten, .Costs = x.IstKosten, .Price = x.Preis,
-                .Text = x.Text, .RTFText = x.RTFText, .HTMLText = x.HTMLText, .TicketId = x.TicketId, .Kind = x.Art,
-                .NotificationLevel = x.NotificationLevel, .CustomerContactPersonId = x.AnsprechpartnerUID,
-                .CustomerProjectId = x.KundenprojektUID, .Color = x.Farbe, .ObserverUID = x.BeobachterUID, .AssistentUID = x.AssistentUID,
-                .StartDate = x.Von, .EndDate = x.Bis, .PlannedStart = x.GeplantVon, .PlannedEnd = x.GeplantBis,
-                .ShowInMyDay = x.InMyDayAnzeigen, .VisibilityState = x.Anzeigestatus, .RoomReservationUID = x.RaumreservierungUID,
-                .RoadmapId = x.RoadmapUID}
+            Dim task = ListTaskRepository.Fill(New TaskData, x)
+            With task
+                .Step = x.Step : .Privacy = x.Privat : .Day = x.Fälligkeit : .Reminder = x.ErinnerungAm : .SprintSortId = x.SprintSortId
+                .PlannedDuration = x.PlanDauerStd : .PlannedDurationDays = x.PlanDauerTage : .Duration = x.IstDauerStd
+                .DurationDays = x.IstDauerTage : .PlannedCosts = x.Plankosten : .Costs = x.IstKosten : .Price = x.Preis
+                .Text = x.Text : .RTFText = x.RTFText : .HTMLText = x.HTMLText : .TicketId = x.TicketId
+                .NotificationLevel = x.NotificationLevel : .StartDate = x.Von : .EndDate = x.Bis
+                .PlannedStart = x.GeplantVon : .PlannedEnd = x.GeplantBis
+            End With
+            Return task
         End Function
 
         Private Shared Sub FillEntity(dbTask As Tasks, x As TaskData)
