@@ -106,22 +106,22 @@ Public Class TaskSummariesRepository
    ''' </summary>
    Private Function GetTaskValue(mode As TaskSummaryMode, points As TaskPoints) As Double
       Select Case mode
-         Case TaskSummaryMode.CountTasks
+         Case TaskSummaryMode.Count
             Return 1.0
 
          Case Else
             Select Case points
-               Case TaskPoints.One
+               Case TaskPoints.P1
                   Return 1.0
-               Case TaskPoints.Thirteen
+               Case TaskPoints.P13
                   Return 13.0
-               Case TaskPoints.Two
+               Case TaskPoints.P2
                   Return 2.0
-               Case TaskPoints.Three
+               Case TaskPoints.P3
                   Return 3.0
-               Case TaskPoints.Five
+               Case TaskPoints.P5
                   Return 5.0
-               Case TaskPoints.Eight
+               Case TaskPoints.P8
                   Return 8.0
             End Select
       End Select
