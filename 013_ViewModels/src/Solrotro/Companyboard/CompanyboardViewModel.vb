@@ -236,7 +236,7 @@ Namespace Solrotro.Companyboard
 			' catch it inside their Try blocks.
 			If employmentId Is Nothing Then Throw New ArgumentNullException(NameOf(employmentId))
 			Dim result = _repository.Teams.GetEmploymentTeams(employmentId.Value)
-			Return New SelectableCollection(Of Team)(result, Nothing)
+			Return New SelectableCollection(Of Team)(result, CType(Nothing, Func(Of Team, Boolean)))
 		End Function
 
 		Private Function GetBusinesses() As SelectableCollection(Of Business)
