@@ -39,7 +39,7 @@ Public Class MeetingVotingTests
 
         alternatives.Show({first, second})
 
-        Assert.True(Threading.SpinWait.SpinUntil(Function() viewModel.Votings.Count = 4, 5000))
+        Assert.True(Threading.SpinWait.SpinUntil(Function() viewModel.Votings.Count = 4 AndAlso viewModel.BusyOperations = 0, 5000))
         Assert.Equal({2, 0, 1}, {first.VotingsOk, first.VotingsMaybe, first.VotingsNotOk})
         Assert.Equal({0, 1, 0}, {second.VotingsOk, second.VotingsMaybe, second.VotingsNotOk})
 
