@@ -300,12 +300,12 @@ Namespace EmployeesAdministration.Employment
 				      .End = t.Ende,
 				      .RemainingWorkingTimePause = t.Pause,
 				      .Title = t.Bezeichnung,
-				      .AdaptionMethod = CType(t.Anpassungsmethode, AdaptionMethod),
+				      .AdaptionMethod = CType(t.Anpassungsmethode, HumanResourcesEnums.MitarbeiterSollzeitenAusnahmeEnum),
 				      .Priority = t.Priorität,
-				      .DefaultHours = t.SollStunden.GetValueOrDefault,
-				      .DefaultDays = t.SollTage.GetValueOrDefault,
-				      .DefaultAbsenceHours = t.FehlStunden.GetValueOrDefault,
-				      .DefaultAbsenceDays = t.FehlTage.GetValueOrDefault,
+				      .DefaultHours = t.SollStunden,
+				      .DefaultDays = t.SollTage,
+				      .DefaultAbsenceHours = t.FehlStunden,
+				      .DefaultAbsenceDays = t.FehlTage,
 				      .Monday = t.Montag,
 				      .Tuesday = t.Dienstag,
 				      .Wednesday = t.Mittwoch,
@@ -317,15 +317,15 @@ Namespace EmployeesAdministration.Employment
 				      .Until = t.Bis,
 				      .RemainingWorkingTimeFrom = t.ArbeitVon,
 				      .RemainingWorkingTimeUntil = t.ArbeitBis,
-				      .TimestampState = CType(t.Stempelstatus, Stempelstatus),
-				      .CreatePlans = CType(t.EinsätzeErstellen, CreatePlans),
+				      .TimestampState = CType(t.Stempelstatus, HumanResourcesEnums.ZeitenStatusEinsatz),
+				      .CreatePlans = CType(t.EinsätzeErstellen, HumanResourcesEnums.SollzeitenAusnahmeEinsatzErzeugenEnum),
 				      .Note = t.Notiz,
 				      .TimeSpanCategoryUID = t.ZeitraumKategorieUID.GetValueOrDefault,
 				      .TimeSpanGroupyUID = t.ZeitraumGruppeUID.GetValueOrDefault,
 				      .TimeSpanUID = t.ZeitraumUID.GetValueOrDefault,
-				      .TimeSpanCategoryOperator = CType(t.ZeitraumKategorieOperator, Enums.Operator),
-				      .TimeSpanGroupOperator = CType(t.ZeitraumGruppeOperator, Enums.Operator),
-				      .TimeSpanOperator = CType(t.ZeitraumOperator, Enums.Operator)}
+				      .TimeSpanCategoryOperator = CType(t.ZeitraumKategorieOperator, HumanResourcesEnums.OperatorEnum),
+				      .TimeSpanGroupOperator = CType(t.ZeitraumGruppeOperator, HumanResourcesEnums.OperatorEnum),
+				      .TimeSpanOperator = CType(t.ZeitraumOperator, HumanResourcesEnums.OperatorEnum)}
 
 		End Function
 
