@@ -1062,6 +1062,16 @@ Public Enum KontaktLinkTypen
     Mitarbeiterkontakt = Mitarbeiter
 End Enum
 
+''' <summary>
+''' The objects a history entry (Historieneinträge.LinkTyp) belongs to. In a module, so that
+''' Models.Feeds.LinkTypes keeps its unqualified name where both namespaces are imported.
+''' </summary>
+Public Module HistoryLinks
+    Public Enum LinkTypes
+        Aufgabe
+    End Enum
+End Module
+
 Public Enum Kostenstellenquellen
     Keine
     Mitarbeiterstamm

@@ -122,6 +122,25 @@ Partial Class HistoryEntriesRepository ' ITaskHistoryEntriesRepository
         End Using
     End Function
 
+    ''' <summary>
+    ''' The task entries, with the name of the employment that wrote them.
+    ''' </summary>
+    Private Function GetEntries(context As Entities) As IQueryable(Of TaskHistoryEntry)
+        Return From x In context.HistorieneinträgeSet
+               Where x.LinkTyp = HumanResourcesEnums.LinkTypes.Aufgabe
+               Group Join e In context.ADR_BeschäftigungenSet On x.BearbeiterUID Equals e.BeschäftigungUID Into employments = Group
+               From e In employments.DefaultIfEmpty()
+               Select New TaskHistoryEntry With {
+                   .HistoryEntryUID = x.HistorienEintragUID,
+                   .Action = x.Aktion,
+                   .EmploymentUID = x.BearbeiterUID,
+                   .EmploymentName = e.ADR.Rufname,
+                   .TaskUID = x.LinkUID,
+                   .ProgramId = x.ProgID,
+                   .Time = x.Zeitpunkt,
+                   .Note = x.Notiz}
+    End Function
+
 #Region "Kompatibilität der Datenbank zur alten Anwendung"
 
 #End Region
