@@ -3,6 +3,7 @@ Imports Lorvator
 Imports Lorvator.DataModels.HumanResources
 Imports HumanResourcesEnums
 Imports Models.MeetingManagement
+Imports ParticipantType = Models.MeetingManagement.ParticipantType
 
 Namespace MeetingManagement
 
@@ -148,6 +149,29 @@ Namespace MeetingManagement
 
                 Return dtoParticipants
             End Using
+        End Function
+
+        ''' <summary>
+        ''' The employments taking part, with the name of the employee and the colors of the
+        ''' employment's department and business (-1 where it has none).
+        ''' </summary>
+        Private Function GetEmploymentParticipants(context As Entities) As IQueryable(Of Participant)
+            Return context.TerminTeilnehmerSet.Select(Function(p) New Participant With {
+                .ParticipantUID = p.TerminTeilnehmerUID,
+                .MeetingUID = p.TerminUID,
+                .TypeItemUID = p.BeschäftigungUID,
+                .TypeItemName = p.ADR_Beschäftigungen.ADR.Rufname,
+                .TypeItemShortName = p.ADR_Beschäftigungen.ADR.Kürzel,
+                .Gender = p.ADR_Beschäftigungen.ADR.Geschlecht,
+                .DepartmentName = p.ADR_Beschäftigungen.FST_AbteilungenStamm.Bezeichnung,
+                .DepartmentColor = If(p.ADR_Beschäftigungen.FST_AbteilungenStamm Is Nothing, -1, p.ADR_Beschäftigungen.FST_AbteilungenStamm.Farbe),
+                .FactoryName = p.ADR_Beschäftigungen.FST_BetriebeStamm.Bezeichnung,
+                .FactoryColor = If(p.ADR_Beschäftigungen.FST_BetriebeStamm Is Nothing, -1, p.ADR_Beschäftigungen.FST_BetriebeStamm.Farbe),
+                .[Function] = p.Funktion,
+                .SortId = p.SortId,
+                .ParticipationType = CType(p.Typ, TeilnehmerTypen),
+                .State = CType(p.TeilnahmeStatus, TerminTeilnahmeStatus),
+                .Type = ParticipantType.Employee})
         End Function
 
         Private Function GetForeignParticipants(context As Entities) As IEnumerable(Of Participant)
@@ -346,7 +370,7 @@ Namespace MeetingManagement
                 .TelefonMobil = participant.TelefoneMobile,
                 .TelefonPrivat = participant.TelefonePrivate,
                 .TerminUID = participant.MeetingUID,
-                .Typ = CType(participant.ParticipationType, Integer),
+                .Typ = CType(participant.Type, Integer),
                 .Vorname = participant.FirstName
             }
         End Function
