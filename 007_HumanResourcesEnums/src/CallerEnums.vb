@@ -988,6 +988,7 @@ End Enum
 
 Public Enum EmpfängerLinkTypen
     Feed
+    Gruppenbeschäftigung = Feed
 End Enum
 
 Public Enum EmpfängerTypen
@@ -995,6 +996,7 @@ Public Enum EmpfängerTypen
     Team
     Collegentreffen
     Mitarbeiter = Employee
+    Group = Employee
 End Enum
 
 Public Enum ErinnerungenLinkTypen

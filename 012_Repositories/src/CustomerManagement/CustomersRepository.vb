@@ -126,7 +126,7 @@ Public Class CustomersRepository
 		End Using
 	End Function
 
-	Private Shared Function GetCustomers(context As Entities, query As Expression(Of Func(Of Kunden, Boolean))) As List(Of Models.CustomerManagement.Customer)
+	Friend Shared Function GetCustomers(context As Entities, query As Expression(Of Func(Of Kunden, Boolean))) As List(Of Models.CustomerManagement.Customer)
 		Dim customers = context.KundenSet.Where(query)
 
 		' The status fields start as "Ohne Status" with -1 for colour and sort order. A customer

@@ -157,7 +157,7 @@ Namespace Feeds
         ''' <summary>
         ''' The stored feed sticker links as FeedSticker items; the query runs when the caller enumerates it.
         ''' </summary>
-        Private Function GetStickers(context As Lorvator.DataModels.HumanResources.Entities) As IQueryable(Of FeedSticker)
+        Friend Shared Function GetStickers(context As Lorvator.DataModels.HumanResources.Entities) As IQueryable(Of FeedSticker)
             Return context.StickerLinksSet.Where(Function(x) x.LinkTyp = HumanResourcesEnums.StickerLinktypen.Feed).Select(Function(x) New FeedSticker With {
                 .EmploymentUID = x.BeschäftigungUID,
                 .FeedUID = x.LinkUID,

@@ -3,6 +3,8 @@ Imports Lorvator.DataModels.HumanResources
 Imports Models
 Imports Models.Feeds
 Imports Models.Repositories
+Imports Part = HumanResourcesEnums.EmpfängerTypen
+Imports LinkType = HumanResourcesEnums.EmpfängerLinkTypen
 
 Namespace Feeds
 
@@ -132,6 +134,73 @@ Namespace Feeds
             Dim changedFeeds = _changedFeeds.Union(_newFeeds).AsQueryable().Where(expression)
             feeds.AddRange(changedFeeds)
             Return feeds
+        End Function
+
+        ''' <summary>
+        ''' The feeds (tasks of kind 30) as the employment sees them: read when it holds a read mark
+        ''' of the feed, on hold when that mark has a display state, answers counted over the
+        ''' feeds of the thread.
+        ''' </summary>
+        Private Function GetFeeds(employmentUID As Guid, context As Entities) As IQueryable(Of Feed)
+            Dim feeds = context.TasksSet.Where(Function(x) x.Art = 30)
+            Dim marks = context.LesevermerkeSet
+            Return From t In feeds
+                   Group Join e In context.ADR_BeschäftigungenSet On t.ErstellerUID Equals e.BeschäftigungUID Into creators = Group
+                   From creator In creators.DefaultIfEmpty()
+                   Group Join c In context.KundenSet On t.KundeUID Equals c.KundeUID Into customers = Group
+                   From customer In customers.DefaultIfEmpty()
+                   Group Join p In context.KundenprojekteSet On t.KundenprojektUID Equals p.KundenprojektUID Into projects = Group
+                   From project In projects.DefaultIfEmpty()
+                   Group Join ev In context.EventsSet On t.EventUID Equals ev.EventUID Into events = Group
+                   From [event] In events.DefaultIfEmpty()
+                   Group Join s In context.SprintsSet On t.SprintUID Equals s.SprintUID Into sprints = Group
+                   From sprint In sprints.DefaultIfEmpty()
+                   Group Join pt In context.TasksSet On t.VorgängerUID Equals pt.TaskUID Into parents = Group
+                   From parent In parents.DefaultIfEmpty()
+                   Group Join ml In context.TerminTasksSet On t.TaskUID Equals ml.TaskUID Into meetingLinks = Group
+                   From meetingLink In meetingLinks.DefaultIfEmpty()
+                   Group Join m In context.TermineSet On meetingLink.TerminUID Equals m.TerminUID Into meetings = Group
+                   From meeting In meetings.DefaultIfEmpty()
+                   Let answers = feeds.Where(Function(a) a.StammTaskUID = t.TaskUID)
+                   Select New Feed With {
+                       .FeedUID = t.TaskUID,
+                       .AnsweredFeedUID = t.ParentTaskUID,
+                       .RootUID = t.StammTaskUID,
+                       .AnswersVisibility = t.Privat,
+                       .Color = t.Farbe,
+                       .Deadline = t.Fälligkeit,
+                       .Marker = t.Markierung,
+                       .IsReadNoteRequired = t.NotificationLevel = 1,
+                       .Text = t.Text,
+                       .Title = t.Titel,
+                       .CreatorUID = t.ErstellerUID,
+                       .CreatedAt = t.ErstelltAm,
+                       .CreatorName = creator.ADR.Rufname,
+                       .CreatorShortname = creator.ADR.Kürzel,
+                       .CreatorImage = creator.ADR.ADR_Fotos.FotoKlein,
+                       .HasBeenRead = marks.Any(Function(r) r.LinkUID = t.TaskUID AndAlso r.BeschäftigungUID = employmentUID),
+                       .IsOnHold = marks.Any(Function(r) r.LinkUID = t.TaskUID AndAlso r.BeschäftigungUID = employmentUID AndAlso r.Anzeigestatus <> 0),
+                       .ReceiversHaveRead = marks.Count(Function(r) r.LinkUID = t.TaskUID AndAlso r.BeschäftigungUID <> t.ErstellerUID),
+                       .Answers = answers.Count(),
+                       .UnreadAnswers = answers.Count(Function(a) Not marks.Any(Function(r) r.LinkUID = a.TaskUID AndAlso r.BeschäftigungUID = employmentUID)),
+                       .LastAnswer = answers.Max(Function(a) CType(a.ErstelltAm, Date?)),
+                       .CustomerUID = t.KundeUID,
+                       .CustomerName = customer.Bezeichnung,
+                       .CustomerProjectUID = t.KundenprojektUID,
+                       .CustomerProjectName = project.Bezeichnung,
+                       .EventUID = t.EventUID,
+                       .EventName = [event].Bezeichnung,
+                       .SprintUID = t.SprintUID,
+                       .SprintName = sprint.Bezeichnung,
+                       .TaskUID = t.VorgängerUID,
+                       .TaskName = parent.Titel,
+                       .TaskKind = If(parent Is Nothing, 0, parent.Art),
+                       .MeetingUID = meeting.TerminUID,
+                       .MeetingName = meeting.Titel}
+        End Function
+
+        Private Function GetStickers(context As Entities, feedUIDs As IEnumerable(Of Guid)) As List(Of FeedSticker)
+            Return FeedStickersRepository.GetStickers(context).Where(Function(x) feedUIDs.Contains(x.FeedUID)).ToList()
         End Function
 
         ''' <summary>

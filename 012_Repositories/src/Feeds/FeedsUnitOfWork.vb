@@ -9,6 +9,7 @@ Imports Repositories.TaskManagement
 Imports Lorvator.DataModels.HumanResources
 Imports Models.Assignment
 Imports Models.TaskManagement
+Imports TaskData = Models.Feeds.TaskData
 
 Namespace Feeds
     ''' <summary>
