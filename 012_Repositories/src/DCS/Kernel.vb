@@ -17,6 +17,7 @@ Namespace DCS
         Public Sub New(componentContextFactory As DataComponentContextFactory)
             _contextFactory = componentContextFactory
             FindDataComponents()
+            SetRepositoryBindings()
         End Sub
 
         ''' <summary>
