@@ -66,6 +66,30 @@ Public Class CompanyAttributeSkillRepository
         End If
     End Sub
 
+    ''' <summary>
+    ''' The attributes and skills of the given businesses and departments, with the names of
+    ''' their category and group; the unsaved ones in place of their stored rows.
+    ''' </summary>
+    Public Function GetAttributesSkills(companyUIDs As List(Of Guid), departmentUIDs As List(Of Guid)) As IEnumerable(Of Models.EmployeesAdministration.Company.AttributeSkill) Implements Models.ICompanyAttributeSkillRepository.GetAttributesSkills
+        Using context = _contextFactory()
+            context.SetAsReadOnly()
+            Dim pending = _changed.Select(Function(x) x.AttributeSkillUID).Union(_deleted).ToList()
+            Dim result = (From p In context.FST_PropertiesSet
+                          Where companyUIDs.Contains(p.BetriebUID) AndAlso departmentUIDs.Contains(p.AbteilungUID) AndAlso Not pending.Contains(p.PropertyUID)
+                          Group Join c In context.FST_PropertyKategorienSet On p.PropertyKategorieUID Equals c.PropertyKategorieUID Into categories = Group
+                          From category In categories.DefaultIfEmpty()
+                          Group Join g In context.FST_PropertyGruppenSet On p.PropertyGruppeUID Equals g.PropertyGruppeUID Into groups = Group
+                          From grp In groups.DefaultIfEmpty()
+                          Select New Models.EmployeesAdministration.Company.AttributeSkill With {.AttributeSkillUID = p.PropertyUID, .Type = p.Typ,
+                              .Scope = p.Gültigkeitsbereich, .Name = p.Bezeichnung, .ShortName = p.Kürzel, .CategoryUID = p.PropertyKategorieUID,
+                              .Category = category.Bezeichnung, .GroupUID = p.PropertyGruppeUID, .Group = grp.Bezeichnung, .SortId = p.SortId,
+                              .Color = p.Farbe, .Icon = p.Icon, .Remark = p.Hinweis, .CompanyUID = p.BetriebUID, .DepartmentUID = p.AbteilungUID,
+                              .Active = p.Aktiv, .ValueType = p.WertTyp, .Storno = p.Storno, .SpeechUID = p.SpracheUID}).ToList()
+            result.AddRange(_changed.Union(_added).Where(Function(x) companyUIDs.Contains(x.CompanyUID) AndAlso departmentUIDs.Contains(x.DepartmentUID)))
+            Return result
+        End Using
+    End Function
+
     Public Sub ClearChanges() Implements Models.ICompanyAttributeSkillRepository.ClearChanges
         _changed.Clear()
         _deleted.Clear()

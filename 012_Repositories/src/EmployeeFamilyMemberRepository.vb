@@ -53,6 +53,30 @@ Public Class EmployeeFamilyMemberRepository
     End Sub
 
     ' clear pending changes
+    ''' <summary>
+    ''' The family members of an employee with the names of their type and state, the unsaved ones
+    ''' in place of their stored rows.
+    ''' </summary>
+    Public Function GetEmployeeFamilyMembers(employeeUID As Guid) As IEnumerable(Of FamilyMember) Implements IFamilyMemberRepository.GetEmployeeFamilyMembers
+        Using context = _contextFactory()
+            context.SetAsReadOnly()
+            Dim pending = _changed.Select(Function(x) x.FamilyMemberUID).Union(_deleted).ToList()
+            Dim result = (From member In context.ADR_FamilienmitgliederSet
+                          Where member.MitarbeiterUID = employeeUID AndAlso Not pending.Contains(member.FamilienmitgliedUID)
+                          Group Join t In context.TypenSet On member.TypUID Equals t.TypUID Into types = Group
+                          From type In types.DefaultIfEmpty()
+                          Group Join s In context.StatuswerteSet On member.StatusUID Equals s.StatusUID Into states = Group
+                          From state In states.DefaultIfEmpty()
+                          Select New FamilyMember With {.FamilyMemberUID = member.FamilienmitgliedUID, .EmployeeUID = member.MitarbeiterUID,
+                              .FirstName = member.Vorname, .LastName = member.Name, .Nickname = member.Rufname, .Profession = member.Beruf,
+                              .Note = member.Notiz, .Telefone1 = member.Telefon1, .Telefone2 = member.Telefon2, .Email = member.Email,
+                              .NotificationLevel = member.Benachrichtigungslevel, .Birthday = member.GeburtsDatum,
+                              .TypeUID = member.TypUID, .TypeName = type.Bezeichnung, .StateUID = member.StatusUID, .StateName = state.Bezeichnung}).ToList()
+            result.AddRange(_changed.Union(_added).Where(Function(x) x.EmployeeUID = employeeUID))
+            Return result
+        End Using
+    End Function
+
     Public Sub ClearChanges() Implements IFamilyMemberRepository.ClearChanges
         _changed.Clear()
         _deleted.Clear()

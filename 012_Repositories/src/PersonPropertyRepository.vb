@@ -47,6 +47,28 @@ Public Class PersonPropertyRepository : Implements IPersonPropertyRepository
         End If
     End Sub
 
+    ''' <summary>
+    ''' The properties with their category and group names, the unsaved ones in place of their
+    ''' stored rows.
+    ''' </summary>
+    Public Function GetPersonProperties() As IEnumerable(Of PersonProperty) Implements IPersonPropertyRepository.GetPersonProperties
+        Using context = _contextFactory()
+            context.SetAsReadOnly()
+            Dim pending = _changed.Select(Function(x) x.PropertyUID).Union(_deleted).ToList()
+            Dim result = (From p In context.FST_PropertiesSet
+                          Where Not pending.Contains(p.PropertyUID)
+                          Group Join c In context.FST_PropertyKategorienSet On p.PropertyKategorieUID Equals c.PropertyKategorieUID Into categories = Group
+                          From category In categories.DefaultIfEmpty()
+                          Group Join g In context.FST_PropertyGruppenSet On p.PropertyGruppeUID Equals g.PropertyGruppeUID Into groups = Group
+                          From grp In groups.DefaultIfEmpty()
+                          Select New PersonProperty With {.PropertyUID = p.PropertyUID, .Name = p.Bezeichnung, .ShortName = p.Kürzel, .SortId = p.SortId,
+                              .Color = p.Farbe, .Icon = p.Icon, .CategoryUID = p.PropertyKategorieUID, .CategoryName = category.Bezeichnung,
+                              .GroupUID = p.PropertyGruppeUID, .GroupName = grp.Bezeichnung}).ToList()
+            result.AddRange(_changed.Union(_added))
+            Return result
+        End Using
+    End Function
+
     Public Sub ClearChanges() Implements IPersonPropertyRepository.ClearChanges
         _changed.Clear()
         _deleted.Clear()

@@ -215,6 +215,18 @@ Public Class PropertyRepository
 
     End Function
 
+    ''' <summary>
+    ''' All properties, the unsaved ones in place of their stored rows.
+    ''' </summary>
+    Public Function GetProperties() As IEnumerable(Of [Property]) Implements IPropertyRepository.GetProperties
+        Using context = Me._contextFactory.Invoke().SetAsReadOnly()
+            Dim pending = Me._changed.Select(Function(x) x.PropertyUID).Union(Me._deleted).ToList()
+            Dim result = GetProperties(context).Where(Function(x) Not pending.Contains(x.PropertyUID)).ToList()
+            result.AddRange(Me._changed.Union(Me._added))
+            Return result
+        End Using
+    End Function
+
     Public Sub ClearChanges() Implements IPropertyRepository.ClearChanges
         Me._added.Clear()
         Me._changed.Clear()

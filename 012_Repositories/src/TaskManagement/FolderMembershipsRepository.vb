@@ -240,6 +240,37 @@ Namespace TaskManagement
                     })
         End Function
 
+        ''' <summary>
+        ''' Copies the employee's name and the employment's home business and department onto the
+        ''' memberships; employments not found leave them unchanged.
+        ''' </summary>
+        Private Sub FillEmploymentMembershipData(context As Entities, memberships As IEnumerable(Of TaskFolderEmploymentMembership))
+            Dim ids = memberships.Select(Function(s) s.EmploymentId).Distinct
+            Dim dict = context.ADR_BeschäftigungenSet.Where(Function(e) ids.Contains(e.BeschäftigungUID)).Select(Function(e) New EmploymentData With {
+                .EmploymentId = e.BeschäftigungUID,
+                .Name = e.ADR.Rufname,
+                .BusinessId = e.StammbetriebUID,
+                .BusinessShortname = e.FST_BetriebeStamm.Kürzel,
+                .BusinessColor = If(e.FST_BetriebeStamm Is Nothing, -1, e.FST_BetriebeStamm.Farbe),
+                .DepartmentId = e.StammabteilungUID,
+                .DepartmentShortname = e.FST_AbteilungenStamm.Kürzel,
+                .DepartmentColor = If(e.FST_AbteilungenStamm Is Nothing, -1, e.FST_AbteilungenStamm.Farbe)
+            }).ToDictionary(Function(s) s.EmploymentId, Function(s) s)
+
+            Dim data As EmploymentData = Nothing
+            For Each membership In memberships
+                If dict.TryGetValue(membership.EmploymentId, data) Then
+                    membership.EmploymentName = data.Name
+                    membership.BusinessId = data.BusinessId
+                    membership.BusinessShortname = data.BusinessShortname
+                    membership.BusinessColor = data.BusinessColor
+                    membership.DepartmentId = data.DepartmentId
+                    membership.DepartmentShortname = data.DepartmentShortname
+                    membership.DepartmentColor = data.DepartmentColor
+                End If
+            Next
+        End Sub
+
         Private Sub FillTeamMembershipData(context As Entities, memberships As IEnumerable(Of TaskFolderTeamMembership))
             ' Distinct keeps the IN list to one entry per team. Teams not found leave TeamName and
             ' TeamColor unchanged.

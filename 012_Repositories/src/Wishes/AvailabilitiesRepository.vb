@@ -159,6 +159,22 @@ Namespace Wishes
       End Using
     End Function
 
+    ''' <summary>
+    ''' The stored availabilities that match, with their employee and wish type, their contract
+    ''' hours and absences.
+    ''' </summary>
+    Private Shared Function GetAvailabilities(context As Entities, query As Expression(Of Func(Of ADR_Verfügbarkeiten, Boolean))) As List(Of Availability)
+      Dim availabilities = context.ADR_VerfügbarkeitenSet.Where(query).Select(Function(x) New Availability With {
+          .Id = x.VerfügbarkeitUID, .EventId = x.EventUID, .Day = x.Datum, .From = x.Von, .Until = x.Bis, .Note = x.Notiz,
+          .CreatedAt = x.ErstelltAm, .CreatedBy = x.ErstellerUID, .CreatedWith = x.ErstelltProgrammId, .SubmittedAt = x.AbgegebenAm,
+          .EmploymentId = x.BeschäftigungUID, .EmployeeColor = x.ADR_Beschäftigungen.Farbe,
+          .EmployeeNickname = x.ADR_Beschäftigungen.ADR.Rufname, .EmployeeShortname = x.ADR_Beschäftigungen.ADR.Kürzel,
+          .WishtypeId = x.WunschbuchtypUID, .WishtypeColor = x.FST_Wunschbuchtypen.Farbe, .WishtypeInternal = x.FST_Wunschbuchtypen.Wunschart,
+          .WishtypeShortname = x.FST_Wunschbuchtypen.Kürzel, .WishtypeSort = x.FST_Wunschbuchtypen.SortId}).ToList()
+      SetInformation(context, availabilities)
+      Return availabilities
+    End Function
+
     Private Shared Sub SetInformation(context As Entities, wishes As IEnumerable(Of Availability))
       ' With no wishes, there is nothing to query.
       If wishes.Count = 0 Then Return

@@ -82,6 +82,21 @@ Partial Public Class WishesRepository
         Return wishes
     End Function
 
+    ''' <summary>
+    ''' The stored wishes that match, with their employee and wish type, their contract hours and
+    ''' absences.
+    ''' </summary>
+    Private Shared Function GetWishes(context As Entities, query As Expression(Of Func(Of ADR_Wünsche, Boolean))) As List(Of Wish)
+        Dim wishes = context.ADR_WünscheSet.Where(query).Select(Function(x) New Wish With {
+            .Day = x.Datum, .Note = x.Bemerkung, .EmploymentId = x.BeschäftigungUID,
+            .EmploymentBusinessId = x.ADR_Beschäftigungen.StammbetriebUID, .EmploymentDepartmentId = x.ADR_Beschäftigungen.StammabteilungUID,
+            .EmployeeColor = x.ADR_Beschäftigungen.Farbe, .EmployeeNickname = x.ADR_Beschäftigungen.ADR.Rufname, .EmployeeShortname = x.ADR_Beschäftigungen.ADR.Kürzel,
+            .WishtypeId = x.WunschbuchtypUID, .WishtypeColor = x.FST_Wunschbuchtypen.Farbe, .WishtypeInternal = x.FST_Wunschbuchtypen.Wunschart,
+            .WishtypeShortname = x.FST_Wunschbuchtypen.Kürzel, .WishtypeSort = x.FST_Wunschbuchtypen.SortId}).ToList()
+        SetInformation(context, wishes)
+        Return wishes
+    End Function
+
     Private Shared Sub SetInformation(context As Entities, wishes As IEnumerable(Of Wish))
         If wishes.Count = 0 Then Exit Sub
 
