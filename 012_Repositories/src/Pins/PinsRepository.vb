@@ -90,16 +90,16 @@ Partial Public Class PinsRepository
     End Sub
 
     Private Sub SaveNewPins(context As Entities)
-        Dim ListOf = _newPins.Select(Function(x) New Pins With {.EmpfängerTyp = x.PinToTyp, .EmpfängerUID = x.PinToUID, .Ende = x.EndDate, .ErstellerUID = x.CreatorUID, .ErstelltAm = x.CreationDate, .LinkTyp = x.LinkTyp, .LinkUID = x.LinkUID, .Notiz = x.Note, .TypUID = If(x.TypUID = Guid.Empty, Nothing, x.TypUID), .PinUID = x.PinUID, .Priorität = x.Prio, .SortId = x.SortID, .Standardaktion = x.DefaultAction, .Start = x.StartDate, .StatusUID = If(x.StateUID = Guid.Empty, Nothing, x.StateUID), .Titel = x.Titel})
+        Dim ListOf = _newPins.Select(Function(x) New Lorvator.DataModels.HumanResources.Pins With {.EmpfängerTyp = x.PinToTyp, .EmpfängerUID = x.PinToUID, .Ende = x.EndDate, .ErstellerUID = x.CreatorUID, .ErstelltAm = x.CreationDate, .LinkTyp = x.LinkTyp, .LinkUID = x.LinkUID, .Notiz = x.Note, .TypUID = If(x.TypUID = Guid.Empty, Nothing, x.TypUID), .PinUID = x.PinUID, .Priorität = x.Prio, .SortId = x.SortID, .Standardaktion = x.DefaultAction, .Start = x.StartDate, .StatusUID = If(x.StateUID = Guid.Empty, Nothing, x.StateUID), .Titel = x.Titel})
         context.PinsSet.AddRange(ListOf)
     End Sub
 
     Private Sub SaveChangedPins(context As Entities)
         Dim ids = _changedPins.Select(Function(x) x.PinUID)
         Dim Model = context.PinsSet.Where(Function(x) ids.Contains(x.PinUID)).ToDictionary(Function(s) s.PinUID, Function(s) s)
-        Dim Item As Pins = Nothing
+        Dim Item As Lorvator.DataModels.HumanResources.Pins = Nothing
 
-        For Each entry In _changedPins
+        For Each entry As Pin In _changedPins
             ' Changed pins without a stored row are skipped, including ones still waiting to be
             ' inserted.
             If Model.TryGetValue(entry.PinUID, Item) Then

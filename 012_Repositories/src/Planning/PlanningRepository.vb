@@ -126,5 +126,35 @@ Namespace Planning
 
             Return groups
         End Function
+
+        ''' <summary>
+        ''' The stored plans of the filter's interval (both days inclusive) with the colors of their
+        ''' business, department, workplace and activity.
+        ''' </summary>
+        Private Shared Function GetPlans(context As Lorvator.DataModels.HumanResources.Entities, filter As Models.Planning.FilterParameter) As IList(Of Models.Planning.Plan)
+            Return (From plan In context.PläneSet
+                    Join workplace In context.FST_ArbeitsplätzeSet On plan.ArbeitsplatzUID Equals workplace.ArbeitsplatzUID
+                    Join business In context.FST_BetriebeSet On workplace.BetriebUID Equals business.BetriebUID
+                    Join department In context.FST_AbteilungenSet On workplace.AbteilungUID Equals department.AbteilungUID
+                    Join activity In context.FST_TätigkeitenSet On plan.TätigkeitUID Equals activity.TätigkeitUID
+                    Where plan.Buchungsdatum >= filter.IntervalStart AndAlso plan.Buchungsdatum <= filter.IntervalEnd
+                    Select New Models.Planning.Plan With {
+                        .PlanId = plan.PlanUID,
+                        .EmploymentId = plan.BeschäftigungUID,
+                        .BookingDate = plan.Buchungsdatum,
+                        .From = plan.Von,
+                        .Until = plan.Bis,
+                        .State = CType(plan.Planstatus, HumanResourcesEnums.PlanStatus),
+                        .Break = If(plan.Pause, 0),
+                        .Hours = If(plan.Stunden, 0),
+                        .BusinessId = business.BetriebUID,
+                        .BusinessColor = business.Farbe,
+                        .DepartmentId = department.AbteilungUID,
+                        .DepartmentColor = department.Farbe,
+                        .WorkplaceId = workplace.ArbeitsplatzUID,
+                        .WorkplaceColor = workplace.Farbe,
+                        .ActivityId = activity.TätigkeitUID,
+                        .ActivityColor = activity.Farbe}).ToList()
+        End Function
     End Class
 End Namespace

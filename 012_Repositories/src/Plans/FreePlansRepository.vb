@@ -35,10 +35,10 @@ Namespace Plans
                 ' A missing storage or a Nothing result counts as no local plans.
                 Dim localPlans As IList(Of Plan) = If(_localPlanStorage?.GetLocalPlans(localQuery), New List(Of Plan))
 
-                Dim localPlanIds = localPlans.Select(Function(s) s.Id)
+                Dim localPlanIds = localPlans.Select(Function(s) s.PlanId)
                 ' Database plans that are also held locally are skipped, so the local copy
                 ' replaces them in the union.
-                Dim freeQuery As Expression(Of Func(Of Plan, Boolean)) = Function(s) Not localPlanIds.Contains(s.Id)
+                Dim freeQuery As Expression(Of Func(Of Plan, Boolean)) = Function(s) Not localPlanIds.Contains(s.PlanId)
 
                 Return context.GetDbPlans(freeQuery.AndAlso(localQuery)).Union(localPlans)
             End Using
@@ -48,8 +48,8 @@ Namespace Plans
             ' A free plan has no employment (Guid.Empty). The same predicate filters both sources,
             ' with both dates inclusive.
             Return Function(s) s.EmploymentId = Guid.Empty AndAlso
-                               s.BookingDate >= intervalStart AndAlso
-                               s.BookingDate <= intervalEnd
+                               s.Day >= intervalStart AndAlso
+                               s.Day <= intervalEnd
         End Function
     End Class
 End Namespace

@@ -39,7 +39,7 @@ Partial Public Class PlansRepository
     End Sub
 
     Public Sub Delete(plan As Models.Plans.Plan) Implements Models.Plans.IPlansRepository.Delete
-        If plan IsNot Nothing AndAlso _deleted.Contains(plan.Id) = False Then
+        If plan IsNot Nothing AndAlso _deleted.Contains(plan.PlanId) = False Then
 
             ' A plan that was only added locally has no row yet, so dropping it from _new is
             ' enough. Recording its id in _deleted would make SaveDeletedPlans search for a row
@@ -47,7 +47,7 @@ Partial Public Class PlansRepository
             If _new.Contains(plan) Then
                 _new.Remove(plan)
             Else
-                _deleted.Add(plan.Id)
+                _deleted.Add(plan.PlanId)
             End If
 
             ' Taken out of _changed so a deleted plan is neither written by SaveChangedPlans nor
@@ -67,13 +67,13 @@ Partial Public Class PlansRepository
 
         ' Lookup order is edited, then added, then database, so an unsaved edit wins over the
         ' stored row.
-        Dim plan = _changed.FirstOrDefault(Function(x) x.Id = id)
+        Dim plan = _changed.FirstOrDefault(Function(x) x.PlanId = id)
 
         '#####################################
         '# Nicht als verändert vorhanden?
         '#####################################
         If plan Is Nothing Then
-            plan = _new.FirstOrDefault(Function(x) x.Id = id)
+            plan = _new.FirstOrDefault(Function(x) x.PlanId = id)
         End If
 
         '#################################################
@@ -97,11 +97,11 @@ Partial Public Class PlansRepository
 
         ' Ids of edited and deleted plans are kept out of the database query. The local edited
         ' version then replaces the stored row, and deleted plans vanish from the result.
-        Dim inQuery = _changed.Select(Function(x) x.Id).Union(_deleted)
+        Dim inQuery = _changed.Select(Function(x) x.PlanId).Union(_deleted)
 
         Dim plans = GetPlans(Function(x) inQuery.Contains(x.PlanUID) = False AndAlso ids.Contains(x.PlanUID))
 
-        Dim predicate = Function(x As Models.Plans.Plan) ids.Contains(x.Id)
+        Dim predicate = Function(x As Models.Plans.Plan) ids.Contains(x.PlanId)
 
         '##########################################################
         '# Veränderte und neue dazu packen, wenn Bedingung zutrifft
@@ -114,7 +114,7 @@ Partial Public Class PlansRepository
     End Function
 
     Public Function GetEventPlans(eventId As Guid) As IList(Of Models.Plans.Plan) Implements Models.Plans.IPlansRepository.GetEventPlans
-        Dim inQuery = _changed.Select(Function(x) x.Id).Union(_deleted)
+        Dim inQuery = _changed.Select(Function(x) x.PlanId).Union(_deleted)
         ' Same merge rule as above. Stored rows of edited or deleted plans are left out, and local
         ' plans for the event are added afterwards.
         Dim plans = GetPlans(Function(x) inQuery.Contains(x.PlanUID) = False AndAlso x.VeranstaltungUID IsNot Nothing AndAlso x.VeranstaltungUID.Value = eventId)
@@ -162,8 +162,8 @@ Partial Public Class PlansRepository
         ' Stored copies of edited or deleted plans are dropped after the query rather than inside
         ' it. The HashSet keeps each lookup constant time for large results.
         If _changed.Count > 0 OrElse _deleted.Count > 0 Then
-            Dim changedIds = New HashSet(Of Guid)(_changed.Select(Function(x) x.Id).Union(_deleted))
-            plans.RemoveAll(Function(x) changedIds.Contains(x.Id))
+            Dim changedIds = New HashSet(Of Guid)(_changed.Select(Function(x) x.PlanId).Union(_deleted))
+            plans.RemoveAll(Function(x) changedIds.Contains(x.PlanId))
         End If
 
         '##########################################################
@@ -174,9 +174,9 @@ Partial Public Class PlansRepository
             ' Mirrors the database condition on the model properties. Both must be changed
             ' together, or local and stored plans are filtered differently.
             Dim predicate = CType(Function(x As Models.Plans.Plan) employmentIds.Contains(x.EmploymentId) _
-                                            AndAlso x.BookingDate >= intervalStart _
-                                            AndAlso x.BookingDate <= intervalEnd _
-                                            AndAlso exclude.Contains(x.Id) = False, Func(Of Models.Plans.Plan, Boolean))
+                                            AndAlso x.Day >= intervalStart _
+                                            AndAlso x.Day <= intervalEnd _
+                                            AndAlso exclude.Contains(x.PlanId) = False, Func(Of Models.Plans.Plan, Boolean))
 
             plans.AddRange(_changed.Where(predicate))
             plans.AddRange(_new.Where(predicate))
@@ -191,8 +191,8 @@ Partial Public Class PlansRepository
         ' Only unsaved plans are searched; there is no database access. Union keeps a plan that
         ' sits in both sets only once.
         Return New List(Of Models.Plans.Plan)(_changed.Union(_new)).Where(Function(s) s.EventId IsNot Nothing AndAlso s.EventId.Value = eventId _
-                                             AndAlso s.BookingDate >= intervalStart _
-                                             AndAlso s.BookingDate <= intervalEnd).ToList
+                                             AndAlso s.Day >= intervalStart _
+                                             AndAlso s.Day <= intervalEnd).ToList
     End Function
 
     Public Function GetLocalPlans(query As Expressions.Expression(Of Func(Of Models.Plans.Plan, Boolean))) As IList(Of Models.Plans.Plan) Implements Models.Plans.IPlansRepository.GetLocalPlans
@@ -235,9 +235,9 @@ Partial Public Class PlansRepository
         ' together.
         Dim predicate = CType(Function(x As Models.Plans.Plan) x.EventId IsNot Nothing _
        AndAlso x.EventId.Value = eventId _
-       AndAlso x.BookingDate >= intervalStart _
-       AndAlso x.BookingDate <= intervalEnd _
-       AndAlso except.Contains(x.Id) = False, Func(Of Models.Plans.Plan, Boolean))
+       AndAlso x.Day >= intervalStart _
+       AndAlso x.Day <= intervalEnd _
+       AndAlso except.Contains(x.PlanId) = False, Func(Of Models.Plans.Plan, Boolean))
 
         '##########################################################
         '# Veränderte herausnehmen
@@ -245,8 +245,8 @@ Partial Public Class PlansRepository
         If _changed.Count > 0 OrElse _deleted.Count > 0 Then
             ' Same merge as in the employment query. Stored copies of edited or deleted plans are
             ' dropped, then local plans matching the same condition are added.
-            Dim changedIds = New HashSet(Of Guid)(_changed.Select(Function(x) x.Id).Union(_deleted))
-            plans.RemoveAll(Function(x) changedIds.Contains(x.Id))
+            Dim changedIds = New HashSet(Of Guid)(_changed.Select(Function(x) x.PlanId).Union(_deleted))
+            plans.RemoveAll(Function(x) changedIds.Contains(x.PlanId))
         End If
 
         '##########################################################
@@ -297,16 +297,16 @@ Partial Public Class PlansRepository
 
         Dim predicate = CType(Function(x As Models.Plans.Plan) x.EventId IsNot Nothing _
                                          AndAlso eventIds.Contains(x.EventId.Value) _
-                                         AndAlso x.BookingDate >= day _
-                                         AndAlso x.BookingDate <= day _
-                                         AndAlso except.Contains(x.Id) = False, Func(Of Models.Plans.Plan, Boolean))
+                                         AndAlso x.Day >= day _
+                                         AndAlso x.Day <= day _
+                                         AndAlso except.Contains(x.PlanId) = False, Func(Of Models.Plans.Plan, Boolean))
 
         '##########################################################
         '# Veränderte herausnehmen
         '##########################################################
         If _changed.Count > 0 OrElse _deleted.Count > 0 Then
-            Dim changedIds = New HashSet(Of Guid)(_changed.Select(Function(x) x.Id).Union(_deleted))
-            plans.RemoveAll(Function(x) changedIds.Contains(x.Id))
+            Dim changedIds = New HashSet(Of Guid)(_changed.Select(Function(x) x.PlanId).Union(_deleted))
+            plans.RemoveAll(Function(x) changedIds.Contains(x.PlanId))
         End If
 
         '##########################################################
@@ -578,7 +578,7 @@ Partial Public Class PlansRepository
 
     Private Shared Sub SaveChangedPlans(context As Lorvator.DataModels.HumanResources.Entities, changedPlans As IEnumerable(Of Models.Plans.Plan))
 
-        Dim changedIds = changedPlans.Select(Function(x) x.Id)
+        Dim changedIds = changedPlans.Select(Function(x) x.PlanId)
         Dim dbPlans = context.PläneSet _
                         .Where(Function(x) changedIds.Contains(x.PlanUID)) _
                         .ToDictionary(Function(x) x.PlanUID, Function(x) x)
@@ -587,7 +587,7 @@ Partial Public Class PlansRepository
 
         For Each plan In changedPlans
             ' A changed plan whose row is no longer in the table is skipped without error.
-            If dbPlans.TryGetValue(plan.Id, dbPlan) Then
+            If dbPlans.TryGetValue(plan.PlanId, dbPlan) Then
                 dbPlan = UpdatePlan(dbPlan, plan)
             End If
         Next
@@ -603,7 +603,7 @@ Partial Public Class PlansRepository
         dbPlan.ArbeitsplatzUID = plan.WorkplaceId
         dbPlan.BeschäftigungUID = plan.EmploymentId
         dbPlan.Bis = plan.Until
-        dbPlan.Buchungsdatum = plan.BookingDate
+        dbPlan.Buchungsdatum = plan.Day
         dbPlan.Einsatztyp = plan.Type
         dbPlan.Erstellt = plan.CreatedAt
         dbPlan.ErstelltVonUID = plan.CreatorId
@@ -656,7 +656,7 @@ Partial Public Class PlansRepository
                 .ArbeitsplatzUID = plan.WorkplaceId,
                 .BeschäftigungUID = plan.EmploymentId,
                 .Bis = plan.Until,
-                .Buchungsdatum = plan.BookingDate,
+                .Buchungsdatum = plan.Day,
                 .Einsatztyp = plan.Type,
                 .Erstellt = plan.CreatedAt,
                 .ErstelltVonUID = plan.CreatorId,
@@ -676,7 +676,7 @@ Partial Public Class PlansRepository
                 .Pause2Bis = plan.Break2Until,
                 .Pause2Von = plan.Break2From,
                 .Planstatus = plan.State,
-                .PlanUID = plan.Id,
+                .PlanUID = plan.PlanId,
                 .Quelle = plan.Source,
                 .QuellUID = plan.SourceId,
                 .SchichtUID = plan.ShiftId,

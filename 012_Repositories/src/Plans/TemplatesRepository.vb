@@ -146,6 +146,23 @@ Namespace Plans
       Next
     End Sub
 
+    ''' <summary>
+    ''' Each workplace of the links with its business, cost center and department.
+    ''' </summary>
+    Private Shared Function GetWorkplaces(context As Lorvator.DataModels.HumanResources.Entities, links As Links) As Dictionary(Of Guid, WorkplaceData)
+      Return (From w In context.FST_ArbeitsplätzeSet
+              Join b In context.FST_BetriebeSet On w.BetriebUID Equals b.BetriebUID
+              Join c In context.FST_KostenstellenSet On w.KostenstelleUID Equals c.KostenstelleUID
+              Join d In context.FST_AbteilungenSet On w.AbteilungUID Equals d.AbteilungUID
+              Where links.WorkplaceIds.Contains(w.ArbeitsplatzUID)
+              Select New WorkplaceData With {
+                .Business = New BusinessData With {.Id = b.BetriebUID, .Color = b.Farbe, .DayChange = b.Tageswechsel, .DayChangeType = CType(b.TageswechselTyp, HumanResourcesEnums.Tageswechseltypen), .Name = b.Bezeichnung, .Shortname = b.Kürzel, .SortId = b.SortId},
+                .Costcenter = New OrganizationTypeData With {.Id = c.KostenstelleUID, .Color = c.Farbe, .Name = c.Bezeichnung, .Shortname = c.Kürzel, .SortId = c.SortId},
+                .Department = New OrganizationTypeData With {.Id = d.AbteilungUID, .Color = d.Farbe, .Name = d.Bezeichnung, .Shortname = d.Kürzel, .SortId = d.SortId},
+                .Workplace = New OrganizationTypeData With {.Id = w.ArbeitsplatzUID, .Color = w.Farbe, .Name = w.Bezeichnung, .Shortname = w.Kürzel, .SortId = w.SortId}}).
+              ToDictionary(Function(x) x.Workplace.Id)
+    End Function
+
     Private Shared Function GetActivities(context As Lorvator.DataModels.HumanResources.Entities, links As Links) As Dictionary(Of Guid, OrganizationTypeData)
       ' The results are keyed by TätigkeitUID. ToDictionary throws if that id repeats.
       Return (From act In context.FST_TätigkeitenSet Where links.ActivityIds.Contains(act.TätigkeitUID)

@@ -67,6 +67,22 @@ Namespace Plans.DayInfos
                                                                                             Where(query).ToList()
         End Function
 
+        ''' <summary>
+        ''' The info types that are not cancelled, with the businesses and departments they are
+        ''' assigned to; the filter runs in memory on the assembled types.
+        ''' </summary>
+        Private Function GetInfotypes(context As Entities, filter As Func(Of DayInfoType, Boolean)) As IList(Of DayInfoType)
+            Dim assignments = context.FST_InfotypenZuordnungenSet.ToList().ToLookup(Function(x) x.InfotypUID)
+            Return context.FST_InfotypenSet.Where(Function(x) Not x.Storno).ToList().
+                Select(Function(x) New DayInfoType With {.InfotypeId = x.InfotypUID,
+                                                         .InfotypeName = x.Bezeichnung,
+                                                         .InfotypeColor = x.Farbe,
+                                                         .InfotypeSortId = x.SortId,
+                                                         .BusinessIds = assignments(x.InfotypUID).Select(Function(a) a.BetriebUID).ToArray(),
+                                                         .DepartmentIds = assignments(x.InfotypUID).Select(Function(a) a.AbteilungUID).ToArray()}).
+                Where(filter).ToList()
+        End Function
+
         Public Sub ClearChanges() Implements IDayInfoRepository.ClearChanges
 
         End Sub

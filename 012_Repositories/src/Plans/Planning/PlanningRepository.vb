@@ -1,7 +1,6 @@
 Imports System.Data.Entity
 Imports Lorvator.DataModels.HumanResources
 Imports HumanResourcesEnums
-Imports Models.Employees
 Imports Models.Plans
 Imports Models.Plans.Planning
 Imports Repositories.Employees
@@ -48,15 +47,15 @@ Namespace Plans.Planning
         Dim plansQuery = FilterQuery.GetPlansQuery(employmentIds, intervalStart, intervalEnd)
         Dim localPlans = _localStorage.GetLocalPlans(plansQuery)
 
-        Dim localPlandIds = localPlans.Select(Function(s) s.Id)
+        Dim localPlandIds = localPlans.Select(Function(s) s.PlanId)
         ' The stored-plan query leaves out every plan whose Id is also held locally, so the local
         ' copy replaces the stored one instead of showing up next to it.
-        Dim freePlansQuery = ExpressionExtensions.AndAlso(Of Func(Of Models.Plans.Plan, Boolean))(Function(s) Not localPlandIds.Contains(s.Id), plansQuery)
+        Dim freePlansQuery = ExpressionExtensions.AndAlso(Of Func(Of Models.Plans.Plan, Boolean))(Function(s) Not localPlandIds.Contains(s.PlanId), plansQuery)
 
         Dim plans = PlansRepository.GetDbPlans(context, freePlansQuery).Union(localPlans)
 
         Dim dayPlanEntries = plans.Select(Function(plan) New DayPlanEntry() With {
-                                 .Day = plan.BookingDate,
+                                 .Day = plan.Day,
                                  .EmploymentId = plan.EmploymentId,
                                  .Plan = plan
                                  }).ToList()
@@ -103,6 +102,30 @@ Namespace Plans.Planning
 
       FillEmploymentData(context, employments, filter.IntervalStart, filter.IntervalEnd)
       Return employments
+    End Function
+
+    ''' <summary>
+    ''' The employments that match a query on their rows, named by the employee's nickname, with
+    ''' their home business and department.
+    ''' </summary>
+    Private Shared Function GetEmployments(context As Entities, query As Expressions.Expression(Of Func(Of ADR_Beschäftigungen, Boolean))) As List(Of Employment)
+      Return (From employment In context.ADR_BeschäftigungenSet.Where(query)
+              Join employee In context.ADRSet On employment.MitarbeiterUID Equals employee.MitarbeiterUID
+              Join business In context.FST_BetriebeSet On employment.StammbetriebUID Equals business.BetriebUID
+              Join department In context.FST_AbteilungenSet On employment.StammabteilungUID Equals department.AbteilungUID
+              Select New Employment With {
+                .EmploymentId = employment.BeschäftigungUID,
+                .EmploymentName = employee.Rufname,
+                .EmploymentSortId = employment.SortId,
+                .Category = CType(employment.Mitarbeiterkategorie, MitarbeiterKategorie),
+                .BusinessId = business.BetriebUID,
+                .BusinessName = business.Bezeichnung,
+                .BusinessSortId = business.SortId,
+                .BusinessColor = business.Farbe,
+                .DepartmentId = department.AbteilungUID,
+                .DepartmentName = department.Bezeichnung,
+                .DepartmentSortId = department.SortId,
+                .DepartmentColor = department.Farbe}).ToList()
     End Function
 
     Private Sub FillEmploymentData(context As Entities, employments As IEnumerable(Of Employment), intervalStart As Date, intervalEnd As Date)
@@ -209,8 +232,8 @@ Namespace Plans.Planning
       ) As Expressions.Expression(Of Func(Of Plan, Boolean))
         ' Both interval ends are inclusive on BookingDate.
         Return Function(s) employmentIds.Contains(s.EmploymentId) AndAlso
-                           s.BookingDate >= intervalStart AndAlso
-                           s.BookingDate <= intervalEnd
+                           s.Day >= intervalStart AndAlso
+                           s.Day <= intervalEnd
       End Function
     End Class
   End Class
