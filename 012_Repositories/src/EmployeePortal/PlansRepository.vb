@@ -39,5 +39,27 @@ Namespace EmployeePortal
         End Function
 #End Region
 
+        ''' <summary>
+        ''' The stored plans with the names of their activity, business, department and workplace.
+        ''' </summary>
+        Private Shared Function GetPlans(context As Entities) As IQueryable(Of Plan)
+            Return From plan In context.PläneSet
+                   Join workplace In context.FST_ArbeitsplätzeSet On plan.ArbeitsplatzUID Equals workplace.ArbeitsplatzUID
+                   Join business In context.FST_BetriebeSet On workplace.BetriebUID Equals business.BetriebUID
+                   Join department In context.FST_AbteilungenSet On workplace.AbteilungUID Equals department.AbteilungUID
+                   Join activity In context.FST_TätigkeitenSet On plan.TätigkeitUID Equals activity.TätigkeitUID
+                   Select New Plan With {
+                       .PlanUID = plan.PlanUID,
+                       .Day = plan.Buchungsdatum,
+                       .EmploymentUID = plan.BeschäftigungUID,
+                       .PlanEnd = plan.Bis,
+                       .PlanStart = plan.Von,
+                       .ActivityColor = activity.Farbe,
+                       .ActivityName = activity.Bezeichnung,
+                       .BusinessName = business.Bezeichnung,
+                       .DepartmentName = department.Bezeichnung,
+                       .WorkplaceName = workplace.Bezeichnung}
+        End Function
+
     End Class
 End Namespace

@@ -115,6 +115,26 @@ Namespace Employees
 			If Me._newPresences.Count > 0 Then Me.SaveNewPresences(context)
 		End Sub
 
+		''' <summary>
+		''' The stored presences with the name, short name and icon of their state.
+		''' </summary>
+		Private Shared Function GetPresences(context As Entities) As IQueryable(Of Presence)
+			Return From x In context.ADR_PräsenzenSet
+			       Group Join state In context.StatuswerteSet On x.StatusUID Equals state.StatusUID Into states = Group
+			       From state In states.DefaultIfEmpty()
+			       Select New Presence With {
+				       .EmploymentUID = x.BeschäftigungUID,
+				       .EndTime = x.Bis,
+				       .Note = x.Notiz,
+				       .PlannedEnd = x.GeplantesEnde,
+				       .PresenceUID = x.PräsenzUID,
+				       .StartTime = x.Von,
+				       .StateUID = x.StatusUID,
+				       .StateIcon = context.SymboleSet.Where(Function(symbol) symbol.SymbolUID = state.SymbolUID).Select(Function(symbol) symbol.SymbolKlein).FirstOrDefault(),
+				       .StateName = state.Bezeichnung,
+				       .StateShortname = state.Kürzel}
+		End Function
+
 		Private Sub SaveChangedPresences(context As Entities)
 			Dim ids As IEnumerable(Of Guid) = Me._changedPresences.Select(Function(x) x.PresenceUID)
 			' Loads all changed rows in one query; a record with no stored row is skipped below.

@@ -49,6 +49,43 @@ Namespace Infoboard
 
 #End Region
 
+        ''' <summary>
+        ''' Every employment with its employee and its home activity, business and department.
+        ''' </summary>
+        Private Shared Function GetEmployees(context As Entities) As IQueryable(Of Employee)
+            Return From employment In context.ADR_BeschäftigungenSet
+                   Join employee In context.ADRSet On employment.MitarbeiterUID Equals employee.MitarbeiterUID
+                   Join activity In context.FST_TätigkeitenSet On employment.StammtätigkeitUID Equals activity.TätigkeitUID
+                   Join business In context.FST_BetriebeSet On employment.StammbetriebUID Equals business.BetriebUID
+                   Join department In context.FST_AbteilungenSet On employment.StammabteilungUID Equals department.AbteilungUID
+                   Select New Employee With {
+                       .EmploymentUID = employment.BeschäftigungUID,
+                       .ActivityColor = activity.Farbe,
+                       .ActivityShortname = activity.Kürzel,
+                       .ActivitySortId = activity.SortId,
+                       .BusinessColor = business.Farbe,
+                       .BusinessName = business.Bezeichnung,
+                       .BusinessSortId = business.SortId,
+                       .BusinessUID = business.BetriebUID,
+                       .DepartmentColor = department.Farbe,
+                       .DepartmentName = department.Bezeichnung,
+                       .DepartmentSortId = department.SortId,
+                       .DepartmentUID = department.AbteilungUID,
+                       .DisplayInStampWatch = employment.ImAushangManagerAnzeigen,
+                       .Email = employee.Email,
+                       .EmployedFrom = employment.Von,
+                       .EmployedTo = employment.Bis,
+                       .Foto = context.ADR_FotosSet.Where(Function(f) f.MitarbeiterUID = employee.MitarbeiterUID).Select(Function(f) f.FotoKlein).FirstOrDefault(),
+                       .Gender = employee.Geschlecht,
+                       .IsEmployeeDeleted = employee.Storno,
+                       .IsEmploymentDeleted = employment.Storno,
+                       .LastName = employee.Name,
+                       .Nickname = employee.Rufname,
+                       .State = CType(employment.Status, HumanResourcesEnums.Beschäftigungsstatus),
+                       .Telefone = employee.Telefon,
+                       .Telefone2 = employee.Telefon2}
+        End Function
+
     End Class
 
 End Namespace

@@ -33,5 +33,63 @@ Partial Public Class PlansRepository
             Return GetPlans(entities).Where(query.AsExpression).ToList
         End Using
     End Function
+
+    ''' <summary>
+    ''' The stored plans of employments, each with its activity, business, department and workplace,
+    ''' the employee's contact data and the employment's home activity, business and department.
+    ''' </summary>
+    Private Shared Function GetPlans(entities As Entities) As IQueryable(Of Plan)
+        Return From plan In entities.PläneSet
+               Join workplace In entities.FST_ArbeitsplätzeSet On plan.ArbeitsplatzUID Equals workplace.ArbeitsplatzUID
+               Join business In entities.FST_BetriebeSet On workplace.BetriebUID Equals business.BetriebUID
+               Join department In entities.FST_AbteilungenSet On workplace.AbteilungUID Equals department.AbteilungUID
+               Join activity In entities.FST_TätigkeitenSet On plan.TätigkeitUID Equals activity.TätigkeitUID
+               Join employment In entities.ADR_BeschäftigungenSet On plan.BeschäftigungUID Equals employment.BeschäftigungUID
+               Join employee In entities.ADRSet On employment.MitarbeiterUID Equals employee.MitarbeiterUID
+               Join homeActivity In entities.FST_TätigkeitenSet On employment.StammtätigkeitUID Equals homeActivity.TätigkeitUID
+               Join homeBusiness In entities.FST_BetriebeSet On employment.StammbetriebUID Equals homeBusiness.BetriebUID
+               Join homeDepartment In entities.FST_AbteilungenSet On employment.StammabteilungUID Equals homeDepartment.AbteilungUID
+               Select New Plan With {
+                   .PlanUID = plan.PlanUID,
+                   .BookingDay = plan.Buchungsdatum,
+                   .PlanEnd = plan.Bis,
+                   .PlanStart = plan.Von,
+                   .State = CType(plan.Planstatus, HumanResourcesEnums.PlanStatus),
+                   .ActivityUID = activity.TätigkeitUID,
+                   .ActivityName = activity.Bezeichnung,
+                   .ActivityColor = activity.Farbe,
+                   .ActivityShortname = activity.Kürzel,
+                   .ActivitySortId = activity.SortId,
+                   .BusinessUID = business.BetriebUID,
+                   .BusinessColor = business.Farbe,
+                   .BusinessName = business.Bezeichnung,
+                   .BusinessSortId = business.SortId,
+                   .DepartmentUID = department.AbteilungUID,
+                   .DepartmentColor = department.Farbe,
+                   .DepartmentName = department.Bezeichnung,
+                   .DepartmentSortId = department.SortId,
+                   .WorkplaceUID = workplace.ArbeitsplatzUID,
+                   .WorkplaceColor = workplace.Farbe,
+                   .WorkplaceName = workplace.Bezeichnung,
+                   .EmploymentUID = employment.BeschäftigungUID,
+                   .DisplayEmploymentInStampWatch = employment.ImAushangManagerAnzeigen,
+                   .Email = employee.Email,
+                   .EmployeeFoto = entities.ADR_FotosSet.Where(Function(f) f.MitarbeiterUID = employee.MitarbeiterUID).Select(Function(f) f.FotoKlein).FirstOrDefault(),
+                   .EmployeeName = employee.Rufname,
+                   .Telefone = employee.Telefon,
+                   .EmploymentDefaultActivityUID = homeActivity.TätigkeitUID,
+                   .EmploymentDefaultActivityColor = homeActivity.Farbe,
+                   .EmploymentDefaultActivityShortname = homeActivity.Kürzel,
+                   .EmploymentDefaultActivitySortId = homeActivity.SortId,
+                   .EmploymentDefaultBusinessUID = homeBusiness.BetriebUID,
+                   .EmploymentDefaultBusinessColor = homeBusiness.Farbe,
+                   .EmploymentDefaultBusinessName = homeBusiness.Bezeichnung,
+                   .EmploymentDefaultBusinessSortId = homeBusiness.SortId,
+                   .EmploymentDefaultDepartmentUID = homeDepartment.AbteilungUID,
+                   .EmploymentDefaultDepartmentColor = homeDepartment.Farbe,
+                   .EmploymentDefaultDepartmentName = homeDepartment.Bezeichnung,
+                   .EmploymentDefaultDepartmentSortId = homeDepartment.SortId,
+                   .EmploymentDefaultWorkplaceUID = employment.StammarbeitsplatzUID}
+    End Function
 End Class
 End Namespace
