@@ -5,10 +5,10 @@ Imports System.Collections.Generic
 
 Namespace Events
     ''' <summary>
-    ''' Repository for events. Add, Delete and MarkAsChanged only record changes. This interface
-    ''' declares no SaveChanges of its own.
+    ''' Repository for events. Add, Delete and MarkAsChanged only record changes.
     ''' </summary>
     Public Interface IEventsRepository
+        Inherits IRepository
 
         ''' <summary>
         ''' [event] is bracketed because Event is a keyword in Visual Basic. The same holds for the
@@ -24,6 +24,7 @@ Namespace Events
         ''' Discards changes recorded through this repository that have not been saved.
         ''' </summary>
         Sub ClearChanges()
+        Sub SaveChanges()
 
         ''' <summary>
         ''' The Event (Model) for the given Id

@@ -126,5 +126,140 @@ Namespace Events
                 End With
             Next
         End Sub
+        Private Function GetEvents(query As Expression(Of Func(Of Model.Events, Boolean))) As List(Of [Event])
+            Using context = _contextFactory.Invoke
+                context.SetAsReadOnly()
+                Return GetEvents(context, query)
+            End Using
+        End Function
+
+        Private Function GetEvents(context As Entities, query As Expression(Of Func(Of Model.Events, Boolean))) As List(Of [Event])
+            Dim midnight = TimeSpan.Zero
+            Dim events = context.EventsSet.Where(query).Select(Function(ev) New [Event]() With {
+                    .AmountChildren = ev.AnzahlKinder,
+                    .BusinessId = ev.BetriebUID,
+                    .CategoryName = ev.Kategorien.Bezeichnung,
+                    .CategoryUID = ev.EventKategorieUID,
+                    .Color = ev.Farbe,
+                    .ContactUID = ev.Ansprechpartner1UID,
+                    .CostsBudget = ev.BudgetKosten,
+                    .CustomerAddressUID = ev.KundenadresseUID,
+                    .CustomerName = ev.Kunden.Name,
+                    .CustomerUID = ev.KundeUID,
+                    .EventEnd = ev.EndeDatum,
+                    .EventEndTime = If(ev.EndeZeit, midnight),
+                    .EventStart = ev.StartDatum,
+                    .EventStartTime = If(ev.StartZeit, midnight),
+                    .EventUID = ev.EventUID,
+                    .GroupName = ev.Gruppen.Bezeichnung,
+                    .GroupUID = ev.EventGruppeUID,
+                    .HasMultipleDays = ev.Mehrtägig,
+                    .HoursBudget = ev.BudgetStunden,
+                    .Id = If(ev.Id, 0),
+                    .IdPrefix = ev.IdPrefix,
+                    .IdSuffix = ev.IdSuffix,
+                    .IsTemplate = ev.IstVorlage,
+                    .MaximumNumberOfPersons = ev.AnzahlGästeBis,
+                    .MinimumNumberOfPersons = ev.AnzahlPersonen,
+                    .Name = ev.Bezeichnung,
+                    .Note = ev.Notiz,
+                    .ParentUID = ev.ParentUID,
+                    .PreparationEnd = ev.EndeNachbereitung,
+                    .PreparationStart = ev.StartVorbereitung,
+                    .RootUID = ev.RootUID,
+                    .Shortname = ev.Kürzel,
+                    .StateUID = ev.StatusUID,
+                    .Visibility = CType(ev.Sichtbarkeitsberechtigung, HumanResourcesEnums.Events.EventVisibilities),
+                    .VisibleInPortal = ev.InMitarbeiterPortalAnzeigen,
+                    .VisibleInPortalFrom = ev.AnzeigenAb,
+                    .WishesUntil = ev.WunschDeadline
+                }).ToList()
+            Dim withState = events.Where(Function(ev) ev.StateUID.HasValue).ToList()
+            SetStates(context, withState.Select(Function(ev) ev.StateUID.Value).Distinct().ToList(), withState)
+            Return events
+        End Function
+
+        ''' <summary>
+        ''' Not cancelled events that overlap the days from startDate to endDate; with the preparation
+        ''' days, an event also counts while it is prepared or wound up.
+        ''' </summary>
+        Private Shared Function GetIntervalQuery(startDate As Date, endDate As Date, includePreparing As Boolean) As Expression(Of Func(Of Model.Events, Boolean))
+            Dim firstDay = startDate.Date
+            Dim lastDay = endDate.Date
+            If includePreparing Then
+                Return Function(ev) Not ev.Storniert AndAlso
+                                    If(ev.StartVorbereitung, ev.StartDatum) <= lastDay AndAlso
+                                    If(ev.EndeNachbereitung, ev.EndeDatum) >= firstDay
+            End If
+            Return Function(ev) Not ev.Storniert AndAlso ev.StartDatum <= lastDay AndAlso ev.EndeDatum >= firstDay
+        End Function
+
+        Public Function GetEvents(startDate As Date, endDate As Date, Optional includePreparing As Boolean = True) As IList(Of [Event]) Implements IEventsRepository.GetEvents
+            Return GetEvents(GetIntervalQuery(startDate, endDate, includePreparing))
+        End Function
+
+        Public Function GetEvents(startDate As Date, endDate As Date, category As Guid?, [group] As Guid?, onlyTemplates As Boolean) As IList(Of ListEvent) Implements IEventsRepository.GetEvents
+            Dim anyCategory = Not category.HasValue
+            Dim anyGroup = Not [group].HasValue
+            Dim categoryId = category.GetValueOrDefault()
+            Dim groupId = [group].GetValueOrDefault()
+            Return GetListEvents(GetIntervalQuery(startDate, endDate, False).AndAlso(
+                                 Function(ev) (anyCategory OrElse ev.EventKategorieUID = categoryId) AndAlso
+                                              (anyGroup OrElse ev.EventGruppeUID = groupId) AndAlso
+                                              ev.IstVorlage = onlyTemplates))
+        End Function
+
+        Public Function GetEvents(startDate As Date, endDate As Date, states As IEnumerable(Of Guid), categories As IEnumerable(Of Guid), groups As IEnumerable(Of Guid)) As IList(Of ListEvent) Implements IEventsRepository.GetEvents
+            Dim stateIds = If(states, {}).ToList()
+            Dim categoryIds = If(categories, {}).ToList()
+            Dim groupIds = If(groups, {}).ToList()
+            Dim anyState = stateIds.Count = 0
+            Dim anyCategory = categoryIds.Count = 0
+            Dim anyGroup = groupIds.Count = 0
+            Return GetListEvents(GetIntervalQuery(startDate, endDate, False).AndAlso(
+                                 Function(ev) (anyState OrElse stateIds.Contains(ev.StatusUID.Value)) AndAlso
+                                              (anyCategory OrElse categoryIds.Contains(ev.EventKategorieUID.Value)) AndAlso
+                                              (anyGroup OrElse groupIds.Contains(ev.EventGruppeUID.Value))))
+        End Function
+
+        Public Function GetEvents(search As String) As IList(Of ListEvent) Implements IEventsRepository.GetEvents
+            Dim text = If(search, String.Empty)
+            Return GetListEvents(Function(ev) Not ev.Storniert AndAlso (ev.Bezeichnung.Contains(text) OrElse ev.Kürzel.Contains(text)))
+        End Function
+
+        Public Function GetTemplates(businessIds As IEnumerable(Of Guid)) As IList(Of [Event]) Implements IEventsRepository.GetTemplates
+            Dim ids = If(businessIds, {}).ToList()
+            Return GetEvents(Function(ev) ev.IstVorlage AndAlso Not ev.Storniert AndAlso ids.Contains(ev.BetriebUID))
+        End Function
+
+        ''' <summary>
+        ''' Events of the day (or of the search range) whose name or short name holds the search text,
+        ''' limited to what the user's employment may see; Source tells how the user is linked.
+        ''' </summary>
+        Public Function SearchEvents(parameters As Search.EventSearchParameters) As IList(Of Search.SearchEventResult) Implements IEventsRepository.SearchEvents
+            Dim fromDay = If(parameters.UseTimeRange, parameters.SearchRangeFrom, parameters.Day)
+            Dim untilDay = If(parameters.UseTimeRange, parameters.SearchRangeUntil, parameters.Day)
+            Dim text = If(parameters.SearchText, String.Empty)
+            Using context = _contextFactory.Invoke
+                context.SetAsReadOnly()
+                Dim query = GetIntervalQuery(fromDay, untilDay, parameters.IncludePreparing).AndAlso(
+                    Function(ev) ev.Bezeichnung.Contains(text) OrElse ev.Kürzel.Contains(text))
+                Dim visibility = EventSearchQueries.GetEventVisibilityQuery(context, EventSearchQueries.VisibilityQueryParameters.FromEventSearchParameters(parameters))
+                If visibility IsNot Nothing Then query = query.AndAlso(visibility)
+                Dim results = GetListEvents(context, query).Select(Function(ev) Search.SearchEventResult.Create(ev)).ToList()
+                If parameters.UserEmploymentId.HasValue Then
+                    Dim employmentId = parameters.UserEmploymentId.Value
+                    Dim eventIds = results.Select(Function(ev) ev.EventUID).ToList()
+                    Dim functions = context.EventbearbeiterSet.Where(Function(editor) editor.BeschäftigungUID = employmentId AndAlso eventIds.Contains(editor.EventUID)).
+                        Select(Function(editor) New With {editor.EventUID, editor.Funktion}).ToList()
+                    For Each result In results
+                        Dim roles = functions.Where(Function(editor) editor.EventUID = result.EventUID).ToList()
+                        result.Source = If(roles.Any(Function(editor) editor.Funktion = HumanResourcesEnums.Events.Bearbeiterfunktionen.Creator), Search.UserEmploymentEventSource.IsCreator,
+                                           If(roles.Count > 0, Search.UserEmploymentEventSource.IsEditor, Search.UserEmploymentEventSource.Employment))
+                    Next
+                End If
+                Return results
+            End Using
+        End Function
     End Class
 End Namespace

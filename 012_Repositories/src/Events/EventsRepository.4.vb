@@ -20,7 +20,7 @@ Namespace Events
                 ' subquery for each event. Only company-link rows count, so an event without such
                 ' rows fails an active filter.
                 Dim visibilitiesQuery = From visibility In context.SichtbarkeitenSet
-                                        Where visibility.LinkTyp = EventLinkTypes.Firma
+                                        Where visibility.LinkTyp = HumanResourcesEnums.SichtbarkeitLinkTypen.Events
                                         Select New With {.EventId = visibility.LinkUID,
                                                          .BusinessId = visibility.BetriebUID,
                                                          .DepartmentId = visibility.AbteilungUID}
