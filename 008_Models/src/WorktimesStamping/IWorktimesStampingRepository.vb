@@ -50,6 +50,8 @@ Public Interface IWorktimesStampingRepository
 
     Function GetEventsWorktimes(ByVal eventIds As IEnumerable(Of Guid), day As DateTime) As IList(Of Worktime)
 
+    Function CalculateHours(startTime As Date?, endTime As Date?) As Double
+
 #End Region
 
 End Interface

@@ -142,6 +142,32 @@ Namespace Events
             FillStates(context, memberInfo)
         End Sub
 
+        Private Sub FillEmploymentEventMember(context As Entities, info As MemberInfo)
+            If Not info.EmploymentIds.Any() Then
+                Return
+            End If
+            Dim membersDictionary = (From employment In context.ADR_BeschäftigungenSet
+                                     Join employee In context.ADRSet On employment.MitarbeiterUID Equals employee.MitarbeiterUID
+                                     Join business In context.FST_BetriebeSet On employment.StammbetriebUID Equals business.BetriebUID
+                                     Join department In context.FST_AbteilungenSet On employment.StammabteilungUID Equals department.AbteilungUID
+                                     Where info.EmploymentIds.Contains(employment.BeschäftigungUID)
+                                     Select employment.BeschäftigungUID, employment.Mitarbeiterkategorie, employee.Vorname, employee.Name, employee.Geschlecht,
+                                            BusinessName = business.Bezeichnung, DepartmentName = department.Bezeichnung).
+                         ToDictionary(Function(x) x.BeschäftigungUID, Function(x) x)
+            For Each member In info.MembersWithEmployments
+                ' Employments without a matching row keep their names unset.
+                If membersDictionary.ContainsKey(member.LinkUID) Then
+                    Dim data = membersDictionary(member.LinkUID)
+                    member.FirstName = data.Vorname
+                    member.LastName = data.Name
+                    member.Gender = If(data.Geschlecht, HumanResourcesEnums.Geschlecht.Weiblich, HumanResourcesEnums.Geschlecht.Männlich)
+                    member.EmploymentCategory = CType(data.Mitarbeiterkategorie, HumanResourcesEnums.MitarbeiterKategorie)
+                    member.BusinessName = data.BusinessName
+                    member.DepartmentName = data.DepartmentName
+                End If
+            Next
+        End Sub
+
         Private Sub FillOtherEventMember(context As Entities, info As MemberInfo)
             If Not info.OtherIds.Any() Then
                 Return

@@ -147,7 +147,7 @@ Namespace WorktimesStamping
         ''' <summary>
         ''' Lädt alle Zeiten der angegebenen Veranstaltungen am angegebenen Tag
         ''' </summary>
-        Public Function GetEventsWorktimes(eventIds As IEnumerable(Of Guid), day As Date) As IList(Of Worktime)
+        Public Function GetEventsWorktimes(eventIds As IEnumerable(Of Guid), day As Date) As IList(Of Worktime) Implements IWorktimesStampingRepository.GetEventsWorktimes
 
             Using context = _contextFactory()
                 context.Database.Connection.Open()
