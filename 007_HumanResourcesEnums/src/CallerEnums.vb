@@ -988,6 +988,7 @@ End Enum
 
 Public Enum EmpfängerLinkTypen
     Feed
+    Gruppenbeschäftigung = Feed
 End Enum
 
 Public Enum EmpfängerTypen
@@ -995,6 +996,7 @@ Public Enum EmpfängerTypen
     Team
     Collegentreffen
     Mitarbeiter = Employee
+    Group = Employee
 End Enum
 
 Public Enum ErinnerungenLinkTypen
@@ -1061,6 +1063,16 @@ Public Enum KontaktLinkTypen
     Person = Mitarbeiter
     Mitarbeiterkontakt = Mitarbeiter
 End Enum
+
+''' <summary>
+''' The objects a history entry (Historieneinträge.LinkTyp) belongs to. In a module, so that
+''' Models.Feeds.LinkTypes keeps its unqualified name where both namespaces are imported.
+''' </summary>
+Public Module HistoryLinks
+    Public Enum LinkTypes
+        Aufgabe
+    End Enum
+End Module
 
 Public Enum Kostenstellenquellen
     Keine
