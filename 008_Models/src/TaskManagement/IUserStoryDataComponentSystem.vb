@@ -2,9 +2,9 @@ Imports Models.Common
 
 Namespace TaskManagement
     ''' <summary>
-    ''' The data components that edit and list user stories, with their tasks, states and types.
+    ''' The data components that edit and list user stories, with their tasks, states, types and participants.
     ''' </summary>
     Public Interface IUserStoryDataComponentSystem
-        Inherits IDataComponentSystem, IUserStoryDataComponent, ITaskDataComponent, IStatesDataComponent, ITypesDataComponent
+        Inherits IDataComponentSystem, IUserStoryDataComponent, ITaskDataComponent, IStatesDataComponent, ITypesDataComponent, Participants.IParticipantsDataComponent
     End Interface
 End Namespace

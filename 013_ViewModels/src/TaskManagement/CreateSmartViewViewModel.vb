@@ -1029,6 +1029,28 @@ Namespace TaskManagement
             Return x
         End Function
 
+        ''' <summary>
+        ''' The saved employments of a view, checked; the user's placeholder, which stands in no
+        ''' table, comes back as the placeholder entry.
+        ''' </summary>
+        Private Function GetEmploymentData(ids As IEnumerable(Of Guid)) As List(Of Models.TaskManagement.Employment)
+            Dim wanted As New HashSet(Of Guid)(If(ids, New Guid() {}))
+            Dim result As New List(Of Models.TaskManagement.Employment)
+            If wanted.Remove(Models.TaskManagement.SmartView.UserEmploymentIDPlaceholder) Then result.Add(GetUserEmploymentPlaceholder)
+            If wanted.Count = 0 Then Return result
+            Using context = _contextFactory.Invoke()
+                result.AddRange(context.ADR_BeschäftigungenSet.Where(Function(x) wanted.Contains(x.BeschäftigungUID)).Select(Function(x) New With {x.BeschäftigungUID, x.Mitarbeiterkategorie, x.ADR.Name, x.ADR.Vorname, x.ADR.Kürzel, x.ADR.Geschlecht}).ToList.
+                    Select(Function(x) New Models.TaskManagement.Employment With {
+                        .UID = x.BeschäftigungUID,
+                        .Name = String.Join(", ", {x.Name, x.Vorname}.Where(Function(n) Not String.IsNullOrEmpty(n))),
+                        .ShortName = x.Kürzel,
+                        .Category = CType(x.Mitarbeiterkategorie, HumanResourcesEnums.MitarbeiterKategorie),
+                        .Gender = x.Geschlecht,
+                        .IsSelected = True}))
+            End Using
+            Return result
+        End Function
+
         Private Function GetTeams(ids As IEnumerable(Of Guid)) As List(Of Models.Organization.Team)
             Dim teamIds As IEnumerable(Of Guid) = If(ids, New Guid() {})
             ' A Nothing id list is treated as empty and gives no teams.
