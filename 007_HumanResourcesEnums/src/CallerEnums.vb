@@ -1283,10 +1283,11 @@ Public Enum LesevermerkAnzeigestatus
 End Enum
 
 ''' <summary>
-''' No caller names a member: the stored number passes through unchanged.
+''' The task edit screen marks a task read as Aufgabe; other stored numbers pass through unchanged.
 ''' </summary>
 Public Enum LesevermerkLinkTypen
     Keine = 0
+    Aufgabe
 End Enum
 
 ''' <summary>

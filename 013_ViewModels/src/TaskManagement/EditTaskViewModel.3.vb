@@ -984,6 +984,33 @@ Namespace TaskManagement
 			Return task
 
 		End Function
+		''' <summary>
+		''' The preset's folder when it stands, else the user's first folder in the order the folder
+		''' lists show (prefix, id, suffix, name), else none.
+		''' </summary>
+		Private Function GetProject(projectUID As Guid, kind As TaskArten) As Guid
+			If projectUID <> Guid.Empty AndAlso _repository.TaskFolders.GetItem(projectUID) IsNot Nothing Then Return projectUID
+			Return _repository.TaskFolders.GetEmploymentFolders(_employmentUID).OrderBy(Function(x) x.IdPrefix).ThenBy(Function(x) x.Id).ThenBy(Function(x) x.IdSuffix).ThenBy(Function(x) x.Name).Select(Function(x) x.ProjectUID).FirstOrDefault
+		End Function
+
+		''' <summary>
+		''' The creator's short name and the creation time, e.g. "MM-241215-083012".
+		''' </summary>
+		Private Function GetNewTaskTicketId(creatorEmploymentUID As Guid) As String
+			Dim shortName = _context.ADR_BeschäftigungenSet.Where(Function(x) x.BeschäftigungUID = creatorEmploymentUID).Select(Function(x) x.ADR.Kürzel).FirstOrDefault
+			Return String.Join("-", {shortName, Date.Now.ToString("yyMMdd-HHmmss")}.Where(Function(x) Not String.IsNullOrEmpty(x)))
+		End Function
+
+		''' <summary>
+		''' The names the task shows for its folder, creator and editor, read from their ids.
+		''' </summary>
+		Private Sub SetNewTaskNames(task As TaskData)
+			Dim nickname = Function(uid As Guid) _context.ADR_BeschäftigungenSet.Where(Function(x) x.BeschäftigungUID = uid).Select(Function(x) x.ADR.Rufname).FirstOrDefault
+			task.ProjectName = If(task.ProjectUID = Guid.Empty, Nothing, _repository.TaskFolders.GetItem(task.ProjectUID)?.Name)
+			task.CreatorName = nickname(task.CreatorUID)
+			task.EditorName = If(task.EditorUID.HasValue, nickname(task.EditorUID.Value), Nothing)
+		End Sub
+
 
 	End Class
 

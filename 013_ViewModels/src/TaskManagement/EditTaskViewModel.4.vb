@@ -127,5 +127,39 @@ Namespace TaskManagement
             End Try
         End Sub
 
+        ''' <summary>
+        ''' The task's details in the order TryLoadTaskDetails takes them: version info, actions,
+        ''' history, meeting links and tags.
+        ''' </summary>
+        Private Function GetTaskData(taskUID As Guid) As Tuple(Of VersionInfo, ObjectModel.ObservableCollection(Of TaskActionData), IEnumerable(Of TaskHistoryEntry), ObjectModel.ObservableCollection(Of MeetingLink), ObjectModel.ObservableCollection(Of TaskTagAssignment))
+            Dim tags = (From x In _context.TaskTagsSet Where x.TaskUID = taskUID
+                        Select New TaskTagAssignment With {.AssignmentUID = x.ZuordnungUID, .TagUID = x.TagUID, .TagName = x.Tags.Bezeichnung, .TagColor = x.Tags.Farbe}).ToList
+            Return Tuple.Create(_repository.VersionInfo.GetTaskInfo(taskUID).FirstOrDefault,
+                                New ObjectModel.ObservableCollection(Of TaskActionData)(_repository.Actions.GetTaskActions(taskUID)),
+                                _repository.HistoryEntries.GetEntries(taskUID),
+                                New ObjectModel.ObservableCollection(Of MeetingLink)(_repository.MeetingLinks.GetMeetings(taskUID)),
+                                New ObjectModel.ObservableCollection(Of TaskTagAssignment)(tags))
+        End Function
+
+        ''' <summary>
+        ''' Marks the task as read by the user now: the user's earlier mark is moved to now, or a
+        ''' first one is written.
+        ''' </summary>
+        Private Async Function CreateReadMarkAsync(taskUID As Guid) As System.Threading.Tasks.Task
+            Await System.Threading.Tasks.Task.Factory.StartNew(
+                Sub()
+                    Dim mark = _repository.ReadMarks.GetReadMark(LesevermerkLinkTypen.Aufgabe, taskUID, _employmentUID)
+                    If mark Is Nothing Then
+                        _repository.ReadMarks.Add(New Models.Common.ReadMark With {
+                            .ReadMarkUID = Guid.NewGuid, .LinkType = LesevermerkLinkTypen.Aufgabe, .LinkUID = taskUID,
+                            .EmploymentUID = _employmentUID, .ReadAt = Date.Now, .ReadWithProgram = CType(_progId, ProgrammIds)})
+                    Else
+                        mark.ReadAt = Date.Now
+                        _repository.ReadMarks.MarkAsChanged(mark)
+                    End If
+                    _repository.ReadMarks.SaveChanges()
+                End Sub)
+        End Function
+
     End Class
 End Namespace

@@ -45,6 +45,69 @@ Partial Public Class EditTaskViewModel
         Return types
     End Function
 
+    ' The edit commands open the caller's editors; a list the editor changed is read again.
+    Private Async Sub EditState()
+        Try
+            If _editStates.EditStates(HumanResourcesEnums.StatuswerteTypen.Task) Then States = New ObjectModel.ReadOnlyCollection(Of NameValuePair(Of Guid))(Await GetStates(_context))
+        Catch ex As Exception
+            _exceptionHandler?.HandleException("Fehler beim Bearbeiten der Status", ex, NameOf(EditState))
+        End Try
+    End Sub
+
+    Private Function CanEditState() As Boolean
+        Return _editStates IsNot Nothing
+    End Function
+
+    Private Sub EditContexts()
+        If _editContexts.EditContexts() Then SetTaskContextName()
+    End Sub
+
+    Private Function CanEditContext() As Boolean
+        Return _editContexts IsNot Nothing
+    End Function
+
+    Private Async Sub EditType()
+        Try
+            If _editTypes.EditTypes(_typesType) Then Types = New ObjectModel.ReadOnlyCollection(Of NameValuePair(Of Guid))(Await GetTypes(_context))
+        Catch ex As Exception
+            _exceptionHandler?.HandleException("Fehler beim Bearbeiten der Typen", ex, NameOf(EditType))
+        End Try
+    End Sub
+
+    Private Function CanEditType() As Boolean
+        Return _editTypes IsNot Nothing
+    End Function
+
+    Private Sub EditActionTypes()
+        If _editTypes.EditTypes(HumanResourcesEnums.TypTypen.TaskAction) Then
+            ActionTypes = (From x In _context.TypenSet Where Not x.Storno AndAlso x.Typ = HumanResourcesEnums.TypTypen.TaskAction
+                           Select New NameValuePair(Of Guid) With {.Value = x.TypUID, .Name = x.Bezeichnung}).ToList
+        End If
+    End Sub
+
+    Private Function CanEditActionTypes() As Boolean
+        Return _editTypes IsNot Nothing
+    End Function
+
+    ''' <summary>
+    ''' A new action of the user for the shown task, dated today, as its next step; it is selected
+    ''' for editing and saved with the task.
+    ''' </summary>
+    Private Sub CreateAction()
+        If Actions Is Nothing Then Actions = New ObjectModel.ObservableCollection(Of TaskActionData)
+        Dim action As New TaskActionData With {
+            .TaskActionUID = Guid.NewGuid, .TaskUID = _task.TaskUID, .EditorUID = _employmentUID,
+            .Day = Date.Now.Date, .Step = If(_actions.Count = 0, 1, _actions.Max(Function(x) x.Step) + 1)}
+        _repository.Actions.Add(action)
+        _actions.Add(action)
+        SelectedAction = action
+        TaskHasUnsavedChanges = True
+    End Sub
+
+    Private Function CanCreateAction() As Boolean
+        Return _task IsNot Nothing
+    End Function
+
 #End Region
 
 End Class

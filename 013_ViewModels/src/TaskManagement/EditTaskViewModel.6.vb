@@ -47,6 +47,28 @@ Partial Public Class EditTaskViewModel
         End Try
     End Function
 
+    ''' <summary>
+    ''' The reminder child marks its edits in the reminders repository, which the task's data
+    ''' context does not save; they are saved here, before the context.
+    ''' </summary>
+    Private Sub HackForReminder()
+        If _reminder.HasUnsavedChanges Then _repository.Reminders.SaveChanges()
+    End Sub
+
+    ''' <summary>
+    ''' Records the save in the task's history: created for a new task, a state change when the
+    ''' state differs from the one loaded, else an edit. Nothing is recorded without task edits.
+    ''' </summary>
+    Private Sub AddHistoryEntries()
+        If _task Is Nothing OrElse Not _taskHasUnsavedChanges Then Return
+        Dim action = If(_isNewTask, TaskHistorieAktionen.Erstellt,
+                        If(IsDifferent(_previousState, _task.StateUID), TaskHistorieAktionen.StatusGewechselt, TaskHistorieAktionen.Bearbeitet))
+        _repository.HistoryEntries.Add(New Models.TaskManagement.TaskHistoryEntry With {
+            .HistoryEntryUID = Guid.NewGuid, .Action = action, .ProgramId = _progId, .TaskUID = _task.TaskUID,
+            .Time = Date.Now, .EmploymentUID = _employmentUID})
+        _previousState = _task.StateUID
+    End Sub
+
     Private Async Function RemoveRepeatAsync(repeatUID As Guid) As Task
         Dim repeat = Await _context.RepeatsSet.FindAsync(repeatUID)
         If repeat IsNot Nothing Then

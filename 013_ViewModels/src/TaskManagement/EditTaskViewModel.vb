@@ -187,6 +187,46 @@ Namespace TaskManagement
             End Select
         End Sub
 
+        ''' <summary>
+        ''' The task's own edits, its notes' and its reminder's, in one flag for the screen.
+        ''' </summary>
+        Public ReadOnly Property HasUnsavedChanges As Boolean
+            Get
+                Return _taskHasUnsavedChanges OrElse (_notesViewModel IsNot Nothing AndAlso _notesViewModel.HasChanges) OrElse (_reminder IsNot Nothing AndAlso _reminder.HasUnsavedChanges)
+            End Get
+        End Property
+
+        Public Property TaskHasUnsavedChanges As Boolean
+            Get
+                Return _taskHasUnsavedChanges
+            End Get
+            Set(value As Boolean)
+                If _taskHasUnsavedChanges <> value Then
+                    _taskHasUnsavedChanges = value
+                    OnPropertyChanged(NameOf(TaskHasUnsavedChanges))
+                    OnPropertyChanged(NameOf(HasUnsavedChanges))
+                End If
+            End Set
+        End Property
+
+        Public ReadOnly Property CreateActionCommand As DelegatedCommand
+            Get
+                Return _CreateActionCommand
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Detaches the handlers on the children and closes the data context.
+        ''' </summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If disposedValue Then Return
+            RemoveHandler _notesViewModel.PropertyChanged, AddressOf NotesViewModel_PropertyChanged
+            RemoveHandler _reminder.PropertyChanged, AddressOf RemindersViewModel_PropertyChanged
+            If _feedsCounts IsNot Nothing Then RemoveHandler _feedsCounts.PropertyChanged, AddressOf FeedsCounts_PropertyChanged
+            _context.Dispose()
+            disposedValue = True
+        End Sub
+
 #Region "Task"
 #Region "Properties"
 #Region "General"

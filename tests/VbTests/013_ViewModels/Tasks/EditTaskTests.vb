@@ -1,0 +1,39 @@
+Imports Lorvator.DataModels.HumanResources
+Imports Models.TaskManagement
+Imports ViewModels.TaskManagement
+Imports Xunit
+
+Public Class EditTaskTests
+
+    <Fact>
+    Public Sub EditingATask_MarksItUnsavedKeepsTheMarkOverListSwapsAndNumbersNewActions()
+        Dim added As New List(Of TaskActionData)
+        Dim actions = New InterfaceFake(Of ITaskActionsRepository)().Answer("Add",
+            Function(args) As Object
+                added.Add(DirectCast(args(0), TaskActionData))
+                Return Nothing
+            End Function).Instance
+        Dim unitOfWork = New InterfaceFake(Of ITaskUnitOfWork)().Answer("get_Actions", Function(args) actions).Instance
+        Dim contextFactory As Func(Of Entities) = Function() New Entities(DataModelsHumanResources.EntitiesTests.ConnectionString())
+        Using viewModel As New EditTaskViewModel(contextFactory, unitOfWork, Nothing, Nothing, Guid.NewGuid(), 0, Nothing, Nothing, Nothing,
+                                                 Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Assert.False(viewModel.CreateActionCommand.CanExecute(Nothing))
+            viewModel.Task = New TaskData() With {.TaskUID = Guid.NewGuid()}
+            Assert.False(viewModel.HasUnsavedChanges)
+
+            viewModel.Kinds = New List(Of Models.Common.NameValuePair(Of HumanResourcesEnums.TaskArten))
+            Assert.False(viewModel.TaskHasUnsavedChanges)
+            viewModel.TaskName = "Angebot schreiben"
+            Assert.True(viewModel.HasUnsavedChanges)
+            viewModel.TaskHasUnsavedChanges = False
+
+            viewModel.CreateActionCommand.Execute(Nothing)
+            viewModel.CreateActionCommand.Execute(Nothing)
+            Assert.Equal({1, 2}, viewModel.Actions.Select(Function(x) x.Step))
+            Assert.Equal(viewModel.Actions, added)
+            Assert.Same(added(1), viewModel.SelectedAction)
+            Assert.True(viewModel.TaskHasUnsavedChanges)
+        End Using
+    End Sub
+
+End Class
