@@ -1,0 +1,36 @@
+Imports HumanResourcesEnums
+Imports Models.Roadmaps
+Imports Models.Roadmaps.Chapters
+Imports Models.Roadmaps.Goals
+Imports Models.ScoreSystem
+Imports ViewModels.Roadmaps
+Imports ViewModels.Roadmaps.Lists
+Imports Xunit
+
+Public Class RoadmapContentTests
+
+    <Fact>
+    Public Async Function RoadmapContent_HangsChaptersUnderTheirGoalAndShowsTheScoresOfTheSelectedItem() As Task
+        Dim roadmap = Guid.NewGuid()
+        Dim goal As New Goal With {.Id = Guid.NewGuid(), .Name = "Ziel"}
+        Dim chapter As New Chapter With {.Id = Guid.NewGuid(), .GoalId = goal.Id, .Name = "Kapitel"}
+        Dim score As New ObjectScore With {.Id = Guid.NewGuid(), .ObjectType = ObjectScoreLinkTyp.Chapter, .ObjectId = chapter.Id, .Value = 4}
+        Dim goals = New InterfaceFake(Of IGoalsRepository)().Answer("GetRoadmapGoals", Function(args) If(DirectCast(args(0), Guid) = roadmap, {goal}, New Goal() {})).Instance
+        Dim chapters = New InterfaceFake(Of IChapterRepository)().Answer("GetGoalsChapters",
+            Function(args) DirectCast(args(0), IEnumerable(Of Guid)).SelectMany(Function(id) If(id = goal.Id, {chapter}, New Chapter() {})).ToList()).Instance
+        Dim scores = New InterfaceFake(Of IObjectScoresRepository)().Answer("GetObjectScores",
+            Function(args) If(CType(args(0), ObjectScoreLinkTyp) = ObjectScoreLinkTyp.Chapter AndAlso DirectCast(args(1), Guid) = chapter.Id, {score}, New ObjectScore() {})).Instance
+        Dim dataComponents = New InterfaceFake(Of IRoadmapsDataComponentSystem)().
+            Answer("get_Goals", Function(args) goals).Answer("get_Chapters", Function(args) chapters).Answer("get_ObjectScores", Function(args) scores).Instance
+        Dim viewModel As New RoadmapContentListViewModel(dataComponents, New InterfaceFake(Of INotifySelectedRoadmapChanged)().Instance)
+
+        Await viewModel.LoadContentItemsAsync(roadmap)
+
+        Dim goalItem = viewModel.ContentItems.Single(Function(x) x.Type = ContentTyp.Goal)
+        Assert.Equal(chapter.Id, goalItem.SubItems.Single().Id)
+        viewModel.SelectedItem = goalItem.SubItems.Single()
+        Await Task.Delay(200)
+        Assert.Equal({score}, viewModel.Scores.Scores)
+    End Function
+
+End Class
