@@ -313,6 +313,7 @@ Namespace Rooms
 
 		Public Async Function SaveChangesAsync() As Task
 			Dim canSaveChanges = Await CheckAndPrepareForSaveAsync()
+			If canSaveChanges Then Await SaveAsync()
 		End Function
 
 	End Class
