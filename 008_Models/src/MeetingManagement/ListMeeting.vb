@@ -65,6 +65,15 @@ Public Class ListMeeting
 
     Public Property IsDayNotFix As Boolean
 
+    ''' <summary>
+    ''' The date a meeting list is grouped and ordered by: the meeting's day.
+    ''' </summary>
+    Public ReadOnly Property Groupable_Date As Date
+        Get
+            Return Day
+        End Get
+    End Property
+
     Public Property FactoryShortName As String
 
     Public Property FactoryColor As Integer

@@ -52,7 +52,7 @@ Namespace MeetingManagement
                     _meeting.StateUID = nullableState
                     ' The lookup uses the raw value. When no state matches, the selected list
                     ' entry's icon, short name and internal value are cleared to Nothing.
-                    Dim state = MeetingList.States?.FirstOrDefault(Function(s) s.SelectableObject.UID = value)
+                    Dim state = MeetingList.States?.FirstOrDefault(Function(s) s.SelectableObject.StateUID = value)
 
                     _selectedMeeting.StateIcon = state?.SelectableObject?.Icon
                     _selectedMeeting.StateShortName = state?.SelectableObject?.ShortName

@@ -382,7 +382,7 @@ Namespace MeetingManagement
         ''' <summary>
         ''' Lädt die Daten der Auswahllisten
         ''' </summary>
-        Private Function GetListData() As MetadataLoadResult
+        Private Function LoadMetadata() As MetadataLoadResult
             Dim result As New MetadataLoadResult() With
                 {
                     .Businesses = GetBusinesses(),

@@ -50,7 +50,7 @@ Namespace MeetingManagement
             Public Votings As List(Of AlternativeVoting)
         End Class
 
-        Private Function GetAgenda() As ObservableCollection(Of MeetingTop)
+        Private Function LoadAgenda() As ObservableCollection(Of MeetingTop)
             ' Without a selected meeting this returns an empty collection instead of querying.
             If _selectedMeeting Is Nothing Then Return New ObservableCollection(Of MeetingTop)
             Dim list = _repository.Tops.GetMeetingTops(_selectedMeeting.MeetingUID) _

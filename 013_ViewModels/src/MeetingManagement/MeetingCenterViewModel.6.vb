@@ -95,9 +95,9 @@ Namespace MeetingManagement
                                                     .SortId = maxSortId + 1,
                                                     .State = status,
                                                     .Title = "Neuer Agendapunkt"}
-                ' The id comes from CreateTop on a worker task. It is set before the item reaches
-                ' the repository and the list.
-                Dim createdTopUID = Await Task.Factory.StartNew(Function() MeetingTop.CreateTop())
+                ' The id comes from the repository on a worker task. It is set before the item
+                ' reaches the repository and the list.
+                Dim createdTopUID = Await Task.Factory.StartNew(Function() _repository.Tops.GetNewUniqueId())
                 newTop.TopUID = createdTopUID
                 _repository.Tops.Add(newTop)
                 _tops.Add(newTop)
@@ -128,7 +128,7 @@ Namespace MeetingManagement
                                                              .ParentUID = _selectedTop.TopUID,
                                                              .SortId = maxSortId + 1,
                                                              .Title = "Neuer Agendapunkt"}
-                Dim createdTopUID = Await Task.Factory.StartNew(Function() MeetingTop.CreateTop())
+                Dim createdTopUID = Await Task.Factory.StartNew(Function() _repository.Tops.GetNewUniqueId())
                 newSubTop.TopUID = createdTopUID
                 _repository.Tops.Add(newSubTop)
                 _tops.Add(newSubTop)
@@ -146,7 +146,7 @@ Namespace MeetingManagement
             Try
                 ' Protocols linked to the item are removed before the item itself is deleted.
                 Me.ProtocolsViewModel.RemoveAllProtocols(ProtokollLinkTypen.Failed, _selectedTop.TopUID)
-                Dim deletedTops As List(Of MeetingTop) = Await Task.Factory.StartNew(Function() _selectedTop.DeleteTop())
+                Dim deletedTops As List(Of MeetingTop) = Await Task.Factory.StartNew(Function() DeleteTop(_selectedTop))
                 ' Every item DeleteTop returns is dropped from the local list, not only the
                 ' selected one.
                 _tops.RemoveAll(deletedTops)
