@@ -59,6 +59,22 @@ Namespace Reports
 			}
 		End Function
 		''' <summary>
+		''' The event's reports (details, agenda, functions, task list, task, locations) for its time, its
+		''' businesses and departments and the selected task.
+		''' </summary>
+		Public Shared Function CreateEventReportFilterPreset(eventId As Guid, intervalStart As DateTime, intervalEnd As DateTime, businessIds As IEnumerable(Of Guid), departmentIds As IEnumerable(Of Guid), taskId As Guid?) As ReportFilterPreset
+			Return New ReportFilterPreset() With
+			{
+				.VisibleReports = {HumanResourcesEnums.Reports.EventDetails, HumanResourcesEnums.Reports.EventAgenda, HumanResourcesEnums.Reports.EventFunctions, HumanResourcesEnums.Reports.EventTaskList, HumanResourcesEnums.Reports.EventTask, HumanResourcesEnums.Reports.EventLocations},
+				.EventId = eventId,
+				.StartDate = intervalStart,
+				.EndDate = intervalEnd,
+				.BusinessIds = businessIds,
+				.DepartmentIds = departmentIds,
+				.TaskId = taskId
+			}
+		End Function
+		''' <summary>
 		''' One preset serves two reports, so both receive the same employment and interval.
 		''' </summary>
 		Public Shared Function CreateEmploymentYearlyMissingsPreset(employmentId As Guid, intervalStart As DateTime, intervalEnd As DateTime) As ReportFilterPreset
