@@ -31,6 +31,13 @@ Namespace Settlements
         Public Property CalculatedAt As Date
 
         ''' <summary>
+        ''' The last day the result's wage counts for, open (Date.MaxValue) until an end is known;
+        ''' NewEndDate holds the days on which that end was moved.
+        ''' </summary>
+        Public Property WageEnd As Date = Date.MaxValue
+        Public Property NewEndDate As IEnumerable(Of Date) = New Date() {}
+
+        ''' <summary>
         ''' Kostenstelle zum Modell (aus Beschäftigung)
         ''' </summary>
         ''' <returns></returns>

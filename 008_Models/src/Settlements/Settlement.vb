@@ -54,6 +54,19 @@ Public Class Settlement
     Public Property Compensations As IEnumerable(Of Compensation)
     Public Property Worktimes As IEnumerable(Of Worktime)
 
+    ''' <summary>
+    ''' The first and the last day the settlement covers.
+    ''' </summary>
+    Public Property FirstDay As Date
+    Public Property LastDay As Date
+
+    ''' <summary>
+    ''' Days on which the employment ended, or a new employment began, within the settled days;
+    ''' empty when it ran through.
+    ''' </summary>
+    Public Property OutDate As IEnumerable(Of Date) = New Date() {}
+    Public Property NewEmploymentDate As IEnumerable(Of Date) = New Date() {}
+
 End Class
 
 End Namespace

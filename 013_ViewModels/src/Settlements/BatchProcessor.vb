@@ -127,7 +127,7 @@ Public Class BatchProcessor
     If dataCount = 0 Then Return Nothing
 
     ' A new settlement is only created when there is at least one result.
-    Dim settlement As Settlement = GetNewSettlement(input.Batch.Id, employment)
+    Dim settlement As Settlement = GetNewSettlement(input.Batch, employment)
     output.NewSettlements.Add(settlement)
     Return settlement
 
@@ -136,16 +136,18 @@ Public Class BatchProcessor
   ''' <summary>
   ''' Erstellt ein neues Settlement (noch ohne Daten vorher)
   ''' </summary>
-  ''' <param name="batchId">ID des Batches, an dem es hängt</param>
+  ''' <param name="batch">Batch, an dem es hängt und dessen Zeitraum es abdeckt</param>
   ''' <param name="employment">Employment, für das es gebildet wird</param>
   ''' <returns>Neues Settlement</returns>
-  Private Shared Function GetNewSettlement(batchId As Guid, employment As Employment) As Settlement
+  Friend Shared Function GetNewSettlement(batch As Batch, employment As Employment) As Settlement
 
     ' Each call creates a new Id. The lists are taken from the employment as they are at this
     ' moment.
     Return New Settlement() With {
       .Absences = employment.Absences,
-      .BatchId = batchId,
+      .BatchId = batch.Id,
+      .FirstDay = batch.IntervalStart,
+      .LastDay = batch.IntervalEnd,
       .Bookings = employment.Bookings,
       .BusinessCostUnitId = employment.BusinessCostUnitId,
       .BusinessName = employment.BusinessName,

@@ -356,7 +356,7 @@ Namespace Settlements
         Private Sub UpdateTimeInModelResults(time As Worktime)
             ' Results whose wage period ends before the time's date, or that have a NewEndDate,
             ' are left unchanged.
-            Dim resultsToUpdate As List(Of ModelResult) = _allModelResults.Where(Function(r) r.EmploymentId = time.EmploymentId AndAlso r.WageEnd >= time.Date AndAlso Not r.NewEndDate.Any()).ToList()
+            Dim resultsToUpdate As List(Of ModelResult) = _allModelResults.Where(Function(r) r.EmploymentId = time.EmploymentId AndAlso r.WageEnd >= time.WorkStart.Date AndAlso Not r.NewEndDate.Any()).ToList()
             For resultIndex = 0 To resultsToUpdate.Count - 1
                 Dim result As ModelResult = resultsToUpdate(resultIndex)
                 For timeResultIndex = 0 To result.UsedWorktimes.Count - 1
@@ -370,7 +370,7 @@ Namespace Settlements
 
         Private Sub UpdateTimeInDayData(time As Worktime)
             ' Only the first day entry that refers to this worktime is updated.
-            Dim data As EmploymentDayData = _employmentData.FirstOrDefault(Function(x) x.WorktimeId = time.Id)
+            Dim data As EmploymentDayData = _employmentData.FirstOrDefault(Function(x) x.TimeId = time.Id)
 
             If data IsNot Nothing Then
                 data.Break = time.Break

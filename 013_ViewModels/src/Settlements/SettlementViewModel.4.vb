@@ -29,7 +29,7 @@ Namespace Settlements
                 Dim timeId As Guid = _selectedDayData.TimeId
 
                 ' Task.Run keeps the synchronous call off the UI thread.
-                Await Task.Run(Sub() _setWorktimeStateCommand.SetWorktimeState(timeId, state.Value))
+                Await Task.Run(Sub() _worktimeStateCommand.SetState(timeId, state.Value))
 
                 Await UpdateWorktimeAsync(timeId)
 

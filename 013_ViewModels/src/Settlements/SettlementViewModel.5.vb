@@ -21,12 +21,11 @@ Partial Public Class SettlementViewModel
         Dim results = _allModelResults
 
         Dim employments = Await Task.Run(Function() As IList(Of Employment)
-                                             Return _repository.Employments.GetEmployments(employmentIds, _meta.SettlementAbortDate, Withworktimes:=True)
+                                             Return _getCalculationDataCommand.GetEmployments(employmentIds, batch.IntervalStart, batch.IntervalEnd, batch.TypeId)
                                          End Function).ConfigureAwait(False)
 
-        ' Deferred query, enumerated by GetByEmploymentIds; it holds only the employments actually
-        ' loaded, not every requested id.
-        Dim ids = From e In employments Select e.Id
+        ' Holidays are read for the businesses of the employments actually loaded.
+        Dim businessIds = (From e In employments Select e.BusinessId).Distinct().ToList()
 
         Dim holidays = Await Task.Run(Function() As HolidaysResult
                                           Dim firstDay = (From w In _settlements Select w.FirstDay.Date).Min
@@ -34,22 +33,22 @@ Partial Public Class SettlementViewModel
                                           ' The range runs 20 days past the latest last day, e.g.
                                           ' a last day of 31 March loads holidays up to 20 April.
                                           Dim lastDay = (From w In _settlements Select w.LastDay.Date).OrderByDescending(Function(s) s).First().AddDays(20)
-                                          Return _repository.Days.GetHolidaysResult(firstDay, lastDay)
+                                          Return _repository.Holidays.GetHolidaysByBusiness(businessIds, firstDay, lastDay)
                                       End Function).ConfigureAwait(False)
 
         Dim bookings = Await Task.Run(Function() As IList(Of Models.Cashbook.Booking)
-                                          Return _repository.Bookings.GetByEmploymentIds(ids)
+                                          Return _repository.Bookings.GetSettlementBookings(batch.Id)
                                       End Function).ConfigureAwait(False)
-        ' ToDictionary throws if two bookings share an Id.
-        Dim bookingsByResult = bookings.ToDictionary(Function(b) b.Id, Function(b) b)
+        ' Keyed by the result each booking was made for; ToDictionary throws if two bookings share one.
+        Dim bookingsByResult = bookings.ToDictionary(Function(b) b.SettlementId.Value, Function(b) b)
 
         Dim surchargeGroups = Await Task.Run(Function() As Dictionary(Of Guid, SurchargeGroup)
                                                  Return GetSurchargeGroups()
                                              End Function).ConfigureAwait(False)
 
         Dim exportOptions = Await _repository.ExportOptions.GetAllExportOptionsAsync().ConfigureAwait(False)
-        ' Keyed by TaskId; duplicate TaskIds make ToDictionary throw.
-        Dim exportOptionsByModel = exportOptions.ToDictionary(Function(e) e.TaskId, Function(e) e)
+        ' Keyed by ModelId; duplicate ModelIds make ToDictionary throw.
+        Dim exportOptionsByModel = exportOptions.ToDictionary(Function(e) e.ModelId, Function(e) e)
 
 
         Return New SettlementCalculationInput() With {
@@ -69,7 +68,7 @@ Partial Public Class SettlementViewModel
         If Not IsBatchSelected Then Return
 
         IsBusy = True
-        Await Task.Factory.StartNew(Sub() _showSettlementReportCommand?.ShowBatchReports(_selectedBatch.Id, _settlements))
+        Await Task.Factory.StartNew(Sub() _showSettlementReportCommand?.ShowBatchReport(_selectedBatch.Id))
         IsBusy = False
     End Sub
 

@@ -131,7 +131,7 @@ Namespace Settlements
 
             ' The state list is built once here from the enum, so BatchStates never changes
             ' afterwards.
-            _settlementStates = NameValuePair(Of AbrechnungslaufStatuswerte).CreateList(Function(x) enumNamesConverter.GetEnumName(x), Function(x) CInt(x.Value))
+            _settlementStates = NameValuePair(Of AbrechnungslaufStatuswerte).CreateList(Function(x) enumNamesConverter.GetName(x), Function(x) CInt(x.Value))
         End Sub
 
 #Region "Companies"
@@ -278,7 +278,7 @@ Namespace Settlements
                 ' Companies. If the id is not in that list, they become Nothing.
                 If _selectedBatch IsNot Nothing AndAlso _selectedBatch.CompanyId <> value AndAlso value <> Guid.Empty Then
                     _selectedBatch.CompanyId = value
-                    Dim company As Company = _companies?.FirstOrDefault(Function(x) x.Id = value)
+                    Dim company As Company = _companies?.FirstOrDefault(Function(x) x.CompanyUID = value)
                     _selectedBatch.CompanyName = company?.Name
                     _selectedBatch.CompanyClientNumber = company?.ClientNumber
                     _selectedBatch.CompanyTaxConsultantNumber = company?.TaxConsultantNumber
@@ -615,6 +615,106 @@ Namespace Settlements
             End Select
             ModelResults = New ObservableCollection(Of ModelResult)(result)
         End Sub
+
+#Region "Loading and saving"
+
+        ''' <summary>
+        ''' Loads the user's shortname, the companies, the batch types and the batches of the year.
+        ''' </summary>
+        Public Async Function LoadDataAsync() As Task
+            Try
+                BusyOperations += 1
+                Dim meta = Await Task.Run(Function() GetMetadata())
+                _userEmployeeShortname = meta.Item1
+                Companies = meta.Item2
+                BatchTypes = meta.Item3
+                Await LoadBatchesAsync()
+            Catch ex As Exception
+                _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingData, ex, NameOf(LoadDataAsync))
+            Finally
+                BusyOperations -= 1
+            End Try
+        End Function
+
+        Private Async Sub OnBatchesFilterChanged()
+            Try
+                Await LoadBatchesAsync()
+            Catch ex As Exception
+                _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingData, ex, NameOf(OnBatchesFilterChanged))
+            End Try
+        End Sub
+
+        Private Async Function LoadBatchesAsync() As Task
+            BusyOperations += 1
+            Try
+                Batches = Await Task.Run(Function() GetBatches())
+            Finally
+                BusyOperations -= 1
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Loads the settlements and model results of the selected batch and their summaries. A
+        ''' result that arrives after another batch was selected is dropped.
+        ''' </summary>
+        Private Async Sub LoadBatchData()
+            Dim batch = _selectedBatch
+            _loadingBatches += 1
+            OnPropertyChanged(NameOf(CanAddSettlement))
+            Try
+                BusyOperations += 1
+                Dim data As Tuple(Of List(Of ModelResult), ObservableCollection(Of Settlement)) = Nothing
+                If batch IsNot Nothing Then data = Await Task.Run(Function() GetSettlements(batch))
+                If Not Equals(batch, _selectedBatch) Then Return
+                _allModelResults = If(data?.Item1, New List(Of ModelResult)())
+                Settlements = If(data?.Item2, New ObservableCollection(Of Settlement)())
+                Await RecalculateSummaries()
+            Catch ex As Exception
+                _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingData, ex, NameOf(LoadBatchData))
+            Finally
+                BusyOperations -= 1
+                _loadingBatches -= 1
+                OnPropertyChanged(NameOf(CanAddSettlement))
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' Rebuilds EmploymentSummary and ModelResultsSummary from the selected batch's settlements
+        ''' and results, unless another batch was selected meanwhile.
+        ''' </summary>
+        Private Async Function RecalculateSummaries() As Task
+            Dim batch = _selectedBatch
+            Dim settlements As IList(Of Settlement) = _settlements?.ToList()
+            Dim results = _allModelResults?.ToList()
+            Dim summary = Await Task.Run(Function() GetSummary(batch, settlements, results))
+            If Not Equals(batch, _selectedBatch) Then Return
+            EmploymentSummary = summary.Item1
+            ModelResultsSummary = summary.Item2
+        End Function
+
+        Private Function GetSurchargeGroups() As Dictionary(Of Guid, SurchargeGroup)
+            Return _repository.SurchargeGroups.GetCurrentGroups().ToDictionary(Function(x) x.Id)
+        End Function
+
+        ''' <summary>
+        ''' Saves every change of the unit of work; bookings made since then count as stored.
+        ''' </summary>
+        Public Async Function SaveChangesAsync() As Task
+            If Not CanSaveChanges Then Return
+            Try
+                IsSaving = True
+                Await Task.Run(Sub() _repository.SaveChanges())
+                _createdBookingsSinceLastSave.Clear()
+                _settlementsWithNewBookings.Clear()
+                HasChanges = False
+            Catch ex As Exception
+                _exceptionHandler?.HandleException(_localizationService?.ErrorSavingData, ex, NameOf(SaveChangesAsync))
+            Finally
+                IsSaving = False
+            End Try
+        End Function
+
+#End Region
 
     End Class
 End Namespace
