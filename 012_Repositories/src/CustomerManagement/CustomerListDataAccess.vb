@@ -6,7 +6,8 @@ Imports Models.CustomerManagement
 Namespace CustomerManagement
 ''' <summary>
 ''' Lists and searches the customers that the given businesses and departments may see (the
-''' customer visibilities); the customers are read as CustomersRepository reads them.
+''' customer visibilities); the customers are read as CustomersRepository reads them. Texts are
+''' searched with IndexOf, which the MySQL provider translates with its parameter (LOCATE).
 ''' </summary>
 <RepositoryComponent>
 Public Class CustomerListDataAccess
@@ -47,10 +48,10 @@ Public Class CustomerListDataAccess
 	Public Function SearchCustomers(searchString As String, businesses As IEnumerable(Of Guid), departments As IEnumerable(Of Guid), options As CustomerSearchOptions) As IList(Of Customer) Implements ICustomerListRepository.SearchCustomers
 		Dim text = If(searchString, "")
 		Return GetVisibleCustomers(businesses, departments,
-			Function(context, customers) customers.Where(Function(x) (options.SearchInCustomers AndAlso (x.Bezeichnung.Contains(text) OrElse x.Name.Contains(text) OrElse x.Vorname.Contains(text) OrElse x.Suchname.Contains(text))) OrElse
-				(options.SearchInCompanies AndAlso x.Firma.Contains(text)) OrElse
-				(options.SearchInAddresses AndAlso context.KundenbetriebeSet.Any(Function(a) a.KundeUID = x.KundeUID AndAlso (a.Bezeichnung.Contains(text) OrElse a.Strasse.Contains(text) OrElse a.Ort.Contains(text)))) OrElse
-				(options.SearchInContacts AndAlso context.AnsprechpartnerSet.Any(Function(c) c.KundeUID = x.KundeUID AndAlso (c.Rufname.Contains(text) OrElse c.Nachname.Contains(text) OrElse c.Vorname.Contains(text))))))
+			Function(context, customers) customers.Where(Function(x) (options.SearchInCustomers AndAlso (x.Bezeichnung.IndexOf(text) >= 0 OrElse x.Name.IndexOf(text) >= 0 OrElse x.Vorname.IndexOf(text) >= 0 OrElse x.Suchname.IndexOf(text) >= 0)) OrElse
+				(options.SearchInCompanies AndAlso x.Firma.IndexOf(text) >= 0) OrElse
+				(options.SearchInAddresses AndAlso context.KundenbetriebeSet.Any(Function(a) a.KundeUID = x.KundeUID AndAlso (a.Bezeichnung.IndexOf(text) >= 0 OrElse a.Strasse.IndexOf(text) >= 0 OrElse a.Ort.IndexOf(text) >= 0))) OrElse
+				(options.SearchInContacts AndAlso context.AnsprechpartnerSet.Any(Function(c) c.KundeUID = x.KundeUID AndAlso (c.Rufname.IndexOf(text) >= 0 OrElse c.Nachname.IndexOf(text) >= 0 OrElse c.Vorname.IndexOf(text) >= 0)))))
 	End Function
 
 	''' <summary>
@@ -60,17 +61,17 @@ Public Class CustomerListDataAccess
 		Return GetVisibleCustomers(businesses, departments,
 			Function(context, customers)
 				With searchOptions
-					If Not String.IsNullOrEmpty(.City) Then customers = customers.Where(Function(x) x.Ort.Contains(.City))
-					If Not String.IsNullOrEmpty(.CompanyName) Then customers = customers.Where(Function(x) x.Firma.Contains(.CompanyName))
+					If Not String.IsNullOrEmpty(.City) Then customers = customers.Where(Function(x) x.Ort.IndexOf(.City) >= 0)
+					If Not String.IsNullOrEmpty(.CompanyName) Then customers = customers.Where(Function(x) x.Firma.IndexOf(.CompanyName) >= 0)
 					Dim number As Integer
 					If Integer.TryParse(.CustomerId, number) Then customers = customers.Where(Function(x) x.Kundennummer = number)
-					If Not String.IsNullOrEmpty(.Description) Then customers = customers.Where(Function(x) x.Bezeichnung.Contains(.Description))
-					If Not String.IsNullOrEmpty(.Email) Then customers = customers.Where(Function(x) x.Email.Contains(.Email))
-					If Not String.IsNullOrEmpty(.FirstName) Then customers = customers.Where(Function(x) x.Vorname.Contains(.FirstName))
-					If Not String.IsNullOrEmpty(.LastName) Then customers = customers.Where(Function(x) x.Name.Contains(.LastName))
-					If Not String.IsNullOrEmpty(.PostCode) Then customers = customers.Where(Function(x) x.PLZ.StartsWith(.PostCode))
-					If Not String.IsNullOrEmpty(.SearchName) Then customers = customers.Where(Function(x) x.Suchname.Contains(.SearchName))
-					If Not String.IsNullOrEmpty(.Telefone) Then customers = customers.Where(Function(x) x.Telefon1.Contains(.Telefone) OrElse x.Mobil.Contains(.Telefone))
+					If Not String.IsNullOrEmpty(.Description) Then customers = customers.Where(Function(x) x.Bezeichnung.IndexOf(.Description) >= 0)
+					If Not String.IsNullOrEmpty(.Email) Then customers = customers.Where(Function(x) x.Email.IndexOf(.Email) >= 0)
+					If Not String.IsNullOrEmpty(.FirstName) Then customers = customers.Where(Function(x) x.Vorname.IndexOf(.FirstName) >= 0)
+					If Not String.IsNullOrEmpty(.LastName) Then customers = customers.Where(Function(x) x.Name.IndexOf(.LastName) >= 0)
+					If Not String.IsNullOrEmpty(.PostCode) Then customers = customers.Where(Function(x) x.PLZ.IndexOf(.PostCode) = 0)
+					If Not String.IsNullOrEmpty(.SearchName) Then customers = customers.Where(Function(x) x.Suchname.IndexOf(.SearchName) >= 0)
+					If Not String.IsNullOrEmpty(.Telefone) Then customers = customers.Where(Function(x) x.Telefon1.IndexOf(.Telefone) >= 0 OrElse x.Mobil.IndexOf(.Telefone) >= 0)
 					If .Branches?.Any() Then customers = customers.Where(Function(x) x.BrancheUID.HasValue AndAlso .Branches.Contains(x.BrancheUID.Value))
 					If .States?.Any() Then customers = customers.Where(Function(x) x.StatusUID.HasValue AndAlso .States.Contains(x.StatusUID.Value))
 					If .Types?.Any() Then
@@ -113,8 +114,8 @@ Public Class CustomerListDataAccess
 		Dim telefone = StringMethods.Conversion.GetCleanedTelefoneNumber(searchOptions?.Telefone)
 		Return From way In context.AnsprechpartnerKontakteSet
 			   Join contact In context.AnsprechpartnerSet On way.AnsprechpartnerUID Equals contact.AnsprechpartnerUID
-			   Where (Not String.IsNullOrEmpty(mail) AndAlso (way.Typ = 10 OrElse way.Typ = 11) AndAlso way.Kontakt.Contains(mail)) OrElse
-					 (Not String.IsNullOrEmpty(telefone) AndAlso way.Typ <> 10 AndAlso way.Typ <> 11 AndAlso context.GetCleanInternationalTelefone(way.Kontakt).Contains(telefone))
+			   Where (Not String.IsNullOrEmpty(mail) AndAlso (way.Typ = 10 OrElse way.Typ = 11) AndAlso way.Kontakt.IndexOf(mail) >= 0) OrElse
+					 (Not String.IsNullOrEmpty(telefone) AndAlso way.Typ <> 10 AndAlso way.Typ <> 11 AndAlso context.GetCleanInternationalTelefone(way.Kontakt).IndexOf(telefone) >= 0)
 			   Select New ContactWayMatch With {.way = way, .contact = contact}
 	End Function
 

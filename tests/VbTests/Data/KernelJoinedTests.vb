@@ -1,0 +1,114 @@
+Imports HumanResourcesEnums
+Imports Lorvator.DataModels.HumanResources
+Imports Models.Roadmaps.Chapters
+Imports Repositories
+Imports Xunit
+
+Namespace DataTests
+    ''' <summary>
+    ''' 012's repositories as its Kernel joins them, on MariaDB: a component system's repositories
+    ''' saved in one context, and the repositories the Kernel binds that were written for it.
+    ''' </summary>
+    Public Class KernelJoinedTests
+        <Fact>
+        Public Sub ComponentSystemSavesWhatItsRepositoriesStaged()
+            Dim system = New DCS.Kernel(Contexts).Get(Of IChaptersDataComponentSystem)()
+            Dim state As New Models.Common.State With {.StateUID = Guid.NewGuid(), .Name = "In Arbeit", .ShortName = "IA", .Type = StatuswerteTypen.Task}
+            system.States.Add(state)
+            system.SaveChanges()
+            Try
+                Assert.Equal("In Arbeit", New Common.StatesRepository(Contexts.ContextFactory).GetState(state.StateUID).Name)
+            Finally
+                RemoveRows(Function(c) c.StatuswerteSet, Function(x) x.StatusUID = state.StateUID)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub CustomerIsFoundByItsContactsNumberInAnyNotation()
+            Dim customer As New Kunden With {.KundeUID = Guid.NewGuid(), .Bezeichnung = "Gärtnerei Linde", .Ort = "Ulm"}
+            Dim contact As New Ansprechpartner With {.AnsprechpartnerUID = Guid.NewGuid(), .KundeUID = customer.KundeUID, .Rufname = "Herr Linde"}
+            Dim number = "+49 731 " & New Random().Next(100000, 999999)
+            Store(customer, contact, New AnsprechpartnerKontakte With {.KontakUID = Guid.NewGuid(), .AnsprechpartnerUID = contact.AnsprechpartnerUID, .Typ = 1, .Kontakt = number})
+            Try
+                Dim found = New CustomerManagement.CustomerListDataAccess(Contexts.ContextFactory).
+                    SearchByContact(New Models.CustomerManagement.ContactSearchFields With {.Telefone = "0049-731-" & number.Substring(8)}).Single()
+                Assert.Equal("Gärtnerei Linde", found.CustomerName)
+                Assert.Equal("Herr Linde", found.ReferencePartnerName)
+                Assert.Equal(number, found.ContactInfo)
+            Finally
+                RemoveRows(Function(c) c.AnsprechpartnerKontakteSet, Function(x) x.AnsprechpartnerUID = contact.AnsprechpartnerUID)
+                RemoveRows(Function(c) c.AnsprechpartnerSet, Function(x) x.AnsprechpartnerUID = contact.AnsprechpartnerUID)
+                RemoveRows(Function(c) c.KundenSet, Function(x) x.KundeUID = customer.KundeUID)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub TaskHistoryNamesTheEmploymentThatWroteIt()
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Vorname = "Uwe", .Name = "Rau", .Rufname = "Uwe"}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID}
+            Store(employee, employment)
+            Dim taskId = Guid.NewGuid()
+            Dim history As New TaskManagement.HistoryEntriesRepository(Contexts.ContextFactory)
+            history.Add(New Models.TaskManagement.TaskHistoryEntry With {.HistoryEntryUID = Guid.NewGuid(), .TaskUID = taskId, .EmploymentUID = employment.BeschäftigungUID,
+                        .Action = TaskHistorieAktionen.Bearbeitet, .Time = #2031-05-06 10:00#, .Note = "fertig"})
+            history.SaveChanges()
+            Try
+                Dim entry = New TaskManagement.HistoryEntriesRepository(Contexts.ContextFactory).GetEntries(taskId).Single()
+                Assert.Equal("Uwe", entry.EmploymentName)
+                Assert.Equal(TaskHistorieAktionen.Bearbeitet, entry.Action)
+            Finally
+                RemoveRows(Function(c) c.HistorieneinträgeSet, Function(x) x.LinkUID = taskId)
+                RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID = employment.BeschäftigungUID)
+                RemoveRows(Function(c) c.ADRSet, Function(x) x.MitarbeiterUID = employee.MitarbeiterUID)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub RemindingIsUnreadUntilReadAndAgainWhenRemindedLater()
+            Dim employmentId = Guid.NewGuid()
+            Dim remindings As New Remindings.RemindingsRepository(Contexts.ContextFactory)
+            Dim reminding As New Models.Remindings.Reminding With {.EmploymentId = employmentId, .LinkTyp = NotificationLinkTyp.Task, .LinkUID = Guid.NewGuid(), .RemindAt = Date.Now.AddMinutes(-5)}
+            remindings.AddReminding(reminding)
+            remindings.SaveChanges()
+            Try
+                Dim due = New Remindings.RemindingsRepository(Contexts.ContextFactory).GetRemindings(employmentId, Date.Now).Single()
+                Assert.False(due.IsRead)
+                Dim reader As New Remindings.RemindingsRepository(Contexts.ContextFactory)
+                reader.AddReadMark(due)
+                reader.SaveChanges()
+                Assert.Empty(New Remindings.RemindingsRepository(Contexts.ContextFactory).GetRemindings(employmentId, Date.Now))
+
+                Dim again As New Remindings.RemindingsRepository(Contexts.ContextFactory)
+                again.RemindAgain(again.GetRemindings(employmentId, getReadRemindings:=True).Single(), Date.Now.AddMinutes(1))
+                again.SaveChanges()
+                Assert.False(New Remindings.RemindingsRepository(Contexts.ContextFactory).GetRemindings(employmentId, Date.Now.AddHours(1)).Single().IsRead)
+            Finally
+                RemoveRows(Function(c) c.NotificationsProtokolleSet, Function(x) x.LinkUID = reminding.RemindingUID)
+                RemoveRows(Function(c) c.ErinnerungenSet, Function(x) x.BeschäftigungUID = employmentId)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub FeedCountsItsAnswersAndWhatTheReaderHasRead()
+            Dim reader = Guid.NewGuid(), writer = Guid.NewGuid()
+            Dim root As New Models.Feeds.Feed With {.FeedUID = Guid.NewGuid(), .Title = "Neue Kasse", .Text = "Ab Montag", .CreatorUID = writer, .CreatedAt = Date.Now}
+            Dim answer As New Models.Feeds.Feed With {.FeedUID = Guid.NewGuid(), .RootUID = root.FeedUID, .AnsweredFeedUID = root.FeedUID, .Title = "Danke", .CreatorUID = writer, .CreatedAt = Date.Now}
+            Dim feeds As New Feeds.FeedsRepository(Contexts.ContextFactory)
+            feeds.Add(root)
+            feeds.Add(answer)
+            feeds.SaveChanges()
+            Store(New Lesevermerke With {.VermerkUID = Guid.NewGuid(), .BeschäftigungUID = reader, .LinkUID = root.FeedUID, .GelesenAm = Date.Now})
+            Try
+                Dim loaded = New Feeds.FeedsRepository(Contexts.ContextFactory).GetFeed(reader, root.FeedUID)
+                Assert.Equal("Neue Kasse", loaded.Title)
+                Assert.True(loaded.HasBeenRead)
+                Assert.Equal(1, loaded.Answers)
+                Assert.Equal(1, loaded.UnreadAnswers)
+                Assert.Equal(1, loaded.ReceiversHaveRead)
+            Finally
+                RemoveRows(Function(c) c.LesevermerkeSet, Function(x) x.LinkUID = root.FeedUID)
+                RemoveRows(Function(c) c.TasksSet, Function(x) x.TaskUID = root.FeedUID OrElse x.TaskUID = answer.FeedUID)
+            End Try
+        End Sub
+    End Class
+End Namespace
