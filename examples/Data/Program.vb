@@ -4,14 +4,16 @@ Imports ViewModels.Services
 
 ''' <summary>
 ''' Plays the program that 012's repositories and 013's view models were made for, on the suite's
-''' MariaDB: Entities comes from the connection string Entities in App.config, every repository
-''' gets the Func(Of Entities) of a DataComponentContextFactory, as 012's Kernel hands it on, and
+''' MariaDB: Entities comes from the connection string Entities in App.config, 012's Kernel hands
+''' out a component system over a DataComponentContextFactory, every repository gets that
+''' factory's Func(Of Entities), as the Kernel hands it on, and
 ''' one view model runs over a repository. It loads and saves through one repository of each area,
 ''' prints what it did and removes what it wrote.
 ''' </summary>
 Module Program
 
     Private ReadOnly Contexts As New DataComponentContextFactory(Function() New Entities(), Nothing)
+    Private ReadOnly Kernel As New DCS.Kernel(Contexts)
 
     Function Main() As Integer
         Try
@@ -50,11 +52,12 @@ Module Program
         RemoveRow(Function(c) c.BasisartikelSet, Function(x) x.BasisArtikelUID = id)
     End Sub
 
+    ''' <summary>The chapters' component system from the Kernel: its states repository stages, the system saves.</summary>
     Private Sub States()
-        Dim repository As New Common.StatesRepository(Contexts.ContextFactory)
+        Dim system = Kernel.Get(Of Models.Roadmaps.Chapters.IChaptersDataComponentSystem)()
         Dim state As New Models.Common.State With {.StateUID = Guid.NewGuid(), .Name = "Beispiel", .ShortName = "BSP", .Type = HumanResourcesEnums.StatuswerteTypen.Task}
-        repository.Add(state)
-        repository.SaveChanges()
+        system.States.Add(state)
+        system.SaveChanges()
         Dim loaded = New Common.StatesRepository(Contexts.ContextFactory).GetState(state.StateUID)
         Console.WriteLine($"States: saved and loaded the task state '{loaded.Name}' ({loaded.ShortName}).")
         RemoveRow(Function(c) c.StatuswerteSet, Function(x) x.StatusUID = state.StateUID)
