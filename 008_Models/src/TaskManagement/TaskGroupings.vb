@@ -6,6 +6,7 @@ Namespace TaskManagement
         Sprint
         State
         Type
+        Typ = Type
         ''' <summary>
         ''' Explicit values; the first five are 0 to 4, and Chapter follows Goal at 21.
         ''' </summary>

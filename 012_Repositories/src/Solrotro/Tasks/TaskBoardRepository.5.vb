@@ -24,7 +24,7 @@ Namespace Solrotro.Tasks
             Return (From listItem In context.SimpleListItemsSet
                     Join list In context.SimpleListsSet
                         On listItem.SimpleListUID Equals list.ListenUID
-                    Where list.LinkTyp = EntityTyp_Task AndAlso taskIds.Contains(list.LinkUID) AndAlso list.TreeTyp = SimpleListTyp.TaskChecklists
+                    Where list.LinkTyp = SimpleListLinkTypen.Aufgabe AndAlso taskIds.Contains(list.LinkUID) AndAlso list.TreeTyp = SimpleListTyp.TaskChecklists
                     Select New With {
                         .TaskUID = CType(list.LinkUID, Guid),
                         .State = listItem.Status
@@ -42,7 +42,7 @@ Namespace Solrotro.Tasks
         ''' </summary>
         Private Function GetNoteCounts(context As Entities, taskIds As IEnumerable(Of Guid)) As Dictionary(Of Guid, Integer)
             Return (From note In context.NotizenSet
-                    Where note.LinkTyp = EntityTyp_Task AndAlso taskIds.Contains(note.LinkUID)
+                    Where note.LinkTyp = NotizenLinkTypen.Aufgaben AndAlso taskIds.Contains(note.LinkUID)
                     Select note.LinkUID) _
                     .GroupBy( _
                         Function(taskId) taskId,
@@ -56,7 +56,7 @@ Namespace Solrotro.Tasks
             ' HasValue check drops feeds with no parent before .Value is read. Tasks without feeds
             ' get no key.
             Return (From feed In context.TasksSet
-                    Where feed.Art = TaskTyp_Feed AndAlso feed.VorgängerUID.HasValue AndAlso taskIds.Contains(feed.VorgängerUID.Value)
+                    Where feed.Art = TaskArten.Feed AndAlso feed.VorgängerUID.HasValue AndAlso taskIds.Contains(feed.VorgängerUID.Value)
                     Select feed.VorgängerUID.Value) _
                     .GroupBy( _
                         Function(taskId) taskId,

@@ -36,13 +36,13 @@ Partial Public Class TaskBoardRepository
         ' empty dictionary.
         Dim preResults = (From project In context.KundenprojekteSet Where ids.Contains(project.KundenprojektUID)).ToList
         Return preResults.ToDictionary(Function(customerProject) customerProject.KundenprojektUID,
-                                             Function(customerProject) (customerProject.ProjektKurzname, customerProject.OrderId))
+                                             Function(customerProject) (customerProject.Kürzel, customerProject.SortId))
     End Function
 
     Private Function GetSprints(context As Entities, ids As IEnumerable(Of Guid)) As Dictionary(Of Guid, (Name As String, SortId As Integer))
         Dim preResults = (From sprint In context.SprintsSet Where ids.Contains(sprint.SprintUID)).ToList
         Return preResults.ToDictionary(Function(sprint) sprint.SprintUID,
-                                       Function(sprint) (sprint.TBD_SprintBezeichnung, sprint.OrderId))
+                                       Function(sprint) (sprint.Bezeichnung, sprint.SortId))
 
     End Function
 

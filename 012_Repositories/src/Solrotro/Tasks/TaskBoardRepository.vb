@@ -29,7 +29,7 @@ Partial Public Class TaskBoardRepository
     Private _chapterInfos As New Dictionary(Of Guid, BoardTask)
 
 
-    Public Function GetTask(id As Guid) As BoardTask Implements ITaskBoardRepository.GetTask
+    Public Overloads Function GetTask(id As Guid) As BoardTask Implements ITaskBoardRepository.GetTask
         ' Opening the connection by hand keeps it open for the whole context, so the several
         ' queries below share one connection instead of reopening it each time.
         Using context = _contextFactory(): SetAsReadOnly(context.Configuration)
@@ -54,7 +54,7 @@ Partial Public Class TaskBoardRepository
     End Function
 
 
-    Public Function GetTasks(ids As IEnumerable(Of Guid), view As SmartView) As IEnumerable(Of BoardTask) Implements ITaskBoardRepository.GetTasks
+    Public Overloads Function GetTasks(ids As IEnumerable(Of Guid), view As SmartView) As IEnumerable(Of BoardTask) Implements ITaskBoardRepository.GetTasks
         Using context = _contextFactory(): SetAsReadOnly(context.Configuration)
             CType(context, DbContext).Database.Connection.Open()
             Dim tasks = GetTasks(ids).Select(Function(task) New With {.task = task, .boardTask = New BoardTask(task)}).Select(Function(a) a.boardTask).ToList
@@ -111,6 +111,27 @@ Partial Public Class TaskBoardRepository
         SetTaskInformations(context, {task})
         SetBoardTaskInformation(context, {task})
     End Sub
+
+    ''' <summary>
+    ''' Fills the tasks' list fields again from their stored rows, as a list task is read.
+    ''' </summary>
+    Private Sub SetTaskInformations(context As Entities, tasks As IEnumerable(Of BoardTask))
+        Dim ids = tasks.Select(Function(t) t.TaskUID).ToList()
+        Dim rows = context.TasksSet.Where(Function(x) ids.Contains(x.TaskUID)).ToDictionary(Function(x) x.TaskUID)
+        Dim row As Lorvator.DataModels.HumanResources.Tasks = Nothing
+        For Each task In tasks
+            If rows.TryGetValue(task.TaskUID, row) Then Fill(task, row)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The view's filter over the stored tasks, which the observers apply to each changed row. The
+    ''' filter needs no database; the context the callers open for it is closed here.
+    ''' </summary>
+    Private Function GetSmartViewDbFilter(context As Entities, view As SmartView, userEmploymentId As Guid) As Linq.Expressions.Expression(Of Func(Of Lorvator.DataModels.HumanResources.Tasks, Boolean))
+        context.Dispose()
+        Return ViewFilter(view, userEmploymentId)
+    End Function
 
 
     ''' <summary>
