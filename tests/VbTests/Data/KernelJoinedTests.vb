@@ -64,6 +64,25 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub TaskBoardCountsTheNotesAndFeedsOfATaskAndGroupsItByState()
+            Dim task As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Kasse tauschen", .Art = TaskArten.Task, .StatusUID = Guid.NewGuid(), .ErstelltAm = Date.Now}
+            Dim feed As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Erledigt?", .Art = TaskArten.Feed, .VorgängerUID = task.TaskUID, .ErstelltAm = Date.Now}
+            Dim note As New Notizen With {.NotizUID = Guid.NewGuid(), .Titel = "Seriennummer", .LinkTyp = NotizenLinkTypen.Aufgaben, .LinkUID = task.TaskUID, .ErstelltDatum = Date.Now}
+            Store(task, feed, note)
+            Try
+                Dim board As New Solrotro.Tasks.TaskBoardRepository(Contexts.ContextFactory)
+                Dim loaded = board.GetTasks({task.TaskUID}, New Models.TaskManagement.SmartView With {.TaskGrouping = Models.TaskManagement.TaskGroupings.State}).Single()
+                Assert.Equal("Kasse tauschen", loaded.Name)
+                Assert.Equal(1, loaded.FeedsCount)
+                Assert.Equal(1, loaded.NotesCount)
+                Assert.Equal(task.StatusUID, loaded.GroupUID)
+            Finally
+                RemoveRows(Function(c) c.NotizenSet, Function(x) x.NotizUID = note.NotizUID)
+                RemoveRows(Function(c) c.TasksSet, Function(x) x.TaskUID = task.TaskUID OrElse x.TaskUID = feed.TaskUID)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub RemindingIsUnreadUntilReadAndAgainWhenRemindedLater()
             Dim employmentId = Guid.NewGuid()
             Dim remindings As New Remindings.RemindingsRepository(Contexts.ContextFactory)
