@@ -43,6 +43,27 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub CustomerProjectNamesItsDefaultParentTaskAndFolder()
+            Dim customer As New Kunden With {.KundeUID = Guid.NewGuid(), .Bezeichnung = "Autohaus Nord"}
+            Dim parent As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Wartung 2031", .Art = TaskArten.Task, .ErstelltAm = Date.Now}
+            Dim folder As New FST_Projekte With {.ProjektUID = Guid.NewGuid(), .Bezeichnung = "Werkstatt"}
+            Dim project As New Kundenprojekte With {.KundenprojektUID = Guid.NewGuid(), .KundeUID = customer.KundeUID, .Bezeichnung = "Hebebühne",
+                .StandardOberaufgabeUID = parent.TaskUID, .StandardAufgabenprojektUID = folder.ProjektUID}
+            Store(customer, parent, folder, project)
+            Try
+                Dim loaded = New CustomerManagement.CustomerProjectsRepository(Contexts.ContextFactory).GetCustomerProjects(customer.KundeUID, Sichtbarkeitslevel.Jeder, False).Single()
+                Assert.Equal("Autohaus Nord", loaded.CustomerName)
+                Assert.Equal("Wartung 2031", loaded.DefaultParentTaskName)
+                Assert.Equal("Werkstatt", loaded.DefaultTasksProjectName)
+            Finally
+                RemoveRows(Function(c) c.KundenprojekteSet, Function(x) x.KundenprojektUID = project.KundenprojektUID)
+                RemoveRows(Function(c) c.FST_ProjekteSet, Function(x) x.ProjektUID = folder.ProjektUID)
+                RemoveRows(Function(c) c.TasksSet, Function(x) x.TaskUID = parent.TaskUID)
+                RemoveRows(Function(c) c.KundenSet, Function(x) x.KundeUID = customer.KundeUID)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub TaskHistoryNamesTheEmploymentThatWroteIt()
             Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Vorname = "Uwe", .Name = "Rau", .Rufname = "Uwe"}
             Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID}
