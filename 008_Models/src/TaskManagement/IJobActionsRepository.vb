@@ -25,6 +25,7 @@ Namespace TaskManagement
         ''' Speichert die vorgenommenen Änderungen
         ''' </summary>
         ''' <remarks></remarks>
+        Sub ClearChanges()
         Sub SaveChanges()
 
         ''' <summary>

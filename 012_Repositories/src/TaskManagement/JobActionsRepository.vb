@@ -245,6 +245,35 @@ Namespace TaskManagement
                                             })
         End Sub
 
+        ''' <summary>
+        ''' The actions with their job, its customer, project and contact person, their editor and
+        ''' their type.
+        ''' </summary>
+        Private Function GetActions(context As Entities) As IQueryable(Of JobAction)
+            Return From x In context.TaskActionsSet
+                   Group Join j In context.TasksSet On x.TaskUID Equals j.TaskUID Into jobs = Group
+                   From job In jobs.DefaultIfEmpty()
+                   Group Join e In context.ADR_BeschäftigungenSet On x.BearbeiterUID Equals e.BeschäftigungUID Into editors = Group
+                   From editor In editors.DefaultIfEmpty()
+                   Group Join t In context.TypenSet On x.TypeUID Equals t.TypUID Into types = Group
+                   From type In types.DefaultIfEmpty()
+                   Group Join c In context.KundenSet On job.KundeUID Equals c.KundeUID Into customers = Group
+                   From customer In customers.DefaultIfEmpty()
+                   Group Join p In context.KundenprojekteSet On job.KundenprojektUID Equals p.KundenprojektUID Into projects = Group
+                   From project In projects.DefaultIfEmpty()
+                   Group Join a In context.AnsprechpartnerSet On job.AnsprechpartnerUID Equals a.AnsprechpartnerUID Into contacts = Group
+                   From contact In contacts.DefaultIfEmpty()
+                   Select New JobAction With {
+                       .ActionUID = x.TaskActionUID, .ActionStart = x.Bearbeitungsbeginn, .ActionEnd = x.Bearbeitungsende, .Deadline = x.Fälligkeit,
+                       .State = x.Status, .Text = x.Text, .Title = x.Titel, .RemindAt = x.Erinnerung, .RemindLevel = x.Erinnerungstyp,
+                       .JobUID = x.TaskUID, .JobName = job.Titel, .CreatorUID = job.ErstellerUID,
+                       .CustomerUID = job.KundeUID, .CustomerName = customer.Bezeichnung,
+                       .CustomerProjectUID = job.KundenprojektUID, .CustomerProjectName = project.Bezeichnung,
+                       .CustomerContactPersonUID = job.AnsprechpartnerUID, .CustomerContactPersonName = contact.Rufname,
+                       .EditorUID = x.BearbeiterUID, .EditorName = editor.ADR.Rufname, .EditorShortname = editor.ADR.Kürzel,
+                       .TypeUID = x.TypeUID, .TypeName = type.Bezeichnung, .TypeShortname = type.Kürzel, .TypeIcon = type.Symbole.SymbolKlein}
+        End Function
+
         Private Function GetDuration(startTime As Nullable(Of DateTime), endTime As Nullable(Of DateTime)) As Decimal
             ' Gives 0 when either time is missing. It is negative when the end lies before the
             ' start.

@@ -143,6 +143,35 @@ Namespace TaskManagement
         End Sub
 
 
+        ''' <summary>
+        ''' The sprints with the names of their business, department, category and group, their
+        ''' symbol, and the count of their tasks and of those in a finished task state.
+        ''' </summary>
+        Private Function GetSprints(context As Entities) As IQueryable(Of Sprint)
+            Dim finishedStates = context.StatuswerteSet.Where(Function(s) s.Typ = SystemStatusTypen.AufgabenStatus AndAlso s.InternerWert = AufgabenStatusInternals.Fertig).Select(Function(s) s.StatusUID)
+            Return From x In context.SprintsSet
+                   Group Join b In context.FST_BetriebeSet On x.BetriebUID Equals b.BetriebUID Into businesses = Group
+                   From business In businesses.DefaultIfEmpty()
+                   Group Join d In context.FST_AbteilungenSet On x.AbteilungUID Equals d.AbteilungUID Into departments = Group
+                   From department In departments.DefaultIfEmpty()
+                   Group Join c In context.KategorienSet On x.KategorieUID Equals c.KategorieUID Into categories = Group
+                   From category In categories.DefaultIfEmpty()
+                   Group Join g In context.GruppenSet On x.GruppeUID Equals g.GruppeUID Into groups = Group
+                   From grp In groups.DefaultIfEmpty()
+                   Group Join y In context.SymboleSet On x.SymbolUID Equals y.SymbolUID Into symbols = Group
+                   From symbol In symbols.DefaultIfEmpty()
+                   Let tasks = context.TasksSet.Where(Function(t) t.SprintUID = x.SprintUID)
+                   Select New Sprint With {
+                       .SprintUID = x.SprintUID, .Name = x.Bezeichnung, .ShortName = x.Kürzel, .SortId = x.SortId, .Color = x.Farbe,
+                       .State = x.Status, .Priority = x.Prio, .StartDate = x.Start, .EndDate = x.Ende, .PlannedStart = x.StartGeplant, .PlannedEnd = x.EndeGeplant,
+                       .BusinessUID = x.BetriebUID, .BusinessName = business.Bezeichnung, .DepartmentUID = x.AbteilungUID, .DepartmentName = department.Bezeichnung,
+                       .SymbolUID = x.SymbolUID, .Symbol = symbol.SymbolMittel,
+                       .CategoryUID = x.KategorieUID, .CategoryName = category.Bezeichnung, .CategoryColor = If(category Is Nothing, -1, category.Farbe),
+                       .CategorySortId = If(category Is Nothing, 0, category.SortId), .GroupUID = x.GruppeUID, .GroupName = grp.Bezeichnung,
+                       .TotalTasks = tasks.Count(),
+                       .CompletedTasks = tasks.Count(Function(t) t.StatusUID.HasValue AndAlso finishedStates.Contains(t.StatusUID.Value))}
+        End Function
+
         Public Function GetEmploymentSprints(employmentId As Guid, day As Date) As IEnumerable(Of Sprint) Implements ISprintsRepository.GetEmploymentSprints
             Dim sprints As IEnumerable(Of Sprint)
             Using context = _contextFactory.Invoke()
