@@ -71,6 +71,36 @@ Public Class SupportCustomerInfoRepository
                                                                                                                   }).ToList()
     End Function
 
+    ''' <summary>
+    ''' The items of the customer's contracts with their article and the contract's name and state.
+    ''' </summary>
+    Private Function GetCustomerContractItems(ByVal context As Entities, ByVal customerId As Guid) As IEnumerable(Of SupportCustomerInfo.ContractItem)
+        Return (From item In context.VertragsobjekteSet
+                Join contract In context.VerträgeSet On item.VertragUID Equals contract.VertragUID
+                Where contract.KundeUID = customerId
+                Group Join a In context.FST_VertragsartikelSet On item.ArtikelUID Equals a.ArtikelUID Into articles = Group
+                From article In articles.DefaultIfEmpty()
+                Group Join s In context.StatuswerteSet On contract.StatusUID Equals s.StatusUID Into states = Group
+                From state In states.DefaultIfEmpty()
+                Select New SupportCustomerInfo.ContractItem With {.ItemUID = item.VertragsObjektUID, .ArticleUID = item.ArtikelUID, .ArticleName = article.Bezeichnung,
+                    .ContractUID = contract.VertragUID, .ContractName = contract.Bezeichnung, .ContractState = state.Bezeichnung, .Date = item.GültigAb}).ToList()
+    End Function
+
+    ''' <summary>
+    ''' The customer's tasks, newest first, with the name and icon of their state.
+    ''' </summary>
+    Private Function GetCustomerTasks(ByVal context As Entities, ByVal customerId As Guid) As IEnumerable(Of SupportCustomerInfo.CustomerTask)
+        Return (From task In context.TasksSet
+                Where task.KundeUID = customerId
+                Group Join s In context.StatuswerteSet On task.StatusUID Equals s.StatusUID Into states = Group
+                From state In states.DefaultIfEmpty()
+                Group Join y In context.SymboleSet On state.SymbolUID Equals y.SymbolUID Into symbols = Group
+                From symbol In symbols.DefaultIfEmpty()
+                Order By task.ErstelltAm Descending
+                Select New SupportCustomerInfo.CustomerTask With {.TaskUID = task.TaskUID, .ParentTaskUID = task.ParentTaskUID, .Titel = task.Titel,
+                    .StateUID = task.StatusUID, .StateName = state.Bezeichnung, .Icon = symbol.SymbolKlein, .CreationDate = task.ErstelltAm}).ToList()
+    End Function
+
     Private Function GetCustomerTaskActions(ByVal context As Entities, ByVal TaskIds As IEnumerable(Of Guid)) As IEnumerable(Of SupportCustomerInfo.CustomerTaskAction)
         Dim result As List(Of SupportCustomerInfo.CustomerTaskAction) = context.TaskActionsSet.Where(Function(action) TaskIds.Contains(action.TaskUID)).Select(Function(action) New SupportCustomerInfo.CustomerTaskAction() With {
                                                                                                                                                                                                                                       .ActionUID = action.TaskActionUID,

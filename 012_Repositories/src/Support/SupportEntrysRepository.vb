@@ -206,6 +206,45 @@ Namespace Support
         End Function
 
         ''' <summary>
+        ''' The support tasks with the names of their editor, creator, business, department, folder,
+        ''' state, customer and contact person.
+        ''' </summary>
+        Private Function GetSupportEntrys(context As Entities) As IQueryable(Of SupportEntry)
+            Return From x In context.TasksSet
+                   Where x.Art = TaskArten.Support
+                   Group Join e In context.ADR_BeschäftigungenSet On x.BearbeiterUID Equals e.BeschäftigungUID Into editors = Group
+                   From editor In editors.DefaultIfEmpty()
+                   Group Join c In context.ADR_BeschäftigungenSet On x.ErstellerUID Equals c.BeschäftigungUID Into creators = Group
+                   From creator In creators.DefaultIfEmpty()
+                   Group Join b In context.FST_BetriebeSet On x.BetriebUID Equals b.BetriebUID Into businesses = Group
+                   From business In businesses.DefaultIfEmpty()
+                   Group Join d In context.FST_AbteilungenSet On x.AbteilungUID Equals d.AbteilungUID Into departments = Group
+                   From department In departments.DefaultIfEmpty()
+                   Group Join p In context.FST_ProjekteSet On x.ProjektUID Equals p.ProjektUID Into projects = Group
+                   From project In projects.DefaultIfEmpty()
+                   Group Join s In context.StatuswerteSet On x.StatusUID Equals s.StatusUID Into states = Group
+                   From state In states.DefaultIfEmpty()
+                   Group Join k In context.KundenSet On x.KundeUID Equals k.KundeUID Into customers = Group
+                   From customer In customers.DefaultIfEmpty()
+                   Group Join a In context.AnsprechpartnerSet On x.AnsprechpartnerUID Equals a.AnsprechpartnerUID Into contacts = Group
+                   From contact In contacts.DefaultIfEmpty()
+                   Select New SupportEntry With {
+                       .TaskUID = x.TaskUID, .ParentUID = x.ParentTaskUID, .Titel = x.Titel, .Text = x.Text, .RTFText = x.RTFText, .SortID = x.Id,
+                       .TicketID = x.TicketId, .StartDate = x.Von, .EndDate = x.Bis, .SettlementDate = x.Fälligkeit, .RemindDate = x.ErinnerungAm,
+                       .NotificationLevel = x.NotificationLevel, .TaskTyp = x.Art, .Mark = x.Markierung, .PlannedStart = x.GeplantVon, .PlannedEnd = x.GeplantBis,
+                       .EditorUID = x.BearbeiterUID, .EditorName = editor.ADR.Rufname, .EditorShort = editor.ADR.Kürzel, .EditorImage = editor.ADR.ADR_Fotos.FotoKlein,
+                       .CreatorUID = x.ErstellerUID, .CreationDay = x.ErstelltAm, .CreatorName = creator.ADR.Rufname, .CreatorShortName = creator.ADR.Kürzel,
+                       .CreatorImage = creator.ADR.ADR_Fotos.FotoKlein,
+                       .BusinessUID = x.BetriebUID, .BusinessLong = business.Bezeichnung, .BusinessShort = business.Kürzel,
+                       .DepartmentUID = x.AbteilungUID, .DepartmentLong = department.Bezeichnung, .DepartmentShort = department.Kürzel,
+                       .ProjectUID = x.ProjektUID, .ProjectLong = project.Bezeichnung, .ProjectShort = project.Kürzel,
+                       .StateUID = x.StatusUID, .StateLong = state.Bezeichnung, .StateShort = state.Kürzel, .StateImage = state.Symbole.SymbolKlein,
+                       .StateInternal = If(state Is Nothing, AufgabenStatusInternals.Einhängen, state.InternerWert),
+                       .CustomerUID = x.KundeUID, .CustomerName = customer.Bezeichnung,
+                       .CustomerContactPartnerUID = x.AnsprechpartnerUID, .CustomerContactPartnerName = contact.Rufname}
+        End Function
+
+        ''' <summary>
         ''' Private, so it can only be reached through ISupportEntrysRepository.
         ''' </summary>
         Private Function GetSupportEntrys(query As IQuery(Of SupportEntry)) As IEnumerable(Of SupportEntry) Implements ISupportEntrysRepository.GetSupportEntrys
