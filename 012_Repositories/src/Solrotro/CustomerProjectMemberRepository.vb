@@ -42,6 +42,32 @@ Public Class CustomerProjectMemberRepository
             _changedMember.Add(member)
     End Sub
 
+    Public Function GetProjectMember(projectId As Guid) As IEnumerable(Of CustomerProjectMember) Implements ICustomerProjectMemberRepository.GetProjectMember
+        Return GetProjectMember({projectId})
+    End Function
+
+    ''' <summary>
+    ''' The members of the projects with the employee's name, short name and photo; the unsaved
+    ''' ones in place of their stored rows.
+    ''' </summary>
+    Public Function GetProjectMember(projectIds As IEnumerable(Of Guid)) As IEnumerable(Of CustomerProjectMember) Implements ICustomerProjectMemberRepository.GetProjectMember
+        Dim ids = projectIds.ToList()
+        Using context = _contextFactory.Invoke()
+            context.SetAsReadOnly()
+            Dim pending = _changedMember.Select(Function(x) x.AssignmentUID).Union(_deletedMember).ToList()
+            Dim result = (From x In context.KundenprojektteilnehmerSet
+                          Where ids.Contains(x.ProjektUID) AndAlso Not pending.Contains(x.ProjektbearbeiterUID)
+                          Group Join e In context.ADR_BeschäftigungenSet On x.BeschäftigungUID Equals e.BeschäftigungUID Into employments = Group
+                          From employment In employments.DefaultIfEmpty()
+                          Order By x.SortId
+                          Select New CustomerProjectMember With {.AssignmentUID = x.ProjektbearbeiterUID, .CustomerProjectUID = x.ProjektUID,
+                              .EmploymentUID = x.BeschäftigungUID, .EmploymentLong = employment.ADR.Rufname, .EmploymentShort = employment.ADR.Kürzel,
+                              .EmploymentImage = employment.ADR.ADR_Fotos.FotoKlein, .MemberFunction = x.Funktion, .SortId = x.SortId}).ToList()
+            result.AddRange(_changedMember.Union(_newMember).Where(Function(x) ids.Contains(x.CustomerProjectUID)))
+            Return result
+        End Using
+    End Function
+
     Public Sub ClearChanges() Implements ICustomerProjectMemberRepository.ClearChanges
         _newMember.Clear()
         _deletedMember.Clear()
