@@ -8,7 +8,7 @@ Namespace TaskManagement
     ''' Repository for task template visibilities
     ''' </summary>
     Public Class TaskTemplateVisibilitiesRepository
-        Implements IGenericRepository(Of Visibility)
+        Implements IGenericRepository(Of Visibility), IGenericReadOnlyRepository(Of Visibility, Guid)
 
         Private _contextFactory As Func(Of DataModels.HumanResources.Entities)
         Private _changedVisibilities As New List(Of Visibility)
@@ -46,19 +46,19 @@ Namespace TaskManagement
             If item IsNot Nothing AndAlso Not _changedVisibilities.Contains(item) AndAlso Not _newVisibilities.Contains(item) Then _changedVisibilities.Add(item)
         End Sub
 
-        Public Function GetItem(id As Guid) As Visibility Implements IRepository(Of Visibility, Guid).GetItem, IGenericRepository(Of Visibility).GetItem
+        Public Function GetItem(id As Guid) As Visibility Implements IGenericReadOnlyRepository(Of Visibility, Guid).GetItem, IGenericRepository(Of Visibility).GetItem
             ' Pending changed or new copies take precedence over the database row.
             Dim result = _changedVisibilities.FirstOrDefault(Function(x) x.VisibilityUID = id)
             If result Is Nothing Then result = _newVisibilities.FirstOrDefault(Function(x) x.VisibilityUID = id)
             If result Is Nothing Then
                 Using context = _contextFactory()
-                    result = GetVisibilities(context).FirstOrDefault((Function(x) x.VisibilityUID = id))
+                    result = GetVisibilities(context).FirstOrDefault(Function(x) x.VisibilityUID = id)
                 End Using
             End If
             Return result
         End Function
 
-        Public Function GetItems(query As IQuery(Of Visibility)) As IEnumerable(Of Visibility) Implements IQueryableRepository(Of Visibility).GetItems
+        Public Function GetItems(query As IQuery(Of Visibility)) As IEnumerable(Of Visibility) Implements IGenericReadOnlyRepository(Of Visibility, Guid).GetItems, IGenericRepository(Of Visibility).GetItems
             If query Is Nothing Then Throw New ArgumentNullException(NameOf(query))
             Using context = _contextFactory.Invoke()
                 If _changedVisibilities.Count = 0 AndAlso _deletedVisibilities.Count = 0 AndAlso _newVisibilities.Count = 0 Then

@@ -5,7 +5,7 @@ Imports Lorvator.DataModels.HumanResources
 Namespace TaskManagement
 
 Partial Public Class TaskTemplatesRepository
-    Implements IGenericRepository(Of TaskTemplate)
+    Implements IGenericRepository(Of TaskTemplate), Models.IRepository
 
     Private _contextFactory As Func(Of Entities)
     ''' <summary>
@@ -79,6 +79,36 @@ Partial Public Class TaskTemplatesRepository
         End Using
     End Function
 
+    ''' <summary>
+    ''' The templates with the names of their folder, context, editor, team and type, and the
+    ''' number of their actions.
+    ''' </summary>
+    Private Function GetTemplates(context As Entities) As IQueryable(Of TaskTemplate)
+        Return From x In context.TaskVorlagenSet
+               Group Join p In context.FST_ProjekteSet On x.ProjektUID Equals p.ProjektUID Into folders = Group
+               From folder In folders.DefaultIfEmpty()
+               Group Join c In context.TaskKontexteSet On x.KontextUID Equals c.KontextUID Into contexts = Group
+               From taskContext In contexts.DefaultIfEmpty()
+               Group Join e In context.ADR_BeschäftigungenSet On x.BearbeiterUID Equals e.BeschäftigungUID Into editors = Group
+               From editor In editors.DefaultIfEmpty()
+               Group Join t In context.FST_TeamsSet On x.TeamUID Equals t.TeamUID Into teams = Group
+               From team In teams.DefaultIfEmpty()
+               Group Join y In context.TypenSet On x.TypUID Equals y.TypUID Into types = Group
+               From type In types.DefaultIfEmpty()
+               Select New TaskTemplate With {
+                   .TemplateUID = x.VorlageUID, .ParentUID = If(x.ParentUID, Guid.Empty), .RootUID = If(x.StammUID, Guid.Empty), .Color = x.Farbe,
+                   .Id = x.Id, .IdPrefix = x.IdPrefix, .Marker = x.Markierung, .PlanCosts = x.Plankosten, .PlanDurationDays = x.PlanDauerTage,
+                   .PlanDurationHours = x.PlanDauerStd, .Price = x.Preis, .Priority = x.Prio, .Privacy = x.Privat, .ProjectSelection = x.Projektauswahl,
+                   .Stars = x.Stars, .Step = x.Step, .Title = x.Titel, .Text = x.Text, .RtfText = x.RTFText, .HTMLText = x.HTMLText,
+                   .BusinessUID = x.BetriebUID, .DepartmentUID = x.AbteilungUID, .ProjectUID = x.ProjektUID, .ProjectName = folder.Bezeichnung,
+                   .ProjectShortName = folder.Kürzel, .ContextUID = x.KontextUID, .ContextName = taskContext.Bezeichnung, .ContextShortName = taskContext.Kürzel,
+                   .ContextIcon = taskContext.Symbole.SymbolKlein, .ContextColor = If(taskContext Is Nothing, -1, taskContext.Farbe),
+                   .EditorUID = x.BearbeiterUID, .EditorName = editor.ADR.Rufname, .TeamUID = x.TeamUID, .TeamName = team.Bezeichnung,
+                   .TypeUID = x.TypUID, .TypeName = type.Bezeichnung, .TypeShortName = type.Kürzel, .TypeIcon = type.Symbole.SymbolKlein,
+                   .TypeColor = If(type Is Nothing, -1, type.Farbe),
+                   .NumberOfActions = context.TaskVorlagenActionsSet.Count(Function(a) a.TaskVorlageUID = x.VorlageUID)}
+    End Function
+
     Private Function GetTemplatesWithQuery(context As Entities, query As IQuery(Of TaskTemplate)) As IEnumerable(Of TaskTemplate)
         ' Changed and deleted IDs are left out of the database results. Changed items are then
         ' added back from memory, so pending edits win and deleted items drop out.
@@ -98,13 +128,13 @@ Partial Public Class TaskTemplatesRepository
         Return result
     End Function
 
-    Public Sub ClearChanges() Implements ISaveRepository.ClearChanges, IGenericRepository(Of TaskTemplate).ClearChanges
+    Public Sub ClearChanges() Implements Models.IRepository.ClearChanges, IGenericRepository(Of TaskTemplate).ClearChanges
         _changedTemplates.Clear()
         _deletedTemplates.Clear()
         _newTemplates.Clear()
     End Sub
 
-    Public Sub SaveChanges() Implements ISaveRepository.SaveChanges, IGenericRepository(Of TaskTemplate).SaveChanges
+    Public Sub SaveChanges() Implements Models.IRepository.SaveChanges, IGenericRepository(Of TaskTemplate).SaveChanges
         If _changedTemplates.Count <> 0 OrElse _deletedTemplates.Count <> 0 OrElse _newTemplates.Count <> 0 Then
             Using context As Entities = _contextFactory.Invoke
                 ' Opening the connection by hand keeps one connection open for the whole lifetime
