@@ -17,23 +17,23 @@ Namespace TaskManagement
     Implements ITaskUnitOfWork
 
     Private ReadOnly _actions As TaskActionsRepository
-    Private ReadOnly _attachments As Models.Documents.IAttachmentsRepository
+    Private ReadOnly _attachments As Documents.AttachmentsRepository
     Private ReadOnly _businesses As Models.Assignment.IBusinessesRepository
     Private ReadOnly _categories As ICategoriesRepository
     Private ReadOnly _customerProjects As IGenericReadOnlyRepository(Of CustomerProject, Guid)
     Private ReadOnly _customers As Models.CustomerManagement.ICustomerListRepository
     Private ReadOnly _employments As Models.EmployeePortal.IEmploymentsRepository
     Private ReadOnly _departments As Models.Assignment.IDepartmentsRepository
-    Private ReadOnly _documents As Models.Documents.IDocumentsUnitOfWork
+    Private ReadOnly _documents As Documents.DocumentsUnitOfWork
     Private ReadOnly _groups As Models.Common.IGroupsRepository
-    Private ReadOnly _historyEntries As ITaskHistoryEntriesRepository
-    Private ReadOnly _meetingsLinks As ITaskMeetingsRepository
-    Private ReadOnly _notes As INotesRepository
+    Private ReadOnly _historyEntries As HistoryEntriesRepository
+    Private ReadOnly _meetingsLinks As MeetingLinksRepository
+    Private ReadOnly _notes As Common.NotesRepository
     Private ReadOnly _projectRights As ProjectRightsRepository
     Private ReadOnly _projects As FoldersRepository
-    Private ReadOnly _readMarks As IReadMarksRepository
-    Private ReadOnly _reminders As IRemindersRepository
-    Private ReadOnly _remindings As Models.Remindings.IRemindingsRepository
+    Private ReadOnly _readMarks As Common.ReadMarksRepository
+    Private ReadOnly _reminders As Common.RemindersRepository
+    Private ReadOnly _remindings As Remindings.RemindingsRepository
     Private ReadOnly _sprints As ISprintsRepository
     Private ReadOnly _state As IStatesRepository
     Private ReadOnly _tags As TagsRepository
@@ -44,11 +44,11 @@ Namespace TaskManagement
     Private ReadOnly _templateVisibilities As TaskTemplateVisibilitiesRepository
     Private ReadOnly _teams As IGenericRepository(Of Models.Organization.Team)
     Private ReadOnly _treeEmployments As Models.Feeds.IEmploymentsRepository
-    Private ReadOnly _treeItems As Models.TreeLists.ITreeListItemRepository
-    Private ReadOnly _treeLists As Models.TreeLists.ITreeListRepository
+    Private ReadOnly _treeItems As TreeLists.TreeListItemRepository
+    Private ReadOnly _treeLists As TreeLists.TreeListRepository
     Private ReadOnly _types As ITypesRepository
     Private ReadOnly _versionInfo As VersionInfoRepository
-    Private ReadOnly _views As IViewsRepository
+    Private ReadOnly _views As Common.ViewsRepository
     ''' <summary>
     ''' The simple list and documents units are nested units of work. They are saved through the
     ''' shared context and cleared together with this unit.
@@ -72,7 +72,7 @@ Namespace TaskManagement
     End Property
 
     ''' <inheritdoc />
-    Public ReadOnly Property Categories As ICategoriesRepository Implements ITaskUnitOfWork.Categories, IFlatTaskUnitOfWork.Categories
+    Public ReadOnly Property Categories As ICategoriesRepository Implements ITaskUnitOfWork.Categories, IFlatTaskUnitOfWork.Categories, Models.Documents.IDocumentsUnitOfWork.Categorys
       Get
         Return _categories
       End Get
@@ -100,21 +100,21 @@ Namespace TaskManagement
     End Property
 
     ''' <inheritdoc />
-    Public ReadOnly Property HistoryEntries As ITaskHistoryEntriesRepository Implements ITaskUnitOfWork.HistoryEntries
+    Public ReadOnly Property HistoryEntries As ITaskHistoryEntriesRepository Implements ITaskUnitOfWork.HistoryEntries, IFlatTaskUnitOfWork.History
       Get
         Return _historyEntries
       End Get
     End Property
 
     ''' <inheritdoc />
-    Public ReadOnly Property MeetingLinks As ITaskMeetingsRepository Implements ITaskUnitOfWork.MeetingLinks
+    Public ReadOnly Property MeetingLinks As ITaskMeetingsRepository Implements ITaskUnitOfWork.MeetingLinks, IFlatTaskUnitOfWork.Meetings
       Get
         Return _meetingsLinks
       End Get
     End Property
 
     ''' <inheritdoc />
-    Public ReadOnly Property Notes As INotesRepository Implements ITaskUnitOfWork.Notes
+    Public ReadOnly Property Notes As INotesRepository Implements ITaskUnitOfWork.Notes, IFlatTaskUnitOfWork.NotesRepository
       Get
         Return _notes
       End Get
@@ -163,7 +163,7 @@ Namespace TaskManagement
     End Property
 
     ''' <inheritdoc />
-    Public ReadOnly Property Tasks As ITasksRepository Implements ITaskUnitOfWork.Tasks
+    Public ReadOnly Property Tasks As ITasksRepository Implements ITaskUnitOfWork.Tasks, IFlatTaskUnitOfWork.TaskRepository
       Get
         Return _tasks
       End Get
@@ -219,7 +219,7 @@ Namespace TaskManagement
     End Property
 
     ''' <inheritdoc />
-    Public ReadOnly Property Types As ITypesRepository Implements ITaskUnitOfWork.Types, ITreeListUnitOfWork.Types
+    Public ReadOnly Property Types As ITypesRepository Implements ITaskUnitOfWork.Types, Models.TreeLists.ITreeListUnitOfWork.Types
       Get
         Return _types
       End Get
