@@ -104,6 +104,23 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub TaskUnitOfWorkSavesItsRepositoriesTogether()
+            Dim taskId = Guid.NewGuid()
+            Dim work As New TaskManagement.TaskUnitOfWork(Contexts.ContextFactory)
+            work.VersionInfo.Add(New Models.TaskManagement.VersionInfo With {.VersionInfoUID = Guid.NewGuid(), .TaskUID = taskId, .AvailableSinceVersion = "6.0"})
+            work.HistoryEntries.Add(New Models.TaskManagement.TaskHistoryEntry With {.HistoryEntryUID = Guid.NewGuid(), .TaskUID = taskId, .Action = TaskHistorieAktionen.Erstellt})
+            work.SaveChanges()
+            Try
+                Dim again As New TaskManagement.TaskUnitOfWork(Contexts.ContextFactory)
+                Assert.Equal("6.0", again.VersionInfo.GetTaskInfo(taskId).Single().AvailableSinceVersion)
+                Assert.Equal(TaskHistorieAktionen.Erstellt, again.HistoryEntries.GetEntries(taskId).Single().Action)
+            Finally
+                RemoveRows(Function(c) c.HistorieneinträgeSet, Function(x) x.LinkUID = taskId)
+                RemoveRows(Function(c) c.TaskVersionInfoSet, Function(x) x.TaskUID = taskId)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub RemindingIsUnreadUntilReadAndAgainWhenRemindedLater()
             Dim employmentId = Guid.NewGuid()
             Dim remindings As New Remindings.RemindingsRepository(Contexts.ContextFactory)
