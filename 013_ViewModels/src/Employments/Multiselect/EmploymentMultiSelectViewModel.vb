@@ -297,5 +297,57 @@ Namespace Employments.Multiselect
                 IsBusy = False
             End Try
         End Function
+
+        ''' <summary>
+        ''' The employments of the given businesses and departments; with DisplayForeign also those
+        ''' of every other business and department. Employments to show are always listed and those
+        ''' to hide never; a selected team keeps its members only, and a team that can't be read
+        ''' lists none.
+        ''' </summary>
+        Private Function GetEmployments() As List(Of Employment)
+            Dim teamIds = GetEmploymentIdsFromTeam()
+            If teamIds Is Nothing Then Return New List(Of Employment)
+            Dim team = teamIds.ToList()
+            Dim byTeam = team.Count > 0
+            Dim factories = _factories.ToList(), departments = _departments.ToList()
+            Dim hide = _hideEmployments.ToList(), show = _showEmployments.ToList()
+            Dim foreign = _displayForeign
+
+            Using ctx = _contextFactory.Invoke()
+                ctx.SetAsReadOnly()
+                ctx.Database.Connection.Open()
+
+                Dim rows = (From x In ctx.ADR_BeschäftigungenSet
+                            Join a In ctx.ADRSet On x.MitarbeiterUID Equals a.MitarbeiterUID
+                            Join b In ctx.FST_BetriebeSet On x.StammbetriebUID Equals b.BetriebUID
+                            Join d In ctx.FST_AbteilungenSet On x.StammabteilungUID Equals d.AbteilungUID
+                            Where Not x.Storno AndAlso Not hide.Contains(x.BeschäftigungUID) AndAlso
+                                  (Not byTeam OrElse team.Contains(x.BeschäftigungUID)) AndAlso
+                                  (foreign OrElse show.Contains(x.BeschäftigungUID) OrElse
+                                   (factories.Contains(x.StammbetriebUID) AndAlso departments.Contains(x.StammabteilungUID)))
+                            Order By a.Name, a.Vorname
+                            Select x.BeschäftigungUID, x.Mitarbeiterkategorie, a.Name, a.Vorname, a.Kürzel, a.Geschlecht, a.PLZ, a.Ort, a.Strasse,
+                                   Foto = If(a.ADR_Fotos Is Nothing, Nothing, a.ADR_Fotos.FotoKlein),
+                                   Business = b.Bezeichnung, BusinessColor = b.Farbe, BusinessShort = b.Kürzel,
+                                   Department = d.Bezeichnung, DepartmentColor = d.Farbe, DepartmentShort = d.Kürzel).ToList()
+
+                Return rows.Select(Function(r) New Employment With {
+                    .Category = CType(r.Mitarbeiterkategorie, Global.HumanResourcesEnums.MitarbeiterKategorie),
+                    .EmploymentUID = r.BeschäftigungUID,
+                    .EmployeeName = $"{r.Name}, {r.Vorname}",
+                    .EmployeeShortName = r.Kürzel,
+                    .EmployeeFoto = r.Foto,
+                    .Gender = r.Geschlecht,
+                    .EmployeePostcode = r.PLZ,
+                    .EmployeeCity = r.Ort,
+                    .EmployeeStreet = r.Strasse,
+                    .FactoryName = r.Business,
+                    .FactoryColor = r.BusinessColor,
+                    .FactoryShortname = r.BusinessShort,
+                    .DepartmentName = r.Department,
+                    .DepartmentColor = r.DepartmentColor,
+                    .DepartmentShortname = r.DepartmentShort}).ToList()
+            End Using
+        End Function
     End Class
 End Namespace
