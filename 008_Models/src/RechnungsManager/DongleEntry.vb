@@ -16,5 +16,18 @@ Public Class DongleEntry
 
   Public Property Serialnumber As String
 
+  ''' <summary>
+  ''' Two entries are the same dongle when customer and serial number match; Nothing equals only
+  ''' Nothing.
+  ''' </summary>
+  Public Shared Operator =(left As DongleEntry, right As DongleEntry) As Boolean
+    If left Is Nothing OrElse right Is Nothing Then Return left Is right
+    Return left.CustomerId = right.CustomerId AndAlso String.Equals(left.Serialnumber, right.Serialnumber)
+  End Operator
+
+  Public Shared Operator <>(left As DongleEntry, right As DongleEntry) As Boolean
+    Return Not left = right
+  End Operator
+
 End Class
 End Namespace

@@ -123,7 +123,7 @@ Namespace Importe.RechnungsManager
                         Join y In re.KundenSet On x.KundeUID Equals y.KundeUID
                         Select New DongleEntry() With {
                                     .CustomerID = y.Kundennummer,
-                                    .Key = x.ID
+                                    .Serialnumber = x.ID
                         }).ToList()
             End Using
         End Function
