@@ -11,6 +11,14 @@ Public Class Process
 	Public Property Type As HumanResourcesEnums.Vorgangstypen
 
 	''' <summary>
+	''' The process types the open processes list names beside Vorgangstypen: a cancelled process
+	''' is a type of its own, the next value after Nachlass.
+	''' </summary>
+	Public Enum Types
+		Canceled = HumanResourcesEnums.Vorgangstypen.Nachlass + 1
+	End Enum
+
+	''' <summary>
 	''' Unlike Contact.CopyFrom, this has no Nothing check, so a Nothing source throws. ProcessUID
 	''' is copied as well.
 	''' </summary>
