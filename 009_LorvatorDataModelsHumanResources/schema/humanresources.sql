@@ -300,7 +300,7 @@ CREATE TABLE IF NOT EXISTS `ADR_Sollzeiten` (
   `Schnittzeitraum` INT NOT NULL,
   `PlanAnrechnung` FLOAT NOT NULL,
   `Durchschnitt` FLOAT NOT NULL,
-  PRIMARY KEY (`BeschäftigungUID`)
+  PRIMARY KEY (`BeschäftigungUID`, `Datum`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `ADR_SollzeitenAusnahmen` (
   `SollzeitenAusnahmeUID` CHAR(36) NOT NULL,

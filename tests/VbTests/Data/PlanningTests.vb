@@ -2,7 +2,7 @@ Imports Lorvator.DataModels.HumanResources
 Imports Xunit
 
 Namespace DataTests
-    ''' <summary>Plans and the infoboard on MariaDB.</summary>
+    ''' <summary>Plans, the infoboard and time accounts on MariaDB.</summary>
     Public Class PlanningTests
         <Fact>
         Public Sub PlanIsSavedAndLoadedWithItsWorkplaceAndRemoved()
@@ -63,6 +63,32 @@ Namespace DataTests
                 RemoveRows(Function(c) c.InfoItemFramesSet, Function(x) x.InfoItemUID = item.InfoItemUID)
                 RemoveRows(Function(c) c.InfoItemSichtbarkeitenSet, Function(x) x.InfoItemUID = item.InfoItemUID)
                 RemoveRows(Function(c) c.InfoItemsSet, Function(x) x.InfoItemUID = item.InfoItemUID)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub BalanceCountsApprovedWorkAndAbsencesAgainstTheRequiredTimeOfTheAccount()
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = Guid.NewGuid(), .ZeitkontoVon = #2031-01-01#}
+            Dim id = employment.BeschäftigungUID
+            Store(employment,
+                  New ADR_Zeiten With {.ZeitUID = Guid.NewGuid(), .BeschäftigungUID = id, .Buchungsdatum = #2031-02-03#, .GerundetStd = 5, .Status = HumanResourcesEnums.ZeitenStatusEinsatz.Genehmigt},
+                  New ADR_Zeiten With {.ZeitUID = Guid.NewGuid(), .BeschäftigungUID = id, .Buchungsdatum = #2031-03-03#, .GerundetStd = 8.5, .Pausendauer = 0.5, .Status = HumanResourcesEnums.ZeitenStatusEinsatz.Genehmigt},
+                  New ADR_Zeiten With {.ZeitUID = Guid.NewGuid(), .BeschäftigungUID = id, .Buchungsdatum = #2031-03-05#, .GerundetStd = 9, .Status = HumanResourcesEnums.ZeitenStatusEinsatz.Erfasst},
+                  New ADR_Fehlzeiten With {.FehlzeitUID = Guid.NewGuid(), .BeschäftigungUID = id, .StartDatum = #2031-03-04#, .EndeDatum = #2031-03-04#, .Status = HumanResourcesEnums.FehlzeitenStatus.Genehmigt},
+                  New ADR_Sollzeiten With {.BeschäftigungUID = id, .Datum = #2031-03-03#, .SollStunden = 6, .SollTage = 1},
+                  New ADR_Sollzeiten With {.BeschäftigungUID = id, .Datum = #2031-03-04#, .SollStunden = 6, .SollTage = 1, .FehlVorgabeStunden = 6, .FehlVorgabeTage = 1})
+            Try
+                Dim saldo = New Repositories.TimeAccounts.TimeAccountsRepository(Contexts.ContextFactory).GetBalanceSaldo({id}, #2031-03-01#, #2031-03-31#)(id)
+                ' Before March: 5 worked hours. In March: 8 worked + 6 absent - 12 required; the
+                ' time still in state Erfasst does not count.
+                Assert.Equal(5.0, saldo.StundenStart)
+                Assert.Equal(2.0, saldo.StundenDelta)
+                Assert.Equal(0.0, saldo.TageDelta)
+            Finally
+                RemoveRows(Function(c) c.ADR_SollzeitenSet, Function(x) x.BeschäftigungUID = id)
+                RemoveRows(Function(c) c.ADR_FehlzeitenSet, Function(x) x.BeschäftigungUID = id)
+                RemoveRows(Function(c) c.ADR_ZeitenSet, Function(x) x.BeschäftigungUID = id)
+                RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID = id)
             End Try
         End Sub
     End Class
