@@ -61,6 +61,26 @@ Partial Public Class DayChangeTimesRepository
         End Using
     End Function
 
+    ''' <summary>
+    ''' The stored plans with the business of their workplace and the nickname of their employee.
+    ''' </summary>
+    Private Shared Function GetTimes(context As Entities) As IQueryable(Of Time)
+        Return From plan In context.PläneSet
+               Join workplace In context.FST_ArbeitsplätzeSet On plan.ArbeitsplatzUID Equals workplace.ArbeitsplatzUID
+               Group Join employment In context.ADR_BeschäftigungenSet On plan.BeschäftigungUID Equals employment.BeschäftigungUID Into employments = Group
+               From employment In employments.DefaultIfEmpty()
+               Group Join employee In context.ADRSet On employment.MitarbeiterUID Equals employee.MitarbeiterUID Into employees = Group
+               From employee In employees.DefaultIfEmpty()
+               Select New Time With {
+                   .PlanUID = plan.PlanUID,
+                   .EmploymentUID = plan.BeschäftigungUID,
+                   .EmploymentName = employee.Rufname,
+                   .BusinessUID = workplace.BetriebUID,
+                   .BookingDate = plan.Buchungsdatum,
+                   .StartDate = plan.Von,
+                   .EndDate = plan.Bis}
+    End Function
+
 #End Region
 
 End Class

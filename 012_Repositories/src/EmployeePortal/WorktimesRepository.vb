@@ -29,5 +29,42 @@ Namespace EmployeePortal
             End Using
         End Function
 
+        ''' <summary>
+        ''' The stored worktimes with the names and colors of their activity, business, department
+        ''' and workplace, where they have them.
+        ''' </summary>
+        Private Shared Function GetTimes(context As Entities) As IQueryable(Of EmployeePortalModels.Worktime)
+            Return From time In context.ADR_ZeitenSet
+                   Group Join workplace In context.FST_ArbeitsplätzeSet On time.ArbeitsplatzUID Equals workplace.ArbeitsplatzUID Into workplaces = Group
+                   From workplace In workplaces.DefaultIfEmpty()
+                   Group Join business In context.FST_BetriebeSet On workplace.BetriebUID Equals business.BetriebUID Into businesses = Group
+                   From business In businesses.DefaultIfEmpty()
+                   Group Join department In context.FST_AbteilungenSet On workplace.AbteilungUID Equals department.AbteilungUID Into departments = Group
+                   From department In departments.DefaultIfEmpty()
+                   Group Join activity In context.FST_TätigkeitenSet On time.TätigkeitUID Equals activity.TätigkeitUID Into activities = Group
+                   From activity In activities.DefaultIfEmpty()
+                   Select New EmployeePortalModels.Worktime With {
+                       .WorktimeUID = time.ZeitUID,
+                       .Break = time.Pausendauer,
+                       .Day = time.Buchungsdatum,
+                       .EmploymentUID = time.BeschäftigungUID,
+                       .IsDeleted = time.Storno,
+                       .IsBreak = time.Pause,
+                       .PlanStart = time.PlanVon,
+                       .PlanEnd = time.PlanBis,
+                       .State = CType(time.Status, HumanResourcesEnums.ZeitenStatusEinsatz),
+                       .WorkStart = time.GerundetVon,
+                       .WorkEnd = time.GerundetBis,
+                       .WorkedHoursNetto = time.GerundetStd - time.Pausendauer,
+                       .ActivityColor = If(activity Is Nothing, 0, activity.Farbe),
+                       .ActivityName = activity.Bezeichnung,
+                       .BusinessColor = If(business Is Nothing, 0, business.Farbe),
+                       .BusinessName = business.Bezeichnung,
+                       .DepartmentColor = If(department Is Nothing, 0, department.Farbe),
+                       .DepartmentName = department.Bezeichnung,
+                       .WorkplaceColor = If(workplace Is Nothing, 0, workplace.Farbe),
+                       .WorkplaceName = workplace.Bezeichnung}
+        End Function
+
     End Class
 End Namespace

@@ -160,6 +160,92 @@ Public Class WorktimesRepository
         End Using
     End Function
 
+    ''' <summary>
+    ''' All stored worktimes as models.
+    ''' </summary>
+    Private Shared Function GetWorktimes(context As HumanResources.Entities) As IQueryable(Of Worktime)
+        Return GetWorktimes(context, Function(x) True)
+    End Function
+
+    ''' <summary>
+    ''' The stored worktimes that match a query on their rows, the reverse of the mapping
+    ''' SaveNewTimes writes, with the names of their employment, event, activity and workplace.
+    ''' </summary>
+    Private Shared Function GetWorktimes(context As HumanResources.Entities, query As Linq.Expressions.Expression(Of Func(Of HumanResources.ADR_Zeiten, Boolean))) As IQueryable(Of Worktime)
+        Return From x In context.ADR_ZeitenSet.Where(query)
+               Group Join employment In context.ADR_BeschäftigungenSet On x.BeschäftigungUID Equals employment.BeschäftigungUID Into employments = Group
+               From employment In employments.DefaultIfEmpty()
+               Group Join employee In context.ADRSet On employment.MitarbeiterUID Equals employee.MitarbeiterUID Into employees = Group
+               From employee In employees.DefaultIfEmpty()
+               Group Join [event] In context.EventsSet On x.VeranstaltungUID Equals [event].EventUID Into events = Group
+               From [event] In events.DefaultIfEmpty()
+               Group Join activity In context.FST_TätigkeitenSet On x.TätigkeitUID Equals activity.TätigkeitUID Into activities = Group
+               From activity In activities.DefaultIfEmpty()
+               Group Join workplace In context.FST_ArbeitsplätzeSet On x.ArbeitsplatzUID Equals workplace.ArbeitsplatzUID Into workplaces = Group
+               From workplace In workplaces.DefaultIfEmpty()
+               Group Join business In context.FST_BetriebeSet On workplace.BetriebUID Equals business.BetriebUID Into businesses = Group
+               From business In businesses.DefaultIfEmpty()
+               Group Join department In context.FST_AbteilungenSet On workplace.AbteilungUID Equals department.AbteilungUID Into departments = Group
+               From department In departments.DefaultIfEmpty()
+               Select New Worktime With {
+                   .TimeUID = x.ZeitUID,
+                   .HappeningUID = x.HappeningUID,
+                   .ShiftUID = x.SchichtUID,
+                   .TimeTypeUID = x.ZeittypUID,
+                   .ParentUID = x.ParentUID,
+                   .ChangedAt = x.Geändert,
+                   .ChangedByUID = x.GeändertVonUID,
+                   .CostsFactor = x.Kosten,
+                   .CreatedAt = x.Erstellt,
+                   .CreatedByUID = x.ErstelltVonUID,
+                   .Day = x.Buchungsdatum,
+                   .EmploymentState = CType(x.MitarbeiterAktion, ZeitenMitarbeiterAktion),
+                   .IsBreak = x.Pause,
+                   .IsDeleted = x.Storno,
+                   .Note = x.Notiz,
+                   .PerformancesCount = context.ADR_Zeiten_LeistungenSet.Count(Function(p) p.ZeitUID = x.ZeitUID),
+                   .State = CType(x.Status, ZeitenStatusEinsatz),
+                   .WageFactor = x.Grundlohn,
+                   .EmploymentUID = x.BeschäftigungUID,
+                   .EmploymentNickname = employee.Rufname,
+                   .EventUID = x.VeranstaltungUID,
+                   .EventName = [event].Bezeichnung,
+                   .EventColor = If([event] Is Nothing, 0, [event].Farbe),
+                   .PlanUID = x.PlanUID,
+                   .PlanStart = x.PlanVon,
+                   .PlanEnd = x.PlanBis,
+                   .PlanBreak = x.Planpause,
+                   .PlanHours = x.PlanStd,
+                   .WorkEnd = x.GerundetBis,
+                   .WorkStart = If(x.GerundetVon, x.ErfasstVon),
+                   .Break = x.Pausendauer,
+                   .WorkedHours = x.GerundetStd,
+                   .StampedStart = x.ErfasstVon,
+                   .StampedEnd = x.ErfasstBis,
+                   .StampedBreak = x.Stempelpause,
+                   .StampedHours = x.ErfasstStd,
+                   .ActivityUID = If(x.TätigkeitUID, Guid.Empty),
+                   .ActivityColor = If(activity Is Nothing, 0, activity.Farbe),
+                   .ActivityName = activity.Bezeichnung,
+                   .ActivityShortname = activity.Kürzel,
+                   .ActivitySortId = If(activity Is Nothing, 0, activity.SortId),
+                   .BusinessUID = If(business Is Nothing, Guid.Empty, business.BetriebUID),
+                   .BusinessColor = If(business Is Nothing, 0, business.Farbe),
+                   .BusinessName = business.Bezeichnung,
+                   .BusinessShortname = business.Kürzel,
+                   .BusinessSortId = If(business Is Nothing, 0, business.SortId),
+                   .DepartmentUID = If(department Is Nothing, Guid.Empty, department.AbteilungUID),
+                   .DepartmentColor = If(department Is Nothing, 0, department.Farbe),
+                   .DepartmentName = department.Bezeichnung,
+                   .DepartmentShortname = department.Kürzel,
+                   .DepartmentSortId = If(department Is Nothing, 0, department.SortId),
+                   .WorkplaceUID = If(x.ArbeitsplatzUID, Guid.Empty),
+                   .WorkplaceColor = If(workplace Is Nothing, 0, workplace.Farbe),
+                   .WorkplaceName = workplace.Bezeichnung,
+                   .WorkplaceShortname = workplace.Kürzel,
+                   .WorkplaceSortId = If(workplace Is Nothing, 0, workplace.SortId)}
+    End Function
+
     Private Sub FillCorrections(context As HumanResources.Entities, worktimes As IEnumerable(Of Worktime))
         Dim changedIds = worktimes.Select(Function(s) s.TimeUID)
 

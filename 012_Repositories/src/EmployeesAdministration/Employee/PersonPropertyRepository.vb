@@ -55,6 +55,23 @@ Namespace EmployeesAdministration.Employee
 		End Sub
 
 
+		''' <summary>
+		''' Every stored property with the names of its category and group.
+		''' </summary>
+		Public Function GetPersonProperties() As IEnumerable(Of Models.EmployeesAdministration.Employee.PersonProperty) Implements Models.EmployeesAdministration.Employee.IPersonPropertyRepository.GetPersonProperties
+			Using ctx = _contextFactory.Invoke
+				Return (From p In ctx.FST_PropertiesSet
+				        Group Join c In ctx.FST_PropertyKategorienSet On p.PropertyKategorieUID Equals c.PropertyKategorieUID Into categories = Group
+				        From c In categories.DefaultIfEmpty()
+				        Group Join g In ctx.FST_PropertyGruppenSet On p.PropertyGruppeUID Equals g.PropertyGruppeUID Into groups = Group
+				        From g In groups.DefaultIfEmpty()
+				        Select New Models.EmployeesAdministration.Employee.PersonProperty With {
+				            .PropertyUID = p.PropertyUID, .Name = p.Bezeichnung, .ShortName = p.Kürzel, .SortId = p.SortId, .Color = p.Farbe, .Icon = p.Icon,
+				            .CategoryUID = p.PropertyKategorieUID, .CategoryName = c.Bezeichnung, .GroupUID = p.PropertyGruppeUID, .GroupName = g.Bezeichnung}).ToList()
+			End Using
+		End Function
+
+
 		Public Sub ClearChanges() Implements Models.EmployeesAdministration.Employee.IPersonPropertyRepository.ClearChanges
 
 			_changed.Clear()
