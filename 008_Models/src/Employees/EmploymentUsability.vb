@@ -25,6 +25,13 @@ Namespace Employees
 
 		End Sub
 
+		''' <summary>
+		''' A whole day, with no From and Until hours.
+		''' </summary>
+		Public Sub New(dayOfWeek As DayOfWeek)
+			Me.New(dayOfWeek, Nothing, Nothing)
+		End Sub
+
 #End Region
 
 	End Structure

@@ -42,6 +42,46 @@ Namespace MissingsSummary
         End Function
 
 
+        ''' <summary>
+        ''' The employments of the home businesses and departments, categories and states (a missing
+        ''' list matches nothing), with their company, business, department and workplace; with
+        ''' filterEmploymentPeriod only those employed at some time between startDate and endDate.
+        ''' </summary>
+        Private Function GetEmployments(context As Entities, startDate As Date, endDate As Date, filterEmploymentPeriod As Boolean, businessIds As IEnumerable(Of Guid), departmentIds As IEnumerable(Of Guid), employmentCategories As IEnumerable(Of HumanResourcesEnums.MitarbeiterKategorie), employmentStates As IEnumerable(Of HumanResourcesEnums.Beschäftigungsstatus)) As IList(Of EmploymentMissingsSummary)
+            Dim businesses = If(businessIds, {}).ToList()
+            Dim departments = If(departmentIds, {}).ToList()
+            Dim categories = If(employmentCategories, {}).Select(Function(x) CInt(x)).ToList()
+            Dim states = If(employmentStates, {}).Select(Function(x) CInt(x)).ToList()
+            Return (From employment In context.ADR_BeschäftigungenSet
+                    Join employee In context.ADRSet On employment.MitarbeiterUID Equals employee.MitarbeiterUID
+                    Join business In context.FST_BetriebeSet On employment.StammbetriebUID Equals business.BetriebUID
+                    Join department In context.FST_AbteilungenSet On employment.StammabteilungUID Equals department.AbteilungUID
+                    Group Join workplace In context.FST_ArbeitsplätzeSet On employment.StammarbeitsplatzUID Equals workplace.ArbeitsplatzUID Into workplaces = Group
+                    From workplace In workplaces.DefaultIfEmpty()
+                    Group Join company In context.FST_FirmenSet On employment.FirmaUID Equals company.FirmaUID Into companies = Group
+                    From company In companies.DefaultIfEmpty()
+                    Where Not employment.Storno AndAlso businesses.Contains(employment.StammbetriebUID) AndAlso departments.Contains(employment.StammabteilungUID) AndAlso
+                          categories.Contains(employment.Mitarbeiterkategorie) AndAlso states.Contains(employment.Status) AndAlso
+                          (Not filterEmploymentPeriod OrElse ((employment.Von Is Nothing OrElse employment.Von <= endDate) AndAlso (employment.Bis Is Nothing OrElse employment.Bis >= startDate)))
+                    Select New EmploymentMissingsSummary With {
+                        .EmploymentId = employment.BeschäftigungUID,
+                        .EmploymentName = employee.Rufname,
+                        .EmploymentSortId = employment.SortId,
+                        .CompanyId = employment.FirmaUID,
+                        .CompanyName = company.Bezeichnung,
+                        .BusinessId = business.BetriebUID,
+                        .BusinessName = business.Bezeichnung,
+                        .BusinessStreet = business.Straße,
+                        .BusinessCity = business.Ort,
+                        .BusinessPostcode = business.PLZ,
+                        .BusinessSortId = business.SortId,
+                        .DepartmentId = department.AbteilungUID,
+                        .DepartmentName = department.Bezeichnung,
+                        .WorkplaceId = employment.StammarbeitsplatzUID,
+                        .WorkplaceName = workplace.Bezeichnung,
+                        .WorkplaceSortId = If(workplace Is Nothing, 0, workplace.SortId)}).ToList()
+        End Function
+
         Private Sub SetMissings(context As Entities, employments As IEnumerable(Of EmploymentMissingsSummary), startDate As Date, endDate As Date)
 
             ' An empty list leaves every field unchanged and sends no query.

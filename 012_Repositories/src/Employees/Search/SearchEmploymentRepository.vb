@@ -104,6 +104,64 @@ Namespace Employees.Search
 						 ((s.ProbeBis Is Nothing AndAlso s.Bis Is Nothing) OrElse
 						  If(s.ProbeBis, s.Bis).Value >= day)
 		End Function
+		''' <summary>
+		''' The employments that may take the plan on its day: those of its business, by home business
+		''' or by an applicability there.
+		''' </summary>
+		Private Function GetEmployments(context As HumanResources.Entities, plan As PlanInfo) As IList(Of EmploymentSearchByPlanResult)
+			Dim businessId = plan.BusinessId
+			Return (From employment In context.ADR_BeschäftigungenSet.Where(GetEmploymentsFilterQuery(plan.Day))
+			        Join employee In context.ADRSet On employment.MitarbeiterUID Equals employee.MitarbeiterUID
+			        Where employment.StammbetriebUID = businessId OrElse
+			              context.ADR_EinsetzbarkeitenSet.Any(Function(a) a.BeschäftigungUID = employment.BeschäftigungUID AndAlso a.BetriebUID = businessId)
+			        Select New EmploymentSearchByPlanResult With {
+			            .EmploymentId = employment.BeschäftigungUID,
+			            .EmploymentName = employee.Rufname,
+			            .EmploymentShortName = employee.Kürzel,
+			            .EmploymentColor = employment.Farbe,
+			            .EmploymentImage = context.ADR_FotosSet.Where(Function(f) f.MitarbeiterUID = employee.MitarbeiterUID).Select(Function(f) f.FotoKlein).FirstOrDefault(),
+			            .DefaultBusinessId = employment.StammbetriebUID,
+			            .DefaultDepartmentId = employment.StammabteilungUID,
+			            .MaxWeekHours = employment.WochenstundenMax,
+			            .MaxMonthHours = employment.MonatsstundenMax}).ToList().
+			        Select(Function(x)
+			                   x.PlanInfo = plan
+			                   Return x
+			               End Function).ToList()
+		End Function
+
+		''' <summary>
+		''' The hours each employment worked in the plan's week and month (rounded hours less breaks,
+		''' without cancelled, open and break entries).
+		''' </summary>
+		Private Sub FillEmploymentRestHours(context As HumanResources.Entities, plan As PlanInfo, employments As IEnumerable(Of EmploymentSearchByPlanResult))
+			Dim employmentIds = employments.Select(Function(s) s.EmploymentId).ToList()
+			Dim weekStart = Utils.GetFirstDayOfWeek(plan.Day), weekEnd = Utils.GetLastDayOfWeek(plan.Day)
+			Dim monthStart = New Date(plan.Day.Year, plan.Day.Month, 1), monthEnd = monthStart.AddMonths(1).AddDays(-1)
+			Dim first = If(weekStart < monthStart, weekStart, monthStart), last = If(weekEnd > monthEnd, weekEnd, monthEnd)
+			Dim times = (From worktime In context.ADR_ZeitenSet.WithoutCorrections
+			             Where employmentIds.Contains(worktime.BeschäftigungUID) AndAlso Not worktime.Storno AndAlso Not worktime.Pause AndAlso Not worktime.Offen AndAlso
+			                   worktime.Buchungsdatum >= first AndAlso worktime.Buchungsdatum <= last
+			             Select worktime.BeschäftigungUID, worktime.Buchungsdatum, Hours = worktime.GerundetStd - worktime.Pausendauer).ToList()
+			For Each employment In employments
+				Dim id = employment.EmploymentId
+				employment.WorkedWeekHours = times.Where(Function(t) t.BeschäftigungUID = id AndAlso t.Buchungsdatum >= weekStart AndAlso t.Buchungsdatum <= weekEnd).Sum(Function(t) t.Hours)
+				employment.WorkedMonthHours = times.Where(Function(t) t.BeschäftigungUID = id AndAlso t.Buchungsdatum >= monthStart AndAlso t.Buchungsdatum <= monthEnd).Sum(Function(t) t.Hours)
+			Next
+		End Sub
+
+		''' <summary>
+		''' The active special days of the week assigned to the candidates' businesses and departments.
+		''' </summary>
+		Private Function GetWeekInformationSpecialDays(context As HumanResources.Entities, p As WeekFilterParameters) As IEnumerable(Of SpecialDayData)
+			Dim businessIds = p.BusinessIds.ToList(), departmentIds = p.DepartmentIds.ToList()
+			Return (From day In context.FST_SondertageSet
+			        Where day.Aktiv AndAlso Not day.Storno AndAlso day.Datum >= p.WeekStart AndAlso day.Datum <= p.WeekEnd AndAlso
+			              context.FST_SondertageZuordnungenSet.Any(Function(a) a.SondertagUID = day.SondertagUID AndAlso businessIds.Contains(a.BetriebUID) AndAlso departmentIds.Contains(a.AbteilungUID))
+			        Order By day.Priorität Descending
+			        Select New SpecialDayData With {.SpecialDayId = day.SondertagUID, .Day = day.Datum, .Name = day.Bezeichnung, .Priority = day.Priorität, .Color = day.Farbe}).ToList()
+		End Function
+
 		Private Sub FillEmploymentWeekDayInformations(context As HumanResources.Entities, day As Date, employments As IEnumerable(Of EmploymentSearchByPlanResult))
 			' VB anonymous type properties are writable, so the CType(Nothing, ...) values only
 			' fix each property's type until the queries below fill them.
