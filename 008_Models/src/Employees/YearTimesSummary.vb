@@ -1,5 +1,15 @@
 Namespace Employees
 Public Class YearTimesSummary
+    Public Sub New(employmentId As Guid, year As Integer, workedHours As Double, planHours As Double, absenceHours As Double, requiredHours As Double, compensationHours As Double)
+        Me.EmploymentId = employmentId
+        Me.Year = year
+        Me.WorkedHours = workedHours
+        Me.PlanHours = planHours
+        Me.AbsenceHours = absenceHours
+        Me.RequiredHours = requiredHours
+        Me.CompensationHours = compensationHours
+    End Sub
+
     Public Property EmploymentId As Guid
     Public Property Year As Integer
 

@@ -138,13 +138,13 @@ Namespace Employees
                   CompensationHours = Sum(DayCompensation)
              Order By SummaryYear * 100 + SummaryMonth
              Select New MonthlyTimesSummary With {
-               .Employment = employment,
+               .EmploymentUID = employment,
                .Year = SummaryYear,
                .Month = SummaryMonth,
-               .WorktimeHours = WorktimeHours,
+               .WorkedHours = WorktimeHours,
                .PlanHours = PlanHours,
                .AbsenceHours = AbsenceHours,
-               .TargetHours = TargetHours,
+               .RequiredHours = TargetHours,
                .CompensationHours = CompensationHours
              }).ToList
 

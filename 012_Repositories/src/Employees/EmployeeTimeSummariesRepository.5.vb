@@ -127,11 +127,11 @@ Namespace Employees
                       Order By summary.Year).ToList()
 
         ' Running balance across years; it relies on result being sorted by year. For example,
-        ' differences 5, -3 and 4 give Cumulated 5, 2 and 6.
+        ' differences 5, -3 and 4 give BalanceHours 5, 2 and 6.
         cumunator = 0.0
         result.ForEach(Sub(s)
-                         cumunator += s.Difference
-                         s.Cumulated = cumunator
+                         cumunator += s.DifferenceHours
+                         s.BalanceHours = cumunator
                        End Sub)
         Return result
 
