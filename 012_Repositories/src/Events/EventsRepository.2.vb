@@ -51,8 +51,9 @@ Namespace Events
             ' Events without a start or end time get 00:00, and a missing Id becomes 0.
             Dim midnight = TimeSpan.Zero
             ' ToList loads the events first, so the lookups below fill these same objects in
-            ' memory.
-            Dim events = context.EventsSet.Where(query).Select(Function(ev) New ListEvent() With {
+            ' memory; the rows are loaded before the projection, as MySQL hands a time's
+            ' COALESCE back as text.
+            Dim events = context.EventsSet.Where(query).AsNoTracking().ToList().Select(Function(ev) New ListEvent() With {
                     .CategoryUID = ev.EventKategorieUID,
                     .Color = ev.Farbe,
                     .EventEnd = ev.EndeDatum,
@@ -134,24 +135,21 @@ Namespace Events
         End Function
 
         Private Function GetEvents(context As Entities, query As Expression(Of Func(Of Model.Events, Boolean))) As List(Of [Event])
-            Dim midnight = TimeSpan.Zero
-            Dim events = context.EventsSet.Where(query).Select(Function(ev) New [Event]() With {
+            ' Loaded as rows first: the times are nullable columns that get 00:00 here.
+            Dim events = context.EventsSet.Where(query).AsNoTracking().ToList().Select(Function(ev) New [Event]() With {
                     .AmountChildren = ev.AnzahlKinder,
                     .BusinessId = ev.BetriebUID,
-                    .CategoryName = ev.Kategorien.Bezeichnung,
                     .CategoryUID = ev.EventKategorieUID,
                     .Color = ev.Farbe,
                     .ContactUID = ev.Ansprechpartner1UID,
                     .CostsBudget = ev.BudgetKosten,
                     .CustomerAddressUID = ev.KundenadresseUID,
-                    .CustomerName = ev.Kunden.Name,
                     .CustomerUID = ev.KundeUID,
                     .EventEnd = ev.EndeDatum,
-                    .EventEndTime = If(ev.EndeZeit, midnight),
+                    .EventEndTime = If(ev.EndeZeit, TimeSpan.Zero),
                     .EventStart = ev.StartDatum,
-                    .EventStartTime = If(ev.StartZeit, midnight),
+                    .EventStartTime = If(ev.StartZeit, TimeSpan.Zero),
                     .EventUID = ev.EventUID,
-                    .GroupName = ev.Gruppen.Bezeichnung,
                     .GroupUID = ev.EventGruppeUID,
                     .HasMultipleDays = ev.Mehrtägig,
                     .HoursBudget = ev.BudgetStunden,
@@ -223,8 +221,9 @@ Namespace Events
         End Function
 
         Public Function GetEvents(search As String) As IList(Of ListEvent) Implements IEventsRepository.GetEvents
+            ' IndexOf rather than Contains: MySQL's EF provider puts the parameter's name into a LIKE.
             Dim text = If(search, String.Empty)
-            Return GetListEvents(Function(ev) Not ev.Storniert AndAlso (ev.Bezeichnung.Contains(text) OrElse ev.Kürzel.Contains(text)))
+            Return GetListEvents(Function(ev) Not ev.Storniert AndAlso (ev.Bezeichnung.IndexOf(text) >= 0 OrElse ev.Kürzel.IndexOf(text) >= 0))
         End Function
 
         Public Function GetTemplates(businessIds As IEnumerable(Of Guid)) As IList(Of [Event]) Implements IEventsRepository.GetTemplates
@@ -243,7 +242,7 @@ Namespace Events
             Using context = _contextFactory.Invoke
                 context.SetAsReadOnly()
                 Dim query = GetIntervalQuery(fromDay, untilDay, parameters.IncludePreparing).AndAlso(
-                    Function(ev) ev.Bezeichnung.Contains(text) OrElse ev.Kürzel.Contains(text))
+                    Function(ev) ev.Bezeichnung.IndexOf(text) >= 0 OrElse ev.Kürzel.IndexOf(text) >= 0)
                 Dim visibility = EventSearchQueries.GetEventVisibilityQuery(context, EventSearchQueries.VisibilityQueryParameters.FromEventSearchParameters(parameters))
                 If visibility IsNot Nothing Then query = query.AndAlso(visibility)
                 Dim results = GetListEvents(context, query).Select(Function(ev) Search.SearchEventResult.Create(ev)).ToList()

@@ -55,17 +55,16 @@ Namespace Events
                 Dim hasDepartments = parameters.DepartmentIds IsNot Nothing AndAlso parameters.DepartmentIds.Count > 0
                 Dim departmentFilterIds = (If(hasDepartments, parameters.DepartmentIds, New Guid() {})).Union({Guid.Empty})
 
-                ' Sichtbarkeitsquery für Events
+                ' Sichtbarkeitsquery für Events; Contains rather than Intersect, which MySQL's EF provider
+                ' does not translate.
                 Dim businessesAndDepartmentsQuery As Expression(Of Func(Of Lorvator.DataModels.HumanResources.Events, Boolean)) =
                     Function(ev) (Not hasBusinesses OrElse
                                   (hasBusinesses AndAlso
                                    visibilitiesQuery.Where(Function(vis) vis.EventId = ev.EventUID) _
-                                                    .Select(Function(s) s.BusinessId) _
-                                                    .Intersect(businessFilterIds).Any())) AndAlso
+                                                    .Any(Function(s) businessFilterIds.Contains(s.BusinessId)))) AndAlso
                                  (Not hasDepartments OrElse
                                   visibilitiesQuery.Where(Function(vis) vis.EventId = ev.EventUID) _
-                                                   .Select(Function(s) s.DepartmentId) _
-                                                   .Intersect(departmentFilterIds).Any())
+                                                   .Any(Function(s) departmentFilterIds.Contains(s.DepartmentId)))
 
                 ' The calls run left to right, so the business and department filter narrows all
                 ' three visibility kinds, not only editor events.
