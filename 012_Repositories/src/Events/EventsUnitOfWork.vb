@@ -3,6 +3,9 @@ Imports Models.Common
 Imports Models.Repositories
 Imports Models.Employees
 Imports Models.Events
+Imports Models.Plans
+Imports Models.Documents
+Imports Models.Cashbook
 Imports System.Data.Entity.Infrastructure
 Imports System.Threading
 Imports HumanResourcesEntities = Lorvator.DataModels.HumanResources.Entities
@@ -120,7 +123,7 @@ Namespace Events
     End Property
 
     ''' <inheritdoc />
-    Public ReadOnly Property Categories As ICategoriesRepository Implements IEventsUnitOfWork.Categories
+    Public ReadOnly Property Categories As ICategoriesRepository Implements IEventsUnitOfWork.Categories, IDocumentsUnitOfWork.Categorys
       Get
         Return _categories
       End Get

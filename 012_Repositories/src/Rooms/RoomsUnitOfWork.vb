@@ -1,6 +1,7 @@
 Imports Lorvator.DataModels.HumanResources
 Imports HumanResources.Enums
 Imports Models.Rooms
+Imports Models.TaskManagement
 
 Namespace Rooms
 
