@@ -36,13 +36,13 @@ Partial Public Class StampingRepository
         If information Is Nothing Then Throw New ArgumentNullException(NameOf(information))
         ' Any other action value is ignored without an error.
         Select Case information.Action
-            Case StampingActions.StampBreakEnd
+            Case StampingActions.BreakEnd
                 StampBreakEnd(information)
-            Case StampingActions.StampBreakStart
+            Case StampingActions.BreakStart
                 StampBreakStart(information)
-            Case StampingActions.StampWorkEnd
+            Case StampingActions.WorkEnd
                 StampWorkEnd(information)
-            Case StampingActions.StampWorkStart
+            Case StampingActions.WorkStart
                 StampWorkStart(information)
         End Select
     End Sub
@@ -187,11 +187,11 @@ Partial Public Class StampingRepository
                 ' A running break is checked before work, so it wins even if WorkStartedAt is also
                 ' set. The only action it allows is ending the break.
                 If result.BreakStartedAt.HasValue Then
-                    result.PossibleActions = {StampingActions.StampBreakEnd}
+                    result.PossibleActions = {StampingActions.BreakEnd}
                 ElseIf result.WorkStartedAt.HasValue Then
-                    result.PossibleActions = {StampingActions.StampBreakStart, StampingActions.StampWorkEnd}
+                    result.PossibleActions = {StampingActions.BreakStart, StampingActions.WorkEnd}
                 Else
-                    result.PossibleActions = {StampingActions.StampWorkStart}
+                    result.PossibleActions = {StampingActions.WorkStart}
                 End If
 
                 ' Photo and name come from the employment for every case, whichever source
@@ -451,6 +451,246 @@ Partial Public Class StampingRepository
                 }
 
     End Function
+
+#Region " Stamping actions "
+
+    ''' <summary>
+    ''' Starts a work time now: an open time row at the chosen workplace and activity, booked to the
+    ''' day that the workplace's business and its day change give.
+    ''' </summary>
+    Private Sub StampWorkStart(information As StampingInformation)
+        Dim now = DateTime.Now
+        Using context = _contextFactory()
+            Dim business = (From workplace In context.FST_ArbeitsplätzeSet
+                            Join company In context.FST_BetriebeSet On workplace.BetriebUID Equals company.BetriebUID
+                            Where workplace.ArbeitsplatzUID = information.WorkplaceUID
+                            Select company.Tageswechsel, company.TageswechselTyp).FirstOrDefault()
+            Dim bookingDay = If(business Is Nothing, now.Date,
+                                GetBuchungsdatum(now.Date.Add(business.Tageswechsel), CType(business.TageswechselTyp, HumanResourcesEnums.Tageswechseltypen), now))
+            context.ADR_ZeitenSet.Add(NewTimeRow(information, now, bookingDay, Guid.Empty))
+            context.SaveChanges()
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Ends the open work time (and a break still running in it) now; the worked hours are the
+    ''' stamped hours less the stamped breaks.
+    ''' </summary>
+    Private Sub StampWorkEnd(information As StampingInformation)
+        Dim now = DateTime.Now
+        Using context = _contextFactory()
+            Dim time = GetOpenTimeRow(context, information)
+            If time Is Nothing Then Return
+            Dim openBreak = context.ADR_ZeitenSet.FirstOrDefault(Function(x) x.ParentUID = time.ZeitUID AndAlso x.Pause AndAlso x.Offen AndAlso Not x.Storno)
+            If openBreak IsNot Nothing Then EndBreakRow(time, openBreak, information, now)
+            time.ErfasstBis = now
+            time.GerundetBis = now
+            time.ErfasstStd = CalculateHours(time.ErfasstVon, now)
+            time.GerundetStd = Math.Max(0, Math.Round(time.ErfasstStd - time.Stempelpause, 2))
+            time.Geht = True
+            time.Offen = False
+            time.TerminalUIDGeht = information.TerminalUID
+            time.Notiz = GetNote(information, time.Notiz)
+            time.Geändert = now
+            time.GeändertVonUID = information.UserUID
+            context.SaveChanges()
+        End Using
+    End Sub
+
+    ''' <summary>Starts a break in the open work time: an open break row under it.</summary>
+    Private Sub StampBreakStart(information As StampingInformation)
+        Dim now = DateTime.Now
+        Using context = _contextFactory()
+            Dim time = GetOpenTimeRow(context, If(information.ParentTimeUID, information.TimeUID))
+            If time Is Nothing Then Return
+            Dim break = NewTimeRow(information, now, time.Buchungsdatum, time.ZeitUID)
+            break.Pause = True
+            break.ArbeitsplatzUID = time.ArbeitsplatzUID
+            break.TätigkeitUID = time.TätigkeitUID
+            context.ADR_ZeitenSet.Add(break)
+            context.SaveChanges()
+        End Using
+    End Sub
+
+    ''' <summary>Ends the running break of the open work time and adds it to the time's breaks.</summary>
+    Private Sub StampBreakEnd(information As StampingInformation)
+        Dim now = DateTime.Now
+        Using context = _contextFactory()
+            Dim time = GetOpenTimeRow(context, information)
+            If time Is Nothing Then Return
+            Dim openBreak = context.ADR_ZeitenSet.FirstOrDefault(Function(x) x.ParentUID = time.ZeitUID AndAlso x.Pause AndAlso x.Offen AndAlso Not x.Storno)
+            If openBreak Is Nothing Then Return
+            EndBreakRow(time, openBreak, information, now)
+            context.SaveChanges()
+        End Using
+    End Sub
+
+    Private Function GetOpenTimeRow(context As Entities, information As StampingInformation) As ADR_Zeiten
+        Return If(information.TimeUID.HasValue, GetOpenTimeRow(context, information.TimeUID), Nothing)
+    End Function
+
+    Private Function GetOpenTimeRow(context As Entities, timeUID As Guid?) As ADR_Zeiten
+        If Not timeUID.HasValue Then Return Nothing
+        Dim id = timeUID.Value
+        Return context.ADR_ZeitenSet.FirstOrDefault(Function(x) x.ZeitUID = id AndAlso x.Offen AndAlso Not x.Pause AndAlso Not x.Storno)
+    End Function
+
+    Private Sub EndBreakRow(time As ADR_Zeiten, break As ADR_Zeiten, information As StampingInformation, now As DateTime)
+        break.ErfasstBis = now
+        break.GerundetBis = now
+        break.ErfasstStd = CalculateHours(break.ErfasstVon, now)
+        break.GerundetStd = break.ErfasstStd
+        break.Offen = False
+        break.TerminalUIDGeht = information.TerminalUID
+        time.Stempelpause += break.ErfasstStd
+        time.GerundetStempelpause += break.ErfasstStd
+        time.Pausendauer += break.ErfasstStd
+    End Sub
+
+    Private Function NewTimeRow(information As StampingInformation, now As DateTime, bookingDay As Date, parentUID As Guid) As ADR_Zeiten
+        Return New ADR_Zeiten With {
+            .ZeitUID = Guid.NewGuid(),
+            .ParentUID = parentUID,
+            .Buchungsdatum = bookingDay,
+            .ArbeitsplatzUID = information.WorkplaceUID,
+            .TätigkeitUID = If(information.ActivityUID = Guid.Empty, CType(Nothing, Guid?), information.ActivityUID),
+            .BeschäftigungUID = information.EmploymentUID,
+            .PlanUID = information.PlanUID,
+            .Kommt = True,
+            .Offen = True,
+            .ErfasstVon = now,
+            .GerundetVon = now,
+            .TerminalUIDKommt = information.TerminalUID,
+            .Notiz = GetNote(information, Nothing),
+            .Status = information.State,
+            .StatusBenutzerUID = information.UserUID,
+            .StatusDate = now,
+            .Erstellt = now,
+            .ErstelltVonUID = information.UserUID,
+            .Geändert = now,
+            .GeändertVonUID = information.UserUID}
+    End Function
+
+#End Region
+
+#Region " Stamp data "
+
+    ''' <summary>
+    ''' Unexecuted query of the workplaces with the names of their business and department.
+    ''' </summary>
+    Private Function GetWorkplacesQuery(context As Entities) As IQueryable(Of Workplace)
+        Return From x In context.FST_ArbeitsplätzeSet
+               Join business In context.FST_BetriebeSet On x.BetriebUID Equals business.BetriebUID
+               Join department In context.FST_AbteilungenSet On x.AbteilungUID Equals department.AbteilungUID
+               Order By x.SortId
+               Select New Workplace With {
+                   .WorkplaceUID = x.ArbeitsplatzUID,
+                   .Name = x.Bezeichnung,
+                   .BusinessUID = x.BetriebUID,
+                   .BusinessName = business.Bezeichnung,
+                   .DepartmentUID = x.AbteilungUID,
+                   .DepartmentName = department.Bezeichnung}
+    End Function
+
+    ''' <summary>Stamp data at a workplace, or Nothing for a workplace that is not found.</summary>
+    Private Function GetStampData(context As Entities, employmentUID As Guid, workplaceUID As Guid, activityUID As Guid?) As StampData
+        Dim workplace = GetWorkplacesQuery(context).FirstOrDefault(Function(x) x.WorkplaceUID = workplaceUID)
+        If workplace Is Nothing Then Return Nothing
+        Dim activityId = activityUID.GetValueOrDefault()
+        Return New StampData With {
+            .Activity = GetActivitiesQuery(context).FirstOrDefault(Function(x) x.ActivityUID = activityId),
+            .BusinessName = workplace.BusinessName,
+            .BusinessUID = workplace.BusinessUID,
+            .DepartmentName = workplace.DepartmentName,
+            .DepartmentUID = workplace.DepartmentUID,
+            .EmploymentUID = employmentUID,
+            .WorkplaceName = workplace.Name,
+            .WorkplaceUID = workplace.WorkplaceUID}
+    End Function
+
+    ''' <summary>
+    ''' Fall 1: the employment's open work time, with the start of a break still running in it.
+    ''' </summary>
+    Private Function GetOffeneZeit(context As Entities, employmentUID As Guid) As StampData
+        Dim time = context.ADR_ZeitenSet.Where(Function(x) x.BeschäftigungUID = employmentUID AndAlso x.Offen AndAlso Not x.Pause AndAlso Not x.Storno).
+            OrderByDescending(Function(x) x.ErfasstVon).FirstOrDefault()
+        If time Is Nothing OrElse Not time.ArbeitsplatzUID.HasValue Then Return Nothing
+        Dim result = GetStampData(context, employmentUID, time.ArbeitsplatzUID.Value, time.TätigkeitUID)
+        If result Is Nothing Then Return Nothing
+        Dim openBreak = context.ADR_ZeitenSet.FirstOrDefault(Function(x) x.ParentUID = time.ZeitUID AndAlso x.Pause AndAlso x.Offen AndAlso Not x.Storno)
+        result.TimeUID = time.ZeitUID
+        result.PlanUID = time.PlanUID
+        result.WorkStartedAt = time.ErfasstVon
+        result.BreakStartedAt = openBreak?.ErfasstVon
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Fall 2: the employment's plan in an allowed business and department that starts nearest to
+    ''' day, within deltaPlan hours of it, and that has no time stamped yet.
+    ''' </summary>
+    Private Function GetPlandaten(context As Entities, employmentUID As Guid, day As Date, deltaPlan As Integer,
+                                  businesses As IEnumerable(Of Guid), departments As IEnumerable(Of Guid)) As StampData
+        Dim earliest = day.AddHours(-deltaPlan)
+        Dim latest = day.AddHours(deltaPlan)
+        Dim businessIds = businesses.ToList()
+        Dim departmentIds = departments.ToList()
+        Dim plans = (From plan In context.PläneSet
+                     Join workplace In context.FST_ArbeitsplätzeSet On plan.ArbeitsplatzUID Equals workplace.ArbeitsplatzUID
+                     Where plan.BeschäftigungUID = employmentUID AndAlso plan.Von IsNot Nothing AndAlso
+                           plan.Von >= earliest AndAlso plan.Von <= latest AndAlso
+                           businessIds.Contains(workplace.BetriebUID) AndAlso departmentIds.Contains(workplace.AbteilungUID) AndAlso
+                           Not context.ADR_ZeitenSet.Any(Function(x) x.PlanUID = plan.PlanUID AndAlso Not x.Storno)
+                     Select plan).ToList()
+        Dim nearest = plans.OrderBy(Function(x) Math.Abs((x.Von.Value - day).TotalMinutes)).FirstOrDefault()
+        If nearest Is Nothing Then Return Nothing
+        Dim result = GetStampData(context, employmentUID, nearest.ArbeitsplatzUID, nearest.TätigkeitUID)
+        If result Is Nothing Then Return Nothing
+        result.PlanUID = nearest.PlanUID
+        result.PlanStart = nearest.Von
+        result.PlanEnd = nearest.Bis
+        result.PlanHours = If(nearest.Stunden, 0)
+        result.PlanBreak = If(nearest.Pause, 0)
+        result.PlanNote = nearest.Notiz
+        Return result
+    End Function
+
+    ''' <summary>The employment's default workplace and activity, where the workplace is allowed.</summary>
+    Private Function GetStempeldatenAusStamm(context As Entities, employmentUID As Guid,
+                                             businesses As IEnumerable(Of Guid), departments As IEnumerable(Of Guid)) As StampData
+        Dim employment = context.ADR_BeschäftigungenSet.First(Function(x) x.BeschäftigungUID = employmentUID)
+        Dim result = GetStampData(context, employmentUID, employment.StammarbeitsplatzUID, employment.StammtätigkeitUID)
+        If result Is Nothing OrElse Not businesses.Contains(result.BusinessUID) OrElse Not departments.Contains(result.DepartmentUID) Then Return Nothing
+        Return result
+    End Function
+
+    ''' <summary>The availability of the employment in an allowed business and department with the highest priority.</summary>
+    Private Function GetStempeldatenAusEinsetzbarkeit(context As Entities, day As Date, employmentUID As Guid,
+                                                      businesses As IEnumerable(Of Guid), departments As IEnumerable(Of Guid)) As StampData
+        Return GetAvailabilityStampData(context, employmentUID, businesses, departments)
+    End Function
+
+    ''' <summary>An assignment elsewhere: the availability with the highest priority in any allowed business.</summary>
+    Private Function GetFremdeinsatzAusEinsetzbarkeit(context As Entities, day As Date, employmentUID As Guid,
+                                                      departments As IEnumerable(Of Guid), businesses As IEnumerable(Of Guid)) As StampData
+        Return GetAvailabilityStampData(context, employmentUID, businesses, Nothing)
+    End Function
+
+    Private Function GetAvailabilityStampData(context As Entities, employmentUID As Guid,
+                                              businesses As IEnumerable(Of Guid), departments As IEnumerable(Of Guid)) As StampData
+        Dim businessIds = businesses.ToList()
+        Dim anyDepartment = departments Is Nothing
+        Dim departmentIds = If(departments, {}).ToList()
+        Dim availability = context.ADR_EinsetzbarkeitenSet.
+            Where(Function(x) x.BeschäftigungUID = employmentUID AndAlso businessIds.Contains(x.BetriebUID) AndAlso
+                              (anyDepartment OrElse departmentIds.Contains(x.AbteilungUID))).
+            OrderBy(Function(x) x.Priorität).FirstOrDefault()
+        If availability Is Nothing Then Return Nothing
+        Return GetStampData(context, employmentUID, availability.ArbeitsplatzUID, availability.TätigkeitUID)
+    End Function
+
+#End Region
+
 
 End Class
 End Namespace
