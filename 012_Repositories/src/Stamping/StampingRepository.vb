@@ -481,7 +481,7 @@ Partial Public Class StampingRepository
         Using context = _contextFactory()
             Dim time = GetOpenTimeRow(context, information)
             If time Is Nothing Then Return
-            Dim openBreak = context.ADR_ZeitenSet.FirstOrDefault(Function(x) x.ParentUID = time.ZeitUID AndAlso x.Pause AndAlso x.Offen AndAlso Not x.Storno)
+            Dim openBreak = GetOpenBreakRow(context, time.ZeitUID)
             If openBreak IsNot Nothing Then EndBreakRow(time, openBreak, information, now)
             time.ErfasstBis = now
             time.GerundetBis = now
@@ -518,7 +518,7 @@ Partial Public Class StampingRepository
         Using context = _contextFactory()
             Dim time = GetOpenTimeRow(context, information)
             If time Is Nothing Then Return
-            Dim openBreak = context.ADR_ZeitenSet.FirstOrDefault(Function(x) x.ParentUID = time.ZeitUID AndAlso x.Pause AndAlso x.Offen AndAlso Not x.Storno)
+            Dim openBreak = GetOpenBreakRow(context, time.ZeitUID)
             If openBreak Is Nothing Then Return
             EndBreakRow(time, openBreak, information, now)
             context.SaveChanges()
@@ -533,6 +533,10 @@ Partial Public Class StampingRepository
         If Not timeUID.HasValue Then Return Nothing
         Dim id = timeUID.Value
         Return context.ADR_ZeitenSet.FirstOrDefault(Function(x) x.ZeitUID = id AndAlso x.Offen AndAlso Not x.Pause AndAlso Not x.Storno)
+    End Function
+
+    Private Function GetOpenBreakRow(context As Entities, timeUID As Guid) As ADR_Zeiten
+        Return context.ADR_ZeitenSet.FirstOrDefault(Function(x) x.ParentUID = timeUID AndAlso x.Pause AndAlso x.Offen AndAlso Not x.Storno)
     End Function
 
     Private Sub EndBreakRow(time As ADR_Zeiten, break As ADR_Zeiten, information As StampingInformation, now As DateTime)
@@ -617,7 +621,7 @@ Partial Public Class StampingRepository
         If time Is Nothing OrElse Not time.ArbeitsplatzUID.HasValue Then Return Nothing
         Dim result = GetStampData(context, employmentUID, time.ArbeitsplatzUID.Value, time.TätigkeitUID)
         If result Is Nothing Then Return Nothing
-        Dim openBreak = context.ADR_ZeitenSet.FirstOrDefault(Function(x) x.ParentUID = time.ZeitUID AndAlso x.Pause AndAlso x.Offen AndAlso Not x.Storno)
+        Dim openBreak = GetOpenBreakRow(context, time.ZeitUID)
         result.TimeUID = time.ZeitUID
         result.PlanUID = time.PlanUID
         result.WorkStartedAt = time.ErfasstVon
