@@ -31,7 +31,7 @@ Namespace WorktimesStamping
                 WorkplaceUID = plan.WorkplaceId
                 ActivityUID = plan.ActivityId
                 EventUID = plan.EventId
-                PlanUID = plan.Id
+                PlanUID = plan.PlanId
                 PlanFrom = plan.From
                 PlanUntil = plan.Until
                 PlanHours = plan.Hours
@@ -364,6 +364,163 @@ Namespace WorktimesStamping
             End Select
 
         End Function
+
+#Region " Stamping on a context "
+
+        ''' <summary>
+        ''' Unexecuted query of the stored times with their workplace, business, department and
+        ''' activity; times without a workplace are left out.
+        ''' </summary>
+        Private Function GetWorktimes(context As Entities) As IQueryable(Of Worktime)
+            Return From x In context.ADR_ZeitenSet
+                   Join workplace In context.FST_ArbeitsplätzeSet On x.ArbeitsplatzUID.Value Equals workplace.ArbeitsplatzUID
+                   Join business In context.FST_BetriebeSet On workplace.BetriebUID Equals business.BetriebUID
+                   Join department In context.FST_AbteilungenSet On workplace.AbteilungUID Equals department.AbteilungUID
+                   Group Join activity In context.FST_TätigkeitenSet On x.TätigkeitUID.Value Equals activity.TätigkeitUID Into activities = Group
+                   From activity In activities.DefaultIfEmpty()
+                   Select New Worktime With {
+                       .TimeUID = x.ZeitUID, .ParentUID = x.ParentUID, .Day = x.Buchungsdatum, .Note = x.Notiz,
+                       .ChangedAt = x.Geändert, .ChangedByUID = x.GeändertVonUID, .CreatedAt = x.Erstellt, .CreatedByUID = x.ErstelltVonUID,
+                       .EmploymentState = CType(x.MitarbeiterAktion, ZeitenMitarbeiterAktion), .State = CType(x.Status, ZeitenStatusEinsatz),
+                       .IsBreak = x.Pause, .IsDeleted = x.Storno, .IsOpen = x.Offen, .EmploymentUID = x.BeschäftigungUID,
+                       .WorkStart = If(x.GerundetVon, x.ErfasstVon), .WorkEnd = x.GerundetBis, .Break = x.Pausendauer, .WorkedHours = x.GerundetStd,
+                       .StampedStart = x.ErfasstVon, .StampedEnd = x.ErfasstBis, .StampedBreak = x.Stempelpause, .StampedHours = x.ErfasstStd,
+                       .PlanId = x.PlanUID, .PlanFrom = x.PlanVon, .PlanUntil = x.PlanBis, .PlanBreak = x.Planpause, .PlanHours = x.PlanStd,
+                       .EventUID = x.VeranstaltungUID,
+                       .ActivityUID = If(activity Is Nothing, Guid.Empty, activity.TätigkeitUID), .ActivityName = activity.Bezeichnung,
+                       .ActivityShortname = activity.Kürzel,
+                       .BusinessUID = business.BetriebUID, .BusinessName = business.Bezeichnung, .BusinessShortname = business.Kürzel, .BusinessColor = business.Farbe,
+                       .DepartmentUID = department.AbteilungUID, .DepartmentName = department.Bezeichnung, .DepartmentShortname = department.Kürzel,
+                       .WorkplaceUID = workplace.ArbeitsplatzUID, .WorkplaceName = workplace.Bezeichnung, .WorkplaceShortname = workplace.Kürzel}
+        End Function
+
+        Private Function GetWorktime(context As Entities, timeUID As Guid) As Worktime
+            Return GetWorktimes(context).FirstOrDefault(Function(x) x.TimeUID = timeUID)
+        End Function
+
+        ''' <summary>
+        ''' Stores an open time that starts at dayTime (now without it), booked to the day that the
+        ''' workplace's business and its day change give; Nothing for an unknown workplace.
+        ''' </summary>
+        Private Function StampNewTime(context As Entities, data As NewTimeData, dayTime As Date?) As Worktime
+            Dim stamp = If(dayTime, Date.Now)
+            Dim business = (From workplace In context.FST_ArbeitsplätzeSet
+                            Join company In context.FST_BetriebeSet On workplace.BetriebUID Equals company.BetriebUID
+                            Where workplace.ArbeitsplatzUID = data.WorkplaceUID
+                            Select company.Tageswechsel, company.TageswechselTyp).FirstOrDefault()
+            If business Is Nothing Then Return Nothing
+            Dim time As New ADR_Zeiten With {
+                .ZeitUID = Guid.NewGuid(), .BeschäftigungUID = data.EmploymentUID, .ArbeitsplatzUID = data.WorkplaceUID,
+                .TätigkeitUID = data.ActivityUID, .VeranstaltungUID = data.EventUID,
+                .PlanUID = data.PlanUID, .PlanVon = data.PlanFrom, .PlanBis = data.PlanUntil,
+                .PlanStd = If(data.PlanHours, 0), .Planpause = If(data.PlanBreak, 0),
+                .Buchungsdatum = GetBookingDate(stamp.Date.Add(business.Tageswechsel), CType(business.TageswechselTyp, Tageswechseltypen), stamp),
+                .ErfasstVon = stamp, .GerundetVon = stamp, .Kommt = True, .Offen = True,
+                .Erstellt = Date.Now, .Geändert = Date.Now, .StatusDate = Date.Now}
+            context.ADR_ZeitenSet.Add(time)
+            context.SaveChanges()
+            Return GetWorktime(context, time.ZeitUID)
+        End Function
+
+        ''' <summary>Ends the time at dayTime (now without it); its hours are less its breaks.</summary>
+        Private Sub StampEndTime(context As Entities, ByRef time As Worktime, dayTime As Date?)
+            Dim stamp = If(dayTime, Date.Now)
+            Dim timeUID = time.TimeUID
+            Dim row = context.ADR_ZeitenSet.First(Function(x) x.ZeitUID = timeUID)
+            EndRow(row, stamp)
+            row.GerundetStd = Math.Max(0, Math.Round(row.ErfasstStd - row.Pausendauer, 2))
+            time.StampedEnd = stamp
+            time.StampedHours = row.ErfasstStd
+            time.WorkEnd = stamp
+            time.WorkedHours = row.GerundetStd
+            time.IsOpen = False
+        End Sub
+
+        ''' <summary>Stores an open break under the time, starting at dayTime (now without it).</summary>
+        Private Function StampBreakStart(context As Entities, time As Worktime, dayTime As Date?) As Worktime
+            Dim stamp = If(dayTime, Date.Now)
+            Dim break As New ADR_Zeiten With {
+                .ZeitUID = Guid.NewGuid(), .ParentUID = time.TimeUID, .Pause = True, .BeschäftigungUID = time.EmploymentUID,
+                .ArbeitsplatzUID = time.WorkplaceUID, .TätigkeitUID = time.ActivityUID, .VeranstaltungUID = time.EventUID,
+                .Buchungsdatum = time.Day, .ErfasstVon = stamp, .GerundetVon = stamp, .Offen = True,
+                .Erstellt = Date.Now, .Geändert = Date.Now, .StatusDate = Date.Now}
+            context.ADR_ZeitenSet.Add(break)
+            context.SaveChanges()
+            Return GetWorktime(context, break.ZeitUID)
+        End Function
+
+        ''' <summary>Ends the break at dayTime (now without it) and adds its hours to its time's break.</summary>
+        Private Sub StampBreakEnd(context As Entities, ByRef break As Worktime, dayTime As Date?)
+            Dim stamp = If(dayTime, Date.Now)
+            Dim breakUID = break.TimeUID
+            Dim parentUID = break.ParentUID
+            Dim row = context.ADR_ZeitenSet.First(Function(x) x.ZeitUID = breakUID)
+            EndRow(row, stamp)
+            row.GerundetStd = row.ErfasstStd
+            Dim parent = context.ADR_ZeitenSet.FirstOrDefault(Function(x) x.ZeitUID = parentUID)
+            If parent IsNot Nothing Then
+                parent.Pausendauer += row.ErfasstStd
+                parent.Stempelpause += row.ErfasstStd
+            End If
+            break.StampedEnd = stamp
+            break.WorkEnd = stamp
+            break.StampedHours = row.ErfasstStd
+            break.WorkedHours = row.ErfasstStd
+            break.IsOpen = False
+        End Sub
+
+        Private Sub EndRow(row As ADR_Zeiten, stamp As Date)
+            row.ErfasstBis = stamp
+            row.GerundetBis = stamp
+            row.ErfasstStd = CalculateHours(row.ErfasstVon, stamp)
+            row.Geht = True
+            row.Offen = False
+            row.Geändert = Date.Now
+        End Sub
+
+        ''' <summary>
+        ''' Sets the given start, end and break of the time (what is Nothing stays) and its hours
+        ''' less the break; the time in currentTimes is replaced by the changed one.
+        ''' </summary>
+        Private Sub ChangeTime(context As Entities, ByRef time As Worktime, ByRef currentTimes As IList(Of Worktime),
+                               newStart As Date?, newEnd As Date?, newBreak As Double?)
+            Dim timeUID = time.TimeUID
+            Dim row = context.ADR_ZeitenSet.First(Function(x) x.ZeitUID = timeUID)
+            If newStart.HasValue Then row.GerundetVon = newStart
+            If newEnd.HasValue Then
+                row.GerundetBis = newEnd
+                row.Geht = True
+                row.Offen = False
+            End If
+            If newBreak.HasValue Then row.Pausendauer = newBreak.Value
+            row.GerundetStd = Math.Max(0, Math.Round(CalculateHours(row.GerundetVon, row.GerundetBis) - row.Pausendauer, 2))
+            row.Geändert = Date.Now
+            time.WorkStart = If(row.GerundetVon, row.ErfasstVon)
+            time.WorkEnd = row.GerundetBis
+            time.Break = row.Pausendauer
+            time.WorkedHours = row.GerundetStd
+            time.IsOpen = row.Offen
+            Dim changed = time
+            Dim index = currentTimes.ToList().FindIndex(Function(x) x.TimeUID = changed.TimeUID)
+            If index >= 0 Then currentTimes(index) = changed
+        End Sub
+
+        ''' <summary>
+        ''' Cancels the deleted breaks of the time; its break becomes the sum of the breaks left.
+        ''' </summary>
+        Private Sub UpdateBreaks(context As Entities, ByRef worktime As Worktime, deletedBreaks As IEnumerable(Of Guid))
+            Dim timeUID = worktime.TimeUID
+            Dim deleted = If(deletedBreaks, {}).ToList()
+            Dim breaks = context.ADR_ZeitenSet.Where(Function(x) x.ParentUID = timeUID AndAlso x.Pause AndAlso Not x.Storno).ToList()
+            For Each break In breaks.Where(Function(x) deleted.Contains(x.ZeitUID))
+                break.Storno = True
+            Next
+            Dim row = context.ADR_ZeitenSet.First(Function(x) x.ZeitUID = timeUID)
+            row.Pausendauer = breaks.Where(Function(x) Not x.Storno).Sum(Function(x) x.GerundetStd)
+            worktime.Break = row.Pausendauer
+        End Sub
+
+#End Region
 
     End Class
 
