@@ -789,7 +789,7 @@ Namespace Solrotro.Tasks
 
             ' Only tabs that were made visible and that the current filter links are loaded. Other
             ' tabs load later through SetTabVisible.
-            For Each tab In _activeFilterViewModel.AvailableTabLinks
+            For Each tab As KeyValuePair(Of TaskBoardTabs, Integer) In _activeFilterViewModel.AvailableTabLinks
                 If _visibleTabs.Contains(tab.Key) Then
                     Select Case tab.Key
                         Case TaskBoardTabs.Documents
