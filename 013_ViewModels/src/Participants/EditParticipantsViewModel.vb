@@ -30,8 +30,9 @@ Namespace Participants
 		End Sub
 
 		Private Sub New(ByVal nameService As IEnumNamesService)
-			' Roles is built once here and does not change afterwards.
-			_Roles = Models.Common.NameValuePair(Of ParticipantRole).CreateList(Function(s) nameService.GetName(s))
+			' Roles is built once here and does not change afterwards; without a name service the names
+			' are Nothing, as services are optional.
+			_Roles = Models.Common.NameValuePair(Of ParticipantRole).CreateList(Function(s) nameService?.GetName(s))
 		End Sub
 
 #End Region

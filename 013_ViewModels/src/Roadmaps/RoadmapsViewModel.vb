@@ -37,9 +37,15 @@ Namespace Roadmaps
 
             _commands = New CommandComponentSystem()
 
-            ' VB runs field initializers before this body, so these four child view models already
-            ' exist here. Scores is not registered with the data component system.
-            _dataComponents.AddSubRepositories(New ViewModel() {
+            ' The lists are built first: the content follows the list's selected roadmap, and the
+            ' tasks, scheduler and scores follow the content. Scores is not registered with the
+            ' data component system.
+            _List = New RoadmapListViewModel(ds, Nothing, _commands)
+            _Contents = New RoadmapContentListViewModel(ds, _List, Nothing, _commands)
+            _Tasks = New RoadmapTasksListViewModel(_Contents, _Contents)
+            _Scheduler = New RoadmapSchedulerViewModel(ds, _Contents)
+            _Scores = New RoadmapScoresViewModel(ds, _Contents)
+            _dataComponents.AddSubRepositories(New ViewModelBase() {
                 _List,
                 Contents,
                 Tasks,
@@ -47,23 +53,15 @@ Namespace Roadmaps
             })
 
             ' Steuerungen für Inhalte
-            _EditGoals = New EditGoalViewModel() With {
-                .ContentList = Contents
-                }
-            _EditChapter = New EditChapterViewModel() With {
-                .ContentList = Contents
-                }
-            _EditStory = New EditUserStoryViewModel()
+            ' The editors get the content list with each selection.
+            _EditGoals = New EditGoalViewModel()
+            _EditChapter = New EditChapterViewModel(ds, Nothing, _commands)
+            _EditStory = New EditUserStoryViewModel(ds, Nothing, _commands)
             _EditTask = New FlatTaskViewModel()
 
-            ' Assigned once at construction; nothing in this class assigns it again.
-            Contents.CurrentlyOpenRoadmap = _List.CurrentlyOpenRoadmap
-            Contents.EditTask = _EditTask
-            Contents.EditStory = _EditStory
             ' Wired only after all four editors exist, so the handler never finds an editor field
             ' that is Nothing.
-            Contents.SelectedContentChangedHandler =
-                Sub(sender, item) OnSelectedContentItemChanged(sender, item)
+            AddHandler Contents.SelectedItemChanged, AddressOf OnSelectedContentItemChanged
 
         End Sub
 
@@ -90,7 +88,7 @@ Namespace Roadmaps
 
 #Region "List"
 
-        Private ReadOnly _List As New Lists.RoadmapListViewModel()
+        Private ReadOnly _List As Lists.RoadmapListViewModel
         Public ReadOnly Property List As RoadmapListViewModel
             Get
                 Return _List
@@ -126,32 +124,28 @@ Namespace Roadmaps
 
         End Sub
 
-        Private ReadOnly _Contents As New Lists.RoadmapContentListViewModel()
+        Private ReadOnly _Contents As Lists.RoadmapContentListViewModel
         Public ReadOnly Property Contents As RoadmapContentListViewModel
             Get
                 Return _Contents
             End Get
         End Property
 
-        Private ReadOnly _Tasks As New Lists.RoadmapTasksListViewModel
+        Private ReadOnly _Tasks As Lists.RoadmapTasksListViewModel
         Public ReadOnly Property Tasks As RoadmapTasksListViewModel
             Get
                 Return _Tasks
             End Get
         End Property
 
-        ''' <summary>
-        ''' Reads _Contents while being initialised, so this field must stay declared after
-        ''' _Contents, or it receives Nothing.
-        ''' </summary>
-        Private ReadOnly _Scheduler As New Scheduler.RoadmapSchedulerViewModel(_Contents)
+        Private ReadOnly _Scheduler As Scheduler.RoadmapSchedulerViewModel
         Public ReadOnly Property Scheduler As RoadmapSchedulerViewModel
             Get
                 Return _Scheduler
             End Get
         End Property
 
-        Private ReadOnly _Scores As New Scores.RoadmapScoresViewModel()
+        Private ReadOnly _Scores As Scores.RoadmapScoresViewModel
         Public ReadOnly Property Scores As RoadmapScoresViewModel
             Get
                 Return _Scores

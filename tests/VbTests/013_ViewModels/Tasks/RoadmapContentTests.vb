@@ -33,4 +33,20 @@ Public Class RoadmapContentTests
         Assert.Equal({score}, viewModel.Scores.Scores)
     End Function
 
+    <Fact>
+    Public Async Function RoadmapsPage_OpensTheGoalSelectedInItsContentInTheGoalEditor() As Task
+        Dim roadmap = Guid.NewGuid()
+        Dim goal As New Goal With {.Id = Guid.NewGuid(), .Name = "Ziel"}
+        Dim goals = New InterfaceFake(Of IGoalsRepository)().Answer("GetRoadmapGoals", Function(args) {goal}).Instance
+        Dim settings = New InterfaceFake(Of Models.Common.ISettingsRepository)().Instance
+        Dim dataComponents = New InterfaceFake(Of IRoadmapsDataComponentSystem)().
+            Answer("get_Goals", Function(args) goals).Answer("get_AppSettingsManager", Function(args) settings).Instance
+        Dim page As New RoadmapsViewModel(dataComponents)
+
+        Await page.Contents.LoadContentItemsAsync(roadmap)
+        page.Contents.SelectedItem = page.Contents.ContentItems.Single()
+
+        Assert.Same(goal, page.EditGoals.Goal)
+    End Function
+
 End Class
