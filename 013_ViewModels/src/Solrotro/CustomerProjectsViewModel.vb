@@ -41,6 +41,240 @@ Partial Public Class CustomerProjectsViewModel
 
 #End Region
 
+#Region "Project, members, tasks and buckets"
+
+    Private _tasks As New ObservableCollection(Of ProjectTaskData)
+    Private _selectedTask As ProjectTaskData
+    Private _members As New ObservableCollection(Of CustomerProjectMember)
+    Private _meetings As New ObservableCollection(Of Meeting)
+    Private _taskFolders As IList(Of Selectable(Of TaskFolder)) = New Selectable(Of TaskFolder)() {}
+    Private _buckets As IList(Of Models.ScrumBuckets.Bucket) = New Models.ScrumBuckets.Bucket() {}
+    Private ReadOnly _createTaskCommand As ViewModels.Tasks.ICreateTaskCommand
+    Private ReadOnly _editBucketsCommand As ScrumBuckets.IEditScrumBucketsCommand
+    Private ReadOnly _createCustomerProjectCommand As CustomerManagement.ICreateCustomerProjectCommand
+    Private ReadOnly _exceptionHandler As Services.IExceptionHandler
+    Private ReadOnly _localizationService As Services.IViewModelStringsService
+
+    ''' <summary>
+    ''' The user's customer projects with the tasks, members and meetings of the selected one. The
+    ''' filters start empty, so the first load shows every project of the user.
+    ''' </summary>
+    Public Sub New(repository As ISolrotroUnitOfWork, userEmploymentUID As Guid,
+                   exceptionHandler As Services.IExceptionHandler, localizationService As Services.IViewModelStringsService,
+                   Optional createTaskCommand As ViewModels.Tasks.ICreateTaskCommand = Nothing,
+                   Optional editBucketsCommand As ScrumBuckets.IEditScrumBucketsCommand = Nothing,
+                   Optional createCustomerProjectCommand As CustomerManagement.ICreateCustomerProjectCommand = Nothing,
+                   Optional getEmploymentComparissonIdsCommand As IGetEmploymentComparissonIdsCommand = Nothing)
+        _repository = ArgumentNull(repository)
+        _userEmploymentUID = userEmploymentUID
+        _exceptionHandler = ArgumentNull(exceptionHandler)
+        _localizationService = ArgumentNull(localizationService)
+        _createTaskCommand = createTaskCommand
+        _editBucketsCommand = editBucketsCommand
+        _createCustomerProjectCommand = createCustomerProjectCommand
+        _getEmploymentComparissonIdsCommand = getEmploymentComparissonIdsCommand
+        _taskTypes = New List(Of FilterData(Of Guid))
+        _taskPrioritys = New List(Of FilterData(Of HumanResourcesEnums.TaskPrioritäten))
+    End Sub
+
+    Public ReadOnly Property Projects As ReadOnlyCollection(Of CustomerProject)
+        Get
+            Return _customerProjects
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Selecting a project loads its tasks, members, meetings and task folders.
+    ''' </summary>
+    Public Property SelectedProject As CustomerProject
+        Get
+            Return _selectedProject
+        End Get
+        Set(value As CustomerProject)
+            If Object.Equals(_selectedProject, value) Then Return
+            _selectedProject = value
+            OnPropertyChanged(NameOf(SelectedProject))
+            TryLoadProjectLinks()
+        End Set
+    End Property
+
+    Public ReadOnly Property Tasks As ObservableCollection(Of ProjectTaskData)
+        Get
+            Return _tasks
+        End Get
+    End Property
+
+    Public Property SelectedTask As ProjectTaskData
+        Get
+            Return _selectedTask
+        End Get
+        Set(value As ProjectTaskData)
+            If Object.Equals(_selectedTask, value) Then Return
+            _selectedTask = value
+            OnPropertyChanged(NameOf(SelectedTask))
+            OnPropertyChanged(NameOf(IsTaskSelected))
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Bucket placeholders have no task UID and do not count as a selected task.
+    ''' </summary>
+    Public ReadOnly Property IsTaskSelected As Boolean
+        Get
+            Return _selectedTask IsNot Nothing AndAlso _selectedTask.TaskUID <> Guid.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property Members As ObservableCollection(Of CustomerProjectMember)
+        Get
+            Return _members
+        End Get
+    End Property
+
+    Public Property SelectedProjectMember As CustomerProjectMember
+        Get
+            Return _selectedProjectMember
+        End Get
+        Set(value As CustomerProjectMember)
+            If Object.Equals(_selectedProjectMember, value) Then Return
+            _selectedProjectMember = value
+            OnPropertyChanged(NameOf(SelectedProjectMember))
+            OnPropertyChanged(NameOf(IsProjectMemberSelected))
+        End Set
+    End Property
+
+    Public ReadOnly Property IsProjectMemberSelected As Boolean
+        Get
+            Return _selectedProjectMember IsNot Nothing
+        End Get
+    End Property
+
+    Public ReadOnly Property Meetings As ObservableCollection(Of Meeting)
+        Get
+            Return _meetings
+        End Get
+    End Property
+
+    Public ReadOnly Property TaskFolders As IList(Of Selectable(Of TaskFolder))
+        Get
+            Return _taskFolders
+        End Get
+    End Property
+
+    Public ReadOnly Property Buckets As IList(Of Models.ScrumBuckets.Bucket)
+        Get
+            Return _buckets
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The type of new tasks: the task type filter's choice when exactly one type is chosen.
+    ''' </summary>
+    Private ReadOnly Property TaskTypeId As Guid?
+        Get
+            Dim chosen = _taskTypes.Where(Function(s) s.IsSelected).ToList
+            Return If(chosen.Count = 1, chosen(0).Value, CType(Nothing, Guid?))
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Loads the projects; the selected one stays selected while it is listed, else the first is
+    ''' selected. loadLinks False skips loading the selected project's tasks and members.
+    ''' </summary>
+    Public Async Function LoadProjectsAsync(Optional loadLinks As Boolean = True) As Task
+        Try
+            BusyOperations += 1
+            _customerProjects = Await Task.Factory.StartNew(Function() GetProjects())
+            OnPropertyChanged(NameOf(Projects))
+            Dim selectedId = If(_selectedProject?.ProjectUID, Guid.Empty)
+            _selectedProject = If(_customerProjects.FirstOrDefault(Function(s) s.ProjectUID = selectedId), _customerProjects.FirstOrDefault)
+            OnPropertyChanged(NameOf(SelectedProject))
+            If loadLinks Then Await LoadProjectLinksAsync()
+        Catch ex As Exception
+            _exceptionHandler.HandleException(_localizationService.ErrorLoadingData, ex, NameOf(LoadProjectsAsync))
+        Finally
+            BusyOperations -= 1
+        End Try
+    End Function
+
+    Private Async Sub TryLoadProjectLinks()
+        Try
+            Await LoadProjectLinksAsync()
+        Catch ex As Exception
+            _exceptionHandler.HandleException(_localizationService.ErrorLoadingData, ex, NameOf(TryLoadProjectLinks))
+        End Try
+    End Sub
+
+    Private Async Function LoadProjectLinksAsync() As Task
+        Try
+            BusyOperations += 1
+            Dim links = Await Task.Factory.StartNew(Function() GetProjectLinks(SelectedProjects))
+            _tasks = links.Item1
+            _members = links.Item2
+            _meetings = links.Item3
+            _taskFolders = links.Item4
+            SelectedTask = Nothing
+            SelectedProjectMember = Nothing
+            OnPropertyChanged(NameOf(Tasks))
+            OnPropertyChanged(NameOf(Members))
+            OnPropertyChanged(NameOf(Meetings))
+            OnPropertyChanged(NameOf(TaskFolders))
+        Finally
+            BusyOperations -= 1
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Loads the buckets of the selected bucket set, by sort id, and with them the tasks again.
+    ''' </summary>
+    Public Async Function LoadBucketsAsync() As Task
+        Dim setId = _selectedBucketSetId
+        _buckets = Await Task.Factory.StartNew(Function()
+                                                   Dim ids = _repository.Bucket.BucketSetBucket.GetBucketSetBuckets(setId).Select(Function(s) s.BucketUID).ToList
+                                                   Return CType(_repository.Bucket.Bucket.GetBuckets(ids).OrderBy(Function(s) s.SortID).ToList, IList(Of Models.ScrumBuckets.Bucket))
+                                               End Function)
+        OnPropertyChanged(NameOf(Buckets))
+        If _selectedTaskGroupMode = TasksGroupMode.Bucket Then Await LoadProjectLinksAsync()
+    End Function
+
+    ''' <summary>
+    ''' Puts the tasks back in their order after one was added.
+    ''' </summary>
+    Private Sub RefreshTasks()
+        _tasks = GetSortedTasks(_tasks)
+        OnPropertyChanged(NameOf(Tasks))
+    End Sub
+
+    Private Function GetProjectMember(projectIds As IEnumerable(Of Guid)) As ObservableCollection(Of CustomerProjectMember)
+        Return New ObservableCollection(Of CustomerProjectMember)(_repository.CustomerProjectMember.GetProjectMember(projectIds))
+    End Function
+
+    Private Function GetProjectMeetings(projectIds As IEnumerable(Of Guid)) As ObservableCollection(Of Meeting)
+        Return New ObservableCollection(Of Meeting)(_repository.SolrotroMeetings.GetEmploymentProjectMeetings(_userEmploymentUID, projectIds))
+    End Function
+
+    ''' <summary>
+    ''' The task folders the tasks lie in, each offered selected.
+    ''' </summary>
+    Private Function GetTaskFolders(tasks As IEnumerable(Of ProjectTaskData)) As IList(Of Selectable(Of TaskFolder))
+        Dim ids = tasks.Where(Function(s) s.TaskUID <> Guid.Empty).Select(Function(s) s.FolderUID).Distinct.ToList
+        If ids.Count = 0 Then Return New Selectable(Of TaskFolder)() {}
+        Return _repository.TaskFolders.GetItems(ids).Select(Function(s) New Selectable(Of TaskFolder)(s) With {.SelectableObjectId = s.ProjectUID, .IsSelected = True}).ToList
+    End Function
+
+    ''' <summary>
+    ''' Adds a placeholder without task UID for each bucket that no task lies in, so the bucket
+    ''' shows as an empty column.
+    ''' </summary>
+    Private Sub AddBucketTaskDummys(tasks As ObservableCollection(Of ProjectTaskData))
+        Dim used = New HashSet(Of Guid)(tasks.Where(Function(s) s.BucketUID.HasValue).Select(Function(s) s.BucketUID.Value))
+        For Each bucket In _buckets.Where(Function(s) Not used.Contains(s.BucketUID))
+            tasks.Add(New ProjectTaskData With {.BucketUID = bucket.BucketUID, .BucketName = bucket.Name, .BucketSortID = bucket.SortID})
+        Next
+    End Sub
+
+#End Region
+
 #Region "Methods"
 
     Public Function GetProjects() As ReadOnlyCollection(Of CustomerProject)

@@ -68,7 +68,7 @@ Namespace Solrotro
             Try
                 BusyOperations += 1
                 Dim loaded = Await Task.Factory.StartNew(Function() _repository.CustomerProjects.GetProjectsForEmployment(_userEmploymentUID).OrderBy(Function(x) x.Priority).ThenBy(Function(x) x.SortId).ThenBy(Function(x) x.Name).ToList)
-                Dim selectedId = _selectedProject?.ProjectUID
+                Dim selectedId = If(_selectedProject?.ProjectUID, Guid.Empty)
                 _projects = New ObservableCollection(Of CustomerProject)(loaded)
                 OnPropertyChanged(NameOf(Projects))
                 SelectedProject = If(_projects.FirstOrDefault(Function(x) x.ProjectUID = selectedId), _projects.FirstOrDefault)
@@ -122,7 +122,7 @@ Namespace Solrotro
         ''' </summary>
         Public Function GetActiveFilter() As Func(Of BoardTask, Boolean) Implements ITaskFilterViewModel.GetActiveFilter
             If Not IsProjectSelected Then Return Nothing
-            Return Function(task) task.CustomerProjectId.HasValue AndAlso task.CustomerProjectId.Value = _selectedProject?.ProjectUID
+            Return Function(task) task.CustomerProjectId.HasValue AndAlso _selectedProject IsNot Nothing AndAlso task.CustomerProjectId.Value = _selectedProject.ProjectUID
         End Function
 
         Public Function GetItemIds() As IEnumerable(Of Guid) Implements ITaskFilterViewModel.GetItemIds
