@@ -49,4 +49,29 @@ Public Class RoadmapContentTests
         Assert.Same(goal, page.EditGoals.Goal)
     End Function
 
+    <Fact>
+    Public Async Function RoadmapScores_PlaceTheLoadedGoalsOnTheFirstScoreCard() As Task
+        Dim roadmap = Guid.NewGuid()
+        Dim goal As New Goal With {.Id = Guid.NewGuid(), .Name = "Ziel"}
+        Dim card As New ScoreCard With {.Id = Guid.NewGuid(), .Name = "Kompetenz", .SortId = 1}
+        Dim result As New Models.ContentScoreResult With {.ObjectId = goal.Id, .X = 3, .Y = 4, .Size = 2}
+        Dim goals = New InterfaceFake(Of IGoalsRepository)().Answer("GetRoadmapGoals", Function(args) {goal}).Instance
+        Dim cards = New InterfaceFake(Of IScoreCardRepository)().
+            Answer("GetScoreCards", Function(args) {New ScoreCard With {.Id = Guid.NewGuid(), .Name = "Später", .SortId = 2}, card}).Instance
+        Dim scores = New InterfaceFake(Of IObjectScoresRepository)().Answer("GetObjectScoreContentResults",
+            Function(args) If(CType(args(0), ObjectScoreLinkTyp) = ObjectScoreLinkTyp.Goal AndAlso DirectCast(args(1), IEnumerable(Of Guid)).SequenceEqual({goal.Id}) AndAlso DirectCast(args(2), Guid) = card.Id,
+                              {result}, New Models.ContentScoreResult() {})).Instance
+        Dim dataComponents = New InterfaceFake(Of IRoadmapsDataComponentSystem)().Answer("get_Goals", Function(args) goals).
+            Answer("get_ScoreCards", Function(args) cards).Answer("get_ObjectScores", Function(args) scores).Instance
+        Dim contents As New RoadmapContentListViewModel(dataComponents, New InterfaceFake(Of INotifySelectedRoadmapChanged)().Instance)
+        Dim viewModel As New ViewModels.Roadmaps.Scores.RoadmapScoresViewModel(dataComponents, contents)
+
+        Await viewModel.LoadDataAsync()
+        Await contents.LoadContentItemsAsync(roadmap)
+        Await Task.Delay(200)
+
+        Assert.Same(card, viewModel.SelectedCard)
+        Assert.Equal({result}, viewModel.Results)
+    End Function
+
 End Class
