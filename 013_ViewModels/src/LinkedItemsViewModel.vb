@@ -17,8 +17,15 @@ Public MustInherit Class LinkedItemsViewModel(Of TItem)
     Private Set(value As ObservableCollection(Of TItem))
       _items = value
       OnPropertyChanged()
+      OnItemsChanged()
     End Set
   End Property
+
+  ''' <summary>
+  ''' Called after each load replaced Items.
+  ''' </summary>
+  Protected Overridable Sub OnItemsChanged()
+  End Sub
 
   Protected Async Function LoadItemsAsync(getItems As Func(Of IEnumerable(Of TItem)), getMessage As Func(Of IViewModelStringsService, String)) As Task
     Try

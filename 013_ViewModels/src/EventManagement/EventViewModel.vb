@@ -328,9 +328,9 @@ Partial Public Class EventViewModel
 	Private Sub ViewModelBase_PropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
 
 		Select Case e.PropertyName
-			Case NameOf(BasicViewModel.IsBusy)
+			Case NameOf(ViewModelBase.IsBusy)
 				Me.IsBusyChanged()
-			Case NameOf(BasicViewModel.HasChanges)
+			Case NameOf(ViewModelBase.HasChanges)
 				Me.HasChangesChanged()
 		End Select
 
@@ -339,9 +339,9 @@ Partial Public Class EventViewModel
 	Private Sub Editors_PropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
 
 		Select Case e.PropertyName
-			Case NameOf(BasicViewModel.IsBusy)
+			Case NameOf(ViewModelBase.IsBusy)
 				Me.IsBusyChanged()
-			Case NameOf(BasicViewModel.HasChanges)
+			Case NameOf(ViewModelBase.HasChanges)
 				Me.HasChangesChanged()
 			Case NameOf(EditorsViewModel.SelectedEditor)
 				' Reapplies the filter using the current setting, so the task list follows the
@@ -358,9 +358,9 @@ Partial Public Class EventViewModel
 	Private Async Sub Tasks_PropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
 
 		Select Case e.PropertyName
-			Case NameOf(BasicViewModel.IsBusy)
+			Case NameOf(ViewModelBase.IsBusy)
 				Me.IsBusyChanged()
-			Case NameOf(BasicViewModel.HasChanges)
+			Case NameOf(ViewModelBase.HasChanges)
 				Me.HasChangesChanged()
 			Case NameOf(EventTasksViewModel.SelectedTask)
 				' With no task selected, Guid.Empty is loaded into EditTask.

@@ -5,7 +5,7 @@ Imports ViewModels.Services
 
 Namespace TaskManagement
     ''' <summary>
-    ''' The tasks linked to one meeting or room reservation (LoadTasks). SetVisibleTasks shows the
+    ''' The tasks linked to one meeting, room reservation or event (LoadTasks). SetVisibleTasks shows the
     ''' loaded tasks that pass a filter, ClearTasks shows none; creating, duplicating and editing go
     ''' through the task commands and reload the list, deleting is passed on to the auto-save
     ''' listeners.
@@ -16,6 +16,7 @@ Namespace TaskManagement
         Public Enum TaskLinkTyp
             Meeting
             RoomReservation
+            [Event]
         End Enum
 
         Private ReadOnly _repository As IFlatTaskUnitOfWork
@@ -86,6 +87,7 @@ Namespace TaskManagement
 
         Private Function GetLinkedTasks(linkTyp As TaskLinkTyp, linkId As Guid) As IList(Of TaskData)
             If linkTyp = TaskLinkTyp.Meeting Then Return _repository.TaskRepository.GetMeetingTasks(linkId)
+            If linkTyp = TaskLinkTyp.Event Then Return _repository.TaskRepository.GetEventTasks(linkId)
             Return _repository.TaskRepository.GetRoomReservationTasks(linkId)
         End Function
 
