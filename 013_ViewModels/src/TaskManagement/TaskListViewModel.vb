@@ -139,7 +139,7 @@ Namespace TaskManagement
             If Not IsTaskSelected Then Return
             Dim task = _selectedTask
             _repository.TaskRepository.Delete(task)
-            _loadedTasks.Remove(task)
+            _loadedTasks = _loadedTasks.Where(Function(t) t IsNot task).ToList()
             ShowVisibleTasks()
             HasChanges = True
             OnSaveChanges()
