@@ -1,13 +1,15 @@
-' The filter resolver types that ReportFilterResolver names for its reports. What options each of
-' these reports offers is recorded nowhere, so none of them inherits an option interface yet and
-' ReportParameter.GetParameters offers no option for them; the program's reporting layer hands in
-' the resolvers.
+' The filter resolver types that ReportFilterResolver names for its reports. Where 002's report data
+' providers read a resolver as an option interface, its type inherits that one; what options the
+' other reports offer is recorded nowhere, so ReportParameter.GetParameters offers none for them.
+' The program's reporting layer hands in the resolvers.
 Namespace Reports
     Public Interface IDocumentsFilterResolver
+        Inherits ISelectItemsResolver
     End Interface
     Public Interface IListFilterResolver
     End Interface
     Public Interface ITreeListFilterResolver
+        Inherits ISelectItemsResolver
     End Interface
     Namespace Absences
         Public Interface IAbsenceSumsFilterResolver
@@ -105,6 +107,7 @@ Namespace Reports
         Public Interface ISimpleListFilterResolver
         End Interface
         Public Interface ITaskDetailFilterResolver
+            Inherits ISelectedTaskResolver
         End Interface
     End Namespace
     Namespace TimeAccount
@@ -127,6 +130,7 @@ Namespace Reports
     End Namespace
     Namespace Worktimes
         Public Interface IApproveWorktimeFilterResolver
+            Inherits ISelectedWorktimeResolver
         End Interface
         Public Interface IEnterWorktimesListFilterResolver
         End Interface
