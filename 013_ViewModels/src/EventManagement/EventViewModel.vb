@@ -222,10 +222,11 @@ Partial Public Class EventViewModel
 		services As IServicesFactory,
 		commands As CommandComponentSystem) As Notes.NotesViewModel
 
-		Dim viewmodel As New Notes.NotesViewModel(
-			dataComponents,
-			services,
-			commands)
+		' The notes take the event module's note and RTF commands, as the other notes lists do.
+		Dim viewmodel As New Notes.NotesViewModel(dataComponents.Notes, userEmploymentId, services.GetExceptionHandler(),
+			Me._commands.GetCreateNoteCommand(), services.GetEnumNamesService(), Me._commands.GetEditRtfCommand(), Me._commands.GetLoadRtfCommand(),
+			Me._commands.GetSaveRtfCommand(), Me._commands.GetGetRtfTemplatesCommand(), Me._commands.GetEditNoteCommand(), Me._commands.GetPrintNoteCommand(),
+			services.GetLocalizationService(), Me._commands.GetSelectParentNoteCommand(), Me._commands.GetGetEmployeeCommand(), Me._commands.GetSwitchNoteLinkCommand())
 		AddHandler viewmodel.PropertyChanged, AddressOf Me.ViewModelBase_PropertyChanged
 		Return viewmodel
 	End Function
