@@ -332,6 +332,66 @@ Namespace Worktimes
             SetShifts(context, shifts, timesWithShifts)
         End Sub
 
+        ''' <summary>
+        ''' The stored times that match query, with their workplace, business, department and
+        ''' activity, then their event, employment and shift; without includeCorrections the
+        ''' correction requests are left out. Times without a workplace are left out.
+        ''' </summary>
+        Private Function GetWorktimes(context As Entities,
+                                      query As Expressions.Expression(Of Func(Of ADR_Zeiten, Boolean)),
+                                      includeCorrections As Boolean) As List(Of Worktime)
+            If Not includeCorrections Then query = query.AndAlso(WorktimesFilterQuery.GetWorktimesExceptCorrectionRequestsQuery)
+            Dim times = (From x In context.ADR_ZeitenSet.Where(query)
+                         Join workplace In context.FST_ArbeitsplätzeSet On x.ArbeitsplatzUID.Value Equals workplace.ArbeitsplatzUID
+                         Join business In context.FST_BetriebeSet On workplace.BetriebUID Equals business.BetriebUID
+                         Join department In context.FST_AbteilungenSet On workplace.AbteilungUID Equals department.AbteilungUID
+                         Group Join activity In context.FST_TätigkeitenSet On x.TätigkeitUID.Value Equals activity.TätigkeitUID Into activities = Group
+                         From activity In activities.DefaultIfEmpty()
+                         Select New Worktime With {
+                             .Id = x.ZeitUID, .ParentId = x.ParentUID, .Day = x.Buchungsdatum, .Note = x.Notiz,
+                             .ChangedAt = x.Geändert, .ChangedById = x.GeändertVonUID, .CreatedAt = x.Erstellt, .CreatedById = x.ErstelltVonUID,
+                             .IsBreak = x.Pause, .IsDeleted = x.Storno, .BreakType = CType(x.PausenBerücksichtigung, EPausenberücksichtigung),
+                             .WorktimeType = CType(x.Einsatztyp, ADREinsatztyp), .EmploymentState = CType(x.MitarbeiterAktion, ZeitenMitarbeiterAktion),
+                             .State = CType(x.Status, ZeitenStatusEinsatz), .EmploymentId = x.BeschäftigungUID, .EventId = x.VeranstaltungUID,
+                             .PlanId = x.PlanUID, .PlanStart = x.PlanVon, .PlanEnd = x.PlanBis, .PlanBreak = x.Planpause, .PlanHours = x.PlanStd,
+                             .WorkStart = If(x.GerundetVon, x.ErfasstVon), .WorkEnd = x.GerundetBis, .Break = x.Pausendauer, .WorkedHours = x.GerundetStd,
+                             .StampedStart = x.ErfasstVon, .StampedEnd = x.ErfasstBis, .StampedBreak = x.Stempelpause, .StampedHours = x.ErfasstStd,
+                             .ShiftId = x.SchichtUID,
+                             .ActivityId = If(activity Is Nothing, Guid.Empty, activity.TätigkeitUID), .ActivityName = activity.Bezeichnung,
+                             .ActivityShortname = activity.Kürzel,
+                             .BusinessId = business.BetriebUID, .BusinessName = business.Bezeichnung, .BusinessShortname = business.Kürzel,
+                             .BusinessColor = business.Farbe, .BusinessSortId = business.SortId, .BusinessDayChange = business.Tageswechsel,
+                             .BusinessDayChangeType = CType(business.TageswechselTyp, Tageswechseltypen),
+                             .DepartmentId = department.AbteilungUID, .DepartmentName = department.Bezeichnung, .DepartmentShortname = department.Kürzel,
+                             .DepartmentColor = department.Farbe, .DepartmentSortId = department.SortId,
+                             .WorkplaceId = workplace.ArbeitsplatzUID, .WorkplaceName = workplace.Bezeichnung, .WorkplaceShortname = workplace.Kürzel,
+                             .WorkplaceColor = workplace.Farbe, .WorkplaceSortId = workplace.SortId}).ToList()
+            SetInformation(context, times)
+            Return times
+        End Function
+
+        ''' <summary>The employee's call name, search code and gender and the employment's category and stamp model.</summary>
+        Private Shared Sub SetEmployments(context As Entities, employmentIds As IEnumerable(Of Guid), times As IEnumerable(Of Worktime))
+            Dim employments = (From employment In context.ADR_BeschäftigungenSet
+                               Join employee In context.ADRSet On employment.MitarbeiterUID Equals employee.MitarbeiterUID
+                               Where employmentIds.Contains(employment.BeschäftigungUID)
+                               Select employment.BeschäftigungUID, employment.Mitarbeiterkategorie, employment.StempelmodellUID,
+                                      employee.Rufname, employee.Suchcode, employee.SuchcodePräfix, employee.Geschlecht).
+                              ToDictionary(Function(x) x.BeschäftigungUID)
+            For Each time As Worktime In times
+                ' Times of an employment without a stored row keep these fields unset.
+                If employments.ContainsKey(time.EmploymentId) Then
+                    Dim data = employments(time.EmploymentId)
+                    time.EmploymentNickname = data.Rufname
+                    time.EmployeeId = data.Suchcode
+                    time.EmploymentPrefix = data.SuchcodePräfix
+                    time.EmploymentGender = data.Geschlecht
+                    time.EmploymentCategory = CType(data.Mitarbeiterkategorie, MitarbeiterKategorie)
+                    time.EmploymentStampModelId = data.StempelmodellUID
+                End If
+            Next
+        End Sub
+
         Private Shared Sub SetEvents(context As Entities, eventIds As IEnumerable(Of Guid), times As IEnumerable(Of Worktime))
             If eventIds.Count = 0 Then Return
 
