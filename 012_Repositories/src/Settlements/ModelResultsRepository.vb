@@ -168,6 +168,95 @@ Namespace Settlements
 
         End Function
 
+        ''' <summary>
+        ''' The sources of one kind (QuellenTyp) of the given results, each with its value, in
+        ''' the order the database returns them.
+        ''' </summary>
+        Private Shared Function GetSources(context As DataModels.Entities, resultIds As IEnumerable(Of Guid), type As AbrechnungsmodellDatenquellen) As IQueryable(Of DataModels.Abrechnungsquellen)
+            Dim sourceType = CInt(type)
+            Return context.AbrechnungsquellenSet.Where(Function(source) resultIds.Contains(source.AbrechnungUID) AndAlso source.QuellenTyp = sourceType)
+        End Function
+
+        Private Sub SetTimeResults(context As DataModels.Entities, resultIds As IEnumerable(Of Guid), resultsGrouped As Dictionary(Of Guid, ModelResult))
+            ' The rows are loaded first: their times are nullable and get the stamped start here.
+            Dim rows = (From source In GetSources(context, resultIds, AbrechnungsmodellDatenquellen.Arbeitszeit)
+                        Join time In context.ADR_ZeitenSet On source.QuellUID Equals time.ZeitUID
+                        Order By time.Buchungsdatum, time.ErfasstVon
+                        Select source.AbrechnungUID, source.Wert, time).ToList()
+            For Each row In rows
+                resultsGrouped(row.AbrechnungUID).UsedWorktimes.Add(New WorktimeResult With {
+                    .TimeId = row.time.ZeitUID,
+                    .Day = row.time.Buchungsdatum,
+                    .TimeBreak = row.time.Pausendauer,
+                    .TimeStart = If(row.time.GerundetVon, row.time.ErfasstVon),
+                    .TimeEnd = If(row.time.GerundetBis, If(row.time.ErfasstBis, row.time.ErfasstVon)),
+                    .TimeHours = row.time.GerundetStd,
+                    .Value = row.Wert})
+            Next
+        End Sub
+
+        Private Sub SetAbsenceResults(context As DataModels.Entities, resultIds As IEnumerable(Of Guid), resultsGrouped As Dictionary(Of Guid, ModelResult))
+            Dim absenceResults = (From source In GetSources(context, resultIds, AbrechnungsmodellDatenquellen.Fehlzeit)
+                                  Join absence In context.ADR_FehlzeitenSet On source.QuellUID Equals absence.FehlzeitUID
+                                  Order By absence.StartDatum
+                                  Select source.AbrechnungUID, result = New AbsenceResult With {
+                                      .AbsenceId = absence.FehlzeitUID,
+                                      .AbsenceDay = absence.StartDatum,
+                                      .Value = source.Wert}).ToList()
+            For Each absence In absenceResults
+                resultsGrouped(absence.AbrechnungUID).UsedAbsences.Add(absence.result)
+            Next
+        End Sub
+
+        Private Sub SetPerformanceResults(context As DataModels.Entities, resultIds As IEnumerable(Of Guid), resultsGrouped As Dictionary(Of Guid, ModelResult))
+            Dim performanceResults = (From source In GetSources(context, resultIds, AbrechnungsmodellDatenquellen.Leistungslohn)
+                                      Join performance In context.ADR_Zeiten_LeistungenSet On source.QuellUID Equals performance.LeistungUID
+                                      Join time In context.ADR_ZeitenSet On performance.ZeitUID Equals time.ZeitUID
+                                      Join type In context.TypenSet On performance.LeistungstypUID Equals type.TypUID
+                                      Order By time.Buchungsdatum
+                                      Select source.AbrechnungUID, result = New PerformanceResult With {
+                                          .PerformanceId = performance.LeistungUID,
+                                          .TimeId = performance.ZeitUID,
+                                          .Day = time.Buchungsdatum,
+                                          .Performance = performance.Anzahl,
+                                          .TypeColor = type.Farbe,
+                                          .TypeName = type.Bezeichnung,
+                                          .Value = source.Wert}).ToList()
+            For Each performance In performanceResults
+                resultsGrouped(performance.AbrechnungUID).UsedPerformances.Add(performance.result)
+            Next
+        End Sub
+
+        Private Sub SetSettlementSourceResults(context As DataModels.Entities, resultIds As IEnumerable(Of Guid), resultsGrouped As Dictionary(Of Guid, ModelResult))
+            Dim settlementResults = (From source In GetSources(context, resultIds, AbrechnungsmodellDatenquellen.Nachtrag)
+                                     Join settlement In context.AbrechnungenSet On source.QuellUID Equals settlement.AbrechnungUID
+                                     Select source.AbrechnungUID, result = New SettlementSourceResult With {
+                                         .SettlementId = settlement.AbrechnungUID,
+                                         .SourceModelId = settlement.ModellUID,
+                                         .FactoredValue = settlement.FaktorisierterWert,
+                                         .Value = source.Wert}).ToList()
+            For Each settlement In settlementResults
+                resultsGrouped(settlement.AbrechnungUID).UsedSettlementSources.Add(settlement.result)
+            Next
+        End Sub
+
+        Private Sub SetWageElementsResults(context As DataModels.Entities, resultIds As IEnumerable(Of Guid), resultsGrouped As Dictionary(Of Guid, ModelResult))
+            Dim wageElementResults = (From source In GetSources(context, resultIds, AbrechnungsmodellDatenquellen.Lohnartenzuweisungen)
+                                      Join assignment In context.ADR_LohnbestandteileSet On source.QuellUID Equals assignment.LohnbestandteilUID
+                                      Join element In context.LohnbestandteileSet On assignment.BestandteilUID Equals element.LohnbestandteilUID
+                                      Order By element.SortId
+                                      Select source.AbrechnungUID, result = New WageElementResult With {
+                                          .AssignmentId = assignment.LohnbestandteilUID,
+                                          .WageElementId = element.LohnbestandteilUID,
+                                          .WageElementColor = element.Farbe,
+                                          .WageElementName = element.Bezeichnung,
+                                          .WageElementSortId = element.SortId,
+                                          .Value = source.Wert}).ToList()
+            For Each wageElement In wageElementResults
+                resultsGrouped(wageElement.AbrechnungUID).UsedWageElements.Add(wageElement.result)
+            Next
+        End Sub
+
         Private Sub SetBookingResults(context As DataModels.Entities, resultIds As IEnumerable(Of Guid), resultsGrouped As Dictionary(Of Guid, ModelResult))
 
             Dim bookingResults = (From source In context.AbrechnungsquellenSet
