@@ -854,10 +854,14 @@ Public Enum SystemStatusTypen
     AufgabenStatus = StatuswerteTypen.Task
 End Enum
 
+''' <summary>
+''' The booking kinds of a time row; the two bookings are the correction requests' kinds, stored with
+''' the numbers of Models' CorrectionRequestType.
+''' </summary>
 Public Enum ADREinsatztyp
     Undefiniert
-    AdministrativeBuchung
-    UrlaubsAbgeltungBuchung
+    AdministrativeBuchung = 21
+    UrlaubsAbgeltungBuchung = 22
 End Enum
 
 Public Enum AbrechnungslaufStatuswerte

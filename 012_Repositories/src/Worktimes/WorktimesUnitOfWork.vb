@@ -13,6 +13,8 @@ Imports Repositories.Employees
 Imports Repositories.StampingModels
 Imports Repositories.Worktimes.CorrectionRequests
 Imports Repositories.Posts
+Imports IPlansRepository = Models.Worktimes.IPlansRepository
+Imports IWorktimesRepository = Models.Worktimes.IWorktimesRepository
 
 Namespace Worktimes
 
