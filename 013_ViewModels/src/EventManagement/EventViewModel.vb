@@ -222,10 +222,11 @@ Partial Public Class EventViewModel
 		services As IServicesFactory,
 		commands As CommandComponentSystem) As Notes.NotesViewModel
 
-		Dim viewmodel As New Notes.NotesViewModel(
-			dataComponents,
-			services,
-			commands)
+		' The notes take the event module's note and RTF commands, as the other notes lists do.
+		Dim viewmodel As New Notes.NotesViewModel(dataComponents.Notes, userEmploymentId, services.GetExceptionHandler(),
+			Me._commands.GetCreateNoteCommand(), services.GetEnumNamesService(), Me._commands.GetEditRtfCommand(), Me._commands.GetLoadRtfCommand(),
+			Me._commands.GetSaveRtfCommand(), Me._commands.GetGetRtfTemplatesCommand(), Me._commands.GetEditNoteCommand(), Me._commands.GetPrintNoteCommand(),
+			services.GetLocalizationService(), Me._commands.GetSelectParentNoteCommand(), Me._commands.GetGetEmployeeCommand(), Me._commands.GetSwitchNoteLinkCommand())
 		AddHandler viewmodel.PropertyChanged, AddressOf Me.ViewModelBase_PropertyChanged
 		Return viewmodel
 	End Function
@@ -328,9 +329,9 @@ Partial Public Class EventViewModel
 	Private Sub ViewModelBase_PropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
 
 		Select Case e.PropertyName
-			Case NameOf(BasicViewModel.IsBusy)
+			Case NameOf(ViewModelBase.IsBusy)
 				Me.IsBusyChanged()
-			Case NameOf(BasicViewModel.HasChanges)
+			Case NameOf(ViewModelBase.HasChanges)
 				Me.HasChangesChanged()
 		End Select
 
@@ -339,9 +340,9 @@ Partial Public Class EventViewModel
 	Private Sub Editors_PropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
 
 		Select Case e.PropertyName
-			Case NameOf(BasicViewModel.IsBusy)
+			Case NameOf(ViewModelBase.IsBusy)
 				Me.IsBusyChanged()
-			Case NameOf(BasicViewModel.HasChanges)
+			Case NameOf(ViewModelBase.HasChanges)
 				Me.HasChangesChanged()
 			Case NameOf(EditorsViewModel.SelectedEditor)
 				' Reapplies the filter using the current setting, so the task list follows the
@@ -358,9 +359,9 @@ Partial Public Class EventViewModel
 	Private Async Sub Tasks_PropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
 
 		Select Case e.PropertyName
-			Case NameOf(BasicViewModel.IsBusy)
+			Case NameOf(ViewModelBase.IsBusy)
 				Me.IsBusyChanged()
-			Case NameOf(BasicViewModel.HasChanges)
+			Case NameOf(ViewModelBase.HasChanges)
 				Me.HasChangesChanged()
 			Case NameOf(EventTasksViewModel.SelectedTask)
 				' With no task selected, Guid.Empty is loaded into EditTask.
