@@ -116,13 +116,13 @@ Namespace MeetingManagement
 				Return _groups
 			End Get
 		End Property
-		ReadOnly Property Notes As Models.Notes.INotesRepository Implements IMeetingsUnitOfWork.Notes
+		ReadOnly Property Notes As Models.Notes.INotesRepository Implements IMeetingsUnitOfWork.Notes, IFlatTaskUnitOfWork.NotesRepository
 			Get
 				Return _notes
 			End Get
 		End Property
 
-		ReadOnly Property Participants As IParticipantsRepository Implements IMeetingsUnitOfWork.Participants, IProtocolsUnitOfWork.Participants
+		ReadOnly Property Participants As IParticipantsRepository Implements IMeetingsUnitOfWork.Participants, Models.Common.IProtocolsUnitOfWork.Participants
 			Get
 				Return _participants
 			End Get
@@ -146,7 +146,7 @@ Namespace MeetingManagement
 			End Get
 		End Property
 
-		ReadOnly Property Protocols As Models.Common.IProtocolsRepository Implements IMeetingsUnitOfWork.Protocols, IProtocolsUnitOfWork.Protocols
+		ReadOnly Property Protocols As Models.Common.IProtocolsRepository Implements IMeetingsUnitOfWork.Protocols, Models.Common.IProtocolsUnitOfWork.Protocols
 			Get
 				Return _protocols
 			End Get
@@ -206,13 +206,13 @@ Namespace MeetingManagement
 			End Get
 		End Property
 
-		Public ReadOnly Property Documents As IDocumentsUnitOfWork Implements IMeetingsUnitOfWork.Documents
+		Public ReadOnly Property Documents As IDocumentsUnitOfWork Implements IMeetingsUnitOfWork.Documents, IFlatTaskUnitOfWork.DocumentsRepository
 			Get
 				Return _documents
 			End Get
 		End Property
 
-		ReadOnly Property Employments As Models.Employees.IEmploymentsRepository Implements IMeetingsUnitOfWork.Employments
+		ReadOnly Property Employments As Models.Employees.IEmploymentsRepository Implements IMeetingsUnitOfWork.Employments, Models.Common.IProtocolsUnitOfWork.Employment
 			Get
 				Return _employments
 			End Get
