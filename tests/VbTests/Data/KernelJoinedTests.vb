@@ -121,6 +121,31 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub MeetingSavedThroughItsUnitOfWorkNamesItsCategoryAndOnlyTemplatesAreListedAsSuch()
+            Dim category As New Kategorien With {.KategorieUID = Guid.NewGuid(), .Bezeichnung = "Team", .Kürzel = "TM", .Farbe = 7}
+            Store(category)
+            Dim work As New MeetingManagement.MeetingUnitOfWork(Contexts.ContextFactory)
+            Dim meeting As New Models.MeetingManagement.Meeting With {.MeetingUID = Guid.NewGuid(), .Title = "Wochenrunde", .Begin = #2031-06-02 9:00#, .End = #2031-06-02 10:00#, .CategoryUID = category.KategorieUID}
+            Dim template As New Models.MeetingManagement.Meeting With {.MeetingUID = Guid.NewGuid(), .Title = "Vorlage Runde", .Begin = #2031-06-02 9:00#, .End = #2031-06-02 10:00#, .IsTemplate = TerminIstVorlage.IstVorlage}
+            work.Meetings.Add(meeting)
+            work.Meetings.Add(template)
+            work.SaveChanges()
+            Try
+                Dim meetings = New MeetingManagement.MeetingUnitOfWork(Contexts.ContextFactory).Meetings
+                Dim loaded = meetings.GetMeeting(meeting.MeetingUID)
+                Assert.Equal("Wochenrunde", loaded.Title)
+                Assert.Equal("Team", loaded.CategoryName)
+                Assert.Equal(7, loaded.CategoryColor)
+                Dim templates = meetings.GetMeetingTemplates()
+                Assert.Contains(templates, Function(m) m.MeetingUID = template.MeetingUID)
+                Assert.DoesNotContain(templates, Function(m) m.MeetingUID = meeting.MeetingUID)
+            Finally
+                RemoveRows(Function(c) c.TermineSet, Function(x) x.TerminUID = meeting.MeetingUID OrElse x.TerminUID = template.MeetingUID)
+                RemoveRows(Function(c) c.KategorienSet, Function(x) x.KategorieUID = category.KategorieUID)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub RemindingIsUnreadUntilReadAndAgainWhenRemindedLater()
             Dim employmentId = Guid.NewGuid()
             Dim remindings As New Remindings.RemindingsRepository(Contexts.ContextFactory)
