@@ -39,6 +39,120 @@ Namespace Solrotro
         ''' </summary>
         Private ReadOnly _localDbFactory As Func(Of LiteDatabase)
 
+        ''' <summary>
+        ''' The repositories and units of work of the unit, as the constructor creates them.
+        ''' </summary>
+        Private _bucket As ScrumBucketUnitOfWork
+        Private _customerProjectMember As CustomerProjectMemberRepository
+        Private _customerProjects As Repositories.CustomerManagement.CustomerProjectsRepository
+        Private _employments As Repositories.Feeds.EmploymentsRepository
+        Private _feeds As FeedsRepository
+        Private _feedStickers As FeedStickersRepository
+        Private _meetings As Repositories.Solrotro.MeetingsRepository
+        Private _myDayAppointment As Repositories.Solrotro.MyDayAppointmentRepository
+        Private _notes As NotesRepository
+        Private _readMarks As ReadMarksRepository
+        Private _receivers As ReceiversRepository
+        Private _states As StatesRepository
+        Private _stickers As StickersRepository
+        Private _taskContext As TaskContextsRepository
+        Private _documents As DocumentsUnitOfWork
+        Private _customer As CustomersRepository
+        Private _typ As TypesRepository
+        Private _pin As PinsUnitOfWork
+        Private _category As CategoriesRepository
+        Private _group As GroupsRepository
+        Private _notification As NotificationRepository
+        Private _simpleList As SimpleListUnitOfWork
+        Private _customerProjectTasks As CustomerProjectTasksRepository
+        Private _meetingParticipations As EmploymentMeetingsRepository
+        Private _holidays As HolidaysRepository
+        Private _meetingAlternatives As MeetingAlternativesRepository
+        Private _meetingAlternativesVotings As AlternativesVotingsRepository
+        Private _settings As SettingsRepository
+        Private _taskHistoryEntries As HistoryEntriesRepository
+        Private _sprints As SprintsRepository
+        Private _sprintParticipants As SprintParticipantRepository
+        Private _taskBoardRepository As Repositories.Solrotro.Tasks.TaskBoardRepository
+        Private _views As Repositories.Common.ViewsRepository
+        Private _taskFolders As FoldersRepository
+        Private _absenceRepository As AbsencesRepository
+        Private _team As TeamsRepository
+        Private _treeLists As TreeListRepository
+        Private _treeItems As TreeListItemRepository
+        Private _remindings As Repositories.Remindings.RemindingsRepository
+        Private _alternatives As MeetingAlternativesRepository
+        Private _alternativeVotings As AlternativesVotingsRepository
+        Private _attachments As AttachmentsRepository
+        Private _businesses As BusinessesRepository
+        Private _companies As CompaniesRepository
+        Private _departments As DepartmentsRepository
+        Private _meetingsRepository As Repositories.MeetingManagement.MeetingsRepository
+        Private _participants As ParticipantsRepository
+        Private _pollOptions As MeetingPollOptionsRepository
+        Private _polls As MeetingPollsRepository
+        Private _pollVotes As MeetingPollVotesRepository
+        Private _protocols As ProtocolsRepository
+        Private _meetingTasks As MeetingTasksRepository
+        Private _tops As TopsRepository
+        Private _customerAddresses As CustomerAddressesRepository
+        Private _customerList As CustomerListDataAccess
+        Private _reservations As MeetingReservationsRepository
+        Private _meetingEmployment As Repositories.Employees.EmploymentsRepository
+        Private _meetingList As Repositories.MeetingManagement.MeetingListRepository
+        Private _serviceTrips As ServiceTripUnitOfWork
+        Private _rooms As RoomsUnitOfWork
+        Private _taskMeetings As MeetingLinksRepository
+        Private _taskActions As TaskActionsRepository
+        Private _taskCustomerProjects As Repositories.Feeds.CustomerProjectsRepository
+        Private _projectRights As ProjectRightsRepository
+        Private _reminders As RemindersRepository
+        Private _tags As TagsRepository
+        Private _taskTemplateActions As TaskTemplateActionsRepository
+        Private _taskTemplates As TaskTemplatesRepository
+        Private _taskTemplateVisibilities As TaskTemplateVisibilitiesRepository
+        Private _versionInfo As VersionInfoRepository
+        Private _tasks As Repositories.TaskManagement.TasksRepository
+        Private _documentEmployments As Repositories.EmployeePortal.EmploymentsRepository
+        Private _reservationBook As Repositories.ReservationBook.ReservationBookRepository
+        Private _reservationRooms As Repositories.Rooms.RoomsRepository
+        Private _editEmployee As EmployeeRepository
+        Private _editEmployeeAddresses As EmployeeAddressRepository
+        Private _editEmployeeContacts As EmployeeContactRepository
+        Private _employeeTimesSummaries As EmployeeTimeSummariesRepository
+        Private _worktimes As WorktimesRepository
+        Private _listTasks As ListTaskRepository
+        Private _events As EventsRepository
+        Private _reservationSeatingPlans As ReservationSeatingPlansRepository
+        Private _roomConditions As RoomConditionsRepository
+        Private _roomReservations As RoomReservationsRepository
+        Private _seatingPlans As SeatingPlansRepository
+        Private _specialDays As SpecialDaysRepository
+        Private _companyboard As Repositories.Solrotro.Companyboard.CompanyboardRepository
+        Private _requiredTimes As RequiredTimesRepository
+        Private _employmentRights As Repositories.Employments.EmploymentRightsRepository
+        Private _teamMembers As TeamMemberRepository
+        Private _taskFolderMembers As FolderMembershipsRepository
+        Private _visibilities As VisibilitiesRepository
+        Private _taskSummaries As TaskSummariesRepository
+        Private _reservedRooms As ReservedRoomsRepository
+        Private _basefolders As BaseFoldersRepository
+        Private _bookingAccounts As Repositories.Cashbook.BookingAccountsRepository
+        Private _bookings As Repositories.Cashbook.BookingsRepository
+        Private _lorvatorAccounts As Repositories.Cashbook.LorvatorAccountsRepository
+        Private _moneyAccounts As Repositories.Cashbook.MoneyAccountsRepository
+        Private _activities As ActivitiesRepository
+        Private _plans As Repositories.Plans.PlansRepository
+        Private _templates As Repositories.Plans.TemplatesRepository
+        Private _workplaces As WorkplacesRepository
+        Private _freePlans As Repositories.Plans.FreePlansRepository
+        Private _dayInfos As Repositories.Plans.DayInfos.DayInfoRepository
+        Private _planning As Repositories.Plans.Planning.PlanningRepository
+        Private _mails As MailsRepository
+        Private _localMails As LocalMailsRepository
+        Private _localMailServers As LocalMailServerRepository
+        Private _assignments As LocalEmploymentMailServerAssignmentsRepository
+
 #End Region
 
 #Region "Public Properties"
@@ -99,8 +213,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property States As Models.Common.IStatesRepository Implements IMeetingsUnitOfWork.States, ITaskUnitOfWork.States, IFlatTaskUnitOfWork.States
-            Implements ISolrotroUnitOfWork.States
+        Public ReadOnly Property States As Models.Common.IStatesRepository Implements IMeetingsUnitOfWork.States, ITaskUnitOfWork.States, IFlatTaskUnitOfWork.States, ISolrotroUnitOfWork.States
             Get
                 Return _states
             End Get
@@ -139,15 +252,13 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Notes As Models.Notes.INotesRepository Implements IMeetingsUnitOfWork.Notes, ITaskUnitOfWork.Notes
-            Implements ISolrotroUnitOfWork.Notes
+        Public ReadOnly Property Notes As Models.Notes.INotesRepository Implements IMeetingsUnitOfWork.Notes, ITaskUnitOfWork.Notes, ISolrotroUnitOfWork.Notes
             Get
                 Return _notes
             End Get
         End Property
 
-        Public ReadOnly Property Documents As Models.Documents.IDocumentsUnitOfWork Implements IMeetingsUnitOfWork.Documents
-            Implements ISolrotroUnitOfWork.Documents
+        Public ReadOnly Property Documents As Models.Documents.IDocumentsUnitOfWork Implements IMeetingsUnitOfWork.Documents, ISolrotroUnitOfWork.Documents
             Get
                 Return _documents
             End Get
@@ -167,22 +278,19 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Typs As Models.Common.ITypesRepository Implements ISolrotroUnitOfWork.Typs
-            Implements ISolrotroUnitOfWork.Types
+        Public ReadOnly Property Typs As Models.Common.ITypesRepository Implements ISolrotroUnitOfWork.Typs, ISolrotroUnitOfWork.Types
             Get
                 Return _typ
             End Get
         End Property
 
-        Public ReadOnly Property Categorys As Models.Common.ICategoriesRepository Implements ISolrotroUnitOfWork.Categorys, IDocumentsUnitOfWork.Categorys
-            Implements ISolrotroUnitOfWork.Categories
+        Public ReadOnly Property Categorys As Models.Common.ICategoriesRepository Implements ISolrotroUnitOfWork.Categorys, IDocumentsUnitOfWork.Categorys, ISolrotroUnitOfWork.Categories
             Get
                 Return _category
             End Get
         End Property
 
-        Public ReadOnly Property Groups As Models.Common.IGroupsRepository Implements IMeetingsUnitOfWork.Groups, IDocumentsUnitOfWork.Groups, IRoomsUnitOfWork.Groups, IBookingsUnitOfWork.Groups
-            Implements ISolrotroUnitOfWork.Groups
+        Public ReadOnly Property Groups As Models.Common.IGroupsRepository Implements IMeetingsUnitOfWork.Groups, IDocumentsUnitOfWork.Groups, IRoomsUnitOfWork.Groups, IBookingsUnitOfWork.Groups, ISolrotroUnitOfWork.Groups
             Get
                 Return _group
             End Get
@@ -195,8 +303,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property SimpleList As Models.SimpleList.ISimpleListUnitOfWork Implements IFlatTaskUnitOfWork.SimpleList
-            Implements ISolrotroUnitOfWork.SimpleList
+        Public ReadOnly Property SimpleList As Models.SimpleList.ISimpleListUnitOfWork Implements IFlatTaskUnitOfWork.SimpleList, ISolrotroUnitOfWork.SimpleList
             Get
                 Return _simpleList
             End Get
@@ -216,8 +323,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Holidays As Models.Common.IHolidaysRepository Implements IRoomsUnitOfWork.Holidays
-            Implements ISolrotroUnitOfWork.Holidays
+        Public ReadOnly Property Holidays As Models.Common.IHolidaysRepository Implements IRoomsUnitOfWork.Holidays, ISolrotroUnitOfWork.Holidays
             Get
                 Return _holidays
             End Get
@@ -230,15 +336,13 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property MeetingAlternativesVotingsRepository As Models.MeetingManagement.IAlternativeVotingsRepository Implements ISolrotroUnitOfWork.MeetingAlternativesVotingsRepository
-            Implements ISolrotroUnitOfWork.MeetingAlternativesVotings
+        Public ReadOnly Property MeetingAlternativesVotingsRepository As Models.MeetingManagement.IAlternativeVotingsRepository Implements ISolrotroUnitOfWork.MeetingAlternativesVotingsRepository, ISolrotroUnitOfWork.MeetingAlternativesVotings
             Get
                 Return _meetingAlternativesVotings
             End Get
         End Property
 
-        Public ReadOnly Property SettingsUnitOfWork As Models.Common.ISettingsRepository Implements ISolrotroUnitOfWork.SettingsUnitOfWork
-            Implements ISolrotroUnitOfWork.Settings
+        Public ReadOnly Property SettingsUnitOfWork As Models.Common.ISettingsRepository Implements ISolrotroUnitOfWork.SettingsUnitOfWork, ISolrotroUnitOfWork.Settings
             Get
                 Return _settings
             End Get
@@ -264,22 +368,19 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property TaskBoardRepository As Models.Solrotro.Tasks.ITaskBoardRepository Implements ISolrotroUnitOfWork.TaskBoardRepository
-            Implements Models.Solrotro.ISolrotroUnitOfWork.TaskBoards
+        Public ReadOnly Property TaskBoardRepository As Models.Solrotro.Tasks.ITaskBoardRepository Implements ISolrotroUnitOfWork.TaskBoardRepository, Models.Solrotro.ISolrotroUnitOfWork.TaskBoards
             Get
                 Return _taskBoardRepository
             End Get
         End Property
 
-        Public ReadOnly Property ViewsRepository As Models.Common.IViewsRepository Implements ISolrotroUnitOfWork.ViewsRepository
-            Implements ISolrotroUnitOfWork.Views
+        Public ReadOnly Property ViewsRepository As Models.Common.IViewsRepository Implements ISolrotroUnitOfWork.ViewsRepository, ISolrotroUnitOfWork.Views
             Get
                 Return _views
             End Get
         End Property
 
-        Public ReadOnly Property TaskFolders As Models.TaskManagement.ITaskFoldersRepository Implements IMeetingsUnitOfWork.TaskFolders, ITaskUnitOfWork.TaskFolders
-            Implements ISolrotroUnitOfWork.TaskFolders
+        Public ReadOnly Property TaskFolders As Models.TaskManagement.ITaskFoldersRepository Implements IMeetingsUnitOfWork.TaskFolders, ITaskUnitOfWork.TaskFolders, ISolrotroUnitOfWork.TaskFolders
             Get
                 Return _taskFolders
             End Get
@@ -313,8 +414,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Remindings As Models.Remindings.IRemindingsRepository Implements IFlatTaskUnitOfWork.Remindings
-            Implements ISolrotroUnitOfWork.Remindings
+        Public ReadOnly Property Remindings As Models.Remindings.IRemindingsRepository Implements IFlatTaskUnitOfWork.Remindings, ISolrotroUnitOfWork.Remindings
             Get
                 Return _remindings
             End Get
@@ -334,15 +434,13 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Attachments As Models.Documents.IAttachmentsRepository Implements IDocumentsUnitOfWork.Attachments
-            Implements ISolrotroUnitOfWork.Attachments
+        Public ReadOnly Property Attachments As Models.Documents.IAttachmentsRepository Implements IDocumentsUnitOfWork.Attachments, ISolrotroUnitOfWork.Attachments
             Get
                 Return _attachments
             End Get
         End Property
 
-        Public ReadOnly Property Businesses As Models.Assignment.IBusinessesRepository Implements IMeetingsUnitOfWork.Businesses, IFlatTaskUnitOfWork.Businesses, IPlansUnitOfWork.Businesses
-            Implements ISolrotroUnitOfWork.Businesses
+        Public ReadOnly Property Businesses As Models.Assignment.IBusinessesRepository Implements IMeetingsUnitOfWork.Businesses, IFlatTaskUnitOfWork.Businesses, IPlansUnitOfWork.Businesses, ISolrotroUnitOfWork.Businesses
             Get
                 Return _businesses
             End Get
@@ -355,8 +453,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Departments As Models.Assignment.IDepartmentsRepository Implements IMeetingsUnitOfWork.Departments, IFlatTaskUnitOfWork.Departments, IPlansUnitOfWork.Departments
-            Implements ISolrotroUnitOfWork.Departments
+        Public ReadOnly Property Departments As Models.Assignment.IDepartmentsRepository Implements IMeetingsUnitOfWork.Departments, IFlatTaskUnitOfWork.Departments, IPlansUnitOfWork.Departments, ISolrotroUnitOfWork.Departments
             Get
                 Return _departments
             End Get
@@ -373,8 +470,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Participants As Models.MeetingManagement.IParticipantsRepository Implements IProtocolsUnitOfWork.Participants
-            Implements ISolrotroUnitOfWork.Participants
+        Public ReadOnly Property Participants As Models.MeetingManagement.IParticipantsRepository Implements IProtocolsUnitOfWork.Participants, ISolrotroUnitOfWork.Participants
             Get
                 Return _participants
             End Get
@@ -401,8 +497,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Protocols As Models.Common.IProtocolsRepository Implements IProtocolsUnitOfWork.Protocols
-            Implements ISolrotroUnitOfWork.Protocols
+        Public ReadOnly Property Protocols As Models.Common.IProtocolsRepository Implements IProtocolsUnitOfWork.Protocols, ISolrotroUnitOfWork.Protocols
             Get
                 Return _protocols
             End Get
@@ -474,8 +569,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Rooms As Models.Rooms.IRoomsUnitOfWork Implements IRoomsUnitOfWork.Rooms
-            Implements ISolrotroUnitOfWork.Rooms
+        Public ReadOnly Property Rooms As Models.Rooms.IRoomsUnitOfWork Implements IRoomsUnitOfWork.Rooms, ISolrotroUnitOfWork.Rooms
             Get
                 Return _rooms
             End Get
@@ -492,8 +586,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Actions As Models.TaskManagement.ITaskActionsRepository Implements IFlatTaskUnitOfWork.Actions
-            Implements ISolrotroUnitOfWork.Actions
+        Public ReadOnly Property Actions As Models.TaskManagement.ITaskActionsRepository Implements IFlatTaskUnitOfWork.Actions, ISolrotroUnitOfWork.Actions
             Get
                 Return _taskActions
             End Get
@@ -552,8 +645,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property VersionInfo As Models.TaskManagement.IVersionInfoRepository Implements IFlatTaskUnitOfWork.VersionInfo
-            Implements ISolrotroUnitOfWork.VersionInfo
+        Public ReadOnly Property VersionInfo As Models.TaskManagement.IVersionInfoRepository Implements IFlatTaskUnitOfWork.VersionInfo, ISolrotroUnitOfWork.VersionInfo
             Get
                 Return _versionInfo
             End Get
@@ -577,8 +669,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property ReservationBook As Models.ReservationBook.IReservationBookRepository Implements IReservationBookUnitOfWork.ReservationBook
-            Implements ISolrotroUnitOfWork.ReservationBook
+        Public ReadOnly Property ReservationBook As Models.ReservationBook.IReservationBookRepository Implements IReservationBookUnitOfWork.ReservationBook, ISolrotroUnitOfWork.ReservationBook
             Get
                 Return _reservationBook
             End Get
