@@ -37,14 +37,14 @@ Namespace TaskManagement
         ''' Only task types not flagged Storno and of kind Aufgaben; Icon is Nothing when the type
         ''' has no SymbolUID.
         ''' </summary>
-        Public Function GetTypes() As IEnumerable(Of Type)
+        Public Function GetTypes() As IEnumerable(Of Type) Implements IJobsRepository.GetTypes
             Using context = _contextFactory.Invoke
                 context.SetAsReadOnly
 
                 Dim ts =
                     context _
                         .TypenSet _
-                        .Where(Function(type) Not type.Storno AndAlso type.Typ = EnumTypen.Aufgaben) _
+                        .Where(Function(type) Not type.Storno AndAlso type.Typ = HumanResourcesEnums.TypTypen.Aufgaben) _
                         .Select(Function(type) New With {
                             type,
                             .icon = If(type.SymbolUID Is Nothing, Nothing, type.Symbole.SymbolKlein)
@@ -62,6 +62,51 @@ Namespace TaskManagement
                         .TypeUID = t.type.TypUID
                     }).ToList
             End Using
+        End Function
+
+        ''' <summary>
+        ''' The jobs (tasks of kind Job) the filter picks: created, edited or observed by its
+        ''' employment as it asks, within its creation, deadline and reminder ranges; finished jobs
+        ''' and jobs that start later only when it includes them.
+        ''' </summary>
+        Public Function GetJobs(filter As JobsFilter) As IEnumerable(Of Job) Implements IJobsRepository.GetJobs
+            Using context = _contextFactory.Invoke
+                context.SetAsReadOnly()
+                Dim jobs = context.TasksSet.Where(Function(x) x.Art = HumanResourcesEnums.TaskArten.Job)
+                With filter
+                    If .EmploymentUID.HasValue Then
+                        Dim id = .EmploymentUID.Value, created = .CreatedByEmployment, edited = .EditedByEmployment, observed = .ObservedByEmployment
+                        jobs = jobs.Where(Function(x) (created AndAlso x.ErstellerUID = id) OrElse (edited AndAlso x.BearbeiterUID = id) OrElse (observed AndAlso x.BeobachterUID = id))
+                    End If
+                    Dim createdFrom = .CreatedFrom, createdTo = .CreatedTo, deadlineFrom = .DeadlineFrom, deadlineTo = .DeadlineTo, reminderFrom = .ReminderFrom, reminderTo = .ReminderTo
+                    If createdFrom.HasValue Then jobs = jobs.Where(Function(x) x.ErstelltAm >= createdFrom.Value)
+                    If createdTo.HasValue Then jobs = jobs.Where(Function(x) x.ErstelltAm <= createdTo.Value)
+                    If deadlineFrom.HasValue Then jobs = jobs.Where(Function(x) x.Fälligkeit >= deadlineFrom.Value)
+                    If deadlineTo.HasValue Then jobs = jobs.Where(Function(x) x.Fälligkeit <= deadlineTo.Value)
+                    If reminderFrom.HasValue Then jobs = jobs.Where(Function(x) x.ErinnerungAm >= reminderFrom.Value)
+                    If reminderTo.HasValue Then jobs = jobs.Where(Function(x) x.ErinnerungAm <= reminderTo.Value)
+                    If Not .IncludeFinishedJobs Then jobs = jobs.Where(Function(x) x.Statuswerte Is Nothing OrElse x.Statuswerte.InternerWert <> HumanResourcesEnums.AufgabenStatusInternals.Fertig)
+                    If Not .IncludeFutureJobs Then
+                        Dim now = Date.Now
+                        jobs = jobs.Where(Function(x) Not x.Von.HasValue OrElse x.Von.Value <= now)
+                    End If
+                End With
+                Return GetJobs(jobs)
+            End Using
+        End Function
+
+        ''' <summary>
+        ''' The jobs of the given tasks with their customer, type, state and the count of their
+        ''' actions and of those in progress.
+        ''' </summary>
+        Private Shared Function GetJobs(tasks As IQueryable(Of Tasks)) As List(Of Job)
+            Return tasks.Select(Function(x) New Job With {
+                .JobUID = x.TaskUID, .Title = x.Titel, .Kind = x.Art, .Deadline = x.Fälligkeit, .JobStart = x.Von, .JobEnd = x.Bis,
+                .CustomerUID = x.KundeUID, .CustomerName = x.Kunden.Bezeichnung, .EditorUID = x.BearbeiterUID,
+                .TypeUID = x.TypUID, .TypeName = x.Typen.Bezeichnung, .TypeShortname = x.Typen.Kürzel, .TypeIcon = x.Typen.Symbole.SymbolKlein,
+                .StateUID = x.StatusUID, .StateName = x.Statuswerte.Bezeichnung, .StateShortname = x.Statuswerte.Kürzel, .StateIcon = x.Statuswerte.Symbole.SymbolKlein,
+                .Actions = x.TaskActions.Count,
+                .ActionsInProgress = x.TaskActions.Where(Function(a) a.Status = HumanResourcesEnums.TaskActionStatus.InArbeit).Count()}).ToList()
         End Function
 
         'Add
