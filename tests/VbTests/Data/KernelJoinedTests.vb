@@ -146,6 +146,25 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub JobsOfTheEditorCountTheirActionsInProgress()
+            Dim editor = Guid.NewGuid()
+            Dim job As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Heizung prüfen", .Art = TaskArten.Job, .BearbeiterUID = editor, .ErstelltAm = Date.Now}
+            Dim other As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Fremder Auftrag", .Art = TaskArten.Job, .ErstelltAm = Date.Now}
+            Store(job, other,
+                  New TaskActions With {.TaskActionUID = Guid.NewGuid(), .TaskUID = job.TaskUID, .BearbeiterUID = editor, .Titel = "Anfahrt", .Status = TaskActionStatus.InArbeit},
+                  New TaskActions With {.TaskActionUID = Guid.NewGuid(), .TaskUID = job.TaskUID, .BearbeiterUID = editor, .Titel = "Bericht", .Status = TaskActionStatus.Erfasst})
+            Try
+                Dim found = New TaskManagement.JobsRepository(Contexts.ContextFactory).GetJobs(New Models.TaskManagement.JobsFilter With {.EmploymentUID = editor, .EditedByEmployment = True}).Single()
+                Assert.Equal("Heizung prüfen", found.Title)
+                Assert.Equal(2, found.Actions)
+                Assert.Equal(1, found.ActionsInProgress)
+            Finally
+                RemoveRows(Function(c) c.TaskActionsSet, Function(x) x.TaskUID = job.TaskUID)
+                RemoveRows(Function(c) c.TasksSet, Function(x) x.TaskUID = job.TaskUID OrElse x.TaskUID = other.TaskUID)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub RemindingIsUnreadUntilReadAndAgainWhenRemindedLater()
             Dim employmentId = Guid.NewGuid()
             Dim remindings As New Remindings.RemindingsRepository(Contexts.ContextFactory)
