@@ -15,6 +15,7 @@ Imports System.Runtime.CompilerServices
 Imports Models.Feeds
 Imports Models.Events
 Imports Models.Users
+Imports IEmploymentsRepository = Models.Wishes.IEmploymentsRepository
 
 Namespace Wishes
 
