@@ -165,6 +165,26 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub WishBookListsTheEmploymentsOnTheDayAndThoseWithAWishWhenAsked()
+            Dim business = Guid.NewGuid(), department = Guid.NewGuid(), day = #2031-07-01#
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Rufname = "Lea", .Kürzel = "LE"}
+            Dim active As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = business, .StammabteilungUID = department, .Status = 2, .Von = #2031-01-01#}
+            Dim left As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = business, .StammabteilungUID = department, .Status = 2, .Bis = #2031-06-30#}
+            Store(employee, active, left, New ADR_Wünsche With {.BeschäftigungUID = left.BeschäftigungUID, .Datum = day, .WunschbuchtypUID = Guid.NewGuid()})
+            Try
+                Dim employments As New Wishes.EmploymentsRepository(Contexts.ContextFactory)
+                Assert.Equal({active.BeschäftigungUID}, employments.GetEmployments({business}, {department}, day, False).Select(Function(e) e.EmploymentUID))
+                Dim withWishes = employments.GetEmployments({business}, {department}, day, True)
+                Assert.Equal(2, withWishes.Count)
+                Assert.Equal("Lea", withWishes(0).Nickname)
+            Finally
+                RemoveRows(Function(c) c.ADR_WünscheSet, Function(x) x.BeschäftigungUID = left.BeschäftigungUID)
+                RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.MitarbeiterUID = employee.MitarbeiterUID)
+                RemoveRows(Function(c) c.ADRSet, Function(x) x.MitarbeiterUID = employee.MitarbeiterUID)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub RemindingIsUnreadUntilReadAndAgainWhenRemindedLater()
             Dim employmentId = Guid.NewGuid()
             Dim remindings As New Remindings.RemindingsRepository(Contexts.ContextFactory)
