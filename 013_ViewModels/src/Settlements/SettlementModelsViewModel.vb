@@ -5,8 +5,8 @@ Imports HumanResourcesEnums
 Imports Models.Common
 Imports Models.Settlements
 Imports ViewModels.ValidationRules
-Imports Redo = ViewModels.UndoRedo.RedoCommand(Of Models.Settlements.SettlementModelsModel)
-Imports Undo = ViewModels.UndoRedo.UndoCommand(Of Models.Settlements.SettlementModelsModel)
+Imports Redo = ViewModels.UndoRedo.RedoCommand(Of Models.Settlements.SettlementModel)
+Imports Undo = ViewModels.UndoRedo.UndoCommand(Of Models.Settlements.SettlementModel)
 Imports MoneyAccount = Models.Assignment.MoneyAccount
 Imports ViewModels.UndoRedo
 Imports ViewModels.DesktopServices
