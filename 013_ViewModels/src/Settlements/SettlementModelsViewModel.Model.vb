@@ -617,9 +617,9 @@ Namespace Settlements
         ''' changed.
         ''' </summary>
         Private Sub SetCalculations()
-            Dim calculations = GetModelItems(_allCalculations, Function(x) x.ModelId).OrderBy(Function(x) x.SortId)
+            Dim modelCalculations = GetModelItems(_allCalculations, Function(x) x.ModelId).OrderBy(Function(x) x.SortId)
             Calculations = New ObservableCollection(Of EndValueCalculationViewModel)(
-                calculations.Select(Function(x) New EndValueCalculationViewModel(_repository, x, Sub() HasChanges = True)))
+                modelCalculations.Select(Function(x) New EndValueCalculationViewModel(_repository, x, Sub() HasChanges = True)))
         End Sub
 
         Private Sub SetWageElements(model As SettlementModel)
@@ -651,13 +651,14 @@ Namespace Settlements
         ''' (WorktimeCalculator), all other models from the employment's assignments (SettlementCalculator).
         ''' </summary>
         Private Sub SetCostcenterSources()
-            Dim values = If(IsWorktimeModel(), {Kostenstellenquellen.Keine, Kostenstellenquellen.Einsatz, Kostenstellenquellen.Zeitdatensatz},
+            ' As a sequence of the values to offer: an array would name the values to leave out.
+            Dim values As IEnumerable(Of Kostenstellenquellen) = If(IsWorktimeModel(), {Kostenstellenquellen.Keine, Kostenstellenquellen.Einsatz, Kostenstellenquellen.Zeitdatensatz},
                                                {Kostenstellenquellen.Keine, Kostenstellenquellen.Zuordnungen})
             CostcenterSources = NameValuePair(Of Kostenstellenquellen).CreateList(Function(x) _enumNames?.GetName(x), values)
         End Sub
 
         Private Sub SetCostUnitSources()
-            Dim values = If(IsWorktimeModel(), {Kostenträgerquellen.Keine, Kostenträgerquellen.Zeitdatensatz, Kostenträgerquellen.ZeitdatensatzGeschäftsfall, Kostenträgerquellen.Einsatz, Kostenträgerquellen.Einsatzgeschäftsfall},
+            Dim values As IEnumerable(Of Kostenträgerquellen) = If(IsWorktimeModel(), {Kostenträgerquellen.Keine, Kostenträgerquellen.Zeitdatensatz, Kostenträgerquellen.ZeitdatensatzGeschäftsfall, Kostenträgerquellen.Einsatz, Kostenträgerquellen.Einsatzgeschäftsfall},
                                                {Kostenträgerquellen.Keine, Kostenträgerquellen.Firma, Kostenträgerquellen.Sparte})
             CostUnitSources = NameValuePair(Of Kostenträgerquellen).CreateList(Function(x) _enumNames?.GetName(x), values)
         End Sub
@@ -686,11 +687,11 @@ Namespace Settlements
             Try
                 BusyOperations += 1
                 Dim groups = Await Task.Run(Function() _repository.SurchargeGroups.GetCurrentGroups().OrderBy(Function(x) x.Name).ToList())
-                Dim moneyAccounts = Await Task.Run(Function() _repository.MoneyAccounts.GetMoneyAccounts(Nothing, _filterBusinesses, _filterDepartments, _userVisibility).OrderBy(Function(x) x.AccountNumber).ThenBy(Function(x) x.Name).ToList())
+                Dim loadedMoneyAccounts = Await Task.Run(Function() _repository.MoneyAccounts.GetMoneyAccounts(Nothing, _filterBusinesses, _filterDepartments, _userVisibility).OrderBy(Function(x) x.AccountNumber).ThenBy(Function(x) x.Name).ToList())
                 _allAccounts = Await Task.Run(Function() _repository.BookingAccounts.GetAccounts(_filterCompanies, _userVisibility).OrderBy(Function(x) x.SortId).ThenBy(Function(x) x.Name).ToList())
                 SurchargeGroups = groups
-                MoneyAccounts = moneyAccounts
-                TargetMoneyAccounts = moneyAccounts
+                MoneyAccounts = loadedMoneyAccounts
+                TargetMoneyAccounts = loadedMoneyAccounts
                 Await ReloadModelsAsync()
             Catch ex As Exception
                 _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingData, ex, NameOf(LoadDataAsync))
