@@ -55,22 +55,25 @@ Namespace Infoboard
         Private Shared Function GetEmployees(context As Entities) As IQueryable(Of Employee)
             Return From employment In context.ADR_BeschäftigungenSet
                    Join employee In context.ADRSet On employment.MitarbeiterUID Equals employee.MitarbeiterUID
-                   Join activity In context.FST_TätigkeitenSet On employment.StammtätigkeitUID Equals activity.TätigkeitUID
-                   Join business In context.FST_BetriebeSet On employment.StammbetriebUID Equals business.BetriebUID
-                   Join department In context.FST_AbteilungenSet On employment.StammabteilungUID Equals department.AbteilungUID
+                   Group Join activity In context.FST_TätigkeitenSet On employment.StammtätigkeitUID Equals activity.TätigkeitUID Into activities = Group
+                   From activity In activities.DefaultIfEmpty()
+                   Group Join business In context.FST_BetriebeSet On employment.StammbetriebUID Equals business.BetriebUID Into businesses = Group
+                   From business In businesses.DefaultIfEmpty()
+                   Group Join department In context.FST_AbteilungenSet On employment.StammabteilungUID Equals department.AbteilungUID Into departments = Group
+                   From department In departments.DefaultIfEmpty()
                    Select New Employee With {
                        .EmploymentUID = employment.BeschäftigungUID,
-                       .ActivityColor = activity.Farbe,
+                       .ActivityColor = If(activity Is Nothing, 0, activity.Farbe),
                        .ActivityShortname = activity.Kürzel,
-                       .ActivitySortId = activity.SortId,
-                       .BusinessColor = business.Farbe,
+                       .ActivitySortId = If(activity Is Nothing, 0, activity.SortId),
+                       .BusinessColor = If(business Is Nothing, 0, business.Farbe),
                        .BusinessName = business.Bezeichnung,
-                       .BusinessSortId = business.SortId,
-                       .BusinessUID = business.BetriebUID,
-                       .DepartmentColor = department.Farbe,
+                       .BusinessSortId = If(business Is Nothing, 0, business.SortId),
+                       .BusinessUID = employment.StammbetriebUID,
+                       .DepartmentColor = If(department Is Nothing, 0, department.Farbe),
                        .DepartmentName = department.Bezeichnung,
-                       .DepartmentSortId = department.SortId,
-                       .DepartmentUID = department.AbteilungUID,
+                       .DepartmentSortId = If(department Is Nothing, 0, department.SortId),
+                       .DepartmentUID = employment.StammabteilungUID,
                        .DisplayInStampWatch = employment.ImAushangManagerAnzeigen,
                        .Email = employee.Email,
                        .EmployedFrom = employment.Von,

@@ -46,9 +46,12 @@ Partial Public Class PlansRepository
                Join activity In entities.FST_TätigkeitenSet On plan.TätigkeitUID Equals activity.TätigkeitUID
                Join employment In entities.ADR_BeschäftigungenSet On plan.BeschäftigungUID Equals employment.BeschäftigungUID
                Join employee In entities.ADRSet On employment.MitarbeiterUID Equals employee.MitarbeiterUID
-               Join homeActivity In entities.FST_TätigkeitenSet On employment.StammtätigkeitUID Equals homeActivity.TätigkeitUID
-               Join homeBusiness In entities.FST_BetriebeSet On employment.StammbetriebUID Equals homeBusiness.BetriebUID
-               Join homeDepartment In entities.FST_AbteilungenSet On employment.StammabteilungUID Equals homeDepartment.AbteilungUID
+               Group Join homeActivity In entities.FST_TätigkeitenSet On employment.StammtätigkeitUID Equals homeActivity.TätigkeitUID Into homeActivities = Group
+               From homeActivity In homeActivities.DefaultIfEmpty()
+               Group Join homeBusiness In entities.FST_BetriebeSet On employment.StammbetriebUID Equals homeBusiness.BetriebUID Into homeBusinesses = Group
+               From homeBusiness In homeBusinesses.DefaultIfEmpty()
+               Group Join homeDepartment In entities.FST_AbteilungenSet On employment.StammabteilungUID Equals homeDepartment.AbteilungUID Into homeDepartments = Group
+               From homeDepartment In homeDepartments.DefaultIfEmpty()
                Select New Plan With {
                    .PlanUID = plan.PlanUID,
                    .BookingDay = plan.Buchungsdatum,
@@ -77,18 +80,18 @@ Partial Public Class PlansRepository
                    .EmployeeFoto = entities.ADR_FotosSet.Where(Function(f) f.MitarbeiterUID = employee.MitarbeiterUID).Select(Function(f) f.FotoKlein).FirstOrDefault(),
                    .EmployeeName = employee.Rufname,
                    .Telefone = employee.Telefon,
-                   .EmploymentDefaultActivityUID = homeActivity.TätigkeitUID,
-                   .EmploymentDefaultActivityColor = homeActivity.Farbe,
+                   .EmploymentDefaultActivityUID = employment.StammtätigkeitUID,
+                   .EmploymentDefaultActivityColor = If(homeActivity Is Nothing, 0, homeActivity.Farbe),
                    .EmploymentDefaultActivityShortname = homeActivity.Kürzel,
-                   .EmploymentDefaultActivitySortId = homeActivity.SortId,
-                   .EmploymentDefaultBusinessUID = homeBusiness.BetriebUID,
-                   .EmploymentDefaultBusinessColor = homeBusiness.Farbe,
+                   .EmploymentDefaultActivitySortId = If(homeActivity Is Nothing, 0, homeActivity.SortId),
+                   .EmploymentDefaultBusinessUID = employment.StammbetriebUID,
+                   .EmploymentDefaultBusinessColor = If(homeBusiness Is Nothing, 0, homeBusiness.Farbe),
                    .EmploymentDefaultBusinessName = homeBusiness.Bezeichnung,
-                   .EmploymentDefaultBusinessSortId = homeBusiness.SortId,
-                   .EmploymentDefaultDepartmentUID = homeDepartment.AbteilungUID,
-                   .EmploymentDefaultDepartmentColor = homeDepartment.Farbe,
+                   .EmploymentDefaultBusinessSortId = If(homeBusiness Is Nothing, 0, homeBusiness.SortId),
+                   .EmploymentDefaultDepartmentUID = employment.StammabteilungUID,
+                   .EmploymentDefaultDepartmentColor = If(homeDepartment Is Nothing, 0, homeDepartment.Farbe),
                    .EmploymentDefaultDepartmentName = homeDepartment.Bezeichnung,
-                   .EmploymentDefaultDepartmentSortId = homeDepartment.SortId,
+                   .EmploymentDefaultDepartmentSortId = If(homeDepartment Is Nothing, 0, homeDepartment.SortId),
                    .EmploymentDefaultWorkplaceUID = employment.StammarbeitsplatzUID}
     End Function
 End Class
