@@ -2,7 +2,7 @@ Imports Lorvator.DataModels.HumanResources
 Imports Xunit
 
 Namespace DataTests
-    ''' <summary>Plans, the infoboard and time accounts on MariaDB.</summary>
+    ''' <summary>Plans, the infoboard, time accounts and the presence list on MariaDB.</summary>
     Public Class PlanningTests
         <Fact>
         Public Sub PlanIsSavedAndLoadedWithItsWorkplaceAndRemoved()
@@ -89,6 +89,40 @@ Namespace DataTests
                 RemoveRows(Function(c) c.ADR_FehlzeitenSet, Function(x) x.BeschäftigungUID = id)
                 RemoveRows(Function(c) c.ADR_ZeitenSet, Function(x) x.BeschäftigungUID = id)
                 RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID = id)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub PresenceListShowsAStampedInTimeWithItsOpenBreakAndThePlanNotYetBegun()
+            Dim business As New FST_Betriebe With {.BetriebUID = Guid.NewGuid(), .Bezeichnung = "Seeterrasse"}
+            Dim department As New FST_Abteilungen With {.AbteilungUID = Guid.NewGuid(), .Bezeichnung = "Service"}
+            Dim workplace As New FST_Arbeitsplätze With {.ArbeitsplatzUID = Guid.NewGuid(), .Bezeichnung = "Bar", .BetriebUID = business.BetriebUID, .AbteilungUID = department.AbteilungUID}
+            Dim stampModel As New FST_Stempelmodelle With {.StempelmodellUID = Guid.NewGuid(), .Bezeichnung = "Standard"}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = Guid.NewGuid(), .StempelmodellUID = stampModel.StempelmodellUID}
+            Dim employee As New ADR With {.MitarbeiterUID = employment.MitarbeiterUID, .Name = "Ried", .Vorname = "Jana", .Rufname = "Jana R."}
+            Dim time As New ADR_Zeiten With {.ZeitUID = Guid.NewGuid(), .BeschäftigungUID = employment.BeschäftigungUID, .Buchungsdatum = #2031-06-02#, .ArbeitsplatzUID = workplace.ArbeitsplatzUID,
+                                             .ErfasstVon = #2031-06-02 08:00#, .Kommt = True, .Offen = True}
+            Dim openBreak As New ADR_Zeiten With {.ZeitUID = Guid.NewGuid(), .ParentUID = time.ZeitUID, .BeschäftigungUID = employment.BeschäftigungUID, .Buchungsdatum = #2031-06-02#,
+                                                  .ErfasstVon = #2031-06-02 12:00#, .Pause = True, .Offen = True}
+            Dim plan As New Pläne With {.PlanUID = Guid.NewGuid(), .BeschäftigungUID = employment.BeschäftigungUID, .Buchungsdatum = #2031-06-02#, .ArbeitsplatzUID = workplace.ArbeitsplatzUID, .Von = #2031-06-02 18:00#}
+            Store(business, department, workplace, stampModel, employment, employee, time, openBreak, plan)
+            Try
+                Dim entries = New Repositories.Employees.PresenceListRepository(Contexts.ContextFactory).GetPresenceList(#2031-06-02#, {business.BetriebUID}, {department.AbteilungUID}, False).ToList()
+                Dim stamped = entries.Single(Function(e) e.TimeUID.HasValue)
+                Assert.Equal(Models.Employees.PresenceStates.InBreak, stamped.PresenceState)
+                Assert.Equal(#2031-06-02 12:00#, stamped.FirstBreakAt.Value)
+                Assert.Equal("Seeterrasse", stamped.BusinessName)
+                Assert.Equal("Jana R.", stamped.Nickname)
+                Assert.Equal(Models.Employees.PresenceStates.Expected, entries.Single(Function(e) Not e.TimeUID.HasValue).PresenceState)
+            Finally
+                RemoveRows(Function(c) c.ADR_ZeitenSet, Function(x) x.BeschäftigungUID = employment.BeschäftigungUID)
+                RemoveRows(Function(c) c.PläneSet, Function(x) x.BeschäftigungUID = employment.BeschäftigungUID)
+                RemoveRows(Function(c) c.ADRSet, Function(x) x.MitarbeiterUID = employee.MitarbeiterUID)
+                RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID = employment.BeschäftigungUID)
+                RemoveRows(Function(c) c.FST_StempelmodelleSet, Function(x) x.StempelmodellUID = stampModel.StempelmodellUID)
+                RemoveRows(Function(c) c.FST_ArbeitsplätzeSet, Function(x) x.ArbeitsplatzUID = workplace.ArbeitsplatzUID)
+                RemoveRows(Function(c) c.FST_AbteilungenSet, Function(x) x.AbteilungUID = department.AbteilungUID)
+                RemoveRows(Function(c) c.FST_BetriebeSet, Function(x) x.BetriebUID = business.BetriebUID)
             End Try
         End Sub
     End Class
