@@ -64,6 +64,24 @@ Namespace ViewModelsSettlements
         End Function
 
         <Fact>
+        Public Async Function TheTimeWindow_MovesItsEndToTheNextDayAndSwitchedOffIsTheWholeDay() As Task
+            Dim data As New ModelsData()
+            Dim vm = Await LoadAsync(data)
+            Assert.False(vm.UseTimeInterval)
+
+            vm.UseTimeInterval = True
+            vm.IntervalEnd = #06:00:00#
+            vm.IntervalStart = #22:00:00#
+            Assert.True(data.Wages.IsEndtimeOfFollowDay)
+
+            vm.UseTimeInterval = False
+            Assert.Equal(New TimeSpan(0, 0, 0), data.Wages.IntervalStart)
+            Assert.Equal(New TimeSpan(23, 59, 59), data.Wages.IntervalEnd)
+            Assert.False(vm.IsIntervalEndOnNextDay)
+            Assert.True(vm.HasChanges)
+        End Function
+
+        <Fact>
         Public Async Function Saving_SavesTheUnitOfWorkOnceAndClearsHasChanges() As Task
             Dim data As New ModelsData()
             Dim vm = Await LoadAsync(data)
@@ -108,7 +126,7 @@ Namespace ViewModelsSettlements
 
             Private Shared ReadOnly Category As Guid = Guid.NewGuid
             Public ReadOnly Wages As New SettlementModel With {.SettlementModelUID = Guid.NewGuid, .NameLong = "Verdienst", .SortId = 1,
-                .SourceType = AbrechnungsmodellDatenquellen.Verdienst, .AccountCategoryId = Category}
+                .SourceType = AbrechnungsmodellDatenquellen.Verdienst, .AccountCategoryId = Category, .IntervalEnd = New TimeSpan(23, 59, 59)}
             Public ReadOnly Hours As New SettlementModel With {.SettlementModelUID = Guid.NewGuid, .NameLong = "Stunden", .SortId = 2,
                 .SourceType = AbrechnungsmodellDatenquellen.Arbeitszeiten}
             Public ReadOnly Cancelled As New SettlementModel With {.SettlementModelUID = Guid.NewGuid, .NameLong = "Alt", .SortId = 3, .Storno = True}
