@@ -22,16 +22,16 @@ Namespace Events
     ''' created per call in SaveChanges.
     ''' </summary>
     Private ReadOnly _absences As IAbsencesRepository
-    Private ReadOnly _attachments As Models.Documents.IAttachmentsRepository
-    Private ReadOnly _availabilities As Models.Wishes.IAvailabilitiesRepository
-    Private ReadOnly _bookings As Models.Cashbook.IBookingsRepository
-    Private ReadOnly _bookingAccounts As Models.Cashbook.IBookingAccountsRepository
+    Private ReadOnly _attachments As Documents.AttachmentsRepository
+    Private ReadOnly _availabilities As Wishes.AvailabilitiesRepository
+    Private ReadOnly _bookings As Cashbook.BookingsRepository
+    Private ReadOnly _bookingAccounts As Cashbook.BookingAccountsRepository
     Private ReadOnly _businesses As Models.Assignment.IBusinessesRepository
     Private ReadOnly _categories As ICategoriesRepository
-    Private ReadOnly _customerContactWays As Models.CustomerManagement.IContactWaysRepository
+    Private ReadOnly _customerContactWays As CustomerManagement.CustomerContactWaysRepository
     Private ReadOnly _customers As Models.CustomerManagement.ICustomersRepository
     Private ReadOnly _departments As Models.Assignment.IDepartmentsRepository
-    Private ReadOnly _editors As IEditorsRepository
+    Private ReadOnly _editors As EditorsRepository
     ''' <summary> The context that spans all repositories. </summary>
     Private ReadOnly _contextFactory As Func(Of HumanResourcesEntities)
     ''' <summary>
@@ -42,7 +42,7 @@ Namespace Events
     Private ReadOnly _editTask As TaskManagement.TaskUnitOfWork
     Private ReadOnly _employeeEmployments As Models.Employees.IEmploymentsRepository
     Private ReadOnly _employments As Models.EmployeePortal.IEmploymentsRepository
-    Private ReadOnly _events As IEventsRepository
+    Private ReadOnly _events As EventsRepository
     Private ReadOnly _feedEmployments As Models.Feeds.IEmploymentsRepository
     ''' <inheritdoc />
     Public ReadOnly Property EmployeeEmployments As Models.Employees.IEmploymentsRepository Implements IEventsUnitOfWork.EmployeeEmployments
@@ -50,35 +50,35 @@ Namespace Events
         Return _employeeEmployments
       End Get
     End Property
-    Private ReadOnly _jobActions As Models.TaskManagement.IJobActionsRepository
-    Private ReadOnly _locationAssignments As ILocationAssignmentsRepository
-    Private ReadOnly _mapMarkers As IEventMapMarkersRepository
-    Private ReadOnly _members As IMembersRepository
-    Private ReadOnly _moneyAccounts As Models.Cashbook.IMoneyAccountsRepository
-    Private ReadOnly _notes As Models.Notes.INotesRepository
-    Private ReadOnly _plans As Models.Plans.IPlansRepository
-    Private ReadOnly _functions As IFunctionsRepository
+    Private ReadOnly _jobActions As TaskManagement.JobActionsRepository
+    Private ReadOnly _locationAssignments As LocationAssignmentsRepository
+    Private ReadOnly _mapMarkers As MapMarkersRepository
+    Private ReadOnly _members As MembersRepository
+    Private ReadOnly _moneyAccounts As Cashbook.MoneyAccountsRepository
+    Private ReadOnly _notes As Common.NotesRepository
+    Private ReadOnly _plans As Plans.PlansRepository
+    Private ReadOnly _functions As FunctionsRepository
     Private ReadOnly _requiredHours As IRequiredTimesRepository
-    Private ReadOnly _reservationSeatingPlans As Models.Rooms.IReservationSeatingPlansRepository
-    Private ReadOnly _roomReservations As Models.Rooms.IRoomReservationsRepository
-    Private ReadOnly _seatingPlans As Models.Rooms.ISeatingPlansRepository
+    Private ReadOnly _reservationSeatingPlans As Rooms.ReservationSeatingPlansRepository
+    Private ReadOnly _roomReservations As Rooms.RoomReservationsRepository
+    Private ReadOnly _seatingPlans As Rooms.SeatingPlansRepository
     Private ReadOnly _shifts As Models.Plans.IShiftsRepository
     Private ReadOnly _states As IStatesRepository
-    Private ReadOnly _tasks As Models.TaskManagement.ITasksRepository
+    Private ReadOnly _tasks As TaskManagement.TasksRepository
     Private ReadOnly _timeAccounts As Models.TimeAccountsRepository.ITimeAccountsRepository
-    Private ReadOnly _treeLists As Models.TreeLists.ITreeListRepository
-    Private ReadOnly _treeItems As Models.TreeLists.ITreeListItemRepository
-    Private ReadOnly _tops As IAgendaRepository
+    Private ReadOnly _treeLists As TreeLists.TreeListRepository
+    Private ReadOnly _treeItems As TreeLists.TreeListItemRepository
+    Private ReadOnly _tops As AgendaRepository
     Private ReadOnly _types As Models.Common.ITypesRepository
     Private ReadOnly _usabilities As Models.Employees.IEmploymentUsabilitiesRepository
     Private ReadOnly _validationRules As Models.Plans.IPlanValidationRulesRepository
-    Private ReadOnly _views As IViewsRepository
-    Private ReadOnly _wishes As Models.Wishes.IWishesRepository
+    Private ReadOnly _views As Common.ViewsRepository
+    Private ReadOnly _wishes As Wishes.WishesRepository
     Private ReadOnly _wishtypes As Models.Wishes.IWishtypesRepository
-    Private ReadOnly _worktimes As Models.Worktimes.IWorktimesRepository
-    Private ReadOnly _visibilities As IVisibilitiesRepository
-    Private ReadOnly _quickMessages As Models.Messages.IQuickMessagesRepository
-    Private ReadOnly _worktimesStamping As Models.WorktimesStamping.IWorktimesStampingRepository
+    Private ReadOnly _worktimes As Worktimes.WorktimesRepository
+    Private ReadOnly _visibilities As Common.VisibilitiesRepository
+    Private ReadOnly _quickMessages As Messages.QuickMessagesRepository
+    Private ReadOnly _worktimesStamping As WorktimesStamping.WorktimesStampingRepository
 
     ''' <inheritdoc />
     Public ReadOnly Property Absences As IAbsencesRepository Implements IEventsUnitOfWork.Absences
