@@ -8,6 +8,7 @@ Imports Repositories.Assignments
 Imports Repositories.Cashbook
 Imports Repositories.Common
 Imports Repositories.Employees
+Imports MoneyAccountsRepository = Repositories.Assignments.MoneyAccountsRepository
 
 Namespace Settlements
 ''' <summary>
