@@ -19,10 +19,16 @@ Namespace DataTests
                   New FST_Abteilungen With {.AbteilungUID = departmentId, .Bezeichnung = "Theke", .Kürzel = "TH"},
                   New FST_Arbeitsplätze With {.ArbeitsplatzUID = workplaceId, .BetriebUID = businessId, .AbteilungUID = departmentId, .Bezeichnung = "Tresen", .Kürzel = "TR"})
 
+            Dim question As New Posts With {.PostUID = Guid.NewGuid()}
+            Store(question, New Posts With {.PostUID = Guid.NewGuid(), .RootUID = question.PostUID, .ParentUID = question.PostUID},
+                  New PostZeiten With {.ZuweisungUID = Guid.NewGuid(), .PostUID = question.PostUID, .ZeitUID = request.ZeitUID},
+                  New PostLesevermerke With {.LesevermerkUID = Guid.NewGuid(), .PostUID = question.PostUID, .EmpfängerUID = employment.BeschäftigungUID, .GelesenAm = #2031-07-04#})
+
             Dim worktimes As New WorktimesUnitOfWork(Contexts.ContextFactory)
             Assert.Equal(30, worktimes.StampingModels.GetEmploymentStampingmodel(employment.BeschäftigungUID).MinimumBreak)
             Dim found = worktimes.CorrectionRequests.GetCorrectionRequests({workplaceId}, {CorrectionRequestType.CorrectMissingWorktime}, employment.BeschäftigungUID, #2031-07-01#, #2031-07-31#).Single()
             Assert.Equal({"Evi", "Tresen", "Stempeln vergessen"}, {found.EmploymentNickname, found.WorkplaceName, found.Note})
+            Assert.Equal({2, 1}, {found.AllPostsCount, found.UnreadPostsCount})
             Assert.Empty(worktimes.Worktimes.GetWorktimes({employment.BeschäftigungUID}, #2031-07-01#, #2031-07-31#))
 
             found.State = HumanResourcesEnums.ZeitenStatusEinsatz.Korrekturgenehmigt

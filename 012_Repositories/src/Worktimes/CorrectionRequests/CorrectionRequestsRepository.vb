@@ -25,7 +25,8 @@ Namespace Worktimes.CorrectionRequests
 
         ''' <summary>
         ''' The requests of the given types at the given workplaces booked in the interval, not
-        ''' cancelled, with their employee, workplace, activity and event.
+        ''' cancelled, with their employee, workplace, activity and event, and their posts with
+        ''' those the user's employment has not read.
         ''' </summary>
         Public Function GetCorrectionRequests(workplaceIds As IEnumerable(Of Guid), correctionTypes As IEnumerable(Of CorrectionRequestType), userEmploymentId As Guid,
                                               intervallStart As Date, intervallEnd As Date) As IList(Of CorrectionRequest) Implements ICorrectionRequestsRepository.GetCorrectionRequests
@@ -54,9 +55,32 @@ Namespace Worktimes.CorrectionRequests
                     .ActivityId = x.time.TätigkeitUID.GetValueOrDefault(), .ActivityName = x.ActivityName, .EventId = x.time.VeranstaltungUID,
                     .Day = x.time.Buchungsdatum, .From = x.time.GerundetVon, .Until = x.time.GerundetBis, .Break = x.time.Pausendauer,
                     .State = CType(x.time.Status, ZeitenStatusEinsatz), .Note = x.time.Notiz, .IsDeleted = x.time.Storno}).ToList()
+                SetPostCounts(context, requests, userEmploymentId)
                 Return requests
             End Using
         End Function
+
+        ''' <summary>
+        ''' Counts the posts on each request (its linked root posts and their replies) and those of
+        ''' them that the user's employment has not marked as read.
+        ''' </summary>
+        Private Shared Sub SetPostCounts(context As Entities, requests As List(Of CorrectionRequest), userEmploymentId As Guid)
+            Dim requestIds = requests.Select(Function(x) x.CorrectionId).ToList()
+            Dim roots = context.PostZeitenSet.Where(Function(x) requestIds.Contains(x.ZeitUID)).Select(Function(x) New With {x.ZeitUID, x.PostUID}).ToList()
+            If roots.Count = 0 Then Return
+            Dim rootIds = roots.Select(Function(x) x.PostUID).ToList()
+            Dim posts = context.PostsSet.Where(Function(x) rootIds.Contains(x.PostUID) OrElse (x.RootUID.HasValue AndAlso rootIds.Contains(x.RootUID.Value))).
+                Select(Function(x) New With {x.PostUID, x.RootUID}).ToList()
+            Dim postIds = posts.Select(Function(x) x.PostUID).ToList()
+            Dim read = New HashSet(Of Guid)(context.PostLesevermerkeSet.Where(Function(x) x.EmpfängerUID = userEmploymentId AndAlso postIds.Contains(x.PostUID)).Select(Function(x) x.PostUID))
+            For Each request In requests
+                Dim requestId = request.CorrectionId
+                Dim requestRoots = roots.Where(Function(x) x.ZeitUID = requestId).Select(Function(x) x.PostUID).ToList()
+                Dim requestPosts = posts.Where(Function(x) requestRoots.Contains(If(x.RootUID, x.PostUID))).ToList()
+                request.AllPostsCount = requestPosts.Count
+                request.UnreadPostsCount = requestPosts.Where(Function(x) Not read.Contains(x.PostUID)).Count()
+            Next
+        End Sub
 
         Public Sub ClearChanges() Implements ICorrectionRequestsRepository.ClearChanges
             _changedRequests.Clear()
