@@ -668,19 +668,25 @@ Partial Public Class StampingRepository
         Return result
     End Function
 
-    ''' <summary>The availability of the employment in an allowed business and department with the highest priority.</summary>
+    ''' <summary>
+    ''' The availability of the employment on the day's weekday in an allowed business and
+    ''' department with the highest priority.
+    ''' </summary>
     Private Function GetStempeldatenAusEinsetzbarkeit(context As Entities, day As Date, employmentUID As Guid,
                                                       businesses As IEnumerable(Of Guid), departments As IEnumerable(Of Guid)) As StampData
-        Return GetAvailabilityStampData(context, employmentUID, businesses, departments)
+        Return GetAvailabilityStampData(context, day, employmentUID, businesses, departments)
     End Function
 
-    ''' <summary>An assignment elsewhere: the availability with the highest priority in any allowed business.</summary>
+    ''' <summary>
+    ''' An assignment elsewhere: the availability on the day's weekday with the highest priority in
+    ''' any allowed business.
+    ''' </summary>
     Private Function GetFremdeinsatzAusEinsetzbarkeit(context As Entities, day As Date, employmentUID As Guid,
                                                       departments As IEnumerable(Of Guid), businesses As IEnumerable(Of Guid)) As StampData
-        Return GetAvailabilityStampData(context, employmentUID, businesses, Nothing)
+        Return GetAvailabilityStampData(context, day, employmentUID, businesses, Nothing)
     End Function
 
-    Private Function GetAvailabilityStampData(context As Entities, employmentUID As Guid,
+    Private Function GetAvailabilityStampData(context As Entities, day As Date, employmentUID As Guid,
                                               businesses As IEnumerable(Of Guid), departments As IEnumerable(Of Guid)) As StampData
         Dim businessIds = businesses.ToList()
         Dim anyDepartment = departments Is Nothing
@@ -688,7 +694,8 @@ Partial Public Class StampingRepository
         Dim availability = context.ADR_EinsetzbarkeitenSet.
             Where(Function(x) x.BeschäftigungUID = employmentUID AndAlso businessIds.Contains(x.BetriebUID) AndAlso
                               (anyDepartment OrElse departmentIds.Contains(x.AbteilungUID))).
-            OrderBy(Function(x) x.Priorität).FirstOrDefault()
+            OrderBy(Function(x) x.Priorität).ToList().
+            FirstOrDefault(Function(x) {x.So, x.Mo, x.Di, x.Mi, x.Do, x.Fr, x.Sa}(day.DayOfWeek))
         If availability Is Nothing Then Return Nothing
         Return GetStampData(context, employmentUID, availability.ArbeitsplatzUID, availability.TätigkeitUID)
     End Function

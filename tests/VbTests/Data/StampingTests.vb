@@ -45,5 +45,26 @@ Namespace DataTests
                 Assert.Equal(1, context.ADR_ZeitenSet.Count(Function(x) x.ParentUID = time.ZeitUID AndAlso x.Pause AndAlso Not x.Offen))
             End Using
         End Sub
+        <Fact>
+        Public Sub OutsideItsHomeBusinessAnEmploymentStampsAtTodaysAvailability()
+            Dim businessId = Guid.NewGuid(), departmentId = Guid.NewGuid(), workplaceId = Guid.NewGuid()
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Vorname = "Max", .Name = "Aus", .Rufname = "Max", .Kürzel = "MA"}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .Von = #2030-01-01#, .StammbetriebUID = Guid.NewGuid()}
+            Dim today = Date.Today.DayOfWeek
+            Store(employee, employment,
+                  New FST_Betriebe With {.BetriebUID = businessId, .Bezeichnung = "Filiale", .Kürzel = "FI"},
+                  New FST_Abteilungen With {.AbteilungUID = departmentId, .Bezeichnung = "Verkauf", .Kürzel = "VK"},
+                  New FST_Arbeitsplätze With {.ArbeitsplatzUID = workplaceId, .BetriebUID = businessId, .AbteilungUID = departmentId, .Bezeichnung = "Kasse 2", .Kürzel = "K2"},
+                  New ADR_Einsetzbarkeiten With {.EinsetzbarkeitUID = Guid.NewGuid(), .BeschäftigungUID = employment.BeschäftigungUID, .BetriebUID = businessId, .AbteilungUID = departmentId,
+                      .ArbeitsplatzUID = workplaceId, .Mo = today = DayOfWeek.Monday, .Di = today = DayOfWeek.Tuesday, .Mi = today = DayOfWeek.Wednesday, .Do = today = DayOfWeek.Thursday,
+                      .Fr = today = DayOfWeek.Friday, .Sa = today = DayOfWeek.Saturday, .So = today = DayOfWeek.Sunday})
+            Dim storeId = Guid.NewGuid()
+            Store(New FST_Arbeitsplätze With {.ArbeitsplatzUID = storeId, .BetriebUID = businessId, .AbteilungUID = departmentId, .Bezeichnung = "Lager", .Kürzel = "LA"},
+                  New ADR_Einsetzbarkeiten With {.EinsetzbarkeitUID = Guid.NewGuid(), .BeschäftigungUID = employment.BeschäftigungUID, .BetriebUID = businessId, .AbteilungUID = departmentId,
+                      .ArbeitsplatzUID = storeId, .Priorität = -1})
+
+            Dim stamping As New StampingRepository(Contexts.ContextFactory)
+            Assert.Equal("Kasse 2", stamping.GetStampingInformation(employment.BeschäftigungUID, Date.Now, 4, {businessId}, {departmentId}, Guid.Empty, Guid.Empty).WorkplaceName)
+        End Sub
     End Class
 End Namespace
