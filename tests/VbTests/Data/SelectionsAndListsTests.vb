@@ -44,5 +44,27 @@ Namespace DataTests
                 RemoveRows(Function(c) c.FST_BetriebeSet, Function(x) x.BetriebUID = business.BetriebUID)
             End Try
         End Sub
+        <Fact>
+        Public Sub LocationIsFoundByItsTownWithItsPartnerAndDeleted()
+            Dim partner As New Kunden With {.KundeUID = Guid.NewGuid(), .Bezeichnung = "Stadthalle GmbH"}
+            Dim town = "Wangen " & Guid.NewGuid().ToString("N")
+            Dim hall As New Locations With {.LocationUID = Guid.NewGuid(), .Bezeichnung = "Stadthalle", .PLZ = "88239", .Ort = town, .PartnerUID = partner.KundeUID, .MaximaleGäste = 400}
+            Dim elsewhere As New Locations With {.LocationUID = Guid.NewGuid(), .Bezeichnung = "Stadthalle", .PLZ = "88131", .Ort = "Lindau"}
+            Store(partner, hall, elsewhere)
+            Try
+                Dim selection As New ViewModels.LocationManagement.SelectLocationViewModel(Joined(Of Models.LocationManagement.ILocationsRepository)(), Nothing, Nothing) With {.SearchDescription = "halle", .SearchTown = town}
+                selection.SearchAsync().Wait()
+                Dim found = selection.Locations.Single()
+                Assert.Equal("Stadthalle GmbH", found.Partner)
+                Assert.Equal(400, found.MaxGuests)
+                selection.SelectedLocation = found
+                selection.deleteLocation()
+                selection.saveLocation()
+                Assert.Null(Joined(Of Models.LocationManagement.ILocationsRepository)().GetLocation(hall.LocationUID))
+            Finally
+                RemoveRows(Function(c) c.LocationsSet, Function(x) x.LocationUID = hall.LocationUID OrElse x.LocationUID = elsewhere.LocationUID)
+                RemoveRows(Function(c) c.KundenSet, Function(x) x.KundeUID = partner.KundeUID)
+            End Try
+        End Sub
     End Class
 End Namespace
