@@ -1,4 +1,7 @@
+Imports System.Data.Common
 Imports System.Data.Entity
+Imports System.Data.Entity.Infrastructure.Interception
+Imports System.Text.RegularExpressions
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
@@ -12,6 +15,20 @@ Public Class MySqlConfiguration
     Public Sub New()
         SetProviderFactory("MySql.Data.MySqlClient", MySqlClientFactory.Instance)
         SetProviderServices("MySql.Data.MySqlClient", New MySqlProviderServices())
+        AddInterceptor(New LikeParameters())
+    End Sub
+End Class
+
+''' <summary>
+''' MySql.Data.Entity 6.9 writes String.Contains, StartsWith and EndsWith with a variable as a LIKE
+''' on the parameter's name in quotes ('%p__linq__0%'), which matches nothing; this puts the
+''' parameter itself into the pattern before a query runs.
+''' </summary>
+Public Class LikeParameters
+    Inherits DbCommandInterceptor
+
+    Public Overrides Sub ReaderExecuting(command As DbCommand, interceptionContext As DbCommandInterceptionContext(Of DbDataReader))
+        command.CommandText = Regex.Replace(command.CommandText, "LIKE\s+'(%?)@?(p__linq__\d+)(%?)'", "LIKE CONCAT('$1', @$2, '$3')")
     End Sub
 End Class
 

@@ -33,6 +33,18 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub SupportSearchFindsACustomerByPartOfItsName()
+            Dim customer As New Kunden With {.KundeUID = Guid.NewGuid(), .Bezeichnung = "Schreinerei " & Guid.NewGuid().ToString("N"), .Ort = "Lindau"}
+            Store(customer)
+            Try
+                Dim found = New Repositories.Support.SupportCustomerInfoRepository(Contexts.ContextFactory, Nothing).SearchCustomer(customer.Bezeichnung.Substring(5, 20))
+                Assert.Equal({customer.KundeUID}, found.Select(Function(x) x.CustomerUID))
+            Finally
+                RemoveRows(Function(c) c.KundenSet, Function(x) x.KundeUID = customer.KundeUID)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub ContactsOfACustomerAreSavedChangedAndDeleted()
             Dim customerId = Guid.NewGuid()
             Dim contacts As New ContactsRepository(Contexts.ContextFactory)
