@@ -6968,3 +6968,8 @@ CREATE TABLE IF NOT EXISTS `FST_Abrechnungsmodelle_Lohnbestandteile` (
 DROP FUNCTION IF EXISTS `GetCleanInternationalTelefone`;
 CREATE FUNCTION `GetCleanInternationalTelefone`(`temp` LONGTEXT) RETURNS LONGTEXT DETERMINISTIC
   RETURN CONCAT(IF(TRIM(`temp`) LIKE '+%', '00', ''), REGEXP_REPLACE(`temp`, '[^0-9]', ''));
+-- EF's canonical DbFunctions.TruncateTime, which MySql.Data.Entity 6.9 sends as a call of a function
+-- of this name: the day of a date and time.
+DROP FUNCTION IF EXISTS `TruncateTime`;
+CREATE FUNCTION `TruncateTime`(`value` DATETIME) RETURNS DATETIME DETERMINISTIC
+  RETURN CAST(DATE(`value`) AS DATETIME);

@@ -6,6 +6,22 @@ Namespace DataTests
     ''' <summary>Rooms and reservations on MariaDB.</summary>
     Public Class RoomsTests
         <Fact>
+        Public Sub ReservedRoomsHoldTheReservationsOfTheirDays()
+            Dim room As New Lorvator.DataModels.HumanResources.Räume With {.RaumUID = Guid.NewGuid(), .BetriebUID = Guid.NewGuid(), .Bezeichnung = "Saal"}
+            Dim reservation As New Lorvator.DataModels.HumanResources.Raumreservierungen With {.ReservierungUID = Guid.NewGuid(), .RaumUID = room.RaumUID, .Beginn = #2031-03-04 10:00#, .Ende = #2031-03-04 12:00#, .ErstelltAm = Date.Now}
+            Dim business As New Lorvator.DataModels.HumanResources.FST_Betriebe With {.BetriebUID = room.BetriebUID, .Bezeichnung = "Hof"}
+            Store(business, room, reservation)
+            Try
+                Dim reserved = New ReservedRoomsRepository(Contexts.ContextFactory).GetReservedRooms(#2031-03-04 11:00#, #2031-03-04 11:30#, {room.BetriebUID}).Single()
+                Assert.Equal({reservation.ReservierungUID}, reserved.Reservations.Select(Function(r) r.Id))
+            Finally
+                RemoveRows(Function(c) c.RaumreservierungenSet, Function(x) x.RaumUID = room.RaumUID)
+                RemoveRows(Function(c) c.RäumeSet, Function(x) x.RaumUID = room.RaumUID)
+                RemoveRows(Function(c) c.FST_BetriebeSet, Function(x) x.BetriebUID = room.BetriebUID)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub RoomIsSavedWithItsConditionsInOneContext()
             Dim rooms As New RoomsRepository(Contexts.ContextFactory)
             Dim conditions As New RoomConditionsRepository(Contexts.ContextFactory)
