@@ -13,11 +13,11 @@ Namespace DatabaseCommands
     ''' MariaDB; each test stores its own rows under new ids.
     ''' </summary>
     Public Class EntityCommandsTests
-        Private Shared Function NewContext() As Entities
+        Friend Shared Function NewContext() As Entities
             Return New Entities(DataModelsHumanResources.EntitiesTests.ConnectionString())
         End Function
 
-        Private Shared Sub Store(ParamArray rows As Object())
+        Friend Shared Sub Store(ParamArray rows As Object())
             Using context = NewContext()
                 For Each row In rows
                     context.Entry(row).State = Data.Entity.EntityState.Added
@@ -27,7 +27,7 @@ Namespace DatabaseCommands
         End Sub
 
         ''' <summary>The program hands in the client's local base folder paths.</summary>
-        Private Class LocalPaths
+        Friend Class LocalPaths
             Implements ViewModels.Common.Commands.IGetLocalBaseFolderPathCommand
             Public Paths As New Dictionary(Of Integer, String)
             Public Function GetLocalPath(baseFolderId As Integer) As String Implements ViewModels.Common.Commands.IGetLocalBaseFolderPathCommand.GetLocalPath

@@ -11,29 +11,11 @@ Namespace DatabaseCommands
     ''' from a temp folder through the local document adapter.
     ''' </summary>
     Public Class ReportDataProvidersTests
-        Private Shared Function NewContext() As Entities
-            Return New Entities(DataModelsHumanResources.EntitiesTests.ConnectionString())
-        End Function
-
-        Private Shared Sub Store(ParamArray rows As Object())
-            Using context = NewContext()
-                For Each row In rows
-                    context.Entry(row).State = Data.Entity.EntityState.Added
-                Next
-                context.SaveChanges()
-            End Using
-        End Sub
-
-        ''' <summary>The reporting layer hands in the filters and the client's base folder paths.</summary>
+        ''' <summary>The reporting layer hands in the filters.</summary>
         Private Class Filters
-            Implements ViewModels.Reports.IDocumentsFilterResolver, ViewModels.Reports.Worktimes.IApproveWorktimeFilterResolver,
-                ViewModels.Common.Commands.IGetLocalBaseFolderPathCommand
+            Implements ViewModels.Reports.IDocumentsFilterResolver, ViewModels.Reports.Worktimes.IApproveWorktimeFilterResolver
             Public Property SelectedItems As IEnumerable(Of Object) Implements ViewModels.Reports.ISelectItemsResolver.SelectedItems
             Public Property WorktimeId As Guid? Implements ViewModels.Reports.ISelectedWorktimeResolver.WorktimeId
-            Public Number As Integer, LocalPath As String
-            Public Function GetLocalPath(baseFolderId As Integer) As String Implements ViewModels.Common.Commands.IGetLocalBaseFolderPathCommand.GetLocalPath
-                Return If(baseFolderId = Number, LocalPath, Nothing)
-            End Function
         End Class
 
         Private Shared Function Attachment(employment As Guid, folder As Guid, file As String) As Anhänge
@@ -48,12 +30,13 @@ Namespace DatabaseCommands
             Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = Guid.NewGuid(), .Von = #2030-01-01#, .DokumenteOrdner = "Anna Berg"}
             Dim contract = Attachment(employment.BeschäftigungUID, folder.BasisordnerUID, "vertrag.txt")
             Dim missing = Attachment(employment.BeschäftigungUID, folder.BasisordnerUID, "zeugnis.txt")
-            Store(folder, employment, contract, missing)
+            EntityCommandsTests.Store(folder, employment, contract, missing)
             Directory.CreateDirectory(Path.Combine(root, "Anna Berg", "Verträge"))
             File.WriteAllBytes(Path.Combine(root, "Anna Berg", "Verträge", "vertrag.txt"), {1, 2, 3})
             Try
-                Dim filters As New Filters With {.Number = folder.Nummer, .LocalPath = root, .SelectedItems = {contract.AnhangUID, missing.AnhangUID}}
-                Dim documents = New DocumentsDataProvider(AddressOf NewContext, filters).GetData(filters).ToDictionary(Function(d) d.Filename)
+                Dim paths As New EntityCommandsTests.LocalPaths
+                paths.Paths(folder.Nummer) = root
+                Dim documents = New DocumentsDataProvider(AddressOf EntityCommandsTests.NewContext, paths).GetData(New Filters With {.SelectedItems = {contract.AnhangUID, missing.AnhangUID}}).ToDictionary(Function(d) d.Filename)
 
                 Assert.Equal(New Byte() {1, 2, 3}, documents("vertrag.txt").Data)
                 Assert.True(documents("vertrag.txt").DataLoaded)
@@ -62,7 +45,7 @@ Namespace DatabaseCommands
 
                 ' The adapter stores a document where the report reads it from.
                 documents("zeugnis.txt").Data = {4}
-                Dim adapter As New FileCommands.Documents.IO.LocalIODocumentAdapter(New Global.DatabaseCommands.Documents.GetAttachmentLinkFolderCommand(AddressOf NewContext))
+                Dim adapter As New FileCommands.Documents.IO.LocalIODocumentAdapter(New Global.DatabaseCommands.Documents.GetAttachmentLinkFolderCommand(AddressOf EntityCommandsTests.NewContext))
                 Assert.True(adapter.Save(documents("zeugnis.txt")))
                 Assert.Equal(New Byte() {4}, File.ReadAllBytes(Path.Combine(root, "Anna Berg", "Verträge", "zeugnis.txt")))
             Finally
@@ -77,11 +60,11 @@ Namespace DatabaseCommands
             Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .Von = #2030-01-01#}
             Dim worktime As New ADR_Zeiten With {.ZeitUID = Guid.NewGuid(), .BeschäftigungUID = employment.BeschäftigungUID, .ArbeitsplatzUID = workplaceId, .Buchungsdatum = #2031-08-04#,
                 .GerundetVon = #2031-08-04 08:00:00#, .GerundetBis = #2031-08-04 14:00:00#, .GerundetStd = 6, .Notiz = "Inventur"}
-            Store(employee, employment, worktime,
+            EntityCommandsTests.Store(employee, employment, worktime,
                   New FST_Betriebe With {.BetriebUID = businessId, .Bezeichnung = "Markt", .Kürzel = "MA"},
                   New FST_Abteilungen With {.AbteilungUID = departmentId, .Bezeichnung = "Lager", .Kürzel = "LA"},
                   New FST_Arbeitsplätze With {.ArbeitsplatzUID = workplaceId, .BetriebUID = businessId, .AbteilungUID = departmentId, .Bezeichnung = "Rampe", .Kürzel = "RA"})
-            Dim provider As New ApproveWorktimeDataProvider(AddressOf NewContext)
+            Dim provider As New ApproveWorktimeDataProvider(AddressOf EntityCommandsTests.NewContext)
 
             Dim time = provider.GetData(New Filters With {.WorktimeId = worktime.ZeitUID}).Single()
             Assert.Equal({"Inventur", "Markt", "Rampe"}, {time.Note, time.BusinessName, time.WorkplaceName})
