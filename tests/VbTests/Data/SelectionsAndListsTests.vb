@@ -66,5 +66,109 @@ Namespace DataTests
                 RemoveRows(Function(c) c.KundenSet, Function(x) x.KundeUID = partner.KundeUID)
             End Try
         End Sub
+        <Fact>
+        Public Sub EmploymentsOfAnEmployeeNameTheirBossAndBusinessAndAreSaved()
+            Dim lena As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Rufname = "Lena"}
+            Dim boss As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Rufname = "Chef"}
+            Dim business As New FST_Betriebe With {.BetriebUID = Guid.NewGuid(), .Bezeichnung = "Werk Süd"}
+            Dim bossEmployment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = boss.MitarbeiterUID}
+            Dim warehouse As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = lena.MitarbeiterUID, .Bezeichnung = "Lager",
+                .StammbetriebUID = business.BetriebUID, .VorgesetzterUID = bossEmployment.BeschäftigungUID}
+            Dim shipping As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = lena.MitarbeiterUID, .Bezeichnung = "Versand"}
+            Store(lena, boss, business, bossEmployment, warehouse, shipping)
+            Try
+                Dim employments = Joined(Of Models.IEmploymentRepository)()
+                Dim loaded = employments.GetEmployments(warehouse.BeschäftigungUID)
+                Assert.Equal({"Lager", "Versand"}, loaded.Select(Function(x) x.Title).OrderBy(Function(x) x))
+                Dim first = loaded.Single(Function(x) x.EmploymentUID = warehouse.BeschäftigungUID)
+                Assert.Equal("Lena", first.Employee)
+                Assert.Equal("Chef", first.Boss)
+                Assert.Equal("Werk Süd", first.DefaultCompany)
+                first.Title = "Lager Nord"
+                employments.MarkAsChanged(first)
+                employments.SaveChanges()
+                Assert.Equal("Lager Nord", Joined(Of Models.IEmploymentRepository)().GetEmployment(warehouse.BeschäftigungUID).Title)
+            Finally
+                RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.MitarbeiterUID = lena.MitarbeiterUID OrElse x.MitarbeiterUID = boss.MitarbeiterUID)
+                RemoveRows(Function(c) c.ADRSet, Function(x) x.MitarbeiterUID = lena.MitarbeiterUID OrElse x.MitarbeiterUID = boss.MitarbeiterUID)
+                RemoveRows(Function(c) c.FST_BetriebeSet, Function(x) x.BetriebUID = business.BetriebUID)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub ShiftModelOfAnEmploymentIsSavedWithItsDefaultModelsTitle()
+            Dim fullTime As New FST_Sollschichtenmodelle With {.SollschichtenmodellUID = Guid.NewGuid(), .Bezeichnung = "Vollzeit"}
+            Store(fullTime)
+            Dim employmentId = Guid.NewGuid()
+            Dim shifts = Joined(Of Models.IWorkingShiftModelRepository)()
+            shifts.Add(New Models.EmployeesAdministration.Employment.WorkingShiftModel With {.WorkingShiftModelUID = Guid.NewGuid(), .DefaultWorkingShiftModelUID = fullTime.SollschichtenmodellUID,
+                       .EmploymentUID = employmentId, .ValidFrom = #2031-01-01#, .BalanceStart = 2.5F})
+            shifts.SaveChanges()
+            Try
+                Dim loaded = Joined(Of Models.IWorkingShiftModelRepository)().GetEmploymentWorkingShiftModels(employmentId).Single()
+                Assert.Equal("Vollzeit", loaded.DefaultWorkingShiftModelTitle)
+                Assert.Equal(2.5F, loaded.BalanceStart)
+                Assert.Equal(#2031-01-01#, Joined(Of Models.IWorkingShiftModelRepository)().GetWorkingShiftModel(loaded.WorkingShiftModelUID).ValidFrom)
+            Finally
+                RemoveRows(Function(c) c.ADR_SollschichtenmodelleSet, Function(x) x.BeschäftigungUID = employmentId)
+                RemoveRows(Function(c) c.FST_SollschichtenmodelleSet, Function(x) x.SollschichtenmodellUID = fullTime.SollschichtenmodellUID)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub SkillOfAnEmployeeIsSavedWithItsCompanySkillsNameAndCategoryAndDeleted()
+            Dim licences As New FST_PropertyKategorien With {.PropertyKategorieUID = Guid.NewGuid(), .Bezeichnung = "Führerscheine"}
+            Dim forklift As New FST_Properties With {.PropertyUID = Guid.NewGuid(), .Bezeichnung = "Stapler", .PropertyKategorieUID = licences.PropertyKategorieUID, .Typ = PropertyTyp.Kompetenz}
+            Store(licences, forklift)
+            Dim employeeId = Guid.NewGuid()
+            Dim skills = Joined(Of Models.EmployeesAdministration.Employee.IAttributeSkillRepository)()
+            skills.Add(New Models.EmployeesAdministration.Employee.AttributeSkill With {.EmployeeAttributeSkillUID = Guid.NewGuid(), .EmployeeUID = employeeId, .CompanyAttributeSkillUID = forklift.PropertyUID, .Value = "B"})
+            skills.SaveChanges()
+            Try
+                Dim again = Joined(Of Models.EmployeesAdministration.Employee.IAttributeSkillRepository)()
+                Dim loaded = again.GetEmployeeAttributesSkills(employeeId).Single()
+                Assert.Equal("Stapler", loaded.CompanyAttributeSkillName)
+                Assert.Equal("Führerscheine", loaded.CompanyAttributeSkillCategory)
+                Assert.Equal(PropertyTyp.Kompetenz, loaded.CompanyAttributeSkillType)
+                again.Delete(loaded)
+                again.SaveChanges()
+                Assert.Empty(Joined(Of Models.EmployeesAdministration.Employee.IAttributeSkillRepository)().GetEmployeeAttributesSkills(employeeId))
+            Finally
+                RemoveRows(Function(c) c.ADR_PropertiesSet, Function(x) x.MitarbeiterUID = employeeId)
+                RemoveRows(Function(c) c.FST_PropertiesSet, Function(x) x.PropertyUID = forklift.PropertyUID)
+                RemoveRows(Function(c) c.FST_PropertyKategorienSet, Function(x) x.PropertyKategorieUID = licences.PropertyKategorieUID)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub SignInListsTheActiveUsersOnly()
+            Dim name = "anna." & Guid.NewGuid().ToString("N").Substring(0, 8)
+            Store(New FST_Benutzer With {.BenutzerUID = Guid.NewGuid(), .Anmeldename = name, .Aktiv = True},
+                  New FST_Benutzer With {.BenutzerUID = Guid.NewGuid(), .Anmeldename = name & ".alt", .Aktiv = False},
+                  New FST_Benutzer With {.BenutzerUID = Guid.NewGuid(), .Anmeldename = name & ".storniert", .Aktiv = True, .Storno = True})
+            Try
+                Dim selection As New ViewModels.Users.SelectUserViewModel(Joined(Of Models.Users.IListUsersRepository)(), Nothing, New Rethrowing())
+                selection.LoadUsersAsync().Wait()
+                Assert.Equal({name}, selection.Users.Select(Function(x) x.LoginName).Where(Function(x) x.StartsWith(name)))
+            Finally
+                RemoveRows(Function(c) c.FST_BenutzerSet, Function(x) x.Anmeldename.StartsWith(name))
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub AssignmentOffersTheBusinessesAndDepartments()
+            Dim business As New FST_Betriebe With {.BetriebUID = Guid.NewGuid(), .Bezeichnung = "Filiale West"}
+            Dim department As New FST_Abteilungen With {.AbteilungUID = Guid.NewGuid(), .Bezeichnung = "Kasse"}
+            Store(business, department)
+            Try
+                Dim selection As New ViewModels.Assignments.SelectAssignmentViewModel(Joined(Of Models.Assignment.IAssignmentUnitOfWork)(), New Rethrowing())
+                selection.InitializeAsync().Wait()
+                Assert.Contains(selection.Businesses, Function(x) x.BusinessUID = business.BetriebUID)
+                Assert.Contains(selection.Departments, Function(x) x.DepartmentUID = department.AbteilungUID)
+            Finally
+                RemoveRows(Function(c) c.FST_AbteilungenSet, Function(x) x.AbteilungUID = department.AbteilungUID)
+                RemoveRows(Function(c) c.FST_BetriebeSet, Function(x) x.BetriebUID = business.BetriebUID)
+            End Try
+        End Sub
     End Class
 End Namespace
