@@ -104,6 +104,87 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub TaskUnitOfWorkSavesItsRepositoriesTogether()
+            Dim taskId = Guid.NewGuid()
+            Dim work As New TaskManagement.TaskUnitOfWork(Contexts.ContextFactory)
+            work.VersionInfo.Add(New Models.TaskManagement.VersionInfo With {.VersionInfoUID = Guid.NewGuid(), .TaskUID = taskId, .AvailableSinceVersion = "6.0"})
+            work.HistoryEntries.Add(New Models.TaskManagement.TaskHistoryEntry With {.HistoryEntryUID = Guid.NewGuid(), .TaskUID = taskId, .Action = TaskHistorieAktionen.Erstellt})
+            work.SaveChanges()
+            Try
+                Dim again As New TaskManagement.TaskUnitOfWork(Contexts.ContextFactory)
+                Assert.Equal("6.0", again.VersionInfo.GetTaskInfo(taskId).Single().AvailableSinceVersion)
+                Assert.Equal(TaskHistorieAktionen.Erstellt, again.HistoryEntries.GetEntries(taskId).Single().Action)
+            Finally
+                RemoveRows(Function(c) c.HistorieneinträgeSet, Function(x) x.LinkUID = taskId)
+                RemoveRows(Function(c) c.TaskVersionInfoSet, Function(x) x.TaskUID = taskId)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub MeetingSavedThroughItsUnitOfWorkNamesItsCategoryAndOnlyTemplatesAreListedAsSuch()
+            Dim category As New Kategorien With {.KategorieUID = Guid.NewGuid(), .Bezeichnung = "Team", .Kürzel = "TM", .Farbe = 7}
+            Store(category)
+            Dim work As New MeetingManagement.MeetingUnitOfWork(Contexts.ContextFactory)
+            Dim meeting As New Models.MeetingManagement.Meeting With {.MeetingUID = Guid.NewGuid(), .Title = "Wochenrunde", .Begin = #2031-06-02 9:00#, .End = #2031-06-02 10:00#, .CategoryUID = category.KategorieUID}
+            Dim template As New Models.MeetingManagement.Meeting With {.MeetingUID = Guid.NewGuid(), .Title = "Vorlage Runde", .Begin = #2031-06-02 9:00#, .End = #2031-06-02 10:00#, .IsTemplate = TerminIstVorlage.IstVorlage}
+            work.Meetings.Add(meeting)
+            work.Meetings.Add(template)
+            work.SaveChanges()
+            Try
+                Dim meetings = New MeetingManagement.MeetingUnitOfWork(Contexts.ContextFactory).Meetings
+                Dim loaded = meetings.GetMeeting(meeting.MeetingUID)
+                Assert.Equal("Wochenrunde", loaded.Title)
+                Assert.Equal("Team", loaded.CategoryName)
+                Assert.Equal(7, loaded.CategoryColor)
+                Dim templates = meetings.GetMeetingTemplates()
+                Assert.Contains(templates, Function(m) m.MeetingUID = template.MeetingUID)
+                Assert.DoesNotContain(templates, Function(m) m.MeetingUID = meeting.MeetingUID)
+            Finally
+                RemoveRows(Function(c) c.TermineSet, Function(x) x.TerminUID = meeting.MeetingUID OrElse x.TerminUID = template.MeetingUID)
+                RemoveRows(Function(c) c.KategorienSet, Function(x) x.KategorieUID = category.KategorieUID)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub JobsOfTheEditorCountTheirActionsInProgress()
+            Dim editor = Guid.NewGuid()
+            Dim job As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Heizung prüfen", .Art = TaskArten.Job, .BearbeiterUID = editor, .ErstelltAm = Date.Now}
+            Dim other As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Fremder Auftrag", .Art = TaskArten.Job, .ErstelltAm = Date.Now}
+            Store(job, other,
+                  New TaskActions With {.TaskActionUID = Guid.NewGuid(), .TaskUID = job.TaskUID, .BearbeiterUID = editor, .Titel = "Anfahrt", .Status = TaskActionStatus.InArbeit},
+                  New TaskActions With {.TaskActionUID = Guid.NewGuid(), .TaskUID = job.TaskUID, .BearbeiterUID = editor, .Titel = "Bericht", .Status = TaskActionStatus.Erfasst})
+            Try
+                Dim found = New TaskManagement.JobsRepository(Contexts.ContextFactory).GetJobs(New Models.TaskManagement.JobsFilter With {.EmploymentUID = editor, .EditedByEmployment = True}).Single()
+                Assert.Equal("Heizung prüfen", found.Title)
+                Assert.Equal(2, found.Actions)
+                Assert.Equal(1, found.ActionsInProgress)
+            Finally
+                RemoveRows(Function(c) c.TaskActionsSet, Function(x) x.TaskUID = job.TaskUID)
+                RemoveRows(Function(c) c.TasksSet, Function(x) x.TaskUID = job.TaskUID OrElse x.TaskUID = other.TaskUID)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub WishBookListsTheEmploymentsOnTheDayAndThoseWithAWishWhenAsked()
+            Dim business = Guid.NewGuid(), department = Guid.NewGuid(), day = #2031-07-01#
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Rufname = "Lea", .Kürzel = "LE"}
+            Dim active As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = business, .StammabteilungUID = department, .Status = 2, .Von = #2031-01-01#}
+            Dim left As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = business, .StammabteilungUID = department, .Status = 2, .Bis = #2031-06-30#}
+            Store(employee, active, left, New ADR_Wünsche With {.BeschäftigungUID = left.BeschäftigungUID, .Datum = day, .WunschbuchtypUID = Guid.NewGuid()})
+            Try
+                Dim employments As New Wishes.EmploymentsRepository(Contexts.ContextFactory)
+                Assert.Equal({active.BeschäftigungUID}, employments.GetEmployments({business}, {department}, day, False).Select(Function(e) e.EmploymentUID))
+                Dim withWishes = employments.GetEmployments({business}, {department}, day, True)
+                Assert.Equal(2, withWishes.Count)
+                Assert.Equal("Lea", withWishes(0).Nickname)
+            Finally
+                RemoveRows(Function(c) c.ADR_WünscheSet, Function(x) x.BeschäftigungUID = left.BeschäftigungUID)
+                RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.MitarbeiterUID = employee.MitarbeiterUID)
+                RemoveRows(Function(c) c.ADRSet, Function(x) x.MitarbeiterUID = employee.MitarbeiterUID)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub RemindingIsUnreadUntilReadAndAgainWhenRemindedLater()
             Dim employmentId = Guid.NewGuid()
             Dim remindings As New Remindings.RemindingsRepository(Contexts.ContextFactory)
