@@ -672,6 +672,11 @@ CREATE TABLE IF NOT EXISTS `FST_BedienerZuordnungen` (
   `KostenstelleUID` CHAR(36) NOT NULL,
   PRIMARY KEY (`BedienerZuordnungUID`)
 ) DEFAULT CHARSET=utf8mb4;
+CREATE TABLE IF NOT EXISTS `FST_BetriebeAbteilungen` (
+  `BetriebUID` CHAR(36) NOT NULL,
+  `AbteilungUID` CHAR(36) NOT NULL,
+  PRIMARY KEY (`BetriebUID`, `AbteilungUID`)
+) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `FST_Benutzer` (
   `BenutzerUID` CHAR(36) NOT NULL,
   `Vorname` LONGTEXT NULL,

@@ -147,9 +147,8 @@ Namespace DataTests
                   New FST_Benutzer With {.BenutzerUID = Guid.NewGuid(), .Anmeldename = name & ".alt", .Aktiv = False},
                   New FST_Benutzer With {.BenutzerUID = Guid.NewGuid(), .Anmeldename = name & ".storniert", .Aktiv = True, .Storno = True})
             Try
-                Dim selection As New ViewModels.Users.SelectUserViewModel(Joined(Of Models.Users.IListUsersRepository)(), Nothing, New Rethrowing())
-                selection.LoadUsersAsync().Wait()
-                Assert.Equal({name}, selection.Users.Select(Function(x) x.LoginName).Where(Function(x) x.StartsWith(name)))
+                Dim users = Joined(Of Models.Users.IListUsersRepository)().GetActiveUsers()
+                Assert.Equal({name}, users.Select(Function(x) x.LoginName).Where(Function(x) x.StartsWith(name)))
             Finally
                 RemoveRows(Function(c) c.FST_BenutzerSet, Function(x) x.Anmeldename.StartsWith(name))
             End Try
@@ -159,13 +158,18 @@ Namespace DataTests
         Public Sub AssignmentOffersTheBusinessesAndDepartments()
             Dim business As New FST_Betriebe With {.BetriebUID = Guid.NewGuid(), .Bezeichnung = "Filiale West"}
             Dim department As New FST_Abteilungen With {.AbteilungUID = Guid.NewGuid(), .Bezeichnung = "Kasse"}
-            Store(business, department)
+            business.FST_Abteilungen.Add(department)
+            Store(business)
             Try
                 Dim selection As New ViewModels.Assignments.SelectAssignmentViewModel(Joined(Of Models.Assignment.IAssignmentUnitOfWork)(), New Rethrowing())
                 selection.InitializeAsync().Wait()
                 Assert.Contains(selection.Businesses, Function(x) x.BusinessUID = business.BetriebUID)
-                Assert.Contains(selection.Departments, Function(x) x.DepartmentUID = department.AbteilungUID)
+                Assert.Equal({business.BetriebUID}, selection.Departments.Single(Function(x) x.DepartmentUID = department.AbteilungUID).Businesses)
             Finally
+                Using context = Contexts.ContextFactory.Invoke()
+                    context.FST_BetriebeSet.Include("FST_Abteilungen").Single(Function(x) x.BetriebUID = business.BetriebUID).FST_Abteilungen.Clear()
+                    context.SaveChanges()
+                End Using
                 RemoveRows(Function(c) c.FST_AbteilungenSet, Function(x) x.AbteilungUID = department.AbteilungUID)
                 RemoveRows(Function(c) c.FST_BetriebeSet, Function(x) x.BetriebUID = business.BetriebUID)
             End Try
