@@ -174,5 +174,22 @@ Namespace DataTests
                 RemoveRows(Function(c) c.FST_BetriebeSet, Function(x) x.BetriebUID = business.BetriebUID)
             End Try
         End Sub
+        <Fact>
+        Public Sub CopyingAbsencesOffersTheEmploymentsOfTheUsersBusiness()
+            Dim business = Guid.NewGuid()
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Rufname = "Jonas"}
+            Dim user As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = business}
+            Dim colleague As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = business}
+            Dim elsewhere As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = Guid.NewGuid()}
+            Store(employee, user, colleague, elsewhere)
+            Try
+                Dim copying As New ViewModels.Absences.CopyAbsencesViewModel(Joined(Of Models.Absences.ICopyAbsencesUnitOfWork)(), user.BeschäftigungUID, New Rethrowing())
+                copying.InitializeAsync().Wait()
+                Assert.Equal({user.BeschäftigungUID, colleague.BeschäftigungUID}.OrderBy(Function(x) x), copying.Employments.Select(Function(x) x.EmploymentUID).OrderBy(Function(x) x))
+            Finally
+                RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.MitarbeiterUID = employee.MitarbeiterUID)
+                RemoveRows(Function(c) c.ADRSet, Function(x) x.MitarbeiterUID = employee.MitarbeiterUID)
+            End Try
+        End Sub
     End Class
 End Namespace
