@@ -1,3 +1,5 @@
+Imports System.Data.Entity
+Imports System.Linq.Expressions
 Imports Lorvator.DataModels.HumanResources
 Imports Models.LocationManagement
 
@@ -9,14 +11,11 @@ Namespace LocationManagement
     ''' </summary>
     <RepositoryComponent>
     Public Class LocationsRepository
-        Inherits RepositoryBase(Of Location)
+        Inherits RowsRepositoryBase(Of Location, Locations)
         Implements ILocationsRepository
 
-        Private _contextFactory As Func(Of Entities)
-
         Public Sub New(contextFactory As Func(Of Entities))
-            If contextFactory Is Nothing Then Throw New ArgumentNullException(NameOf(contextFactory))
-            _contextFactory = contextFactory
+            MyBase.New(contextFactory)
         End Sub
 
         Public Overrides Sub Add(location As Location) Implements ILocationsRepository.Add
@@ -76,7 +75,7 @@ Namespace LocationManagement
                                   .Street = x.Strasse, .PostCode = x.PLZ, .Town = x.Ort, .MaxGuests = x.MaximaleGäste, .ValidFrom = x.GültigAb, .ValidUntil = x.GültigBis,
                                   .ContactName = x.Ansprechpartner, .ContactTelephone = x.Telefon, .RemarkGuests = x.GästeHinweis, .RemarkEmployees = x.MitarbeiterHinweis,
                                   .Note = x.Notiz, .Latitude = x.Latitude, .Longitude = x.Longitude, .PartnerUID = x.PartnerUID, .Partner = context.KundenSet.Where(Function(k) k.KundeUID = x.PartnerUID).Select(Function(k) k.Bezeichnung).FirstOrDefault()}).ToList()
-                Dim pending = _changed.Concat(_deleted).Select(Function(x) x.LocationUID).ToList()
+                Dim pending = GetPendingKeys()
                 result.RemoveAll(Function(x) pending.Contains(x.LocationUID))
                 result.AddRange(_changed.Concat(_added).Where(localQuery))
                 Return result
@@ -84,37 +83,30 @@ Namespace LocationManagement
         End Function
 
         Public Overrides Sub SaveChanges() Implements ILocationsRepository.SaveChanges
-            Using context = _contextFactory()
-                SaveChanges(context)
-                context.SaveChanges()
-            End Using
-            ClearChanges()
+            MyBase.SaveChanges()
         End Sub
 
-        ''' <summary>
-        ''' Stages the pending changes on the caller's context; the caller saves it.
-        ''' </summary>
-        Public Overrides Sub SaveChanges(context As Entities)
-            If _changed.Count > 0 Then
-                Dim ids = _changed.Select(Function(x) x.LocationUID).ToList()
-                Dim rows = context.LocationsSet.Where(Function(x) ids.Contains(x.LocationUID)).ToDictionary(Function(x) x.LocationUID)
-                Dim row As Locations = Nothing
-                For Each location In _changed
-                    If rows.TryGetValue(location.LocationUID, row) Then CopyTo(location, row)
-                Next
-            End If
-            If _deleted.Count > 0 Then
-                Dim ids = _deleted.Select(Function(x) x.LocationUID).ToList()
-                context.LocationsSet.RemoveRange(context.LocationsSet.Where(Function(x) ids.Contains(x.LocationUID)))
-            End If
-            For Each location In _added
-                Dim row As New Locations With {.LocationUID = location.LocationUID}
-                CopyTo(location, row)
-                context.LocationsSet.Add(row)
-            Next
-        End Sub
+        Protected Overrides Function GetRows(context As Entities) As DbSet(Of Locations)
+            Return context.LocationsSet
+        End Function
 
-        Private Shared Sub CopyTo(location As Location, row As Locations)
+        Protected Overrides Function GetKey(item As Location) As Guid
+            Return item.LocationUID
+        End Function
+
+        Protected Overrides Function GetKey(row As Locations) As Guid
+            Return row.LocationUID
+        End Function
+
+        Protected Overrides Function HasKeyIn(keys As List(Of Guid)) As Expression(Of Func(Of Locations, Boolean))
+            Return Function(x) keys.Contains(x.LocationUID)
+        End Function
+
+        Protected Overrides Function NewRow(item As Location) As Locations
+            Return New Locations With {.LocationUID = item.LocationUID}
+        End Function
+
+        Protected Overrides Sub CopyTo(location As Location, row As Locations)
             row.Bezeichnung = location.Description
             row.Kürzel = location.Acronym
             row.SortId = location.SortId

@@ -1,3 +1,5 @@
+Imports System.Data.Entity
+Imports System.Linq.Expressions
 Imports Lorvator.DataModels.HumanResources
 Imports Models.EmployeesAdministration.Employee
 
@@ -9,14 +11,11 @@ Namespace EmployeesAdministration.Employee
     ''' </summary>
     <RepositoryComponent>
     Public Class AttributeSkillRepository
-        Inherits RepositoryBase(Of AttributeSkill)
+        Inherits RowsRepositoryBase(Of AttributeSkill, ADR_Properties)
         Implements IAttributeSkillRepository
 
-        Private _contextFactory As Func(Of Entities)
-
         Public Sub New(contextFactory As Func(Of Entities))
-            If contextFactory Is Nothing Then Throw New ArgumentNullException(NameOf(contextFactory))
-            _contextFactory = contextFactory
+            MyBase.New(contextFactory)
         End Sub
 
         Public Overrides Sub Add(attributeSkill As AttributeSkill) Implements IAttributeSkillRepository.Add
@@ -39,7 +38,7 @@ Namespace EmployeesAdministration.Employee
         ''' The employee's stored attributes and skills, the pending ones in place of their rows.
         ''' </summary>
         Public Function GetEmployeeAttributesSkills(employeeUID As Guid) As IEnumerable(Of AttributeSkill) Implements IAttributeSkillRepository.GetEmployeeAttributesSkills
-            Dim pending = _changed.Concat(_deleted).Select(Function(x) x.EmployeeAttributeSkillUID).ToList()
+            Dim pending = GetPendingKeys()
             Using context = _contextFactory()
                 context.SetAsReadOnly()
                 Dim result = (From s In context.ADR_PropertiesSet
@@ -63,37 +62,30 @@ Namespace EmployeesAdministration.Employee
         End Function
 
         Public Overrides Sub SaveChanges() Implements IAttributeSkillRepository.SaveChanges
-            Using context = _contextFactory()
-                SaveChanges(context)
-                context.SaveChanges()
-            End Using
-            ClearChanges()
+            MyBase.SaveChanges()
         End Sub
 
-        ''' <summary>
-        ''' Stages the pending changes on the caller's context; the caller saves it.
-        ''' </summary>
-        Public Overrides Sub SaveChanges(context As Entities)
-            If _changed.Count > 0 Then
-                Dim ids = _changed.Select(Function(x) x.EmployeeAttributeSkillUID).ToList()
-                Dim rows = context.ADR_PropertiesSet.Where(Function(x) ids.Contains(x.MitarbeiterPropertyUID)).ToDictionary(Function(x) x.MitarbeiterPropertyUID)
-                Dim row As ADR_Properties = Nothing
-                For Each attributeSkill In _changed
-                    If rows.TryGetValue(attributeSkill.EmployeeAttributeSkillUID, row) Then CopyTo(attributeSkill, row)
-                Next
-            End If
-            If _deleted.Count > 0 Then
-                Dim ids = _deleted.Select(Function(x) x.EmployeeAttributeSkillUID).ToList()
-                context.ADR_PropertiesSet.RemoveRange(context.ADR_PropertiesSet.Where(Function(x) ids.Contains(x.MitarbeiterPropertyUID)))
-            End If
-            For Each attributeSkill In _added
-                Dim row As New ADR_Properties With {.MitarbeiterPropertyUID = attributeSkill.EmployeeAttributeSkillUID}
-                CopyTo(attributeSkill, row)
-                context.ADR_PropertiesSet.Add(row)
-            Next
-        End Sub
+        Protected Overrides Function GetRows(context As Entities) As DbSet(Of ADR_Properties)
+            Return context.ADR_PropertiesSet
+        End Function
 
-        Private Shared Sub CopyTo(attributeSkill As AttributeSkill, row As ADR_Properties)
+        Protected Overrides Function GetKey(item As AttributeSkill) As Guid
+            Return item.EmployeeAttributeSkillUID
+        End Function
+
+        Protected Overrides Function GetKey(row As ADR_Properties) As Guid
+            Return row.MitarbeiterPropertyUID
+        End Function
+
+        Protected Overrides Function HasKeyIn(keys As List(Of Guid)) As Expression(Of Func(Of ADR_Properties, Boolean))
+            Return Function(x) keys.Contains(x.MitarbeiterPropertyUID)
+        End Function
+
+        Protected Overrides Function NewRow(item As AttributeSkill) As ADR_Properties
+            Return New ADR_Properties With {.MitarbeiterPropertyUID = item.EmployeeAttributeSkillUID}
+        End Function
+
+        Protected Overrides Sub CopyTo(attributeSkill As AttributeSkill, row As ADR_Properties)
             row.MitarbeiterUID = attributeSkill.EmployeeUID
             row.BeschäftigungUID = attributeSkill.EmploymentUID
             row.PropertyUID = attributeSkill.CompanyAttributeSkillUID

@@ -1,3 +1,5 @@
+Imports System.Data.Entity
+Imports System.Linq.Expressions
 Imports HumanResourcesEnums
 Imports Lorvator.DataModels.HumanResources
 Imports Models
@@ -12,14 +14,11 @@ Namespace EmployeesAdministration.Employment
     ''' </summary>
     <RepositoryComponent>
     Public Class EmploymentRepository
-        Inherits RepositoryBase(Of EmploymentModel)
+        Inherits RowsRepositoryBase(Of EmploymentModel, ADR_Beschäftigungen)
         Implements IEmploymentRepository
 
-        Private _contextFactory As Func(Of Entities)
-
         Public Sub New(contextFactory As Func(Of Entities))
-            If contextFactory Is Nothing Then Throw New ArgumentNullException(NameOf(contextFactory))
-            _contextFactory = contextFactory
+            MyBase.New(contextFactory)
         End Sub
 
         Public Overrides Sub Add(employment As EmploymentModel) Implements IEmploymentRepository.Add
@@ -57,7 +56,7 @@ Namespace EmployeesAdministration.Employment
         ''' and the added ones that localQuery keeps.
         ''' </summary>
         Private Function GetEmployments(filter As Func(Of Entities, IQueryable(Of ADR_Beschäftigungen)), localQuery As Func(Of EmploymentModel, Boolean)) As List(Of EmploymentModel)
-            Dim pending = _changed.Concat(_deleted).Select(Function(x) x.EmploymentUID).ToList()
+            Dim pending = GetPendingKeys()
             Using context = _contextFactory()
                 context.SetAsReadOnly()
                 Dim rows = (From e In filter(context)
@@ -128,7 +127,7 @@ Namespace EmployeesAdministration.Employment
                 .DocumentFolder = row.DokumenteOrdner, .DocumentPrefix = row.DokumentePräfix, .DocumentSuffix = row.DokumenteSuffix, .Color = row.Farbe}
         End Function
 
-        Private Shared Sub CopyTo(employment As EmploymentModel, row As ADR_Beschäftigungen)
+        Protected Overrides Sub CopyTo(employment As EmploymentModel, row As ADR_Beschäftigungen)
             With employment
                 row.MitarbeiterUID = .EmployeeUID : row.Bezeichnung = .Title : row.BeschäftigungId = .Id : row.Status = .Status
                 row.Von = .EmploymentBegin : row.Bis = .EmploymentEnd : row.ProbeVon = .TestPieceBegin : row.ProbeBis = .TestPieceEnd
@@ -154,34 +153,27 @@ Namespace EmployeesAdministration.Employment
         End Sub
 
         Public Overrides Sub SaveChanges() Implements IEmploymentRepository.SaveChanges
-            Using context = _contextFactory()
-                SaveChanges(context)
-                context.SaveChanges()
-            End Using
-            ClearChanges()
+            MyBase.SaveChanges()
         End Sub
 
-        ''' <summary>
-        ''' Stages the pending changes on the caller's context; the caller saves it.
-        ''' </summary>
-        Public Overrides Sub SaveChanges(context As Entities)
-            If _changed.Count > 0 Then
-                Dim ids = _changed.Select(Function(x) x.EmploymentUID).ToList()
-                Dim rows = context.ADR_BeschäftigungenSet.Where(Function(x) ids.Contains(x.BeschäftigungUID)).ToDictionary(Function(x) x.BeschäftigungUID)
-                Dim row As ADR_Beschäftigungen = Nothing
-                For Each item In _changed
-                    If rows.TryGetValue(item.EmploymentUID, row) Then CopyTo(item, row)
-                Next
-            End If
-            If _deleted.Count > 0 Then
-                Dim ids = _deleted.Select(Function(x) x.EmploymentUID).ToList()
-                context.ADR_BeschäftigungenSet.RemoveRange(context.ADR_BeschäftigungenSet.Where(Function(x) ids.Contains(x.BeschäftigungUID)))
-            End If
-            For Each item In _added
-                Dim row As New ADR_Beschäftigungen With {.BeschäftigungUID = item.EmploymentUID}
-                CopyTo(item, row)
-                context.ADR_BeschäftigungenSet.Add(row)
-            Next
-        End Sub
+        Protected Overrides Function GetRows(context As Entities) As DbSet(Of ADR_Beschäftigungen)
+            Return context.ADR_BeschäftigungenSet
+        End Function
+
+        Protected Overrides Function GetKey(item As EmploymentModel) As Guid
+            Return item.EmploymentUID
+        End Function
+
+        Protected Overrides Function GetKey(row As ADR_Beschäftigungen) As Guid
+            Return row.BeschäftigungUID
+        End Function
+
+        Protected Overrides Function HasKeyIn(keys As List(Of Guid)) As Expression(Of Func(Of ADR_Beschäftigungen, Boolean))
+            Return Function(x) keys.Contains(x.BeschäftigungUID)
+        End Function
+
+        Protected Overrides Function NewRow(item As EmploymentModel) As ADR_Beschäftigungen
+            Return New ADR_Beschäftigungen With {.BeschäftigungUID = item.EmploymentUID}
+        End Function
     End Class
 End Namespace

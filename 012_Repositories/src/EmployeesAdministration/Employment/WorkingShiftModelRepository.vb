@@ -1,3 +1,5 @@
+Imports System.Data.Entity
+Imports System.Linq.Expressions
 Imports HumanResourcesEnums
 Imports Lorvator.DataModels.HumanResources
 Imports Models
@@ -11,14 +13,11 @@ Namespace EmployeesAdministration.Employment
     ''' </summary>
     <RepositoryComponent>
     Public Class WorkingShiftModelRepository
-        Inherits RepositoryBase(Of WorkingShiftModel)
+        Inherits RowsRepositoryBase(Of WorkingShiftModel, ADR_Sollschichtenmodelle)
         Implements IWorkingShiftModelRepository
 
-        Private _contextFactory As Func(Of Entities)
-
         Public Sub New(contextFactory As Func(Of Entities))
-            If contextFactory Is Nothing Then Throw New ArgumentNullException(NameOf(contextFactory))
-            _contextFactory = contextFactory
+            MyBase.New(contextFactory)
         End Sub
 
         Public Overrides Sub Add(workingShiftModel As WorkingShiftModel) Implements IWorkingShiftModelRepository.Add
@@ -50,7 +49,7 @@ Namespace EmployeesAdministration.Employment
         ''' and the added ones that localQuery keeps.
         ''' </summary>
         Private Function GetWorkingShiftModels(filter As Linq.Expressions.Expression(Of Func(Of ADR_Sollschichtenmodelle, Boolean)), localQuery As Func(Of WorkingShiftModel, Boolean)) As List(Of WorkingShiftModel)
-            Dim pending = _changed.Concat(_deleted).Select(Function(x) x.WorkingShiftModelUID).ToList()
+            Dim pending = GetPendingKeys()
             Using context = _contextFactory()
                 context.SetAsReadOnly()
                 Dim result = (From x In context.ADR_SollschichtenmodelleSet.Where(filter)
@@ -69,37 +68,30 @@ Namespace EmployeesAdministration.Employment
         End Function
 
         Public Overrides Sub SaveChanges() Implements IWorkingShiftModelRepository.SaveChanges
-            Using context = _contextFactory()
-                SaveChanges(context)
-                context.SaveChanges()
-            End Using
-            ClearChanges()
+            MyBase.SaveChanges()
         End Sub
 
-        ''' <summary>
-        ''' Stages the pending changes on the caller's context; the caller saves it.
-        ''' </summary>
-        Public Overrides Sub SaveChanges(context As Entities)
-            If _changed.Count > 0 Then
-                Dim ids = _changed.Select(Function(x) x.WorkingShiftModelUID).ToList()
-                Dim rows = context.ADR_SollschichtenmodelleSet.Where(Function(x) ids.Contains(x.MitarbeitersollschichtenmodellUID)).ToDictionary(Function(x) x.MitarbeitersollschichtenmodellUID)
-                Dim row As ADR_Sollschichtenmodelle = Nothing
-                For Each model In _changed
-                    If rows.TryGetValue(model.WorkingShiftModelUID, row) Then CopyTo(model, row)
-                Next
-            End If
-            If _deleted.Count > 0 Then
-                Dim ids = _deleted.Select(Function(x) x.WorkingShiftModelUID).ToList()
-                context.ADR_SollschichtenmodelleSet.RemoveRange(context.ADR_SollschichtenmodelleSet.Where(Function(x) ids.Contains(x.MitarbeitersollschichtenmodellUID)))
-            End If
-            For Each model In _added
-                Dim row As New ADR_Sollschichtenmodelle With {.MitarbeitersollschichtenmodellUID = model.WorkingShiftModelUID}
-                CopyTo(model, row)
-                context.ADR_SollschichtenmodelleSet.Add(row)
-            Next
-        End Sub
+        Protected Overrides Function GetRows(context As Entities) As DbSet(Of ADR_Sollschichtenmodelle)
+            Return context.ADR_SollschichtenmodelleSet
+        End Function
 
-        Private Shared Sub CopyTo(model As WorkingShiftModel, row As ADR_Sollschichtenmodelle)
+        Protected Overrides Function GetKey(item As WorkingShiftModel) As Guid
+            Return item.WorkingShiftModelUID
+        End Function
+
+        Protected Overrides Function GetKey(row As ADR_Sollschichtenmodelle) As Guid
+            Return row.MitarbeitersollschichtenmodellUID
+        End Function
+
+        Protected Overrides Function HasKeyIn(keys As List(Of Guid)) As Expression(Of Func(Of ADR_Sollschichtenmodelle, Boolean))
+            Return Function(x) keys.Contains(x.MitarbeitersollschichtenmodellUID)
+        End Function
+
+        Protected Overrides Function NewRow(item As WorkingShiftModel) As ADR_Sollschichtenmodelle
+            Return New ADR_Sollschichtenmodelle With {.MitarbeitersollschichtenmodellUID = item.WorkingShiftModelUID}
+        End Function
+
+        Protected Overrides Sub CopyTo(model As WorkingShiftModel, row As ADR_Sollschichtenmodelle)
             row.SollschichtenmodellUID = model.DefaultWorkingShiftModelUID
             row.BeschäftigungUID = model.EmploymentUID
             row.GültigAb = model.ValidFrom
