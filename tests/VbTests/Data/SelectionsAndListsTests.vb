@@ -16,7 +16,7 @@ Namespace DataTests
         End Function
 
         <Fact>
-        Public Sub OpenProcessesListsTheUnpaidCancelledProcessesOfVisibleCustomers()
+        Public Sub ProcessListsShowTheProcessesOfVisibleCustomersByTypeAndPayment()
             Dim business As New FST_Betriebe With {.BetriebUID = Guid.NewGuid(), .Bezeichnung = "Kontor"}
             Dim department As New FST_Abteilungen With {.AbteilungUID = Guid.NewGuid(), .Bezeichnung = "Vertrieb"}
             Dim customer As New Kunden With {.KundeUID = Guid.NewGuid(), .Bezeichnung = "Bäckerei Holm"}
@@ -35,6 +35,12 @@ Namespace DataTests
                 Assert.Equal("R-42/31", process.ProcessId)
                 Assert.Equal("Bäckerei Holm", process.CustomerName)
                 Assert.Equal("Storniert", process.StateName)
+
+                Dim bills As New ViewModels.CustomerManagement.ProcessListViewModel(Joined(Of Models.CustomerManagement.ProcessList.IProcessListRepository)(), New Rethrowing(), Nothing) With {
+                    .FilterBusinesses = {business.BetriebUID}, .FilterDepartments = {department.AbteilungUID},
+                    .ShowBills = True, .ShowDeliveries = False, .ShowDiscounts = False, .ShowOrders = False, .ShowOffers = False}
+                bills.LoadProcessesAsync().Wait()
+                Assert.Equal(44, CInt(bills.Processes.Single().ProcessId))
             Finally
                 RemoveRows(Function(c) c.VorgängeSet, Function(x) x.KundeUID = customer.KundeUID OrElse x.KundeUID = hidden.KundeUID)
                 RemoveRows(Function(c) c.KundensichtbarkeitenSet, Function(x) x.KundeUID = customer.KundeUID)
