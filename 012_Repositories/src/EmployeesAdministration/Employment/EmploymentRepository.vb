@@ -46,9 +46,10 @@ Namespace EmployeesAdministration.Employment
         ''' </summary>
         Public Function GetEmployments(employmentUID As Guid) As List(Of EmploymentModel) Implements IEmploymentRepository.GetEmployments
             Dim employeeUID = If(_changed.Concat(_added).FirstOrDefault(Function(x) x.EmploymentUID = employmentUID)?.EmployeeUID, Guid.Empty)
-            Return GetEmployments(Function(context) context.ADR_BeschäftigungenSet.Where(Function(x) x.MitarbeiterUID = employeeUID OrElse
+            Dim pendingEmployee = employeeUID <> Guid.Empty
+            Return GetEmployments(Function(context) context.ADR_BeschäftigungenSet.Where(Function(x) (pendingEmployee AndAlso x.MitarbeiterUID = employeeUID) OrElse
                                       context.ADR_BeschäftigungenSet.Any(Function(e) e.BeschäftigungUID = employmentUID AndAlso e.MitarbeiterUID = x.MitarbeiterUID)),
-                                  Function(x) x.EmploymentUID = employmentUID OrElse x.EmployeeUID = employeeUID)
+                                  Function(x) x.EmploymentUID = employmentUID OrElse (pendingEmployee AndAlso x.EmployeeUID = employeeUID))
         End Function
 
         ''' <summary>
