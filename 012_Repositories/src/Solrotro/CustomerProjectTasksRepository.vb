@@ -103,6 +103,7 @@ Namespace Solrotro
                 db.Database.Connection.Open()
 
                 SaveChanges(db)
+                db.SaveChanges()
                 ' The marked set is cleared only after copying succeeds. An exception keeps the
                 ' marks for another attempt.
                 ClearChanges()
