@@ -57,7 +57,7 @@ Namespace Solrotro
         Private _stickers As StickersRepository
         Private _taskContext As TaskContextsRepository
         Private _documents As DocumentsUnitOfWork
-        Private _customer As CustomersRepository
+        Private _customer As Repositories.CustomerManagement.CustomersRepository
         Private _typ As TypesRepository
         Private _pin As PinsUnitOfWork
         Private _category As CategoriesRepository
@@ -77,7 +77,7 @@ Namespace Solrotro
         Private _views As Repositories.Common.ViewsRepository
         Private _taskFolders As FoldersRepository
         Private _absenceRepository As AbsencesRepository
-        Private _team As TeamsRepository
+        Private _team As Repositories.Organization.TeamsRepository
         Private _treeLists As TreeListRepository
         Private _treeItems As TreeListItemRepository
         Private _remindings As Repositories.Remindings.RemindingsRepository
@@ -168,13 +168,13 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Employments As Models.Feeds.IEmploymentsRepository Implements ISolrotroUnitOfWork.Employments, ITreeListUnitOfWork.Employments
+        Public ReadOnly Property Employments As Models.Feeds.IEmploymentsRepository Implements ISolrotroUnitOfWork.Employments, Models.TreeLists.ITreeListUnitOfWork.Employments
             Get
                 Return _employments
             End Get
         End Property
 
-        Public ReadOnly Property Feeds As Models.Feeds.IFeedsRepository Implements ISolrotroUnitOfWork.Feeds, IMeetingsUnitOfWork.Feeds
+        Public ReadOnly Property Feeds As Models.Feeds.IFeedsRepository Implements ISolrotroUnitOfWork.Feeds, Models.MeetingManagement.IMeetingsUnitOfWork.Feeds
             Get
                 Return _feeds
             End Get
@@ -194,7 +194,7 @@ Namespace Solrotro
         End Property
 
         Public ReadOnly Property Readmarks As Models.Common.IReadMarksRepository _
-            Implements ISolrotroUnitOfWork.Readmarks
+            Implements ISolrotroUnitOfWork.Readmarks, ITaskUnitOfWork.ReadMarks
             Get
                 Return _readMarks
             End Get
@@ -207,13 +207,13 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Tasks As Models.TaskManagement.ITasksRepository Implements ISolrotroUnitOfWork.Tasks, ITaskUnitOfWork.Tasks
+        Public ReadOnly Property Tasks As Models.TaskManagement.ITasksRepository Implements ISolrotroUnitOfWork.Tasks, ITaskUnitOfWork.Tasks, IFlatTaskUnitOfWork.TaskRepository
             Get
                 Return _tasks
             End Get
         End Property
 
-        Public ReadOnly Property States As Models.Common.IStatesRepository Implements IMeetingsUnitOfWork.States, ITaskUnitOfWork.States, IFlatTaskUnitOfWork.States, ISolrotroUnitOfWork.States
+        Public ReadOnly Property States As Models.Common.IStatesRepository Implements Models.MeetingManagement.IMeetingsUnitOfWork.States, ITaskUnitOfWork.States, IFlatTaskUnitOfWork.States, ISolrotroUnitOfWork.States
             Get
                 Return _states
             End Get
@@ -246,19 +246,19 @@ Namespace Solrotro
             End Get
         End Property
 
-        Private ReadOnly Property TaskContext As Models.TaskManagement.ITaskContextsRepository
+        Private ReadOnly Property TaskContext As Models.TaskManagement.ITaskContextsRepository Implements ISolrotroUnitOfWork.TaskContext, ITaskUnitOfWork.TaskContext
             Get
                 Return _taskContext
             End Get
         End Property
 
-        Public ReadOnly Property Notes As Models.Notes.INotesRepository Implements IMeetingsUnitOfWork.Notes, ITaskUnitOfWork.Notes, ISolrotroUnitOfWork.Notes
+        Public ReadOnly Property Notes As Models.Notes.INotesRepository Implements Models.MeetingManagement.IMeetingsUnitOfWork.Notes, ITaskUnitOfWork.Notes, ISolrotroUnitOfWork.Notes, IFlatTaskUnitOfWork.NotesRepository
             Get
                 Return _notes
             End Get
         End Property
 
-        Public ReadOnly Property Documents As Models.Documents.IDocumentsUnitOfWork Implements IMeetingsUnitOfWork.Documents, ISolrotroUnitOfWork.Documents
+        Public ReadOnly Property Documents As Models.Documents.IDocumentsUnitOfWork Implements Models.MeetingManagement.IMeetingsUnitOfWork.Documents, ISolrotroUnitOfWork.Documents, IFlatTaskUnitOfWork.DocumentsRepository
             Get
                 Return _documents
             End Get
@@ -278,19 +278,19 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Typs As Models.Common.ITypesRepository Implements ISolrotroUnitOfWork.Typs, ISolrotroUnitOfWork.Types
+        Public ReadOnly Property Typs As Models.Common.ITypesRepository Implements ISolrotroUnitOfWork.Typs, ISolrotroUnitOfWork.Types, Models.TreeLists.ITreeListUnitOfWork.Types
             Get
                 Return _typ
             End Get
         End Property
 
-        Public ReadOnly Property Categorys As Models.Common.ICategoriesRepository Implements ISolrotroUnitOfWork.Categorys, IDocumentsUnitOfWork.Categorys, ISolrotroUnitOfWork.Categories
+        Public ReadOnly Property Categorys As Models.Common.ICategoriesRepository Implements ISolrotroUnitOfWork.Categorys, Models.Documents.IDocumentsUnitOfWork.Categorys, IFlatTaskUnitOfWork.Categories, ITaskUnitOfWork.Categories, Models.Rooms.IRoomsUnitOfWork.Categories, Models.Cashbook.IBookingsUnitOfWork.Categories, Models.MeetingManagement.IMeetingsUnitOfWork.Categories
             Get
                 Return _category
             End Get
         End Property
 
-        Public ReadOnly Property Groups As Models.Common.IGroupsRepository Implements IMeetingsUnitOfWork.Groups, IDocumentsUnitOfWork.Groups, IRoomsUnitOfWork.Groups, IBookingsUnitOfWork.Groups, ISolrotroUnitOfWork.Groups
+        Public ReadOnly Property Groups As Models.Common.IGroupsRepository Implements Models.MeetingManagement.IMeetingsUnitOfWork.Groups, Models.Documents.IDocumentsUnitOfWork.Groups, Models.Rooms.IRoomsUnitOfWork.Groups, Models.Cashbook.IBookingsUnitOfWork.Groups, ISolrotroUnitOfWork.Groups
             Get
                 Return _group
             End Get
@@ -323,7 +323,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Holidays As Models.Common.IHolidaysRepository Implements IRoomsUnitOfWork.Holidays, ISolrotroUnitOfWork.Holidays
+        Public ReadOnly Property Holidays As Models.Common.IHolidaysRepository Implements Models.Rooms.IRoomsUnitOfWork.Holidays, ISolrotroUnitOfWork.Holidays
             Get
                 Return _holidays
             End Get
@@ -336,20 +336,20 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property MeetingAlternativesVotingsRepository As Models.MeetingManagement.IAlternativeVotingsRepository Implements ISolrotroUnitOfWork.MeetingAlternativesVotingsRepository, ISolrotroUnitOfWork.MeetingAlternativesVotings
+        Public ReadOnly Property MeetingAlternativesVotingsRepository As Models.MeetingManagement.IAlternativeVotingsRepository Implements ISolrotroUnitOfWork.MeetingAlternativesVotingsRepository
             Get
                 Return _meetingAlternativesVotings
             End Get
         End Property
 
-        Public ReadOnly Property SettingsUnitOfWork As Models.Common.ISettingsRepository Implements ISolrotroUnitOfWork.SettingsUnitOfWork, ISolrotroUnitOfWork.Settings
+        Public ReadOnly Property SettingsUnitOfWork As Models.Common.ISettingsRepository Implements ISolrotroUnitOfWork.SettingsUnitOfWork
             Get
                 Return _settings
             End Get
         End Property
 
         Public ReadOnly Property TaskHistoryEntries As Models.TaskManagement.ITaskHistoryEntriesRepository _
-            Implements ISolrotroUnitOfWork.TaskHistoryEntries
+            Implements ISolrotroUnitOfWork.TaskHistoryEntries, IFlatTaskUnitOfWork.History, ITaskUnitOfWork.HistoryEntries
             Get
                 Return _taskHistoryEntries
             End Get
@@ -368,7 +368,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property TaskBoardRepository As Models.Solrotro.Tasks.ITaskBoardRepository Implements ISolrotroUnitOfWork.TaskBoardRepository, Models.Solrotro.ISolrotroUnitOfWork.TaskBoards
+        Public ReadOnly Property TaskBoardRepository As Models.Solrotro.Tasks.ITaskBoardRepository Implements ISolrotroUnitOfWork.TaskBoardRepository
             Get
                 Return _taskBoardRepository
             End Get
@@ -380,7 +380,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property TaskFolders As Models.TaskManagement.ITaskFoldersRepository Implements IMeetingsUnitOfWork.TaskFolders, ITaskUnitOfWork.TaskFolders, ISolrotroUnitOfWork.TaskFolders
+        Public ReadOnly Property TaskFolders As Models.TaskManagement.ITaskFoldersRepository Implements Models.MeetingManagement.IMeetingsUnitOfWork.TaskFolders, ITaskUnitOfWork.TaskFolders, ISolrotroUnitOfWork.TaskFolders
             Get
                 Return _taskFolders
             End Get
@@ -434,13 +434,13 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Attachments As Models.Documents.IAttachmentsRepository Implements IDocumentsUnitOfWork.Attachments, ISolrotroUnitOfWork.Attachments
+        Public ReadOnly Property Attachments As Models.Documents.IAttachmentsRepository Implements Models.Documents.IDocumentsUnitOfWork.Attachments, Models.MeetingManagement.IMeetingsUnitOfWork.Attachments
             Get
                 Return _attachments
             End Get
         End Property
 
-        Public ReadOnly Property Businesses As Models.Assignment.IBusinessesRepository Implements IMeetingsUnitOfWork.Businesses, IFlatTaskUnitOfWork.Businesses, IPlansUnitOfWork.Businesses, ISolrotroUnitOfWork.Businesses
+        Public ReadOnly Property Businesses As Models.Assignment.IBusinessesRepository Implements Models.MeetingManagement.IMeetingsUnitOfWork.Businesses, IFlatTaskUnitOfWork.Businesses, Models.Plans.IPlansUnitOfWork.Businesses, ISolrotroUnitOfWork.Businesses
             Get
                 Return _businesses
             End Get
@@ -453,14 +453,14 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Departments As Models.Assignment.IDepartmentsRepository Implements IMeetingsUnitOfWork.Departments, IFlatTaskUnitOfWork.Departments, IPlansUnitOfWork.Departments, ISolrotroUnitOfWork.Departments
+        Public ReadOnly Property Departments As Models.Assignment.IDepartmentsRepository Implements Models.MeetingManagement.IMeetingsUnitOfWork.Departments, IFlatTaskUnitOfWork.Departments, Models.Plans.IPlansUnitOfWork.Departments, ISolrotroUnitOfWork.Departments
             Get
                 Return _departments
             End Get
         End Property
 
         ''' <summary>
-        ''' Private implementation of IMeetingsUnitOfWork.Meetings. It returns _meetingsRepository,
+        ''' Private implementation of Models.MeetingManagement.IMeetingsUnitOfWork.Meetings. It returns _meetingsRepository,
         ''' a different instance and type from the _meetings exposed as SolrotroMeetings.
         ''' </summary>
         Private ReadOnly Property Meetings As Models.MeetingManagement.IMeetingsRepository _
@@ -470,7 +470,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Participants As Models.MeetingManagement.IParticipantsRepository Implements IProtocolsUnitOfWork.Participants, ISolrotroUnitOfWork.Participants
+        Public ReadOnly Property Participants As Models.MeetingManagement.IParticipantsRepository Implements Models.Common.IProtocolsUnitOfWork.Participants, ISolrotroUnitOfWork.Participants
             Get
                 Return _participants
             End Get
@@ -497,14 +497,14 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Protocols As Models.Common.IProtocolsRepository Implements IProtocolsUnitOfWork.Protocols, ISolrotroUnitOfWork.Protocols
+        Public ReadOnly Property Protocols As Models.Common.IProtocolsRepository Implements Models.Common.IProtocolsUnitOfWork.Protocols, ISolrotroUnitOfWork.Protocols
             Get
                 Return _protocols
             End Get
         End Property
 
         ''' <summary>
-        ''' A private member that implements IMeetingsUnitOfWork.Tasks. It is reachable only through
+        ''' A private member that implements Models.MeetingManagement.IMeetingsUnitOfWork.Tasks. It is reachable only through
         ''' that interface, which keeps it from clashing with the public Tasks property of a
         ''' different type.
         ''' </summary>
@@ -530,7 +530,7 @@ Namespace Solrotro
         End Property
 
         Public ReadOnly Property CustomerList As Models.CustomerManagement.ICustomerListRepository _
-            Implements ISolrotroUnitOfWork.CustomerList
+            Implements ISolrotroUnitOfWork.CustomerList, ITaskUnitOfWork.Customers
             Get
                 Return _customerList
             End Get
@@ -544,19 +544,19 @@ Namespace Solrotro
         End Property
 
         ''' <summary>
-        ''' Implements IMeetingsUnitOfWork.Employments privately. It returns _meetingEmployment, not
+        ''' Implements Models.MeetingManagement.IMeetingsUnitOfWork.Employments privately. It returns _meetingEmployment, not
         ''' _employments, because the two interfaces expect different repository types under the
         ''' same name.
         ''' </summary>
         Private ReadOnly Property IMeetingsUnitOfWork_Employments As Models.Employees.IEmploymentsRepository _
-            Implements Models.MeetingManagement.IMeetingsUnitOfWork.Employments
+            Implements Models.MeetingManagement.IMeetingsUnitOfWork.Employments, Models.Common.IProtocolsUnitOfWork.Employment
             Get
                 Return _meetingEmployment
             End Get
         End Property
 
         Public ReadOnly Property MeetingListRepository As Models.MeetingManagement.IMeetingListRepository _
-            Implements ISolrotroUnitOfWork.MeetingListRepository
+            Implements ISolrotroUnitOfWork.MeetingListRepository, Models.Rooms.IRoomsUnitOfWork.ListMeetings
             Get
                 Return _meetingList
             End Get
@@ -569,7 +569,7 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property Rooms As Models.Rooms.IRoomsUnitOfWork Implements IRoomsUnitOfWork.Rooms, ISolrotroUnitOfWork.Rooms
+        Public ReadOnly Property Rooms As Models.Rooms.IRoomsUnitOfWork Implements Models.MeetingManagement.IMeetingsUnitOfWork.Rooms
             Get
                 Return _rooms
             End Get
@@ -577,10 +577,10 @@ Namespace Solrotro
 
         ''' <summary>
         ''' Implements IFlatTaskUnitOfWork.Meetings privately, so it does not collide with the
-        ''' public SolrotroMeetings or the IMeetingsUnitOfWork members.
+        ''' public SolrotroMeetings or the Models.MeetingManagement.IMeetingsUnitOfWork members.
         ''' </summary>
         Private ReadOnly Property IFlatTaskUnitOfWork_Meetings As Models.TaskManagement.ITaskMeetingsRepository _
-            Implements IFlatTaskUnitOfWork.Meetings
+            Implements IFlatTaskUnitOfWork.Meetings, ITaskUnitOfWork.MeetingLinks
             Get
                 Return _taskMeetings
             End Get
@@ -669,13 +669,13 @@ Namespace Solrotro
             End Get
         End Property
 
-        Public ReadOnly Property ReservationBook As Models.ReservationBook.IReservationBookRepository Implements IReservationBookUnitOfWork.ReservationBook, ISolrotroUnitOfWork.ReservationBook
+        Public ReadOnly Property ReservationBook As Models.ReservationBook.IReservationBookRepository Implements Models.ReservationBook.IReservationBookUnitOfWork.ReservationBook, ISolrotroUnitOfWork.ReservationBook
             Get
                 Return _reservationBook
             End Get
         End Property
 
-        Private ReadOnly Property ReservationRooms As Models.Rooms.IRoomsRepository
+        Private ReadOnly Property ReservationRooms As Models.Rooms.IRoomsRepository Implements Models.Rooms.IRoomsUnitOfWork.Rooms, Models.ReservationBook.IReservationBookUnitOfWork.RoomsList
             Get
                 Return _reservationRooms
             End Get
@@ -984,7 +984,7 @@ Namespace Solrotro
 
             _taskContext = New TaskContextsRepository(contextFactory)
             _documents = New DocumentsUnitOfWork(contextFactory)
-            _customer = New CustomersRepository(contextFactory)
+            _customer = New Repositories.CustomerManagement.CustomersRepository(contextFactory)
             _typ = New TypesRepository(contextFactory)
             _pin = New PinsUnitOfWork(contextFactory)
             _category = New CategoriesRepository(contextFactory)
@@ -1007,7 +1007,7 @@ Namespace Solrotro
             _views = New Repositories.Common.ViewsRepository(contextFactory)
             _taskFolders = New FoldersRepository(contextFactory)
             _absenceRepository = New AbsencesRepository(contextFactory)
-            _team = New TeamsRepository(contextFactory)
+            _team = New Repositories.Organization.TeamsRepository(contextFactory)
             _treeLists = New TreeListRepository(contextFactory)
             _treeItems = New TreeListItemRepository(contextFactory)
             _remindings = New Repositories.Remindings.RemindingsRepository(contextFactory)
@@ -1031,7 +1031,7 @@ Namespace Solrotro
             _customerList = New CustomerListDataAccess(contextFactory)
             _reservations = New MeetingReservationsRepository(contextFactory)
             ' A separate EmploymentsRepository from the Feeds one assigned to _employments. The
-            ' two are different types, serving IMeetingsUnitOfWork and ISolrotroUnitOfWork
+            ' two are different types, serving Models.MeetingManagement.IMeetingsUnitOfWork and ISolrotroUnitOfWork
             ' respectively.
             _meetingEmployment = New Repositories.Employees.EmploymentsRepository(contextFactory)
             _meetingList = New Repositories.MeetingManagement.MeetingListRepository(contextFactory)
@@ -1225,7 +1225,7 @@ Namespace Solrotro
         ''' LiteDatabase, has the three local mail repositories write into it and disposes it
         ''' afterwards. It does not clear pending changes; SaveChanges does that after calling it.
         ''' </summary>
-        Public Sub SaveLocalChanges() Implements ISolrotroUnitOfWork.SaveLocalChanges
+        Public Sub SaveLocalChanges()
             If _localDbFactory IsNot Nothing Then
                 ' One database instance serves all three repositories for this save and is
                 ' disposed when the Using block ends.
@@ -1246,8 +1246,7 @@ Namespace Solrotro
         ''' changes. That lets a caller combine this unit of work with other work in the same
         ''' context and decide when to commit.
         ''' </summary>
-        Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities) _
-            Implements ISolrotroUnitOfWork.SaveChanges
+        Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities)
 
             ' Each call only stages its pending changes into the shared context. Nothing reaches
             ' the database until the caller commits, so a failure in one repository leaves the
