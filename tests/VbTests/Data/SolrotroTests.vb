@@ -1,6 +1,8 @@
 Imports HumanResourcesEnums
 Imports Lorvator.DataModels.HumanResources
+Imports Models.Solrotro.Companyboard
 Imports Repositories.Solrotro
+Imports ViewModels.Solrotro.Calendar
 Imports Xunit
 
 Namespace DataTests
@@ -29,6 +31,48 @@ Namespace DataTests
             tasks.MarkAsChanged(rootData)
             tasks.SaveChanges()
             Assert.Equal("Kasse tauschen", New CustomerProjectTasksRepository(Contexts.ContextFactory).GetTask(root.TaskUID).Name)
+        End Sub
+        <Fact>
+        Public Sub UnitOfWorkSavesAProjectTaskChangedThroughIt()
+            Dim task As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Angebot", .Art = TaskArten.Task, .KundenprojektUID = Guid.NewGuid(), .ErstelltAm = Date.Now}
+            Store(task)
+            Dim work As New SolrotroUnitOfWork(Contexts.ContextFactory, Nothing)
+            Dim data = work.CustomerProjectTasks.GetTask(task.TaskUID)
+            data.Priority = TaskPrioritäten.Hoch
+            work.CustomerProjectTasks.MarkAsChanged(data)
+            work.SaveChanges()
+            Assert.Equal(TaskPrioritäten.Hoch, New SolrotroUnitOfWork(Contexts.ContextFactory, Nothing).CustomerProjectTasks.GetTask(task.TaskUID).Priority)
+        End Sub
+
+        <Fact>
+        Public Sub CalendarShowsTheActiveSpecialDaysOfTheEmploymentsBusinessAndDepartment()
+            Dim services As New SignedIn()
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = services.Employment, .MitarbeiterUID = Guid.NewGuid(), .StammbetriebUID = Guid.NewGuid(), .StammabteilungUID = Guid.NewGuid()}
+            Dim fair As New FST_Sondertage With {.SondertagUID = Guid.NewGuid(), .Bezeichnung = "Messe", .Datum = #2031-05-06#, .Priorität = 1, .Aktiv = True}
+            Dim dropped As New FST_Sondertage With {.SondertagUID = Guid.NewGuid(), .Bezeichnung = "Inventur", .Datum = #2031-05-07#, .Aktiv = False}
+            Store(employment, fair, dropped,
+                  New FST_SondertageZuordnungen With {.SondertagUID = fair.SondertagUID, .BetriebUID = employment.StammbetriebUID, .AbteilungUID = employment.StammabteilungUID},
+                  New FST_SondertageZuordnungen With {.SondertagUID = dropped.SondertagUID, .BetriebUID = employment.StammbetriebUID, .AbteilungUID = employment.StammabteilungUID})
+
+            Dim calendar As New CalendarViewModel(New SolrotroUnitOfWork(Contexts.ContextFactory, Nothing), services)
+            calendar.LoadDayItems(#2031-05-01#, #2031-05-31#).Wait()
+            Assert.Equal("Messe", calendar.CalendarItems.GetVisibleItem(#2031-05-06#).Name)
+            Assert.Null(calendar.CalendarItems.GetVisibleItem(#2031-05-07#))
+        End Sub
+
+        <Fact>
+        Public Sub CompanyboardListsTheBusinessesEmploymentsWithDefaultContactsAndDetails()
+            Dim person As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Vorname = "Eva", .Name = "Brandt"}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = person.MitarbeiterUID, .StammbetriebUID = Guid.NewGuid(), .Bezeichnung = "Vertrieb"}
+            Dim mail As New Kontaktwege With {.KontaktwegUID = Guid.NewGuid(), .LinkTyp = KontaktLinkTypen.Mitarbeiter, .LinkUID = person.MitarbeiterUID, .Bezeichnung = "Büro", .Wert = "eva@example.org", .Typ = KontaktTypen.Mail, .IstStandard = True}
+            Dim privat As New Kontaktwege With {.KontaktwegUID = Guid.NewGuid(), .LinkTyp = KontaktLinkTypen.Mitarbeiter, .LinkUID = person.MitarbeiterUID, .Bezeichnung = "Privat", .Wert = "0171", .Typ = KontaktTypen.MobilPrivat, .Sichtbarkeitslevel = Sichtbarkeitslevel.Leiter}
+            Store(person, employment, mail, privat)
+
+            Dim board = New SolrotroUnitOfWork(Contexts.ContextFactory, Nothing).Companyboard
+            Dim listed = board.GetEmploymentsList(New CompanyBoardFilter With {.EmploymentId = Guid.NewGuid(), .Businesses = {employment.StammbetriebUID}}).Single()
+            Assert.Equal("Eva Brandt", listed.Name)
+            Assert.Equal("eva@example.org", listed.DefaultMailContact)
+            Assert.Equal({"Büro"}, board.GetEmploymentDetail(listed, Sichtbarkeitslevel.Jeder).ContactWays.Select(Function(c) c.Name))
         End Sub
     End Class
 End Namespace

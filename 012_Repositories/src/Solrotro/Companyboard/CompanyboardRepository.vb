@@ -31,16 +31,17 @@ Namespace Solrotro.Companyboard
         Public Function GetEmploymentsList(filter As CompanyBoardFilter) As IEnumerable(Of ListEmployment) Implements ICompanyboardRepository.GetEmploymentsList
             If filter Is Nothing Then Throw New ArgumentNullException(NameOf(filter))
             Dim today = Date.Today
-            Dim businesses = filter.Businesses?.ToList, departments = filter.Departments?.ToList, teams = filter.Teams?.ToList
+            Dim anyBusiness = filter.Businesses Is Nothing, anyDepartment = filter.Departments Is Nothing, anyTeam = filter.Teams Is Nothing
+            Dim businesses = If(filter.Businesses, {}).ToList, departments = If(filter.Departments, {}).ToList, teams = If(filter.Teams, {}).ToList
             Dim visibility As Integer = filter.Visibility
             Using context As Entities = _contextFactory.Invoke()
                 context.SetAsReadOnly()
                 context.Database.Connection.Open()
                 Dim employments = (From e In context.ADR_BeschäftigungenSet
                                    Where (Not e.Von.HasValue OrElse e.Von.Value <= today) AndAlso (Not e.Bis.HasValue OrElse e.Bis.Value >= today) AndAlso
-                                         (businesses Is Nothing OrElse businesses.Contains(e.StammbetriebUID)) AndAlso
-                                         (departments Is Nothing OrElse departments.Contains(e.StammabteilungUID)) AndAlso
-                                         (teams Is Nothing OrElse context.ADR_TeamZuordnungenSet.Any(Function(t) t.BeschäftigungUID = e.BeschäftigungUID AndAlso teams.Contains(t.TeamUID)))
+                                         (anyBusiness OrElse businesses.Contains(e.StammbetriebUID)) AndAlso
+                                         (anyDepartment OrElse departments.Contains(e.StammabteilungUID)) AndAlso
+                                         (anyTeam OrElse context.ADR_TeamZuordnungenSet.Any(Function(t) t.BeschäftigungUID = e.BeschäftigungUID AndAlso teams.Contains(t.TeamUID)))
                                    From person In context.ADRSet.Where(Function(p) p.MitarbeiterUID = e.MitarbeiterUID).DefaultIfEmpty()
                                    From business In context.FST_BetriebeSet.Where(Function(b) b.BetriebUID = e.StammbetriebUID).DefaultIfEmpty()
                                    From department In context.FST_AbteilungenSet.Where(Function(d) d.AbteilungUID = e.StammabteilungUID).DefaultIfEmpty()
