@@ -74,5 +74,15 @@ Namespace DataTests
             Assert.Equal("eva@example.org", listed.DefaultMailContact)
             Assert.Equal({"Büro"}, board.GetEmploymentDetail(listed, Sichtbarkeitslevel.Jeder).ContactWays.Select(Function(c) c.Name))
         End Sub
+        <Fact>
+        Public Sub MyDayHoldsTheEmploymentsPlannedTasksAndMeetingsInStartOrder()
+            Dim employmentId = Guid.NewGuid()
+            Dim task As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Bericht", .Art = TaskArten.Task, .BearbeiterUID = employmentId, .GeplantVon = #2031-06-02 11:00#, .GeplantBis = #2031-06-02 12:00#, .ErstelltAm = Date.Now}
+            Dim meeting As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Jour fixe", .Von = #2031-06-02 9:00#, .Bis = #2031-06-02 10:00#}
+            Store(task, meeting, New TerminTeilnehmer With {.TerminTeilnehmerUID = Guid.NewGuid(), .TerminUID = meeting.TerminUID, .BeschäftigungUID = employmentId})
+
+            Dim day = New SolrotroUnitOfWork(Contexts.ContextFactory, Nothing).MyDayAppointment.GetMyDayAppointments(#2031-06-02#, #2031-06-03#, employmentId)
+            Assert.Equal({"Jour fixe", "Bericht"}, day.Select(Function(a) a.Titel))
+        End Sub
     End Class
 End Namespace
