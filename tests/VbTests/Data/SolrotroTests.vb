@@ -12,7 +12,7 @@ Namespace DataTests
         Public Sub ProjectTasksAreListedWithStateAndSubtasksHiddenOnesOnlyById()
             Dim projectId = Guid.NewGuid()
             Dim state As New Statuswerte With {.StatusUID = Guid.NewGuid(), .Bezeichnung = "In Arbeit", .Kürzel = "IA", .SortId = 3, .InternerWert = AufgabenStatusInternals.InArbeit}
-            Dim root As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Kasse", .Art = TaskArten.Task, .KundenprojektUID = projectId, .StatusUID = state.StatusUID, .Prio = 2, .ErstelltAm = Date.Now}
+            Dim root As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Kasse", .Art = TaskArten.Task, .KundenprojektUID = projectId, .StatusUID = state.StatusUID, .Prio = 2, .BearbeiterUID = Guid.NewGuid(), .ErstelltAm = Date.Now}
             Dim subTask As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Drucker", .Art = TaskArten.Task, .KundenprojektUID = projectId, .ParentTaskUID = root.TaskUID, .ErstelltAm = Date.Now}
             Dim hidden As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Alt", .Art = TaskArten.Task, .KundenprojektUID = projectId, .Anzeigestatus = TaskAnzeigeStatus.Storniert, .ErstelltAm = Date.Now}
             Store(state, root, subTask, hidden)
@@ -25,6 +25,8 @@ Namespace DataTests
             Assert.Equal(1, rootData.SubTasksCountTotal)
             Assert.Equal("Kasse", listed.Single(Function(t) t.TaskUID = subTask.TaskUID).ParentTaskName)
             Assert.Equal({"Kasse"}, tasks.GetTasks({projectId}, loadSubTasks:=False).Select(Function(t) t.Name))
+            Dim editorsTasks As New ViewModels.Solrotro.Queries.ProjectTasksQueryEmployeeTasks(root.BearbeiterUID.Value, {Guid.Empty}, {TaskPrioritäten.Hoch})
+            Assert.Equal({"Kasse"}, tasks.GetTasks({projectId}, editorsTasks).Select(Function(t) t.Name))
             Assert.Equal("Alt", tasks.GetTask(hidden.TaskUID, internalSort:=7).Name)
 
             rootData.Name = "Kasse tauschen"
