@@ -74,8 +74,7 @@ Namespace MeetingManagement
 
         ''' <summary>
         ''' The meetings the query selects, with the names and colors of their factory, department,
-        ''' category, group and state; the day is cut from the start in memory, as the database's
-        ''' provider knows no TruncateTime.
+        ''' category, group and state; the day is cut from the start in memory.
         ''' </summary>
         Private Shared Function GetListMeetings(context As Entities, query As Expression(Of Func(Of Termine, Boolean))) As List(Of ListMeeting)
             Dim meetings = (From m In context.TermineSet.Where(query)
