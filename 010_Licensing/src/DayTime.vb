@@ -81,9 +81,9 @@ Public Class DayTime
 
     Public Shared Function SecondsDifference(ByVal dt1 As DateTime, ByVal dt2 As DateTime) As Integer
         Dim ts As TimeSpan = dt1.Subtract(dt2)
-        ' Combines hours, minutes and seconds: 1 h 2 min 3 s gives 3723. The result is negative
-        ' when dt1 is earlier.
-        Return ts.Seconds + (ts.Minutes * 60) + (ts.Hours * 3600)
+        ' Combines days, hours, minutes and seconds: 1 h 2 min 3 s gives 3723, 1 day 3 s gives
+        ' 86403. The result is negative when dt1 is earlier.
+        Return ts.Seconds + (ts.Minutes * 60) + (ts.Hours * 3600) + (ts.Days * 86400)
     End Function
 
 

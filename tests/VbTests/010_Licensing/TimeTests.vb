@@ -29,6 +29,7 @@ Namespace LicensingTests
         Public Sub DayTimeCountsSecondsAndFallsBackToTheSystemClock()
             Assert.Equal(3723, DayTime.SecondsDifference(New Date(2026, 1, 1, 1, 2, 3), New Date(2026, 1, 1)))
             Assert.Equal(-16, DayTime.SecondsDifference(New Date(2026, 1, 1), New Date(2026, 1, 1, 0, 0, 16)))
+            Assert.Equal(86403, DayTime.SecondsDifference(New Date(2026, 1, 2, 0, 0, 3), New Date(2026, 1, 1)))
 
             ' The time servers are this machine, which runs none: the system clock answers.
             Dim before As Date = Date.UtcNow
