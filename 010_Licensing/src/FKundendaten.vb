@@ -135,8 +135,8 @@ Public Class FKundendaten
             With dtpVon1
                 ' The bounds are widened before Value is set because Value must lie between
                 ' MinDate and MaxDate.
-                .MinDate = Date.MinValue
-                .MaxDate = Date.MaxValue
+                .MinDate = DateTimePicker.MinimumDateTime
+                .MaxDate = DateTimePicker.MaximumDateTime
                 .Value = New Date(value.Ticks).AddYears(1900)
             End With
         End Set
@@ -148,8 +148,8 @@ Public Class FKundendaten
         End Get
         Set(value As TimeSpan)
             With dtpVon2
-                .MinDate = Date.MinValue
-                .MaxDate = Date.MaxValue
+                .MinDate = DateTimePicker.MinimumDateTime
+                .MaxDate = DateTimePicker.MaximumDateTime
                 .Value = New Date(value.Ticks).AddYears(1900)
             End With
         End Set
@@ -161,8 +161,8 @@ Public Class FKundendaten
         End Get
         Set(value As TimeSpan)
             With dtpBis1
-                .MinDate = Date.MinValue
-                .MaxDate = Date.MaxValue
+                .MinDate = DateTimePicker.MinimumDateTime
+                .MaxDate = DateTimePicker.MaximumDateTime
                 .Value = New Date(value.Ticks).AddYears(1900)
             End With
         End Set
@@ -174,8 +174,8 @@ Public Class FKundendaten
         End Get
         Set(value As TimeSpan)
             With dtpBis2
-                .MinDate = Date.MinValue
-                .MaxDate = Date.MaxValue
+                .MinDate = DateTimePicker.MinimumDateTime
+                .MaxDate = DateTimePicker.MaximumDateTime
                 .Value = New Date(value.Ticks).AddYears(1900)
             End With
         End Set
