@@ -659,6 +659,7 @@ Partial Class FProtectionInfo
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.Margin = New System.Windows.Forms.Padding(4, 4, 4, 4)
         Me.MaximizeBox = False
+        Me.MaximumSize = New System.Drawing.Size(650, 612)
         Me.MinimizeBox = False
         Me.Name = "FProtectionInfo"
         Me.ShowInTaskbar = False
