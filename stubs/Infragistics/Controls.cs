@@ -61,12 +61,27 @@ namespace Infragistics.Win.Misc
         public bool UseAppStyling { get; set; } = true;
     }
 
-    /// <summary>A panel whose children go into its ClientArea, which fills it.</summary>
+    /// <summary>
+    /// A panel whose children go into its ClientArea, which fills it. A designer adds the children
+    /// before it sizes the panel: until the panel is shown, the client area takes each new size of
+    /// the panel at once without moving the children, and a scaling of the form scales the children
+    /// but not the client area, so the children's anchors are measured from the panel's own size.
+    /// </summary>
     public class UltraPanel : Panel
     {
+        private sealed class ClientAreaPanel : Panel
+        {
+            protected override void ScaleControl(SizeF factor, BoundsSpecified specified) { }
+        }
+
         private Appearance _appearance;
-        public UltraPanel() { ClientArea = new Panel { Dock = DockStyle.Fill }; Controls.Add(ClientArea); }
+        public UltraPanel() { ClientArea = new ClientAreaPanel { Dock = DockStyle.Fill }; Controls.Add(ClientArea); }
         public Panel ClientArea { get; }
+        protected override void OnSizeChanged(System.EventArgs e)
+        {
+            if (!IsHandleCreated) { ClientArea.SuspendLayout(); ClientArea.Bounds = DisplayRectangle; ClientArea.ResumeLayout(false); }
+            base.OnSizeChanged(e);
+        }
         public Appearance Appearance { get => _appearance; set { _appearance = value; value?.ApplyTo(this); } }
         public bool UseAppStyling { get; set; } = true;
         public DefaultableBoolean UseOsThemes { get; set; }
