@@ -75,7 +75,7 @@ Module Program
         Open(New FInfoDialog(Nothing, Nothing, ProgrammId, lizenzDbPfad, LizenzStrukturVersion, DaysUntilInfo, DaysUntilWarning, settings))
         Open(New FProtectionInfo())
         Open(New SerNrAuswahl())
-        Open(New FKundendaten())
+        Open(New FKundendaten With {.Von1 = New TimeSpan(8, 0, 0), .Bis1 = New TimeSpan(12, 0, 0), .Von2 = New TimeSpan(13, 0, 0), .Bis2 = New TimeSpan(17, 0, 0)})
         Protection.ShowActivation(Nothing, Nothing, Protection.ShowProtection.ForceShowing, ProgrammId, lizenzDbPfad, LizenzStrukturVersion, settings, DaysUntilInfo, DaysUntilWarning)
         Console.WriteLine($"Modus nach der Aktivierung: {Protection.w.ProgrammModusToString}")
     End Sub
