@@ -16,7 +16,7 @@ Namespace LicensingTests
         Private Const Version As Integer = 11
 
         ''' <summary>The host's settings, kept in memory.</summary>
-        Private Class Settings
+        Friend Class Settings
             Implements IProtectionSettingsProvider
             Public Property Seriennummer As String = String.Empty Implements IProtectionSettingsProvider.Seriennummer
             Public Property LizenzDbVersion As Double Implements IProtectionSettingsProvider.LizenzDbVersion
@@ -33,7 +33,7 @@ Namespace LicensingTests
             End Sub
         End Class
 
-        Private Shared Function NewProtection(settings As Settings) As Protection
+        Friend Shared Function NewProtection(settings As Settings) As Protection
             Return New Protection(ProgId, Version, Path.Combine(Path.GetTempPath(), "GLSysUse.liz"), Protection.ELizenzUpdateStatus.NotExecuted, Nothing, settings)
         End Function
 
