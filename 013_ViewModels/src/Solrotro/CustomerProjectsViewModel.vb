@@ -185,6 +185,7 @@ Partial Public Class CustomerProjectsViewModel
         Try
             BusyOperations += 1
             _customerProjects = Await Task.Factory.StartNew(Function() GetProjects())
+            If _taskTypes.Count = 0 Then Await Task.Factory.StartNew(Sub() LoadTaskFilters())
             OnPropertyChanged(NameOf(Projects))
             Dim selectedId = If(_selectedProject?.ProjectUID, Guid.Empty)
             _selectedProject = If(_customerProjects.FirstOrDefault(Function(s) s.ProjectUID = selectedId), _customerProjects.FirstOrDefault)
@@ -196,6 +197,16 @@ Partial Public Class CustomerProjectsViewModel
             BusyOperations -= 1
         End Try
     End Function
+
+    ''' <summary>
+    ''' The task filters offer every task type, "Keiner" for tasks without one, and every priority,
+    ''' each chosen, so the project's tasks show until the user narrows them.
+    ''' </summary>
+    Private Sub LoadTaskFilters()
+        _taskTypes = _repository.Typs.GetTypes(HumanResourcesEnums.TypTypen.Tasks).Select(Function(s) New FilterData(Of Guid)(s.Name, s.TypeUID, True)).ToList
+        _taskTypes.Insert(0, New FilterData(Of Guid)("Keiner", Guid.Empty, True))
+        _taskPrioritys = FilterData(Of HumanResourcesEnums.TaskPrioritäten).CreateList(Function(s) HumanResourcesEnums.EnumNames.GetGermanName(s), Function(s) True)
+    End Sub
 
     Private Async Sub TryLoadProjectLinks()
         Try

@@ -29,6 +29,22 @@ Partial Public Class TaskBoardRepository
         SetSprints(references.TasksWithSprint, sprints)
         SetGoals(references.TasksWithGoal, goals)
         SetChapters(references.TasksWithChapter, chapters)
+        SetStates(context, tasks)
+    End Sub
+
+    ''' <summary>
+    ''' The name and sort id of each task's state, which its state column shows and is ordered by.
+    ''' </summary>
+    Private Sub SetStates(context As Entities, tasks As IEnumerable(Of BoardTask))
+        Dim ids = tasks.Where(Function(t) t.StateUID.HasValue).Select(Function(t) t.StateUID.Value).Distinct.ToList
+        Dim states = context.StatuswerteSet.Where(Function(s) ids.Contains(s.StatusUID)).ToDictionary(Function(s) s.StatusUID)
+        Dim state As Statuswerte = Nothing
+        For Each task In tasks
+            If task.StateUID.HasValue AndAlso states.TryGetValue(task.StateUID.Value, state) Then
+                task.StateName = state.Bezeichnung
+                task.StateSortId = state.SortId
+            End If
+        Next
     End Sub
 
     Private Function GetCustomerProjects(context As Entities, ids As IEnumerable(Of Guid)) As Dictionary(Of Guid, (Name As String, SortId As Integer))

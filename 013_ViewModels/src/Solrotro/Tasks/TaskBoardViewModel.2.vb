@@ -173,7 +173,7 @@ Namespace Solrotro.Tasks
                     .OrderBy(Function(project) project.IdPrefix) _
                     .ThenBy(Function(project) project.SortId) _
                     .ThenBy(Function(project) project.Name) _
-                    .Select(Function(project) New Selectable(Of TaskFolder)(project)))
+                    .Select(Function(project) New Selectable(Of TaskFolder)(project) With {.SelectableObjectId = project.ProjectUID, .IsSelected = True}))
             Return result
         End Function
 
@@ -193,7 +193,7 @@ Namespace Solrotro.Tasks
                                             .Name = _services?.GetLocalizationService()?.NoContext}})
             result.AddRange(
                 _repository.TaskContext.GetItems(New Models.Repositories.Query(Of TaskContext)(Function(s) contexts.Contains(s.ContextUID))) _
-                    .Select(Function(context) New Selectable(Of TaskContext)(context)))
+                    .Select(Function(context) New Selectable(Of TaskContext)(context) With {.SelectableObjectId = context.ContextUID, .IsSelected = True}))
             Return result
         End Function
 
@@ -217,7 +217,7 @@ Namespace Solrotro.Tasks
             End If
             result.AddRange(
                 _repository.Employments.GetItems(employments.Select(Function(s) s.GetValueOrDefault)) _
-                    .Select(Function(contact) New Selectable(Of Employment)(contact)))
+                    .Select(Function(contact) New Selectable(Of Employment)(contact) With {.SelectableObjectId = contact.EmploymentUID, .IsSelected = True}))
             Return result
         End Function
 

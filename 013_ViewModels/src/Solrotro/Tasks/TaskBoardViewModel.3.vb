@@ -63,6 +63,7 @@ Partial Public Class TaskBoardViewModel
         result.AddRange((From t In _repository.Typs.GetTypes((From id In typeIds Select id.GetValueOrDefault))
                          Select New Selectable(Of Models.Common.Type) With {
                              .SelectableObjectId = t.TypeUID,
+                             .IsSelected = True,
                              .SelectableObject = t
                          }))
 

@@ -23,7 +23,8 @@ Namespace Solrotro.Tasks
         End Sub
 
         Private Async Sub TrySetDetailTask()
-            DetailTask = Await Task.Factory.StartNew(Function() _repository?.Tasks.GetTask(DetailTask.TaskUID))
+            Dim selectedId = If(_selectedTask?.TaskUID, Guid.Empty)
+            DetailTask = Await Task.Factory.StartNew(Function() _repository?.Tasks.GetTask(selectedId))
         End Sub
 
         Private Async Sub TrySetTaskDetail()
