@@ -47,6 +47,8 @@ Namespace TaskManagement
             Try
                 BusyOperations += 1
                 _taskUID = taskUID
+                States = New ObjectModel.ReadOnlyCollection(Of Models.Common.NameValuePair(Of Guid))(Await GetStates(_context))
+                Types = New ObjectModel.ReadOnlyCollection(Of Models.Common.NameValuePair(Of Guid))(Await GetTypes(_context))
 
                 ' The repository call runs on a worker thread. A missing task yields Nothing, and
                 ' every name below then falls back.
@@ -90,6 +92,18 @@ Namespace TaskManagement
             Else
                 TryLoadTaskDetails(taskUID)
             End If
+        End Function
+
+        ''' <summary>
+        ''' Shows a new task made from the presets, in the standard task state, as a stored task is
+        ''' shown; the next save stores it with its "Erstellt" history entry.
+        ''' </summary>
+        Public Async Function LoadNewTaskAsync(presets As Models.Tasks.NewTaskData) As System.Threading.Tasks.Task
+            Dim newTask = Await System.Threading.Tasks.Task.Factory.StartNew(Function() GetTaskFromNewTaskData(_repository.States.GetDefaultState(StatuswerteTypen.Task)?.StateUID, presets))
+            _repository.Tasks.Add(newTask)
+            Await LoadTaskAsync(newTask.TaskUID)
+            _isNewTask = True
+            TaskHasUnsavedChanges = True
         End Function
 
         ''' <summary>

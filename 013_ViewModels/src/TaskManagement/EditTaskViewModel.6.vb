@@ -35,7 +35,9 @@ Partial Public Class EditTaskViewModel
                 End Sub)
             _notesViewModel.HasChanges = False
             _reminder.HasUnsavedChanges = False
-            ' On failure, _isNewTask and TaskHasUnsavedChanges keep their values.
+            ' The unit of work saves the task and its history; the context its tags and repeat. On
+            ' failure, _isNewTask and TaskHasUnsavedChanges keep their values.
+            Await Threading.Tasks.Task.Factory.StartNew(Sub() _repository.SaveChanges())
             Await _context.SaveChangesAsync()
             _isNewTask = False
             TaskHasUnsavedChanges = False
