@@ -909,14 +909,14 @@ End Enum
 Public Enum AdressLinkTypen
     Keiner
     Person
-    Mitarbeiter
-    Privatadresse
     MitarbeiterTagesAdresse
     Kunde
     KundenAdresse
     Termin
     Location_
     Zugewiesen = Person
+    Mitarbeiter = Person
+    Privatadresse = Person
 End Enum
 
 Public Enum AnhangLinkTypen

@@ -121,6 +121,8 @@ Partial Public Class EmployeeAdministrationViewModel
                 LoadDataEmployeeDegreeOfDisability()
 
                 LoadDataEmployeeAttributesSkills()
+
+                LoadDataEmployeeProperties()
 #End Region
 
             Else

@@ -26,6 +26,7 @@ Partial Public Class EmployeeAdministrationViewModel
         Public Property FamilyMembers As New List(Of FamilyMember)
         Public Property EmployeeDegreesOfDisability As New List(Of DegreeOfDisability)
         Public Property EmployeeAttributesSkills As New List(Of AttributeSkill)
+        Public Property EmployeeProperties As New List(Of AttributeSkill)
         Public Property CompanyAttributeSkills As New List(Of Models.EmployeesAdministration.Company.AttributeSkill)
         Public Property Employment As Models.EmployeesAdministration.Employment.Employment
         Public Property EmploymentAnualData As New List(Of AnualData)
@@ -131,6 +132,7 @@ Partial Public Class EmployeeAdministrationViewModel
 
     Private Sub LoadDataEmployeeFamilyMembers()
         _payload.FamilyMembers = _familyMemberRepository.GetEmployeeFamilyMembers(_payload.EmployeeUID).ToList()
+        _allMemberProperties = _familyMemberPropertyRepository.GetAllFamilyMembersProperties(_payload.FamilyMembers.Select(Function(m) m.FamilyMemberUID).ToList()).ToList()
     End Sub
 
     Private Sub LoadDataEmployeeDegreeOfDisability()
@@ -141,8 +143,21 @@ Partial Public Class EmployeeAdministrationViewModel
         _payload.EmployeeAttributesSkills = _attributeSkillRepository.GetEmployeeAttributesSkills(_payload.EmployeeUID).ToList()
     End Sub
 
+    ''' <summary>
+    ''' The employee's properties are the entries of the type that AddProperty gives, Eigenschaft.
+    ''' </summary>
+    Private Sub LoadDataEmployeeProperties()
+        _payload.EmployeeProperties = _employeePropertyRepository.GetEmployeeAttributesSkills(_payload.EmployeeUID).Where(Function(p) p.CompanyAttributeSkillType = PropertyTyp.Eigenschaft).ToList()
+    End Sub
+
+    ''' <summary>
+    ''' The employment and the cost centres and groups it can be given.
+    ''' </summary>
     Private Sub LoadDataEmploymentBaseData()
         _payload.Employment = _employmentRepository.GetEmployment(_payload.EmploymentUID)
+        EmploymentCostCenters = New BindingList(Of NameValuePair(Of Guid))(GetEmployeeCostCenters)
+        EmploymentEmployeeGroups = New BindingList(Of NameValuePair(Of Guid))(GetEmployeeGroups)
+        EmploymentEmployeeSortGroups = New BindingList(Of NameValuePair(Of Guid))(GetEmployeeSortGroups)
     End Sub
 
     Private Sub LoadDataEmploymentAnualData()
@@ -158,10 +173,10 @@ Partial Public Class EmployeeAdministrationViewModel
     End Sub
 
     ''' <summary>
-    ''' The repository reads a shift model by its own UID only, so the selected model is read again.
+    ''' Of the shift models stored for the employment, the one that began last.
     ''' </summary>
     Private Sub LoadDataEmploymentContractDataWorkingShiftModel()
-        _payload.WorkingShiftModel = If(_workingShiftModel Is Nothing, Nothing, _workingShiftModelRepository.GetWorkingShiftModel(_workingShiftModel.WorkingShiftModelUID))
+        _payload.WorkingShiftModel = _workingShiftModelRepository.GetEmploymentWorkingShiftModels(_payload.EmploymentUID).OrderByDescending(Function(m) m.ValidFrom).FirstOrDefault()
     End Sub
 
     Private Sub LoadDataEmploymentContractDataDefaultWorkingTimeException()
@@ -191,6 +206,7 @@ Partial Public Class EmployeeAdministrationViewModel
             FamilyMembers = New ObjectModel.ObservableCollection(Of FamilyMember)(payload.FamilyMembers)
             EmployeeDegreesOfDisability = New ObjectModel.ObservableCollection(Of DegreeOfDisability)(payload.EmployeeDegreesOfDisability)
             EmployeeAttributesSkills = New ObjectModel.ObservableCollection(Of AttributeSkill)(payload.EmployeeAttributesSkills)
+            EmployeeProperties = New ObjectModel.ObservableCollection(Of AttributeSkill)(payload.EmployeeProperties)
             Employments = New ObjectModel.ObservableCollection(Of Models.EmployeesAdministration.Employment.Employment)(payload.Employments)
         End If
         Employment = If(payload.Employment, payload.Employments.FirstOrDefault(Function(x) x.EmploymentUID = payload.EmploymentUID))

@@ -60,7 +60,7 @@ Partial Public Class EmployeeAdministrationViewModel
         ' Selecting through the property raises all field notifications, so bound fields show
         ' the new entry.
         If setAsNewEmployeeAttributeSkill Then
-            EmployeeAttributeSkill = employeeAttributeSkill
+            Me.EmployeeAttributeSkill = employeeAttributeSkill
         End If
         ' With changeSaveState False, the entry is still added to the repository and the list;
         ' only HasChanges is left as it was.
