@@ -69,7 +69,7 @@ Public Class IncorrectWorktimesCalculator
             If Me.EndDate IsNot Nothing Then
                 Return Me.StartDate < checkedDate AndAlso Me.EndDate.Value > checkedDate
             Else
-                Return Me.StartDate > checkedDate
+                Return Me.StartDate < checkedDate
             End If
 
         End Function

@@ -24,10 +24,10 @@ Inherits ViewModelBase
             ' time.
             tsk = Task.Factory.StartNew(Function()
                                             ' Only non-cancelled rows whose id is in
-                                            ' _globalFilterDepartmentIds are kept. An empty
+                                            ' _globalFilterBusinessIds are kept. An empty
                                             ' selection yields an empty list. ToList runs the
                                             ' query inside the task, off the calling thread.
-                                            Return New ObservableCollection(Of FilterData(Of Guid))(context.FST_AbteilungenSet.Where(Function(x) x.Storno = False AndAlso _globalFilterDepartmentIds.Contains(x.AbteilungUID)).Select(Function(x) New FilterData(Of Guid) With {.Color = x.Farbe, .IsSelected = True, .Name = x.Bezeichnung, .ShortName = x.Kürzel, .Value = x.AbteilungUID}).ToList)
+                                            Return New ObservableCollection(Of FilterData(Of Guid))(context.FST_BetriebeSet.Where(Function(x) x.Storno = False AndAlso _globalFilterBusinessIds.Contains(x.BetriebUID)).Select(Function(x) New FilterData(Of Guid) With {.Color = x.Farbe, .IsSelected = True, .Name = x.Bezeichnung, .ShortName = x.Kürzel, .Value = x.BetriebUID}).ToList)
                                         End Function)
             Await tsk
             ' The task has already finished after Await, so Result does not block.

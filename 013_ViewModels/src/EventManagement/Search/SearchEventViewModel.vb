@@ -307,7 +307,7 @@ Partial Public Class SearchEventViewModel
             .UseTimeRange = UseTimeRangeFilter,
             .UserEmploymentId = employmentId,
             .BusinessIds = If(userRights Is Nothing, Nothing, userRights.Value.Item1),
-            .DepartmentIds = If(userRights Is Nothing, Nothing, userRights.Value.Item2)
+            .DepartmentIds = If(userRights Is Nothing, Nothing, userRights.Value.Item3)
         }
         Return parameters
     End Function
