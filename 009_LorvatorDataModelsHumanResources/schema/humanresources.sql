@@ -677,6 +677,16 @@ CREATE TABLE IF NOT EXISTS `FST_BetriebeAbteilungen` (
   `AbteilungUID` CHAR(36) NOT NULL,
   PRIMARY KEY (`BetriebUID`, `AbteilungUID`)
 ) DEFAULT CHARSET=utf8mb4;
+CREATE TABLE IF NOT EXISTS `FST_BetriebeKostenstellen` (
+  `BetriebUID` CHAR(36) NOT NULL,
+  `KostenstelleUID` CHAR(36) NOT NULL,
+  PRIMARY KEY (`BetriebUID`, `KostenstelleUID`)
+) DEFAULT CHARSET=utf8mb4;
+CREATE TABLE IF NOT EXISTS `FST_BetriebeWunschbuchtypen` (
+  `BetriebUID` CHAR(36) NOT NULL,
+  `WunschbuchtypUID` CHAR(36) NOT NULL,
+  PRIMARY KEY (`BetriebUID`, `WunschbuchtypUID`)
+) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `FST_Benutzer` (
   `BenutzerUID` CHAR(36) NOT NULL,
   `Vorname` LONGTEXT NULL,

@@ -21,10 +21,11 @@ Namespace Assignments
 
             ' Matches cost centers linked to the empty business id or to any of the given
             ' businesses, so an empty list still returns the first kind. It is kept as an
-            ' expression so Entity Framework can turn it into SQL.
+            ' expression so Entity Framework can turn it into SQL; Contains rather than Intersect,
+            ' which MySQL's EF provider does not translate.
             Dim query As Expression(Of Func(Of FST_Kostenstellen, Boolean)) =
                 Function(x) x.FST_Betriebe.Select(Function(y) y.BetriebUID).Contains(Guid.Empty) OrElse
-                    x.FST_Betriebe.Select(Function(y) y.BetriebUID).Intersect(businesses).Any()
+                    x.FST_Betriebe.Select(Function(y) y.BetriebUID).Any(Function(id) businesses.Contains(id))
 
             Dim result = Await GetCostCentersAsync(query)
 

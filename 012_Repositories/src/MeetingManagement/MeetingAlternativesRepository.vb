@@ -117,7 +117,8 @@ Public Class MeetingAlternativesRepository
 		' for yes and 2 for no.
 		Return From x In context.TerminalternativenSet
 			   Join meeting In context.TermineSet On x.TerminUID Equals meeting.TerminUID
-			   Select x, meeting, meetingCategory = If(meeting.KategorieUID.HasValue, context.KategorienSet.FirstOrDefault(Function(s) s.KategorieUID = meeting.KategorieUID.Value), Nothing)
+			   Group Join c In context.KategorienSet On meeting.KategorieUID Equals c.KategorieUID Into categories = Group
+			   From meetingCategory In categories.DefaultIfEmpty()
 			   Select New MeetingAlternative With {
 				.AlternativeUID = x.TerminalternativeUID,
 				.Day = x.Datum,

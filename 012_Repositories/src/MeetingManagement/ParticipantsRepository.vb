@@ -96,8 +96,8 @@ Namespace MeetingManagement
                 Dim foreignParticipants = GetForeignParticipants(context) _
                     .Where(Function(x) x.MeetingUID = meetingId AndAlso Not updatedParticipants.Contains(x.ParticipantUID)).ToList()
 
-                Dim contactPersonParticipants = GetContactPersonParticipants(context) _
-                    .Where(Function(x) x.MeetingUID = meetingId AndAlso Not updatedParticipants.Contains(x.ParticipantUID)).ToList()
+                Dim contactPersonParticipants = WithEmailAddresses(context, GetContactPersonParticipants(context) _
+                    .Where(Function(x) x.MeetingUID = meetingId AndAlso Not updatedParticipants.Contains(x.ParticipantUID)).ToList())
 
                 'Add new Entities in current context
                 Dim newParticipants = _newParticipants.Union(_changedParticipants).Where(Function(x) x.MeetingUID = meetingId AndAlso Not _deletedParticipants.Contains(x.ParticipantUID))
@@ -128,8 +128,8 @@ Namespace MeetingManagement
                 ' participantId are still added below.
                 Select Case type
                     Case TerminTeilnehmerarten.Kunde
-                        dtoParticipants = GetContactPersonParticipants(context) _
-                            .Where(Function(x) Not updatedParticipants.Contains(x.ParticipantUID) AndAlso x.TypeItemUID = participantId).ToList()
+                        dtoParticipants = WithEmailAddresses(context, GetContactPersonParticipants(context) _
+                            .Where(Function(x) Not updatedParticipants.Contains(x.ParticipantUID) AndAlso x.TypeItemUID = participantId).ToList())
                     Case TerminTeilnehmerarten.Mitarbeiter
                         dtoParticipants = GetEmploymentParticipants(context) _
                             .Where(Function(x) Not updatedParticipants.Contains(x.ParticipantUID) AndAlso x.TypeItemUID = participantId).ToList()
@@ -203,20 +203,16 @@ Namespace MeetingManagement
 
         Private Function GetContactPersonParticipants(context As Entities) As IQueryable(Of Participant)
             ' Inner join: a customer participant whose contact person row is missing is left out.
-            ' email is one contact row with Typ 10 for that person, or Nothing when there is none,
-            ' which gives a null EmailAddress.
+            ' The e-mail address is set by WithEmailAddresses once the participants are loaded.
             Dim dtoParticipants = (From p In context.TerminKundenTeilnehmerSet
                                    Join y In context.AnsprechpartnerSet On p.AnsprechpartnerUID Equals _
                                                                            y.AnsprechpartnerUID
-                                   Select New With {p, y, .email = CType(context.AnsprechpartnerKontakteSet.FirstOrDefault(Function(cont) cont.AnsprechpartnerUID _
-                                                                                                                                          = y.AnsprechpartnerUID _
-                                                                                                                                      AndAlso cont.Typ = 10), AnsprechpartnerKontakte)})
+                                   Select New With {p, y})
 
             ' Returned as IQueryable, so filters added by callers become part of the same database
             ' query.
             Return dtoParticipants.Select(Function(x) New Participant With _
             {
-                .EmailAddress = If(x.email Is Nothing, Nothing, x.email.Kontakt),
                 .TypeItemFoto = Nothing,
                 .SortId = x.p.SortId,
                 .TypeItemName = x.y.Rufname,
@@ -229,6 +225,21 @@ Namespace MeetingManagement
                 .Type = ParticipantType.CustomerParticipant,
                 .MeetingUID = x.p.TerminUID
             })
+        End Function
+
+        ''' <summary>
+        ''' Sets each contact person participant's e-mail address: one contact row with Typ 10 for
+        ''' that person, or Nothing when there is none. It is loaded after the participants, as the
+        ''' MySQL provider can't translate a FirstOrDefault inside their projection.
+        ''' </summary>
+        Private Shared Function WithEmailAddresses(context As Entities, participants As List(Of Participant)) As List(Of Participant)
+            Dim contactIds = participants.Select(Function(x) x.TypeItemUID).ToList()
+            Dim emails = context.AnsprechpartnerKontakteSet.Where(Function(cont) cont.Typ = 10 AndAlso contactIds.Contains(cont.AnsprechpartnerUID)).
+                Select(Function(cont) New With {cont.AnsprechpartnerUID, cont.Kontakt}).ToList()
+            For Each participant In participants
+                participant.EmailAddress = emails.Where(Function(x) x.AnsprechpartnerUID = participant.TypeItemUID).Select(Function(x) x.Kontakt).FirstOrDefault()
+            Next
+            Return participants
         End Function
 
         ''' <summary>

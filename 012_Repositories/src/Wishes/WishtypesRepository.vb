@@ -74,7 +74,7 @@ Namespace Wishes
             ' A type matches if its business list contains Guid.Empty or shares at least one id
             ' with the argument, and it is not deleted. Example: argument {A}; a type with {A, B}
             ' matches, a type with only {B} does not.
-            Return GetWishtypes(Function(x) (x.Businesses.Contains(Guid.Empty) OrElse x.Businesses.Intersect(businesses).Count > 0) AndAlso Not x.IsDeleted)
+            Return GetWishtypes(Function(x) (x.Businesses.Contains(Guid.Empty) OrElse x.Businesses.Any(Function(id) businesses.Contains(id))) AndAlso Not x.IsDeleted)
 
         End Function
 

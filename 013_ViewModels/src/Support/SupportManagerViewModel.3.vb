@@ -143,16 +143,17 @@ Namespace Support
                         context.Database.Connection.Open()
 
                         ' Because of the inner join, an employment without an ADR row gives no
-                        ' result and falls back. The photo lookup only fills Foto, so a missing
-                        ' photo still yields the name and short name.
+                        ' result and falls back. The photo is loaded after the name, as the MySQL
+                        ' provider can't translate a FirstOrDefault inside the projection, and a
+                        ' missing photo still yields the name and short name.
                         Dim employee = (From emp In context.ADR_BeschäftigungenSet
                                         Join adr In context.ADRSet On emp.MitarbeiterUID Equals adr.MitarbeiterUID
-                                        Let image = context.ADR_FotosSet.FirstOrDefault(Function(s) s.MitarbeiterUID = emp.MitarbeiterUID)
                                         Where emp.BeschäftigungUID = _userEmploymentUID
-                                        Select adr.Rufname, adr.Kürzel, Foto = If(image IsNot Nothing, image.FotoKlein, Nothing)).FirstOrDefault()
+                                        Select adr.MitarbeiterUID, adr.Rufname, adr.Kürzel).FirstOrDefault()
 
                         If employee IsNot Nothing Then
-                            Return New Tuple(Of String, String, Byte())(employee.Rufname, employee.Kürzel, employee.Foto)
+                            Dim image = context.ADR_FotosSet.FirstOrDefault(Function(s) s.MitarbeiterUID = employee.MitarbeiterUID)
+                            Return New Tuple(Of String, String, Byte())(employee.Rufname, employee.Kürzel, If(image IsNot Nothing, image.FotoKlein, Nothing))
                         End If
                         Return New Tuple(Of String, String, Byte())(STR_NOEMPLOYMENT, String.Empty, Nothing)
                     End Using
