@@ -270,11 +270,13 @@ Namespace ServiceTrips
         Private Function GetParticipants(context As Entities) As IQueryable(Of ServiceTripParticipant)
 
             ' Employments with no ADR row are dropped by the inner join, and an employee with
-            ' several ADR rows yields one row per ADR row. Only the first photo found is used, and
-            ' Icon stays Nothing when there is none.
+            ' several ADR rows yields one row per ADR row. The photo is left-joined by its key, as
+            ' the MySQL provider can't translate a FirstOrDefault here, and Icon stays Nothing when
+            ' there is none.
             Dim employees = From x In context.ADR_BeschäftigungenSet
                             Join adr In context.ADRSet On x.MitarbeiterUID Equals adr.MitarbeiterUID
-                            Let image = context.ADR_FotosSet.FirstOrDefault(Function(s) s.MitarbeiterUID = x.MitarbeiterUID)
+                            Group Join f In context.ADR_FotosSet On x.MitarbeiterUID Equals f.MitarbeiterUID Into images = Group
+                            From image In images.DefaultIfEmpty()
                             Select x.BeschäftigungUID, adr.Rufname, Icon = If(image Is Nothing, Nothing, image.FotoKlein)
 
             ' Also an inner join, so participants whose employment is missing from the employee

@@ -72,6 +72,8 @@ Namespace DataTests
             Assert.Equal({business.BetriebUID}, costCenters.Single(Function(x) x.Id = costCenter.KostenstelleUID).BusinessIds)
             Dim wishtypes = New WishtypesRepository(Contexts.ContextFactory).GetWishtypes({business.BetriebUID})
             Assert.Equal({business.BetriebUID}, wishtypes.Single(Function(x) x.TypeUID = wishtype.WunschbuchtypUID).Businesses)
+            Dim portalWishtypes = New WishtypesRepository(Contexts.ContextFactory).GetItems(New ViewModels.EmployeePortal.Queries.WishTypesQuery({business.BetriebUID}))
+            Assert.Contains(portalWishtypes, Function(x) x.TypeUID = wishtype.WunschbuchtypUID)
             Assert.DoesNotContain(Await New CostCentersRepository(Contexts.ContextFactory).GetCostCentersAsync({Guid.NewGuid()}), Function(x) x.Id = costCenter.KostenstelleUID)
         End Function
 

@@ -23,7 +23,7 @@ Namespace EmployeePortal.Queries
 			' A type listing Guid.Empty is selected even when no businesses are given; deleted
 			' types are never selected.
 			Return Function(type) _
-				(type.Businesses.Contains(Guid.Empty) OrElse type.Businesses.Any AndAlso type.Businesses.Intersect(_businesses).Any) _
+				(type.Businesses.Contains(Guid.Empty) OrElse type.Businesses.Any AndAlso type.Businesses.Any(Function(id) _businesses.Contains(id))) _
 					AndAlso type.IsDeleted = False
 
 		End Function
