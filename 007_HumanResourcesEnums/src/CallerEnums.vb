@@ -1167,7 +1167,7 @@ End Enum
 Public Enum NotizStatus
     Aktuell
     Archiviert
-    NichtErledigt = Aktuell
+    NichtErledigt
 End Enum
 
 Public Enum SimpleListTyp

@@ -2,10 +2,12 @@ Imports DynamicInterfaceProxy
 
 ''' <summary>
 ''' Implements interface members dynamically. Property reads return repositories, and
-''' SaveChanges and ClearChanges calls are routed to the factory.
+''' SaveChanges and ClearChanges calls are routed to the factory. The view models handed to
+''' AddSubRepositories pass their saves to it.
 ''' </summary>
 Public Class DynamicDataComponentSystemsProxy
     Inherits DynamicProxy
+    Implements ViewModels.IAutoSaveListener
 
 #Region "Private Fields"
 
@@ -59,7 +61,7 @@ Public Class DynamicDataComponentSystemsProxy
 
 
     Protected Overrides Function TryInvokeMember(interfaceType As Type, name As String, args() As Object, ByRef result As Object) As Boolean
-        ' Methods are matched by name alone. Arguments are ignored and result is left unset.
+        ' Methods are matched by name alone; only AddSubRepositories reads its argument, and result is left unset.
         Select Case name
             Case "ClearChanges"
                 ClearChanges()
@@ -69,13 +71,19 @@ Public Class DynamicDataComponentSystemsProxy
                 SaveChanges()
 
                 Return True
+            Case "AddSubRepositories"
+                For Each viewModel In CType(args(0), IEnumerable(Of Object))
+                    TryCast(viewModel, ViewModels.AutoSaveViewModelBase)?.AddListener(Me)
+                Next
+
+                Return True
             Case Else
                 Return False
         End Select
     End Function
 
 
-    Public Sub SaveChanges()
+    Public Sub SaveChanges() Implements ViewModels.IAutoSaveListener.SaveChanges
 
         ' Repositories write into the shared context, one save commits it all, and pending
         ' changes are cleared only after that save succeeds.

@@ -4,6 +4,7 @@ Namespace Common
   ''' Keeps new, changed and deleted settings in memory until SaveChanges writes them together.
   ''' Lookups ignore these queues and read from a fresh read-only context.
   ''' </summary>
+  <RepositoryComponent>
   Public Class SettingsRepository
     Implements Models.Common.ISettingsRepository
 

@@ -136,14 +136,13 @@ Namespace DCS
         End Function
 
         ''' <summary>
-        ''' Collects interface-typed properties from the interfaces TComponentSystem extends.
-        ''' GetInterfaces does not list the type itself, so its own declared properties are not
-        ''' included here.
+        ''' Collects interface-typed properties from TComponentSystem and the interfaces it extends,
+        ''' each interface once.
         ''' </summary>
         Private Function GetSystemRepositoriesInterfaces(Of TComponentSystem)() As IEnumerable(Of Type)
             Dim compSystemType = GetType(TComponentSystem)
-            Dim systemInterfaces = compSystemType.GetInterfaces()
-            Dim subProperties = systemInterfaces.SelectMany(Function(s) s.GetProperties()).Where(Function(s) s.PropertyType.IsInterface).Select(Function(s) s.PropertyType)
+            Dim systemInterfaces = compSystemType.GetInterfaces().Concat({compSystemType})
+            Dim subProperties = systemInterfaces.SelectMany(Function(s) s.GetProperties()).Where(Function(s) s.PropertyType.IsInterface).Select(Function(s) s.PropertyType).Distinct()
             Return subProperties
         End Function
 
@@ -157,7 +156,6 @@ Namespace DCS
             Dim repositoryType As Type = Nothing
             For Each repInterface In repositoriesInterfaces
                 If DataComponentBindings.TryGetValue(repInterface, repositoryType) Then
-                    ' The same interface reached through two extended interfaces makes Add throw.
                     If repositoryType.GetCustomAttributes(GetType(RepositoryComponent), True).Any Then repositories.Add(repInterface, InstantiateRepository(repositoryType))
                 End If
             Next

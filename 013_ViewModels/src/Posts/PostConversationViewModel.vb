@@ -115,9 +115,9 @@ Partial Public Class PostConversationViewModel
             Next
             ' The default link sorts first. The sort is stable, so the other links keep their
             ' input order.
-            Links = New Models.Common.Collections.ObservableCollection(Of SelectablePostLink)(newLinks.OrderByDescending(Function(s) s.IsSelected))
+            Me.Links = New Models.Common.Collections.ObservableCollection(Of SelectablePostLink)(newLinks.OrderByDescending(Function(s) s.IsSelected))
         Else
-            Links = New Models.Common.Collections.ObservableCollection(Of SelectablePostLink)
+            Me.Links = New Models.Common.Collections.ObservableCollection(Of SelectablePostLink)
         End If
     End Sub
 

@@ -26,9 +26,13 @@ Namespace Tasks
         Private _entries As New ObservableCollection(Of TaskHistoryEntry)
         Property Entries As ObservableCollection(Of TaskHistoryEntry)
             Get
-                Return Nothing
+                Return _entries
             End Get
             Set
+                If Not Equals(_entries, value) Then
+                    _entries = value
+                    OnPropertyChanged()
+                End If
             End Set
         End Property
     End Class
