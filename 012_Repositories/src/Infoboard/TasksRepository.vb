@@ -156,18 +156,25 @@ Partial Public Class TasksRepository
     End Sub
 
     ''' <summary>
-    ''' The stored rows as Task items; the query runs when the caller enumerates it.
+    ''' The stored rows as Task items with their state's name, icon and internal value; the query
+    ''' runs when the caller enumerates it.
     ''' </summary>
     Private Function GetTasks(context As Entities) As IQueryable(Of Task)
-        Return context.TasksSet.Select(Function(x) New Task With {
+        Return From x In context.TasksSet
+               Group Join s In context.StatuswerteSet On x.StatusUID Equals s.StatusUID Into states = Group
+               From state In states.DefaultIfEmpty()
+               Select New Task With {
             .DepartmentUID = x.AbteilungUID,
             .BusinessUID = x.BetriebUID,
             .Color = x.Farbe,
             .Deadline = x.Fälligkeit,
             .StateUID = x.StatusUID,
+            .StateName = state.Bezeichnung,
+            .StateIcon = state.Symbole.SymbolKlein,
+            .StateInternal = CType(If(state Is Nothing, 0, state.InternerWert), HumanResourcesEnums.AufgabenStatusInternals),
             .Text = x.RTFText,
             .TaskUID = x.TaskUID,
-            .Title = x.Titel})
+            .Title = x.Titel}
     End Function
 End Class
 End Namespace
