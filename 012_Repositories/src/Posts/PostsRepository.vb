@@ -370,13 +370,21 @@ Public Class PostsRepository
             .Rufname = employee.Rufname,
             .Farbe = employment.Farbe,
             .Foto = If(employee.ADR_Fotos IsNot Nothing, employee.ADR_Fotos.FotoKlein, Nothing)}
+    ' Loaded first and the receivers looked up afterwards: MySql.Data.Entity can't translate the
+    ' receiver's lookup inside the query (an APPLY).
+    Dim loaded = (From post In context.PostsSet
+                  Join creator In employments On post.ErstellerUID Equals creator.BeschäftigungUID
+                  Where post.RootUID IsNot Nothing AndAlso rootIds.Contains(post.RootUID.Value)
+                  Select post, creator).ToList()
+    Dim receiverIds = loaded.Where(Function(x) x.post.EmpfängerTyp = Models.Posts.PostReceiverType.Employee AndAlso x.post.EmpfängerUID <> Guid.Empty).
+                             Select(Function(x) x.post.EmpfängerUID).Distinct().ToList()
+    Dim receivers = employments.Where(Function(s) receiverIds.Contains(s.BeschäftigungUID)).ToList()
     Dim posts =
-        From post In context.PostsSet
-        Join creator In employments On post.ErstellerUID Equals creator.BeschäftigungUID
+        From x In loaded
+        Let post = x.post, creator = x.creator
         Let receiver = If(post.EmpfängerTyp = Models.Posts.PostReceiverType.Employee AndAlso post.EmpfängerUID <> Guid.Empty,
-                          employments.FirstOrDefault(Function(s) s.BeschäftigungUID = post.EmpfängerUID),
+                          receivers.FirstOrDefault(Function(s) s.BeschäftigungUID = post.EmpfängerUID),
                           Nothing)
-        Where post.RootUID IsNot Nothing AndAlso rootIds.Contains(post.RootUID.Value)
         Select New Models.Posts.Post With {
             .CreatedAt = post.ErstelltZeitpunkt,
             .CreatorId = post.ErstellerUID,
@@ -390,7 +398,7 @@ Public Class PostsRepository
             .CreatorIcon = creator.Foto,
             .CreatorName = creator.Rufname,
             .ReceiverName = If(receiver Is Nothing, Nothing, receiver.Rufname)}
-    Return posts
+    Return posts.AsQueryable()
   End Function
 
 

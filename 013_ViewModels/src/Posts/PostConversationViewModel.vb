@@ -122,7 +122,8 @@ Partial Public Class PostConversationViewModel
     End Sub
 
     ''' <summary>
-    ''' Priority order: Request, Absence, ExpenseClaim, EmployeeNumber, WorkItem.
+    ''' Priority order: Request, Absence, ExpenseClaim, EmployeeNumber, WorkItem; otherwise the first
+    ''' link's type (a task's, meeting's or plan's single link).
     ''' </summary>
     Private Function GetDefaultLinkType(links As IEnumerable(Of Generic.KeyValuePair(Of PostLinkType, Guid))) As PostLinkType
         Dim linkTypes = links.Select(Function(s) s.Key)
@@ -137,7 +138,7 @@ Partial Public Class PostConversationViewModel
         ElseIf linkTypes.Contains(PostLinkType.WorkItem) Then
             Return PostLinkType.WorkItem
         Else
-            Return Nothing
+            Return links.First().Key
         End If
     End Function
 
