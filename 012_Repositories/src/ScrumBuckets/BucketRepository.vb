@@ -107,7 +107,7 @@ Public Class BucketRepository
             context.Database.Connection.Open()
             ' ToList runs the query while the context is still alive; a lazy result would fail
             ' after disposal.
-            Return GetBuckets(context).Where(Query.AsExpression()).ToList()
+            Return FillLinks(context, GetBuckets(context).Where(Query.AsExpression()).ToList())
         End Using
     End Function
 
@@ -117,7 +117,7 @@ Public Class BucketRepository
             context.Database.Connection.Open()
             Dim buckets = GetBuckets(context)
             ' An empty ids list yields an empty result.
-            Return buckets.Where(Function(x) ids.Contains(x.BucketUID)).ToList()
+            Return FillLinks(context, buckets.Where(Function(x) ids.Contains(x.BucketUID)).ToList())
         End Using
     End Function
 
@@ -164,33 +164,16 @@ Public Class BucketRepository
     End Sub
 
     ''' <summary>
-    ''' Only LinkTyp 0 resolves a status: with an empty LinkUID the name is an empty string and the
-    ''' icon Nothing, other link types get "Nicht zugewiesen". The result is bound to the context
-    ''' and must be materialized before it is disposed.
+    ''' The buckets without their link's name and icon, which FillLinks adds to the loaded
+    ''' buckets: MySql.Data.Entity can't translate the state's lookup inside the query. The result
+    ''' is bound to the context and must be materialized before it is disposed.
     ''' </summary>
     Private Function GetBuckets(context As Entities) As IQueryable(Of Bucket)
-        Dim statusWerte = From s In context.StatuswerteSet
-                          Let image = If(s.SymbolUID IsNot Nothing, context.SymboleSet.FirstOrDefault(Function(x) x.SymbolUID = s.SymbolUID.Value), Nothing)
-                          Select New With {
-                            .StatusUID = s.StatusUID,
-                            .Bezeichnung = s.Bezeichnung,
-                            .Image = If(image IsNot Nothing, image.SymbolMittel, Nothing)
-                          }
-
         Dim result = From x In context.Buckets
-                     Let state = If(x.LinkTyp = 0 AndAlso Not x.LinkUID = Guid.Empty,
-                                    statusWerte.FirstOrDefault(Function(s) s.StatusUID = x.LinkUID),
-                                    Nothing)
                      Select New Bucket With {
                                 .BucketUID = x.BucketUID,
                                 .Color = x.Farbe,
                                 .Info = x.Info,
-                                .LinkIcon = If(x.LinkTyp = 0,
-                                               If(state IsNot Nothing, state.Image, Nothing),
-                                               Nothing),
-                                .LinkName = If(x.LinkTyp = 0,
-                                               If(state IsNot Nothing, state.Bezeichnung, String.Empty),
-                                               "Nicht zugewiesen"),
                                 .LinkTyp = CType(x.LinkTyp, HumanResourcesEnums.ScrumBucketLinkTypen),
                                 .LinkUID = x.LinkUID,
                                 .Name = x.Bezeichnung,
@@ -198,6 +181,31 @@ Public Class BucketRepository
                                 .SortID = x.SortId
                          }
         Return result
+    End Function
+
+    ''' <summary>
+    ''' Only LinkTyp 0 resolves a status: with an empty LinkUID the name is an empty string and the
+    ''' icon Nothing, other link types get "Nicht zugewiesen".
+    ''' </summary>
+    Private Function FillLinks(context As Entities, buckets As List(Of Bucket)) As List(Of Bucket)
+        Dim stateIds = buckets.Where(Function(x) x.LinkTyp = 0 AndAlso Not x.LinkUID = Guid.Empty).Select(Function(x) x.LinkUID).Distinct().ToList()
+        Dim statusWerte = (From s In context.StatuswerteSet
+                           Where stateIds.Contains(s.StatusUID)
+                           Select New With {
+                             .StatusUID = s.StatusUID,
+                             .Bezeichnung = s.Bezeichnung,
+                             .Image = s.Symbole.SymbolMittel
+                           }).ToList()
+        For Each bucket In buckets
+            Dim state = If(bucket.LinkTyp = 0 AndAlso Not bucket.LinkUID = Guid.Empty,
+                           statusWerte.FirstOrDefault(Function(s) s.StatusUID = bucket.LinkUID),
+                           Nothing)
+            bucket.LinkIcon = If(state IsNot Nothing, state.Image, Nothing)
+            bucket.LinkName = If(bucket.LinkTyp = 0,
+                                 If(state IsNot Nothing, state.Bezeichnung, String.Empty),
+                                 "Nicht zugewiesen")
+        Next
+        Return buckets
     End Function
 
 #End Region 'Private Methods
