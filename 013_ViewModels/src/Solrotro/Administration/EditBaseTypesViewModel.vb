@@ -10,9 +10,13 @@ Namespace Solrotro.Administration
     Inherits AutoSaveViewModelBase
     Implements IAutoSaveListener
 
-    Private Shared _solroTrotateTypes As StatuswerteTypen()
-    Private Shared _teamworkTypeTypes As TypTypen()
-    Private Shared _teamworkCategoryTypes As KategorieTypen()
+    ''' <summary>
+    ''' The kinds offered: the default selections below and those Solrotro's task board and meta
+    ''' data editor work with.
+    ''' </summary>
+    Private Shared _solroTrotateTypes As StatuswerteTypen() = {StatuswerteTypen.Kategorie, StatuswerteTypen.Aufgaben, StatuswerteTypen.Customer, StatuswerteTypen.Sales, StatuswerteTypen.Request, StatuswerteTypen.Terminated}
+    Private Shared _teamworkTypeTypes As TypTypen() = {TypTypen.Fortbildung, TypTypen.Allgemein, TypTypen.Project, TypTypen.Activity, TypTypen.Issue, TypTypen.Lead}
+    Private Shared _teamworkCategoryTypes As KategorieTypen() = {KategorieTypen.Teilnehmernummer, KategorieTypen.Sprint, KategorieTypen.Project, KategorieTypen.Activity, KategorieTypen.Issue, KategorieTypen.Sales, KategorieTypen.Campaign, KategorieTypen.Presales}
 
     Private _EditStatesViewModel As EditStatesViewModel
     Private _EditTypesViewModel As EditTypesViewModel
