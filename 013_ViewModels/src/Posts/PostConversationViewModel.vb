@@ -115,14 +115,15 @@ Partial Public Class PostConversationViewModel
             Next
             ' The default link sorts first. The sort is stable, so the other links keep their
             ' input order.
-            Links = New Models.Common.Collections.ObservableCollection(Of SelectablePostLink)(newLinks.OrderByDescending(Function(s) s.IsSelected))
+            Me.Links = New Models.Common.Collections.ObservableCollection(Of SelectablePostLink)(newLinks.OrderByDescending(Function(s) s.IsSelected))
         Else
-            Links = New Models.Common.Collections.ObservableCollection(Of SelectablePostLink)
+            Me.Links = New Models.Common.Collections.ObservableCollection(Of SelectablePostLink)
         End If
     End Sub
 
     ''' <summary>
-    ''' Priority order: Request, Absence, ExpenseClaim, EmployeeNumber, WorkItem.
+    ''' Priority order: Request, Absence, ExpenseClaim, EmployeeNumber, WorkItem; otherwise the first
+    ''' link's type (a task's, meeting's or plan's single link).
     ''' </summary>
     Private Function GetDefaultLinkType(links As IEnumerable(Of Generic.KeyValuePair(Of PostLinkType, Guid))) As PostLinkType
         Dim linkTypes = links.Select(Function(s) s.Key)
@@ -137,7 +138,7 @@ Partial Public Class PostConversationViewModel
         ElseIf linkTypes.Contains(PostLinkType.WorkItem) Then
             Return PostLinkType.WorkItem
         Else
-            Return Nothing
+            Return links.First().Key
         End If
     End Function
 
