@@ -33,7 +33,7 @@ Public Class EmployeeFamilyMemberPropertyRepository
       If _added.Contains(familyMemberProperty) Then
         _added.Remove(familyMemberProperty)
       Else
-        _deleted.Add(familyMemberProperty.PropertyUID)
+        _deleted.Add(familyMemberProperty.FamilyMemberPropertyUID)
       End If
       ' Removing it from the changed set keeps a deleted item from also being written as an
       ' update.
@@ -81,16 +81,16 @@ Public Class EmployeeFamilyMemberPropertyRepository
   End Sub
 
   Private Sub SaveChangedFamilyMemberProperty(context As Entities)
-    Dim changedGuids = _changed.Select(Function(x) x.PropertyUID)
-    ' One query loads every stored row for the changed items, keyed by PropertyUID.
+    Dim changedGuids = _changed.Select(Function(x) x.FamilyMemberPropertyUID)
+    ' One query loads every stored row for the changed items, keyed by ZuweisungUID.
     Dim dbPropertyUIDs = context.ADR_FamilienmitgliedPropertiesSet _
-                          .Where(Function(x) changedGuids.Contains(x.PropertyUID)) _
-                          .ToDictionary(Function(x) x.PropertyUID, Function(x) x)
+                          .Where(Function(x) changedGuids.Contains(x.ZuweisungUID)) _
+                          .ToDictionary(Function(x) x.ZuweisungUID, Function(x) x)
 
     Dim dbProperties As ADR_FamilienmitgliedProperties = Nothing
     For Each changedProperty In _changed
       ' A changed item with no stored row is skipped without error.
-      If dbPropertyUIDs.TryGetValue(changedProperty.PropertyUID, dbProperties) Then
+      If dbPropertyUIDs.TryGetValue(changedProperty.FamilyMemberPropertyUID, dbProperties) Then
         dbProperties.Bemerkung = changedProperty.Note
         dbProperties.FamilienmitgliedUID = changedProperty.FamilyMemberUID
         dbProperties.PropertyUID = changedProperty.PropertyUID
@@ -102,8 +102,8 @@ Public Class EmployeeFamilyMemberPropertyRepository
 
   Private Sub SaveDeletedFamilyMemberProperty(context As Entities)
     ' Builds key-only stubs and marks them Deleted, so stored rows are removed without being
-    ' loaded first. Only PropertyUID is kept for deletions.
-    Dim deletedFamilyMemberProperty As List(Of ADR_FamilienmitgliedProperties) = _deleted.Select(Function(x) New ADR_FamilienmitgliedProperties With {.PropertyUID = x}).ToList()
+    ' loaded first. Only the key ZuweisungUID is kept for deletions.
+    Dim deletedFamilyMemberProperty As List(Of ADR_FamilienmitgliedProperties) = _deleted.Select(Function(x) New ADR_FamilienmitgliedProperties With {.ZuweisungUID = x}).ToList()
     For Each dfp In deletedFamilyMemberProperty
       context.Entry(dfp).State = Entity.EntityState.Deleted
     Next
@@ -126,21 +126,21 @@ Public Class EmployeeFamilyMemberPropertyRepository
     Dim dbList As IEnumerable(Of FamilyMemberProperty)
     Using context As Entities = _contextFactory.Invoke.SetAsReadOnly()
 
-      ' Local changed and added items take precedence. Stored rows with the same PropertyUID are
+      ' Local changed and added items take precedence. Stored rows with the same ZuweisungUID are
       ' excluded below.
       Dim localFamilyMemberPropertyList = _changed _
                                                   .Union(_added) _
                                                   .Where(Function(x) familyMemberUIDs.Contains(x.FamilyMemberUID))
 
       Dim localProperties = localFamilyMemberPropertyList _
-                                                        .Select(Function(x) x.PropertyUID) _
+                                                        .Select(Function(x) x.FamilyMemberPropertyUID) _
                                                         .ToList()
 
       ' ToList runs the query before the context is disposed. The returned sequence is enumerated
       ' after the Using block ends.
       Dim dbFamilyMemberProperty = context.ADR_FamilienmitgliedPropertiesSet _
                                           .Where(Function(fp) familyMemberUIDs.Contains(fp.FamilienmitgliedUID) _
-                                                             AndAlso Not localProperties.Contains(fp.PropertyUID)) _
+                                                             AndAlso Not localProperties.Contains(fp.ZuweisungUID)) _
                                           .Select(Function(fp) New FamilyMemberProperty With {
                                                                           .PropertyUID = fp.PropertyUID,
                                                                           .FamilyMemberPropertyUID = fp.ZuweisungUID,

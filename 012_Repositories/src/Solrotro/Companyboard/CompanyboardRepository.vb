@@ -86,7 +86,7 @@ Namespace Solrotro.Companyboard
                     .ContactWays = context.KontaktwegeSet.Where(Function(c) c.LinkTyp = KontaktLinkTypen.Mitarbeiter AndAlso c.LinkUID = employeeId AndAlso c.Sichtbarkeitslevel <= level AndAlso
                                                                     (Not c.GültigVon.HasValue OrElse c.GültigVon.Value <= today) AndAlso (Not c.GültigBis.HasValue OrElse c.GültigBis.Value >= today)).
                         Select(Function(c) New ContactWay With {.ContactWayId = c.KontaktwegUID, .Name = c.Bezeichnung, .Value = c.Wert, .Type = CType(c.Typ, KontaktTypen)}).ToList(),
-                    .Addresses = context.AdressenSet.Where(Function(a) a.LinkTyp = KontaktLinkTypen.Mitarbeiter AndAlso a.LinkUID = employeeId AndAlso a.Sichtbarkeitslevel <= level AndAlso
+                    .Addresses = context.AdressenSet.Where(Function(a) a.LinkTyp = AdressLinkTypen.Mitarbeiter AndAlso a.LinkUID = employeeId AndAlso a.Sichtbarkeitslevel <= level AndAlso
                                                                (Not a.GültigVon.HasValue OrElse a.GültigVon.Value <= today) AndAlso (Not a.GültigBis.HasValue OrElse a.GültigBis.Value >= today)).
                         Select(Function(a) New Address With {.AddressId = a.AdressUID, .Street = a.Strasse, .Addition = a.Zusatz, .Postcode = a.PLZ, .Place = a.Ort, .CountryCode = CType(a.Land, Ländercodes)}).ToList()}
             End Using
