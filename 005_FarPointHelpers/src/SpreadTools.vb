@@ -568,11 +568,14 @@ Public Class SpreadTools
                     groupingColumnsThisLevel.Add(Zwischensummen.Values(index2).Column)
                 Next
 
-                Dim iGroup As Integer
-                Dim LastSubTotalRow As Integer
+                Dim iGroup As Integer = 0
+                Dim LastSubTotalRow As Integer = 0
                 Dim iInsertRow As Integer
-                For iZeile = 0 To SheetView.RowCount - 1
-                    If Not IsFiltered(SheetView, iZeile, OnlyVisible) Then
+                ' The end is read anew on each pass, so the rows that an inserted subtotal row
+                ' pushes down are reached too. The subtotal rows of inner levels open no group.
+                iZeile = 0
+                Do While iZeile < SheetView.RowCount
+                    If Not IsFiltered(SheetView, iZeile, OnlyVisible) AndAlso Not "SpreadToolsZS".Equals(SheetView.RowHeader.Rows(iZeile).Tag) Then
                         Dim strGroupingValue As String
 
                         strGroupingValue = GetGroupingKey(SheetView, groupingColumnsThisLevel, iZeile)
@@ -594,7 +597,8 @@ Public Class SpreadTools
                             iGroup += 1
                         End If
                     End If
-                Next
+                    iZeile += 1
+                Loop
 
                 ' After the loop, the last group is closed by appending a subtotal row after the
                 ' final row.

@@ -37,10 +37,10 @@ Public Class SpreadToolsTests
     <Fact>
     Public Sub AddSummenInsertsASubtotalPerGroupAndOneGrandTotal()
         Dim spread As FpSpread = Nothing
-        Dim sheet = NewSheet(4, 3, spread)
-        Dim groups = {"B", "A", "B", "A"}
-        Dim amounts = {5.0, 1.0, 7.0, 2.0}
-        For i = 0 To 3
+        Dim sheet = NewSheet(6, 3, spread)
+        Dim groups = {"B", "A", "C", "B", "A", "B"}
+        Dim amounts = {10.0, 1.0, 100.0, 20.0, 2.0, 30.0}
+        For i = 0 To 5
             sheet.Cells(i, 1).Value = groups(i)
             sheet.Cells(i, 2).Value = amounts(i)
         Next
@@ -52,10 +52,37 @@ Public Class SpreadToolsTests
                                               Nothing, Nothing, 0, "", levels))
         Next
 
-        ' A, A, subtotal A, B, B, subtotal B, grand total: the second pass rebuilt the same rows.
-        Assert.Equal(7, sheet.RowCount)
-        Assert.Equal({"ZS", "ZS"}, {sheet.Cells(2, 0).Text, sheet.Cells(5, 0).Text})
-        Assert.Equal({3.0, 12.0, 15.0}, {CDbl(sheet.Cells(2, 2).Value), CDbl(sheet.Cells(5, 2).Value), CDbl(sheet.Cells(6, 2).Value)})
+        ' A, A, subtotal A, B, B, B, subtotal B, C, subtotal C, grand total: the second pass
+        ' rebuilt the same rows, and the rows pushed down by a subtotal get theirs too.
+        Assert.Equal(10, sheet.RowCount)
+        Assert.Equal({"ZS", "ZS", "ZS"}, {sheet.Cells(2, 0).Text, sheet.Cells(6, 0).Text, sheet.Cells(8, 0).Text})
+        Assert.Equal({3.0, 60.0, 100.0, 163.0}, {CDbl(sheet.Cells(2, 2).Value), CDbl(sheet.Cells(6, 2).Value), CDbl(sheet.Cells(8, 2).Value), CDbl(sheet.Cells(9, 2).Value)})
+    End Sub
+
+    <Fact>
+    Public Sub AddSummenWithTwoLevelsGivesEachGroupOfEachLevelOneSubtotal()
+        Dim spread As FpSpread = Nothing
+        Dim sheet = NewSheet(4, 4, spread)
+        Dim outer = {"y", "x", "x", "x"}
+        Dim inner = {"1", "2", "1", "1"}
+        Dim amounts = {8.0, 4.0, 1.0, 2.0}
+        For i = 0 To 3
+            sheet.Cells(i, 1).Value = outer(i)
+            sheet.Cells(i, 2).Value = inner(i)
+            sheet.Cells(i, 3).Value = amounts(i)
+        Next
+        Dim levels As New SortedList(Of Integer, SpreadTools.Zwischensumme) From {
+            {0, New SpreadTools.Zwischensumme(1, "", "ZS1", Drawing.Color.Empty, Drawing.Color.Empty, Nothing, Nothing)},
+            {1, New SpreadTools.Zwischensumme(2, "", "ZS2", Drawing.Color.Empty, Drawing.Color.Empty, Nothing, Nothing)}}
+
+        Assert.True(SpreadTools.AddSummen(spread, sheet, {3}, {SpreadTools.ESummenArt.Summe}, False, Drawing.Color.Empty, Drawing.Color.Empty,
+                                          Nothing, Nothing, 0, "", levels))
+
+        ' x/1, x/1, subtotal x/1, x/2, subtotal x/2, subtotal x, y/1, subtotal y/1, subtotal y,
+        ' grand total.
+        Assert.Equal(10, sheet.RowCount)
+        Assert.Equal({"", "", "ZS2", "", "ZS2", "ZS1", "", "ZS2", "ZS1", ""}, Enumerable.Range(0, 10).Select(Function(r) sheet.Cells(r, 0).Text).ToArray())
+        Assert.Equal({3.0, 4.0, 8.0, 15.0}, {CDbl(sheet.Cells(2, 3).Value), CDbl(sheet.Cells(4, 3).Value), CDbl(sheet.Cells(7, 3).Value), CDbl(sheet.Cells(9, 3).Value)})
     End Sub
 
     <Fact>
