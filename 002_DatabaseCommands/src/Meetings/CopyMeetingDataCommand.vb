@@ -374,20 +374,17 @@ Public Class CopyMeetingDataCommand
                         .Where(GetGeneralExceptedEntityTypesQuery())
 
             Dim result = New List(Of TerminTops)
-            Dim guidRefs = New Dictionary(Of Guid, Guid)
+            ' Every source key gets its new key before any top is copied, so a top finds its
+            ' parent's new key at every depth, whatever the order. If the parent is not among the
+            ' source tops, the copy keeps ParentTopUID unset.
+            Dim guidRefs = sourceTops.ToDictionary(Function(s) s.TerminTopUID, Function(s) Guid.NewGuid())
 
-            ' Roots sort first because False orders before True, so a top whose parent is a root
-            ' always finds that parent's new key in guidRefs. If the parent is not in guidRefs
-            ' yet, or is not among the source tops, the copy keeps ParentTopUID unset.
+            ' Roots sort first because False orders before True.
             For Each top In sourceTops.OrderBy(Function(s) s.ParentTopUID.HasValue)
 
                 ' The new key and the target meeting are set before the copy loop and are left out
                 ' of props, so they are kept.
-                Dim target = New TerminTops() With {.TerminTopUID = Guid.NewGuid(), .TerminUID = targetId}
-
-                ' This maps the source key to the new key so that later children can find their
-                ' parent.
-                guidRefs.Add(top.TerminTopUID, target.TerminTopUID)
+                Dim target = New TerminTops() With {.TerminTopUID = guidRefs(top.TerminTopUID), .TerminUID = targetId}
 
                 Dim parent = Guid.Empty
                 If top.ParentTopUID.HasValue AndAlso guidRefs.TryGetValue(top.ParentTopUID.Value, parent) Then target.ParentTopUID = parent
