@@ -333,9 +333,10 @@ Namespace Worktimes
         End Sub
 
         ''' <summary>
-        ''' The stored times that match query, with their workplace, business, department and
-        ''' activity, then their event, employment and shift; without includeCorrections the
-        ''' correction requests are left out. Times without a workplace are left out.
+        ''' The stored times that match query, with their workplace, business, department, cost
+        ''' centre, cost rate and activity, then their event, employment and shift; without
+        ''' includeCorrections the correction requests are left out. Times without a workplace are
+        ''' left out.
         ''' </summary>
         Private Function GetWorktimes(context As Entities,
                                       query As Expressions.Expression(Of Func(Of ADR_Zeiten, Boolean)),
@@ -347,6 +348,8 @@ Namespace Worktimes
                          Join department In context.FST_AbteilungenSet On workplace.AbteilungUID Equals department.AbteilungUID
                          Group Join activity In context.FST_TätigkeitenSet On x.TätigkeitUID.Value Equals activity.TätigkeitUID Into activities = Group
                          From activity In activities.DefaultIfEmpty()
+                         Group Join costcenter In context.FST_KostenstellenSet On workplace.KostenstelleUID Equals costcenter.KostenstelleUID Into costcenters = Group
+                         From costcenter In costcenters.DefaultIfEmpty()
                          Select New Worktime With {
                              .Id = x.ZeitUID, .ParentId = x.ParentUID, .Day = x.Buchungsdatum, .Note = x.Notiz,
                              .ChangedAt = x.Geändert, .ChangedById = x.GeändertVonUID, .CreatedAt = x.Erstellt, .CreatedById = x.ErstelltVonUID,
@@ -365,7 +368,10 @@ Namespace Worktimes
                              .DepartmentId = department.AbteilungUID, .DepartmentName = department.Bezeichnung, .DepartmentShortname = department.Kürzel,
                              .DepartmentColor = department.Farbe, .DepartmentSortId = department.SortId,
                              .WorkplaceId = workplace.ArbeitsplatzUID, .WorkplaceName = workplace.Bezeichnung, .WorkplaceShortname = workplace.Kürzel,
-                             .WorkplaceColor = workplace.Farbe, .WorkplaceSortId = workplace.SortId}).ToList()
+                             .WorkplaceColor = workplace.Farbe, .WorkplaceSortId = workplace.SortId,
+                             .CostcenterId = workplace.KostenstelleUID, .CostcenterName = costcenter.Bezeichnung,
+                             .CostcenterColor = If(costcenter Is Nothing, 0, costcenter.Farbe), .CostcenterSortId = If(costcenter Is Nothing, 0, costcenter.SortId),
+                             .CostsFactor = x.Kosten}).ToList()
             SetInformation(context, times)
             Return times
         End Function
