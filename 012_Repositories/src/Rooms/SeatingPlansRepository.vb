@@ -158,7 +158,8 @@ Namespace Rooms
                                                                             .NoteInternal = x.plan.Notiz,
                                                                             .RoomId = x.plan.RaumUID,
                                                                             .Shortname = x.plan.Kürzel,
-                                                                            .SortId = x.plan.SortId})
+                                                                            .SortId = x.plan.SortId,
+                                                                            .Type = CType(x.plan.Typ, HumanResourcesEnums.Rooms.SeatingPlanTypes)})
 
       ' ToList runs the query here, which has to happen before the additional lookups on the same
       ' context.
