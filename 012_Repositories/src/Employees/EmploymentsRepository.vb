@@ -243,7 +243,9 @@ Namespace Employees
                        .DefaultDepartment = employment.StammabteilungUID,
                        .DepartmentName = context.FST_AbteilungenSet.Where(Function(d) d.AbteilungUID = employment.StammabteilungUID).Select(Function(d) d.Bezeichnung).FirstOrDefault(),
                        .DefaultActivity = employment.StammtätigkeitUID,
-                       .DefaultWorkplace = employment.StammarbeitsplatzUID}
+                       .DefaultWorkplace = employment.StammarbeitsplatzUID,
+                       .WeeklyHoursContract = If(context.ADR_BeschäftigungsvertragsdatenSet.Where(Function(c) c.BeschäftigungUID = employment.BeschäftigungUID).Select(Function(c) CType(c.Wochenstunden, Double?)).FirstOrDefault(), 0),
+                       .MonthlyHoursContract = If(context.ADR_BeschäftigungsvertragsdatenSet.Where(Function(c) c.BeschäftigungUID = employment.BeschäftigungUID).Select(Function(c) CType(c.Monatsstunden, Double?)).FirstOrDefault(), 0)}
         End Function
 
         Private Function GetEmployments(context As Entities, query As Expression(Of Func(Of ADR_Beschäftigungen, Boolean))) As List(Of Employment)

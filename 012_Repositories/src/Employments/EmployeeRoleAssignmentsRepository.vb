@@ -108,6 +108,7 @@ Namespace Employments
                                           .EmploymentUID = assignment.BeschäftigungUID,
                                           .RoleColor = role.Farbe,
                                           .RoleName = role.Bezeichnung,
+                                          .RoleSortId = role.SortId,
                                           .RoleUID = assignment.RolleUID,
                                           .ValidFrom = assignment.GültigVon,
                                           .ValidTo = assignment.GültigBis})

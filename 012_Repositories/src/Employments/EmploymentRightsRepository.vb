@@ -62,7 +62,7 @@ Public Class EmploymentRightsRepository
 			cancelledRoles = From s In context.FST_MitarbeiterrollenSet Where s.Storno Select s.RolleUID
 			date_ = Date.Today
 			assignedRoles = (From role In context.ADR_RollenSet
-							 Where role.BeschäftigungUID = employmentId AndAlso (Not role.GültigBis.HasValue OrElse role.GültigBis.Value < date_)
+							 Where role.BeschäftigungUID = employmentId AndAlso (Not role.GültigBis.HasValue OrElse role.GültigBis.Value >= date_)
 							 Select role.RolleUID).ToList
 			withTypes = type.HasValue
 

@@ -168,6 +168,7 @@ Namespace ProjectTimes
                 Return If(_selectedWorktime?.Note, String.Empty)
             End Get
             Set(value As String)
+                If Me.IsWorktimeSelected Then _selectedWorktime.Note = value
                 OnWorktimeChanged()
             End Set
         End Property
@@ -739,6 +740,8 @@ Namespace ProjectTimes
                             ' exits here.
                             If index >= Me._worktimes.Count - 1 Then Exit For
                         Next
+                        Me._repository.Stamping.Delete(Me._selectedWorktime)
+                        Me._worktimes.Remove(Me._selectedWorktime)
                     End If
                     Me.OnSaveChanges()
                     Me.UpdateEnabledActions()

@@ -164,6 +164,8 @@ Namespace ReservationBook
             _repository.ReservationBook.MarkAsChanged(reservation)
             HasChanges = True
             OnSaveChanges()
+            ' Only the edit view model's reservation of the same id takes the passed data.
+            If Not (EditReservationViewModel.SelectedReservation?.Id = reservation.Id).GetValueOrDefault() Then Return
             EditReservationViewModel.SelectedReservation.UpdateFromReservation(reservation)
             EditReservationViewModel.OnReservationPropertiesChanged()
         End Sub
@@ -295,6 +297,7 @@ Namespace ReservationBook
                 Dim vars = Await Task.Factory.StartNew(Function() Tuple.Create(GetRooms()))
                 Rooms = New SelectableCollection(Of Room)(vars.Item1)
                 AddHandler _rooms.IsSelectedChanged, AddressOf FilterChanged
+                ApplyFilter()
             Catch ex As Exception
                 _services?.GetExceptionHandler()?.HandleException(_services?.GetLocalizationService()?.ErrorLoadingFilters, ex, NameOf(LoadFilter))
             Finally

@@ -101,12 +101,13 @@ Namespace Employments.Multiselect
                     _selectedTeam = value
                     OnPropertyChanged()
 
-                    ' The reload isn't awaited, so the select-all below acts on the list held at
-                    ' this moment.
-                    TryLoadEmploymentsAsync()
-
-                    ' Guid.Empty is the "Alle" entry, which does not select every employment.
-                    If value <> Guid.Empty Then SetAllEmploymentsSelectedState(True)
+                    ' The team's employments are selected in the reloaded list, once the reload
+                    ' has ended. Guid.Empty is the "Alle" entry, which does not select every employment.
+                    Dim reloadAndSelect = Async Sub()
+                                              Await LoadDataAsync()
+                                              If value <> Guid.Empty Then SetAllEmploymentsSelectedState(True)
+                                          End Sub
+                    reloadAndSelect()
                 End If
             End Set
         End Property
