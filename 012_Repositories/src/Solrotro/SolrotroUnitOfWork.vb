@@ -148,6 +148,7 @@ Namespace Solrotro
         Private _freePlans As Repositories.Plans.FreePlansRepository
         Private _dayInfos As Repositories.Plans.DayInfos.DayInfoRepository
         Private _planning As Repositories.Plans.Planning.PlanningRepository
+        Private _useRequests As Repositories.UseRequests.UseRequestsRepository
         Private _mails As MailsRepository
         Private _localMails As LocalMailsRepository
         Private _localMailServers As LocalMailServerRepository
@@ -946,7 +947,7 @@ Namespace Solrotro
         Public ReadOnly Property UseRequests As Models.UseRequests.IUseRequestsRepository _
             Implements ISolrotroUnitOfWork.UseRequests
             Get
-                Return Nothing
+                Return _useRequests
             End Get
         End Property
 
@@ -1090,6 +1091,7 @@ Namespace Solrotro
             _dayInfos = New Repositories.Plans.DayInfos.DayInfoRepository(contextFactory)
             ' Shares the _plans instance with _freePlans, so keep it after _plans is assigned.
             _planning = New Repositories.Plans.Planning.PlanningRepository(contextFactory, _plans)
+            _useRequests = New Repositories.UseRequests.UseRequestsRepository(contextFactory)
             _mails = New MailsRepository(contextFactory)
             ' The local mail store is optional. Without a local database factory, _localMails,
             ' _localMailServers and _assignments stay Nothing. LocalMails, Server and Assignments
@@ -1180,6 +1182,7 @@ Namespace Solrotro
             _moneyAccounts.ClearChanges()
             _plans.ClearChanges()
             _dayInfos.ClearChanges()
+            _useRequests.ClearChanges()
             _mails.ClearChanges()
             ' The null-conditional calls are required because the three local mail repositories
             ' exist only when a local database factory was given.
@@ -1322,6 +1325,7 @@ Namespace Solrotro
             _moneyAccounts.SaveChanges(context)
             _plans.SaveChanges(context)
             _dayInfos.SaveChanges(context)
+            _useRequests.SaveChanges(context)
             ' The local mail repositories are left out here because they write to the LiteDB
             ' store, not this context. SaveLocalChanges handles them.
             _mails.SaveChanges(context)

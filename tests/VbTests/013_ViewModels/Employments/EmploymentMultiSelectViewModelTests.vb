@@ -39,5 +39,36 @@ Namespace ViewModelsEmployments
                 RemoveRows(Function(c) c.FST_AbteilungenSet, Function(x) x.AbteilungUID = department)
             End Try
         End Sub
+
+        <Fact>
+        Public Async Function ChoosingATeamListsAndSelectsItsEmployments() As Task
+            Dim business = Guid.NewGuid(), department = Guid.NewGuid(), team = Guid.NewGuid()
+            Dim rows As New List(Of Object) From {New FST_Betriebe With {.BetriebUID = business, .Bezeichnung = "Hof"}, New FST_Abteilungen With {.AbteilungUID = department, .Bezeichnung = "Küche"}}
+            Dim employments As New List(Of Guid)
+            For Each name In {"Lind", "Esche", "Ahorn"}
+                Dim person As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Name = name, .Vorname = "Team"}
+                rows.AddRange({person, New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = person.MitarbeiterUID, .StammbetriebUID = business, .StammabteilungUID = department}})
+                employments.Add(DirectCast(rows.Last(), ADR_Beschäftigungen).BeschäftigungUID)
+            Next
+            rows.AddRange({New ADR_TeamZuordnungen With {.BeschäftigungUID = employments(0), .TeamUID = team}, New ADR_TeamZuordnungen With {.BeschäftigungUID = employments(2), .TeamUID = team}})
+            Store(rows.ToArray())
+            Try
+                Dim viewModel As New EmploymentMultiSelectViewModel(Contexts.ContextFactory, {business}, {department}, Nothing, False, Modes.MultiSelect, Guid.Empty, exceptionHandler:=New Rethrowing())
+                Await viewModel.LoadDataAsync()
+                viewModel.SelectedTeam = team
+                For wait = 1 To 100
+                    If viewModel.HasSelectedEmployment Then Exit For
+                    Await Task.Delay(50)
+                Next
+                Assert.Equal({employments(2), employments(0)}, viewModel.Employments.Select(Function(e) e.EmploymentUID))
+                Assert.Equal({employments(2), employments(0)}, viewModel.GetSelectedEmploymentIds())
+            Finally
+                RemoveRows(Function(c) c.ADR_TeamZuordnungenSet, Function(x) x.TeamUID = team)
+                RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) employments.Contains(x.BeschäftigungUID))
+                RemoveRows(Function(c) c.ADRSet, Function(x) x.Vorname = "Team" AndAlso (x.Name = "Lind" OrElse x.Name = "Esche" OrElse x.Name = "Ahorn"))
+                RemoveRows(Function(c) c.FST_BetriebeSet, Function(x) x.BetriebUID = business)
+                RemoveRows(Function(c) c.FST_AbteilungenSet, Function(x) x.AbteilungUID = department)
+            End Try
+        End Function
     End Class
 End Namespace
