@@ -219,9 +219,12 @@ namespace DevExpress.XtraGrid.Views.Tile
         public HorzAlignment HorizontalContentAlignment { get; set; }
     }
 
+    /// <summary>The tile view's special columns; a new group column regroups the view's rows at once.</summary>
     public class TileViewColumns
     {
-        public GridColumn GroupColumn { get; set; }
+        private GridColumn groupColumn;
+        internal TileView Owner;
+        public GridColumn GroupColumn { get => groupColumn; set { groupColumn = value; Owner?.RefreshData(); } }
         public GridColumn CheckedColumn { get; set; }
         public GridColumn BackgroundImageColumn { get; set; }
     }
@@ -273,13 +276,13 @@ namespace DevExpress.XtraGrid.Views.Tile
         private readonly List<TileViewItem> items = new List<TileViewItem>();
         private readonly List<Tuple<Rectangle, string>> headers = new List<Tuple<Rectangle, string>>();
 
-        public TileView() { panel = new TilePanel(this); }
+        public TileView() { panel = new TilePanel(this); ColumnSet = new TileViewColumns { Owner = this }; }
 
         public TileViewItemElementCollection TileTemplate { get; } = new TileViewItemElementCollection();
         public List<TableColumnDefinition> TileColumns { get; } = new List<TableColumnDefinition>();
         public List<TableRowDefinition> TileRows { get; } = new List<TableRowDefinition>();
         public TileViewOptionsTiles OptionsTiles { get; } = new TileViewOptionsTiles();
-        public TileViewColumns ColumnSet { get; } = new TileViewColumns();
+        public TileViewColumns ColumnSet { get; }
         public event TileViewItemCustomizeEventHandler ItemCustomize;
         public event TileViewItemClickEventHandler ItemClick;
 

@@ -1,6 +1,7 @@
 // Stand-in for the Syroot.Windows.IO.KnownFolders package (not served): answers the user's real
 // downloads folder on this machine ($XDG_DOWNLOAD_DIR, else the one named in the user's
-// user-dirs.dirs, else ~/Downloads).
+// user-dirs.dirs, else ~/Downloads), created when it is missing, as the known folder always
+// exists on Windows.
 using System;
 using System.IO;
 using System.Linq;
@@ -15,7 +16,15 @@ namespace Syroot.Windows.IO
 
         public KnownFolderType Type { get; }
 
-        public string Path => DownloadsPath();
+        public string Path
+        {
+            get
+            {
+                var path = DownloadsPath();
+                Directory.CreateDirectory(path);
+                return path;
+            }
+        }
 
         private static string DownloadsPath()
         {

@@ -22,12 +22,14 @@ namespace CsTests.Produktassistent.Portal
   /// <summary>
   /// The start page, the setups page and the products page through their view models and the
   /// program's client (DataClientFactory) against the portal stand-in (stubs/SupportPortal/start.sh,
-  /// port SUPPORT_PORTAL_PORT, 5080 if unset). Downloads go to a fresh folder.
+  /// port SUPPORT_PORTAL_PORT, 5080 if unset). Downloads go to a fresh folder: the configured one,
+  /// or with no folder set the user's Downloads folder, which XDG_DOWNLOAD_DIR points at.
   /// </summary>
   [Collection("Produktassistent")]
   public class PortalPagesTests : IDisposable
   {
     private readonly string downloads = Path.Combine(Path.GetTempPath(), "portalpages-" + Guid.NewGuid().ToString("N"));
+    private readonly string userDownloads = Environment.GetEnvironmentVariable("XDG_DOWNLOAD_DIR");
 
     public PortalPagesTests()
     {
@@ -45,6 +47,7 @@ namespace CsTests.Produktassistent.Portal
       Globals.Settings = null;
       Globals.CustomerSettings = null;
       Globals.AccessToken = null;
+      Environment.SetEnvironmentVariable("XDG_DOWNLOAD_DIR", userDownloads);
       if (Directory.Exists(downloads)) Directory.Delete(downloads, true);
     }
 
@@ -171,9 +174,12 @@ namespace CsTests.Produktassistent.Portal
       Assert.Equal(StartpageViewModel.CustomerAccessStates.NotVerified, vm.AccessState);
     });
 
+    /// <summary>No downloads folder is set, as after the first start: the setup goes into the user's Downloads folder, made when missing.</summary>
     [Fact]
     public void SetupsPageListsFiltersGroupsAndDownloadsASetupWithProgress() => OnUiThread(async () =>
     {
+      Globals.Settings.DownloadsFolder = null;
+      Environment.SetEnvironmentVariable("XDG_DOWNLOAD_DIR", downloads);
       var vm = new SetupsViewModel(DataClientFactory.GetClient(), new ServiceFactory());
       using (var form = new Form { Width = 1200, Height = 800 })
       {
@@ -184,11 +190,14 @@ namespace CsTests.Produktassistent.Portal
 
         // Only the states selected by default are listed: the beta update is left out.
         Assert.Equal(new[] { "Lohn-Manager 12.4", "Zeiten-Manager 8.1" }, vm.Setups.Select(setup => setup.Name));
-        var groupings = Field<ComboBox>(page, "cmbGroupings");
-        groupings.SelectedIndex = 1;
+        var tiles = Field<TileView>(page, "tvSetups");
+        Assert.Equal(new[] { "Typ: Produkt (2)" }, tiles.GroupHeaders);
+        // A new grouping shows at once.
+        Field<ComboBox>(page, "cmbGroupings").SelectedIndex = 1;
+        Assert.Equal(new[] { "Status: Öffentlich (2)" }, tiles.GroupHeaders);
         vm.FilterStates.Single(filter => filter.Name == "Beta").IsSelected = true;
         Assert.Equal(3, vm.Setups.Count());
-        Assert.Equal(new[] { "Beta", "Öffentlich" }, Field<TileView>(page, "tvSetups").GroupHeaders.Select(header => header.Split(':', '(')[1].Trim()));
+        Assert.Equal(new[] { "Beta", "Öffentlich" }, tiles.GroupHeaders.Select(header => header.Split(':', '(')[1].Trim()));
 
         // Details and the installed version, as the check file does not exist here.
         await Until(() => vm.Setups.All(setup => setup.InstallationState != InstallationStates.NoInformation || setup.CheckMethod == global::CongaSupportModels.Setups.CheckMethods.Undefined));
