@@ -55,7 +55,7 @@ namespace CsTests.CongaSupportModels
     {
       var token = client.CustomerLogin.GetCustomerToken(4712, "verwaltung@beispiel-klinik.example");
 
-      Assert.Equal(new[] { "LM-4712-0021-9" }, client.Serialnumbers.GetSerialnumbers(token).Select(number => number.Number));
+      Assert.Equal(new[] { "21-4712-5-124-9" }, client.Serialnumbers.GetSerialnumbers(token).Select(number => number.Number));
       var refused = Assert.Throws<WebException>(() => client.Serialnumbers.GetSerialnumbers("unknown"));
       Assert.Equal(HttpStatusCode.Unauthorized, ((HttpWebResponse) refused.Response).StatusCode);
     }

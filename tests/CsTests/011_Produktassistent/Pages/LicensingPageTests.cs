@@ -1,10 +1,11 @@
 using System;
 using System.IO;
 using System.Linq;
-using System.Threading.Tasks;
 using System.Windows.Forms;
 using CongaSupportDataClients.WebApi;
 using DevExpress.XtraEditors;
+using DevExpress.XtraGrid;
+using DevExpress.XtraGrid.Views.Grid;
 using Licensing;
 using Models.CustomerManagement;
 using Produktassistent;
@@ -24,17 +25,29 @@ namespace CsTests.Produktassistent.Pages
   [Collection("Produktassistent")]
   public class LicensingPageTests
   {
+    /// <summary>The page groups the serial numbers by the program that each number names before its first hyphen.</summary>
     [Fact]
-    public async Task SerialnumbersOfTheCustomersTokenAndTheDrivesOfThisMachineLoad()
+    public void SerialnumbersOfTheCustomersTokenShowUnderTheirProgramsAndTheDrivesOfThisMachineLoad()
     {
       var client = new WebApiClient($"http://127.0.0.1:{Environment.GetEnvironmentVariable("SUPPORT_PORTAL_PORT") ?? "5080"}/support/");
       Globals.AccessToken = client.CustomerLogin.GetCustomerToken(4711, "it@muster-hotel.example");
       try
       {
         var vm = new LicensingViewModel(client, new ServiceFactory(), new ProductAssistantCommandFactory(), new DriveListProvider());
-        await vm.LoadDataAsync();
-
-        Assert.Equal(new[] { "LM-4711-0021-7", "ZM-4711-5503-3" }, vm.Serials.Select(number => number.Number));
+        using (var page = new LicensingControl())
+        {
+          page.SetBindings(vm);
+          // The page's thread runs the load's continuations, as the program's message loop does.
+          var load = vm.LoadDataAsync();
+          while (!load.IsCompleted) Application.DoEvents();
+          load.Wait();
+          var grid = (GridView)((GridControl)page.Controls.Find("grdSerialnumbers", true)[0]).MainView;
+          Assert.Equal(new[]
+          {
+            "Programm: Lohnmanager (21) (1)", "21-4711-8-124-7 | 12.4 | 8 - Netzwerk-Dongle",
+            "Programm: Zeiten Manager (5503) (1)", "5503-4711-2-81-3 | 8.1 | 2 - Lokales Dongle"
+          }, grid.GetShownRows());
+        }
         Assert.True(vm.CanCreateSerialnumbersFile);
         var root = Assert.Single(vm.Drives, drive => drive.Name == "/");
         Assert.Equal(new DriveInfo("/").TotalSize.ToString(), root.Size);
