@@ -7,10 +7,13 @@ using System.Threading;
 using System.Threading.Tasks;
 using System.Windows.Forms;
 using DevExpress.Utils.VisualEffects;
+using DevExpress.XtraGrid.Views.Grid;
 using DevExpress.XtraGrid.Views.Tile;
 using Produktassistent;
 using Produktassistent.Controls;
+using Produktassistent.Commands;
 using Produktassistent.Factories;
+using Produktassistent.Licenses;
 using Produktassistent.Products;
 using Produktassistent.Services;
 using Produktassistent.Settings;
@@ -20,10 +23,11 @@ using Xunit;
 namespace CsTests.Produktassistent.Portal
 {
   /// <summary>
-  /// The start page, the setups page and the products page through their view models and the
-  /// program's client (DataClientFactory) against the portal stand-in (stubs/SupportPortal/start.sh,
-  /// port SUPPORT_PORTAL_PORT, 5080 if unset). Downloads go to a fresh folder: the configured one,
-  /// or with no folder set the user's Downloads folder, which XDG_DOWNLOAD_DIR points at.
+  /// The start page, the setups page, the products page and the licence page through their view
+  /// models and the program's client (DataClientFactory) against the portal stand-in
+  /// (stubs/SupportPortal/start.sh, port SUPPORT_PORTAL_PORT, 5080 if unset). Downloads go to a
+  /// fresh folder: the configured one, or with no folder set the user's Downloads folder, which
+  /// XDG_DOWNLOAD_DIR points at.
   /// </summary>
   [Collection("Produktassistent")]
   public class PortalPagesTests : IDisposable
@@ -259,6 +263,37 @@ namespace CsTests.Produktassistent.Portal
 
         vm.NavigateBackToStartDiagramm();
         Assert.True(vm.CurrentDiagram.IsStartDiagram);
+        form.Close();
+      }
+    });
+
+    /// <summary>
+    /// The licence page lists the serial numbers of the customer's token under the program that
+    /// each number names before its first hyphen, and the drives of this machine.
+    /// </summary>
+    [Fact]
+    public void LicencePageListsTheCustomersSerialnumbersUnderTheirProgramsAndTheDrivesOfThisMachine() => OnUiThread(async () =>
+    {
+      var client = DataClientFactory.GetClient();
+      Globals.AccessToken = client.CustomerLogin.GetCustomerToken(4711, "it@muster-hotel.example");
+      var vm = new LicensingViewModel(client, new ServiceFactory(), new ProductAssistantCommandFactory(), new DriveListProvider());
+      using (var form = new Form { Width = 1200, Height = 800 })
+      {
+        var page = new LicensingControl { Dock = DockStyle.Fill };
+        form.Controls.Add(page);
+        page.SetBindings(vm);
+        form.Show();
+        await vm.LoadDataAsync();
+
+        Assert.Equal(new[]
+        {
+          "Programm: Lohnmanager (21) (1)", "21-4711-8-124-7 | 12.4 | 8 - Netzwerk-Dongle",
+          "Programm: Zeiten Manager (5503) (1)", "5503-4711-2-81-3 | 8.1 | 2 - Lokales Dongle"
+        }, ((GridView)Field<DevExpress.XtraGrid.GridControl>(page, "grdSerialnumbers").MainView).GetShownRows());
+        Assert.True(vm.CanCreateSerialnumbersFile);
+        var root = Assert.Single(vm.Drives, drive => drive.Name == "/");
+        Assert.Equal(new DriveInfo("/").TotalSize.ToString(), root.Size);
+        Assert.Matches(@"^\d{3}-\d+$", root.DongleId);
         form.Close();
       }
     });
