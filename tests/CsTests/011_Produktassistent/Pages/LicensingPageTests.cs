@@ -1,9 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
-using System.Threading.Tasks;
 using System.Windows.Forms;
-using CongaSupportDataClients.WebApi;
 using DevExpress.XtraEditors;
 using Licensing;
 using Models.CustomerManagement;
@@ -17,35 +15,12 @@ using Xunit;
 namespace CsTests.Produktassistent.Pages
 {
   /// <summary>
-  /// The licence page: serial numbers from the portal stand-in (stubs/SupportPortal/start.sh), the
-  /// drives of this machine, the serial numbers file and the licence update, which the licence
-  /// server stand-in refuses.
+  /// The licence page: the serial numbers file and the licence update, which the licence server
+  /// stand-in refuses (its serial numbers from the portal stand-in: PortalPagesTests).
   /// </summary>
   [Collection("Produktassistent")]
   public class LicensingPageTests
   {
-    [Fact]
-    public async Task SerialnumbersOfTheCustomersTokenAndTheDrivesOfThisMachineLoad()
-    {
-      var client = new WebApiClient($"http://127.0.0.1:{Environment.GetEnvironmentVariable("SUPPORT_PORTAL_PORT") ?? "5080"}/support/");
-      Globals.AccessToken = client.CustomerLogin.GetCustomerToken(4711, "it@muster-hotel.example");
-      try
-      {
-        var vm = new LicensingViewModel(client, new ServiceFactory(), new ProductAssistantCommandFactory(), new DriveListProvider());
-        await vm.LoadDataAsync();
-
-        Assert.Equal(new[] { "LM-4711-0021-7", "ZM-4711-5503-3" }, vm.Serials.Select(number => number.Number));
-        Assert.True(vm.CanCreateSerialnumbersFile);
-        var root = Assert.Single(vm.Drives, drive => drive.Name == "/");
-        Assert.Equal(new DriveInfo("/").TotalSize.ToString(), root.Size);
-        Assert.Matches(@"^\d{3}-\d+$", root.DongleId);
-      }
-      finally
-      {
-        Globals.AccessToken = null;
-      }
-    }
-
     [Fact]
     public void SerialnumbersFileListsEachNumberWithProgramVersionAndMethod()
     {
