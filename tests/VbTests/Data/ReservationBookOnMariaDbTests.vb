@@ -29,13 +29,13 @@ Namespace DataTests
                 Assert.Equal({ids(0), ids(1)}, Shown(viewModel, ids))
 
                 viewModel.FilterEmploymentDefaultBusinessRooms = False
-                For wait = 1 To 100
-                    If viewModel.Rooms.Count > 0 AndAlso Shown(viewModel, ids).Count = 3 Then Exit For
-                    Await Task.Delay(50)
-                Next
+                Await WaitFor(Function() viewModel.Rooms.Count > 0 AndAlso Shown(viewModel, ids).Count = 3)
                 Assert.Equal(ids, Shown(viewModel, ids))
 
-                Await viewModel.EditReservationViewModel.LoadReservationAsync(ids(1))
+                ' The user selects Yoga once the reload's own selection has been loaded for editing.
+                Await WaitFor(Function() viewModel.EditReservationViewModel.SelectedReservation?.Id = viewModel.SelectedReservation?.Id)
+                viewModel.SelectedReservation = viewModel.Reservations.Single(Function(r) r.Id = ids(1))
+                Await WaitFor(Function() viewModel.EditReservationViewModel.SelectedReservation?.Id = ids(1))
                 Dim moved = viewModel.Reservations.Single(Function(r) r.Id = ids(0))
                 moved.StartDate = Date.Today.AddHours(14)
                 moved.EndDate = Date.Today.AddHours(15)
@@ -56,6 +56,13 @@ Namespace DataTests
         Private Shared Function NewReservation(room As Räume, hour As Integer, title As String, employment As ADR_Beschäftigungen) As Raumreservierungen
             Return New Raumreservierungen With {.ReservierungUID = Guid.NewGuid(), .RaumUID = room.RaumUID, .Titel = title, .Beginn = Date.Today.AddHours(hour), .Ende = Date.Today.AddHours(hour + 1),
                 .ErstellerUID = employment.BeschäftigungUID, .BearbeiterUID = employment.BeschäftigungUID, .ErstelltAm = Date.Now}
+        End Function
+
+        Private Shared Async Function WaitFor(condition As Func(Of Boolean)) As Task
+            For wait = 1 To 100
+                If condition() Then Return
+                Await Task.Delay(50)
+            Next
         End Function
 
         Private Shared Function Shown(viewModel As ReservationBookViewModel, ids As List(Of Guid)) As List(Of Guid)
