@@ -33,9 +33,9 @@ Namespace DataTests
                 Assert.Equal(ids, Shown(viewModel, ids))
 
                 ' The user selects Yoga once the reload's own selection has been loaded for editing.
-                Await WaitFor(Function() viewModel.EditReservationViewModel.SelectedReservation?.Id = viewModel.SelectedReservation?.Id)
+                Await WaitFor(Function() Equals(viewModel.EditReservationViewModel.SelectedReservation?.Id, viewModel.SelectedReservation?.Id))
                 viewModel.SelectedReservation = viewModel.Reservations.Single(Function(r) r.Id = ids(1))
-                Await WaitFor(Function() viewModel.EditReservationViewModel.SelectedReservation?.Id = ids(1))
+                Await WaitFor(Function() (viewModel.EditReservationViewModel.SelectedReservation?.Id = ids(1)).GetValueOrDefault())
                 Dim moved = viewModel.Reservations.Single(Function(r) r.Id = ids(0))
                 moved.StartDate = Date.Today.AddHours(14)
                 moved.EndDate = Date.Today.AddHours(15)
