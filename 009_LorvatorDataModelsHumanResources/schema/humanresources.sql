@@ -90,7 +90,7 @@ CREATE TABLE IF NOT EXISTS `ADR_Beschäftigungsjahresdaten` (
   `ZusätzlicherUrlaubAlter1` FLOAT NOT NULL,
   `ZusätzlicherUrlaubAlter2` FLOAT NOT NULL,
   `ZusätzlicherUrlaubGdB` FLOAT NOT NULL,
-  PRIMARY KEY (`BeschäftigungUID`)
+  PRIMARY KEY (`BeschäftigungUID`, `Jahr`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `ADR_Beschäftigungsmeldungen` (
   `MeldungUID` CHAR(36) NOT NULL,
@@ -345,7 +345,7 @@ CREATE TABLE IF NOT EXISTS `ADR_Sprachmodelle` (
   `SprachmodellUID` CHAR(36) NOT NULL,
   `GültigAb` DATETIME(3) NOT NULL,
   `GültigBis` DATETIME(3) NULL,
-  PRIMARY KEY (`BeschäftigungUID`)
+  PRIMARY KEY (`BeschäftigungUID`, `GültigAb`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `ADR_TeamZuordnungen` (
   `BeschäftigungUID` CHAR(36) NOT NULL,
@@ -357,7 +357,7 @@ CREATE TABLE IF NOT EXISTS `ADR_TeamZuordnungen` (
   `SortId` INT NOT NULL,
   `Funktion` LONGTEXT NULL,
   `ZeigeAushangPlanfilter` TINYINT(1) NOT NULL,
-  PRIMARY KEY (`BeschäftigungUID`)
+  PRIMARY KEY (`BeschäftigungUID`, `TeamUID`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `ADR_UpAndDowns` (
   `UpAndDownUID` CHAR(36) NOT NULL,
@@ -376,7 +376,7 @@ CREATE TABLE IF NOT EXISTS `ADR_Wünsche` (
   `WunschbuchtypUID` CHAR(36) NOT NULL,
   `Bemerkung` LONGTEXT NULL,
   `EventUID` CHAR(36) NULL,
-  PRIMARY KEY (`BeschäftigungUID`)
+  PRIMARY KEY (`BeschäftigungUID`, `Datum`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `ADR_Zeiten` (
   `ZeitUID` CHAR(36) NOT NULL,
@@ -472,7 +472,7 @@ CREATE TABLE IF NOT EXISTS `ADR_ZeitkontoAusgleiche` (
   `Tage` DOUBLE NOT NULL,
   `AusgleichUID` CHAR(36) NOT NULL,
   `AbrechnungsmodellUID` CHAR(36) NULL,
-  PRIMARY KEY (`BeschäftigungUID`)
+  PRIMARY KEY (`AusgleichUID`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `Agenden` (
   `AgendaUID` CHAR(36) NOT NULL,
@@ -535,7 +535,7 @@ CREATE TABLE IF NOT EXISTS `CultureStrings` (
   `ThreeLetterWindowsLanguageName` LONGTEXT NULL,
   `IsDefault` TINYINT(1) NOT NULL,
   `Bezeichnung` LONGTEXT NULL,
-  PRIMARY KEY (`ObjektUID`)
+  PRIMARY KEY (`ObjektUID`, `SupportedLanguageId`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `CustomizationObjects` (
   `CustomizationObjectUID` CHAR(36) NOT NULL,
@@ -730,7 +730,7 @@ CREATE TABLE IF NOT EXISTS `FST_Benutzerrechte` (
   `Schreiben` TINYINT(1) NOT NULL,
   `Löschen` TINYINT(1) NOT NULL,
   `Storno` TINYINT(1) NOT NULL,
-  PRIMARY KEY (`BenutzerUID`)
+  PRIMARY KEY (`BenutzerUID`, `BetriebUID`, `AbteilungUID`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `FST_Benutzerrollen` (
   `BenutzerrolleUID` CHAR(36) NOT NULL,
@@ -1210,7 +1210,7 @@ CREATE TABLE IF NOT EXISTS `FST_SchichtenZuordnungen` (
   `SchichtUID` CHAR(36) NOT NULL,
   `BetriebUID` CHAR(36) NOT NULL,
   `AbteilungUID` CHAR(36) NOT NULL,
-  PRIMARY KEY (`SchichtUID`)
+  PRIMARY KEY (`SchichtUID`, `BetriebUID`, `AbteilungUID`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `FST_Sollschichtenmodelle` (
   `SollschichtenmodellUID` CHAR(36) NOT NULL,
@@ -1294,7 +1294,7 @@ CREATE TABLE IF NOT EXISTS `FST_SondertageZuordnungen` (
   `SondertagUID` CHAR(36) NOT NULL,
   `BetriebUID` CHAR(36) NOT NULL,
   `AbteilungUID` CHAR(36) NOT NULL,
-  PRIMARY KEY (`SondertagUID`)
+  PRIMARY KEY (`SondertagUID`, `BetriebUID`, `AbteilungUID`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `FST_Sprachmodelle` (
   `SprachmodellUID` CHAR(36) NOT NULL,
@@ -1412,7 +1412,7 @@ CREATE TABLE IF NOT EXISTS `FST_TätigkeitenZuordnungen` (
   `TätigkeitUID` CHAR(36) NOT NULL,
   `BetriebUID` CHAR(36) NOT NULL,
   `AbteilungUID` CHAR(36) NOT NULL,
-  PRIMARY KEY (`TätigkeitUID`)
+  PRIMARY KEY (`TätigkeitUID`, `BetriebUID`, `AbteilungUID`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `FST_Teams` (
   `TeamUID` CHAR(36) NOT NULL,
@@ -1436,7 +1436,7 @@ CREATE TABLE IF NOT EXISTS `FST_Umsatzbestände` (
   `KostenstelleUID` CHAR(36) NOT NULL,
   `Bezeichnung` LONGTEXT NULL,
   `SortId` INT NOT NULL,
-  PRIMARY KEY (`BetriebUID`)
+  PRIMARY KEY (`BestandId`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `FST_Vorschlagsgruppen` (
   `VorschlagsgruppeUID` CHAR(36) NOT NULL,
@@ -1477,7 +1477,7 @@ CREATE TABLE IF NOT EXISTS `FST_ZeiträumeZuordnungen` (
   `ZeitraumUID` CHAR(36) NOT NULL,
   `BetriebUID` CHAR(36) NOT NULL,
   `AbteilungUID` CHAR(36) NOT NULL,
-  PRIMARY KEY (`ZeitraumUID`)
+  PRIMARY KEY (`ZeitraumUID`, `BetriebUID`, `AbteilungUID`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `FST_ZeitraumGruppen` (
   `ZeitraumGruppeUID` CHAR(36) NOT NULL,
@@ -1944,7 +1944,7 @@ CREATE TABLE IF NOT EXISTS `PrintMitarbeiterPlan` (
   `Stunden06` DOUBLE NULL,
   `Pause06` DOUBLE NULL,
   `Notiz06` LONGTEXT NULL,
-  PRIMARY KEY (`SessionUID`)
+  PRIMARY KEY (`RowUID`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `ReservierungsToDos` (
   `ReservierungsToDoUID` CHAR(36) NOT NULL,
@@ -2109,7 +2109,7 @@ CREATE TABLE IF NOT EXISTS `Verbindungen` (
   `ParentUID` CHAR(36) NOT NULL,
   `ChildType` INT NOT NULL,
   `ChildUID` CHAR(36) NOT NULL,
-  PRIMARY KEY (`ParentUID`)
+  PRIMARY KEY (`ParentUID`, `ChildUID`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `Vornamen` (
   `VornameUID` CHAR(36) NOT NULL,
@@ -2928,7 +2928,7 @@ CREATE TABLE IF NOT EXISTS `FST_InfotypenZuordnungen` (
   `AbteilungUID` CHAR(36) NOT NULL,
   `BetriebUID` CHAR(36) NOT NULL,
   `InfotypenZuordnungUID` CHAR(36) NOT NULL,
-  PRIMARY KEY (`InfotypUID`)
+  PRIMARY KEY (`InfotypenZuordnungUID`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `ReservierteRäume` (
   `ReservierterRaumUID` CHAR(36) NOT NULL,
@@ -3610,7 +3610,7 @@ CREATE TABLE IF NOT EXISTS `FST_TeamsZuordnungen` (
   `BetriebUID` CHAR(36) NOT NULL,
   `AbteilungUID` CHAR(36) NOT NULL,
   `ZuordnungUID` CHAR(36) NOT NULL,
-  PRIMARY KEY (`TeamUID`)
+  PRIMARY KEY (`ZuordnungUID`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `TaskSetSichtbarkeiten` (
   `SichtbarkeitUID` CHAR(36) NOT NULL,
@@ -6045,7 +6045,7 @@ CREATE TABLE IF NOT EXISTS `View_ZeitkontoTagesbewegungen` (
   `TageDiff` DOUBLE NULL,
   `BeschäftigungUID` CHAR(36) NOT NULL,
   `AusgleichBetrag` DOUBLE NULL,
-  PRIMARY KEY (`BeschäftigungUID`)
+  PRIMARY KEY (`BeschäftigungUID`, `Datum`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `Eventbearbeiter` (
   `ZuweisungUID` CHAR(36) NOT NULL,

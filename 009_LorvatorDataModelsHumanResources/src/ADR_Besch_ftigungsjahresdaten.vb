@@ -4,12 +4,13 @@ Imports System.ComponentModel.DataAnnotations.Schema
 Public Class ADR_Beschäftigungsjahresdaten
 
     ''' <summary>
-    ''' BeschäftigungUID alone is the key, so Jahr is not part of it and each employment holds a
-    ''' single row of year figures.
+    ''' The key is the employment with the year, so each employment holds one row of year figures
+    ''' per year.
     ''' </summary>
-    <Key>
+    <Key, Column(Order:=0)>
     <Required>
     Public Property BeschäftigungUID As Guid
+    <Key, Column(Order:=1)>
     Public Property Jahr As Integer
     Public Property AnzahlUrlaubstage As Double
     Public Property Resturlaub As Double
