@@ -12,8 +12,9 @@ Imports PortalWish = Models.EmployeePortal.Wish
 
 Namespace DataTests
     ''' <summary>
-    ''' 012's writers store two rows of one employment on MariaDB: 009 keys wishes by employment
-    ''' and day, year figures by employment and year, team members by employment and team.
+    ''' Two rows of one employment on MariaDB, stored by 012's writers or summed by its time
+    ''' accounts: 009 keys wishes by employment and day, year figures by employment and year, team
+    ''' members by employment and team, and equalizations by their own id.
     ''' </summary>
     Public Class RowsPerEmploymentOnMariaDbTests
         Private ReadOnly _employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Rufname = "Lina"}
@@ -66,6 +67,17 @@ Namespace DataTests
             For Each team In teams
                 Assert.Equal("Lina", New TeamMemberRepository(Contexts.ContextFactory).GetTeamMembers(team).Single().EmploymentName)
             Next
+        End Sub
+
+        <Fact>
+        Public Sub TheBalanceCountsEachOfTwoEqualizations()
+            _employment.ZeitkontoVon = #2031-01-01#
+            Store(_employment,
+                  New ADR_ZeitkontoAusgleiche With {.AusgleichUID = Guid.NewGuid(), .BeschäftigungUID = _employment.BeschäftigungUID, .Datum = #2031-03-10#, .Stunden = 3},
+                  New ADR_ZeitkontoAusgleiche With {.AusgleichUID = Guid.NewGuid(), .BeschäftigungUID = _employment.BeschäftigungUID, .Datum = #2031-03-20#, .Stunden = 5})
+
+            Dim saldo = New Repositories.TimeAccounts.TimeAccountsRepository(Contexts.ContextFactory).GetBalanceSaldo({_employment.BeschäftigungUID}, #2031-03-01#, #2031-03-31#)
+            Assert.Equal(8.0, saldo(_employment.BeschäftigungUID).StundenDelta)
         End Sub
     End Class
 End Namespace
