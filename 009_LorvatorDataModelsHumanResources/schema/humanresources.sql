@@ -1944,7 +1944,7 @@ CREATE TABLE IF NOT EXISTS `PrintMitarbeiterPlan` (
   `Stunden06` DOUBLE NULL,
   `Pause06` DOUBLE NULL,
   `Notiz06` LONGTEXT NULL,
-  PRIMARY KEY (`RowUID`)
+  PRIMARY KEY (`SessionUID`)
 ) DEFAULT CHARSET=utf8mb4;
 CREATE TABLE IF NOT EXISTS `ReservierungsToDos` (
   `ReservierungsToDoUID` CHAR(36) NOT NULL,
