@@ -148,6 +148,25 @@ Partial Public Class CustomerProjectsViewModel
         Bucket
     End Enum
 
+    Public Event TaskGroupModeChanged As TaskGroupModeChangedEventHandler
+
+    ''' <summary>
+    ''' Groups the tasks by state or by the buckets of the selected bucket set; the tasks are
+    ''' loaded again, in bucket grouping together with the buckets.
+    ''' </summary>
+    Public Property SelectedTaskGroupMode As TasksGroupMode
+        Get
+            Return _selectedTaskGroupMode
+        End Get
+        Set(value As TasksGroupMode)
+            If _selectedTaskGroupMode = value Then Return
+            _selectedTaskGroupMode = value
+            OnPropertyChanged(NameOf(SelectedTaskGroupMode))
+            RaiseEvent TaskGroupModeChanged(Me)
+            If value = TasksGroupMode.Bucket Then TryLoadBuckets() Else TryLoadProjectLinks()
+        End Set
+    End Property
+
 
 #End Region
 

@@ -168,6 +168,22 @@ Partial Public Class CustomerProjectsViewModel
     End Property
 
     ''' <summary>
+    ''' The bucket set whose buckets group the tasks; a change loads its buckets, and in bucket
+    ''' grouping the tasks again.
+    ''' </summary>
+    Public Property SelectedBucketSetId As Guid
+        Get
+            Return _selectedBucketSetId
+        End Get
+        Set(value As Guid)
+            If _selectedBucketSetId = value Then Return
+            _selectedBucketSetId = value
+            OnPropertyChanged(NameOf(SelectedBucketSetId))
+            TryLoadBuckets()
+        End Set
+    End Property
+
+    ''' <summary>
     ''' The type of new tasks: the task type filter's choice when exactly one type is chosen.
     ''' </summary>
     Private ReadOnly Property TaskTypeId As Guid?
@@ -213,6 +229,14 @@ Partial Public Class CustomerProjectsViewModel
             Await LoadProjectLinksAsync()
         Catch ex As Exception
             _exceptionHandler.HandleException(_localizationService.ErrorLoadingData, ex, NameOf(TryLoadProjectLinks))
+        End Try
+    End Sub
+
+    Private Async Sub TryLoadBuckets()
+        Try
+            Await LoadBucketsAsync()
+        Catch ex As Exception
+            _exceptionHandler.HandleException(_localizationService.ErrorLoadingData, ex, NameOf(TryLoadBuckets))
         End Try
     End Sub
 

@@ -133,6 +133,54 @@ Namespace DataTests
         End Function
 
         <Fact>
+        Public Async Function CustomerProjectGroupedByTheChosenBucketSetShowsItsBucketsWithTheirTasks() As Task
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = Guid.NewGuid()}
+            Dim project As New Kundenprojekte With {.KundenprojektUID = Guid.NewGuid(), .Bezeichnung = "Ladenbau"}
+            Dim states = {New Statuswerte With {.StatusUID = Guid.NewGuid(), .Bezeichnung = "Begonnen", .Typ = StatuswerteTypen.Task},
+                          New Statuswerte With {.StatusUID = Guid.NewGuid(), .Bezeichnung = "Abgenommen", .Typ = StatuswerteTypen.Task}}
+            Dim buckets = {New Buckets With {.BucketUID = Guid.NewGuid(), .Bezeichnung = "Zu tun", .LinkUID = states(0).StatusUID, .SortId = 1},
+                           New Buckets With {.BucketUID = Guid.NewGuid(), .Bezeichnung = "Fertig", .LinkUID = states(1).StatusUID, .SortId = 2}}
+            Dim bucketSet As New BucketSets With {.SetUID = Guid.NewGuid(), .Bezeichnung = "Ablauf"}
+            Dim tasks = {New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Regale", .Art = TaskArten.Task, .KundenprojektUID = project.KundenprojektUID, .StatusUID = states(0).StatusUID,
+                             .BearbeiterUID = employment.BeschäftigungUID, .ErstelltAm = Date.Now},
+                         New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Theke", .Art = TaskArten.Task, .KundenprojektUID = project.KundenprojektUID, .StatusUID = states(1).StatusUID,
+                             .BearbeiterUID = employment.BeschäftigungUID, .ErstelltAm = Date.Now}}
+            Store(employment, project, states(0), states(1), buckets(0), buckets(1), bucketSet, tasks(0), tasks(1),
+                  New BucketSetBuckets With {.ZuweisungUID = Guid.NewGuid(), .SetUID = bucketSet.SetUID, .BucketUID = buckets(0).BucketUID},
+                  New BucketSetBuckets With {.ZuweisungUID = Guid.NewGuid(), .SetUID = bucketSet.SetUID, .BucketUID = buckets(1).BucketUID},
+                  New Kundenprojektteilnehmer With {.ProjektbearbeiterUID = Guid.NewGuid(), .ProjektUID = project.KundenprojektUID, .BeschäftigungUID = employment.BeschäftigungUID})
+            Try
+                Dim viewModel As New ViewModels.Solrotro.CustomerProjectsViewModel(New Solrotro.SolrotroUnitOfWork(Contexts.ContextFactory, Nothing), employment.BeschäftigungUID,
+                                                                                  Handler(), New InterfaceFake(Of IViewModelStringsService)().Instance)
+                Await viewModel.LoadProjectsAsync()
+                viewModel.SelectedBucketSetId = bucketSet.SetUID
+                For i = 1 To 100
+                    If viewModel.Buckets.Count = 2 Then Exit For
+                    Await Task.Delay(50)
+                Next
+                viewModel.SelectedTaskGroupMode = ViewModels.Solrotro.CustomerProjectsViewModel.TasksGroupMode.Bucket
+                For i = 1 To 100
+                    If viewModel.Tasks.All(Function(t) t.BucketUID.HasValue) AndAlso Not viewModel.IsBusy Then Exit For
+                    Await Task.Delay(50)
+                Next
+                Assert.Equal({"Zu tun", "Fertig"}, viewModel.Buckets.Select(Function(b) b.Name))
+                Assert.Equal({(tasks(0).TaskUID, buckets(0).BucketUID), (tasks(1).TaskUID, buckets(1).BucketUID)},
+                             viewModel.Tasks.Select(Function(t) (t.TaskUID, t.BucketUID.GetValueOrDefault())).OrderBy(Function(t) t.Item2 = buckets(1).BucketUID))
+                Assert.Empty(_errors)
+            Finally
+                RemoveRows(Function(c) c.KundenprojektteilnehmerSet, Function(x) x.ProjektUID = project.KundenprojektUID)
+                RemoveRows(Function(c) c.TasksSet, Function(x) x.KundenprojektUID = project.KundenprojektUID)
+                RemoveRows(Function(c) c.BucketSetBuckets, Function(x) x.SetUID = bucketSet.SetUID)
+                RemoveRows(Function(c) c.BucketSets, Function(x) x.SetUID = bucketSet.SetUID)
+                Dim bucketIds = buckets.Select(Function(b) b.BucketUID).ToList(), stateIds = states.Select(Function(b) b.StatusUID).ToList()
+                RemoveRows(Function(c) c.Buckets, Function(x) bucketIds.Contains(x.BucketUID))
+                RemoveRows(Function(c) c.StatuswerteSet, Function(x) stateIds.Contains(x.StatusUID))
+                RemoveRows(Function(c) c.KundenprojekteSet, Function(x) x.KundenprojektUID = project.KundenprojektUID)
+                RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID = employment.BeschäftigungUID)
+            End Try
+        End Function
+
+        <Fact>
         Public Async Function TaskBoardShowsTheTasksInCaptionedStateColumnsAndASelectedTasksDetail() As Task
             Dim services As New SignedIn()
             Dim folder As New FST_Projekte With {.ProjektUID = Guid.NewGuid(), .Bezeichnung = "Werkstatt"}
