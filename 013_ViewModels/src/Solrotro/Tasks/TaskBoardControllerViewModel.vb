@@ -52,8 +52,9 @@ Namespace Solrotro.Tasks
             If _taskBoardViewModel Is Nothing Then
                 ' The filter is read through the lambda on every call. Rebinding
                 ' _activeFilterViewModel in BindFilterViewModel therefore takes effect without
-                ' recreating the task board.
-                _taskBoardViewModel = _viewModelsFactory.GetTaskBoardViewModel(Function() _activeFilterViewModel.GetActiveFilter, dispatcher, AddressOf GetSummaryInterval)
+                ' recreating the task board. With no filter bound, as in OverdueTasks mode, every
+                ' task of the smart view passes.
+                _taskBoardViewModel = _viewModelsFactory.GetTaskBoardViewModel(Function() If(_activeFilterViewModel Is Nothing, New Func(Of BoardTask, Boolean)(Function(task) True), _activeFilterViewModel.GetActiveFilter), dispatcher, AddressOf GetSummaryInterval)
                 _taskBoardViewModel.AddListener(Me)
                 AddHandler _taskBoardViewModel.TaskStateChanged, AddressOf HandleTaskStateChanged
             End If
@@ -852,9 +853,9 @@ Namespace Solrotro.Tasks
         End Function
 
         Private Async Function LoadLinkedBookings(id As Guid) As Task
-            If Not _bookingMetaDataLoaded Then
+            If Not _bookingMetaDataLoaded.Contains(_filterListMode) Then
                 Await BookingsViewModel.LoadMetadataAsync
-                _bookingMetaDataLoaded = True
+                _bookingMetaDataLoaded.Add(_filterListMode)
             End If
 
             ' Bookings are loaded only in CustomerProject and Teams modes. Other modes load
@@ -867,7 +868,7 @@ Namespace Solrotro.Tasks
             End Select
         End Function
 
-        Private _bookingMetaDataLoaded As Boolean
+        Private _bookingMetaDataLoaded As New HashSet(Of TaskSelectionListContents)
 
         ' CUSTOMER PROJECTS VM
         Private _customerProjectsInitialized As Boolean
