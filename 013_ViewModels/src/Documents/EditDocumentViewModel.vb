@@ -23,6 +23,7 @@ Public Class EditDocumentViewModel
     Public Sub New(Optional service As IServicesFactory = Nothing, Optional commands As IDocumentCommandsFactory = Nothing)
         _services = service
         _commands = commands
+        _addDocumentCommand = commands?.GetAddDocumentCommand()
     End Sub
 
     Public ReadOnly Property CanSaveFiles As Boolean

@@ -90,7 +90,7 @@ Namespace EventManagement
                 AddHandler demand.WorktimeValueChanged, Sub(d) RaiseEvent WorktimeChanged(d)
             Next
             Dim ev = _getSelectedEvent?.Invoke()
-            If ev IsNot Nothing Then _selectedDay = ev.EventStart.Date
+            If ev IsNot Nothing Then SelectedDay = ev.EventStart.Date
             SelectedDemand = Items.FirstOrDefault()
             CreateSummaries()
         End Sub

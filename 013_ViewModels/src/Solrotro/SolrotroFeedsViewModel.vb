@@ -455,6 +455,7 @@ Namespace Solrotro
                     f.Color = g.Color
                     f.ItemsOnHold = g.ItemsOnHold
                     f.NewItems = g.NewItems
+                    f.UnreadFeedsInGroup = g.UnreadFeedsInGroup
                 Else
                     oldGroups.Add(g)
                 End If

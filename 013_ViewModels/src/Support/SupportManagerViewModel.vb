@@ -811,6 +811,7 @@ Partial Public Class SupportManagerViewModel
         _editCustomerCommand = EditCustomerCommand
         _selectCustomerContactPartnerCommand = SelectCustomerContactPartnerCommand
         _selectEditorCommand = SelectEditorCommand
+        _editRTFCommand = EditRtfCommand
         _selectCustomerResultCommand = SelectCustomerResultCommand
         _createTaskCommand = CreateTaskCommand
         _createNoteCommand = CreateNoteCommand

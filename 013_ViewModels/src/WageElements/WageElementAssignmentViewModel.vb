@@ -41,6 +41,7 @@ Public Class WageElementAssignmentViewModel
                 _assignment.Costs = _assignment.Figure * _assignment.CostFactor
                 OnElementChanged
                 OnPropertyChanged("Figure")
+                OnPropertyChanged("Costs")
             End If
         End Set
     End Property

@@ -35,7 +35,7 @@ Public Class EventDemandsTests
 
         viewModel.SelectedDay = day.AddDays(-1)
         Assert.Equal({0, 0, 0}, viewModel.Hours.Select(Function(h) h.PlannedEmployments))
-        Assert.Equal({day.AddDays(-1)}, daysSelected)
+        Assert.Equal({day, day.AddDays(-1)}, daysSelected)
     End Sub
 
 End Class
