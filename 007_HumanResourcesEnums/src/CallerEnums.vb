@@ -71,12 +71,12 @@ Public Enum AnsprechpartnerStatusInternals
 End Enum
 
 Public Enum AufgabenStatusInternals
-    InVorbereitung
-    Wartend
-    InArbeit
-    FertigFuerTest
-    Fertig
-    Archiv
+    InVorbereitung = 0
+    Wartend = 10
+    InArbeit = 20
+    FertigFuerTest = 35
+    Fertig = 30
+    Archiv = 40
     Einhängen
     Neu
     Aktiv
@@ -129,9 +129,9 @@ End Enum
 Public Enum Beschäftigungsstatus
     Alle
     Keine
-    OhneBeschäftigung
-    MitBeschäftigung
-    ZurProbe
+    OhneBeschäftigung = 3
+    MitBeschäftigung = 2
+    ZurProbe = 4
     Ruhend
     InBewerbung
     Archiv
@@ -998,7 +998,7 @@ End Enum
 Public Enum EmpfängerTypen
     Employee
     Team
-    Collegentreffen
+    Collegentreffen = Team
     Mitarbeiter = Employee
     Group = Employee
 End Enum
@@ -1022,12 +1022,12 @@ Public Enum FeedAntwortenSichtbarkeiten
 End Enum
 
 Public Enum FehlzeitenStatus
-    Angefragt
-    InBearbeitung
-    Genehmigt
-    Abgelehnt
-    Storniert
-    Alle
+    Angefragt = 0
+    InBearbeitung = 2
+    Genehmigt = 99
+    Abgelehnt = 1
+    Storniert = -1
+    Alle = 5
     Requested = Angefragt
     Approved = Genehmigt
     Declined = Abgelehnt

@@ -73,8 +73,8 @@ Namespace Settlements
 			Dim calcs = Await GetCalculationsAsync(Function(x) modelIds.Contains(x.ModellUID))
 
 			' Pending local adds, edits and deletes are merged into the loaded rows, keyed by
-			' ModelId and limited to the requested models.
-			HandleLocalChanges(calcs, Function(x) x.ModelId, Function(x) modelIds.Contains(x.ModelId))
+			' the calculation's Id and limited to the requested models.
+			HandleLocalChanges(calcs, Function(x) x.Id, Function(x) modelIds.Contains(x.ModelId))
 
 			Return calcs
 		End Function

@@ -65,7 +65,7 @@ Namespace TaskManagement
         End Sub
 
         Private Shared Function ReadListTasks(context As Entities, where As Expression(Of Func(Of Tasks, Boolean))) As IList(Of ListTask)
-            Return context.TasksSet.Where(where).ToList.Select(Function(x) Fill(New ListTask, x)).ToList
+            Return context.TasksSet.Include("Statuswerte").Where(where).ToList.Select(Function(x) Fill(New ListTask, x)).ToList
         End Function
 
         ''' <summary>
@@ -126,6 +126,7 @@ Namespace TaskManagement
                 .CustomerContactPersonId = x.AnsprechpartnerUID : .CustomerProjectId = x.KundenprojektUID : .ObserverUID = x.BeobachterUID
                 .AssistentUID = x.AssistentUID : .ShowInMyDay = x.InMyDayAnzeigen : .VisibilityState = x.Anzeigestatus
                 .RoomReservationUID = x.RaumreservierungUID : .RoadmapId = x.RoadmapUID
+                .StateType = CType(If(x.Statuswerte?.InternerWert, 0), HumanResourcesEnums.AufgabenStatusInternals)
             End With
             Return task
         End Function

@@ -231,7 +231,7 @@ Namespace TaskManagement
             Dim excluded = _changedTasks.Select(Function(x) x.TaskUID).Union(_deletedTasks).ToList
             Dim result As List(Of TaskData)
             Using context = _contextFactory()
-                result = context.TasksSet.Where(where).Where(Function(x) Not excluded.Contains(x.TaskUID)).ToList.Select(AddressOf ToModel).ToList
+                result = context.TasksSet.Include("Statuswerte").Where(where).Where(Function(x) Not excluded.Contains(x.TaskUID)).ToList.Select(AddressOf ToModel).ToList
             End Using
             If pending IsNot Nothing Then result.AddRange(_changedTasks.Union(_newTasks).Where(pending))
             Return result

@@ -31,5 +31,21 @@ Namespace DataTests
                 RemoveRows(Function(c) c.FST_AbrechnungsmodelleSet, Function(x) x.AbrechnungsmodellUID = model.SettlementModelUID)
             End Try
         End Sub
+
+        <Fact>
+        Public Sub ReloadAfterAnUnsavedEditKeepsEveryCalculationOfTheModel()
+            Dim model = Guid.NewGuid()
+            Store(New Lorvator.DataModels.HumanResources.FST_Abrechnungsmodelle_Abschlussberechnungen With {.BerechnungUID = Guid.NewGuid(), .ModellUID = model, .Wert = 2, .SortId = 1},
+                  New Lorvator.DataModels.HumanResources.FST_Abrechnungsmodelle_Abschlussberechnungen With {.BerechnungUID = Guid.NewGuid(), .ModellUID = model, .Wert = 3, .SortId = 2})
+            Try
+                Dim calculations As New EndValueCalculationsRepository(Contexts.ContextFactory)
+                Dim edited = calculations.GetCalculationsAsync({model}).Result.Single(Function(c) c.SortId = 1)
+                edited.Value = 5
+                calculations.MarkAsChanged(edited)
+                Assert.Equal({3D, 5D}, calculations.GetCalculationsAsync({model}).Result.Select(Function(c) c.Value).OrderBy(Function(v) v))
+            Finally
+                RemoveRows(Function(c) c.FST_Abrechnungsmodelle_AbschlussberechnungenSet, Function(x) x.ModellUID = model)
+            End Try
+        End Sub
     End Class
 End Namespace
