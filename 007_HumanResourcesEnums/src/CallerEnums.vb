@@ -623,10 +623,10 @@ Public Enum KontaktTypen
     MobilGeschäftlich
     Mobil
     Fax
-    Mail
-    SMSPlan
-    MailPlan
-    FacebookPosten
+    Mail = 10
+    SMSPlan = 6
+    MailPlan = 11
+    FacebookPosten = 12
     GooglePosten
     Telefon
     Sonstige
@@ -644,11 +644,11 @@ Public Enum KontoTageslosungen
 End Enum
 
 Public Enum KundenStatusInternals
-    ErfasstInteressent
-    VerkaufPruefung
-    Aktuell
-    NichtAktuell
-    Archiv
+    ErfasstInteressent = 0
+    VerkaufPruefung = 10
+    Aktuell = 20
+    NichtAktuell = 30
+    Archiv = 40
 End Enum
 
 Public Enum KundenVIPLevel

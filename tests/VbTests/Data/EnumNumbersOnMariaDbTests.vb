@@ -61,5 +61,30 @@ Namespace DataTests
                 RemoveRows(Function(c) c.FST_TeamsSet, Function(x) x.TeamUID = team.TeamUID)
             End Try
         End Sub
+
+        <Fact>
+        Public Sub AContactPartnersMailSavedAsMailFindsItsCustomer()
+            Dim customer As New Kunden With {.KundeUID = Guid.NewGuid(), .Bezeichnung = "Schreinerei Holm"}
+            Dim partner As New Ansprechpartner With {.AnsprechpartnerUID = Guid.NewGuid(), .KundeUID = customer.KundeUID, .Nachname = "Holm"}
+            Dim mail = Guid.NewGuid().ToString("N") & "@holm.example"
+            Store(customer, partner)
+            Try
+                Dim ways As New Repositories.CustomerManagement.CustomerContactWaysRepository(Contexts.ContextFactory)
+                ways.Add(New Models.CustomerManagement.ContactWay With {.ContactWayUID = Guid.NewGuid(), .ContactUID = partner.AnsprechpartnerUID, .ContactAddress = mail, .Type = KontaktTypen.Mail})
+                ways.SaveChanges()
+                Assert.Equal({customer.KundeUID}, New Repositories.CustomerManagement.CustomersRepository(Contexts.ContextFactory).GetCustomersByEmail(mail).Select(Function(c) c.CustomerUID))
+            Finally
+                RemoveRows(Function(c) c.AnsprechpartnerKontakteSet, Function(x) x.AnsprechpartnerUID = partner.AnsprechpartnerUID)
+                RemoveRows(Function(c) c.AnsprechpartnerSet, Function(x) x.AnsprechpartnerUID = partner.AnsprechpartnerUID)
+                RemoveRows(Function(c) c.KundenSet, Function(x) x.KundeUID = customer.KundeUID)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub TheCustomerStatesTheInvoiceImportStoresAreNamed()
+            Dim offered = New Statuswerte().GetInternalValues(StatuswerteTypen.Kunde)
+            Assert.Contains(New KeyValuePair(Of Integer, String)(20, "Aktuell"), offered)
+            Assert.Contains(New KeyValuePair(Of Integer, String)(30, "Nicht aktuell"), offered)
+        End Sub
     End Class
 End Namespace
