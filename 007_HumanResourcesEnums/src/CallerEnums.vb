@@ -953,8 +953,8 @@ Public Enum BuchungLinkTypen
 End Enum
 
 Public Enum DienstfahrtInKalenderAnzeigen
-    NichtAnzeigen
-    Anzeigen
+    NichtAnzeigen = 1
+    Anzeigen = 0
 End Enum
 
 Public Enum DienstfahrtLinkTypen

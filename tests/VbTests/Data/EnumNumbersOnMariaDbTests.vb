@@ -86,5 +86,23 @@ Namespace DataTests
             Assert.Contains(New KeyValuePair(Of Integer, String)(20, "Aktuell"), offered)
             Assert.Contains(New KeyValuePair(Of Integer, String)(30, "Nicht aktuell"), offered)
         End Sub
+
+        <Fact>
+        Public Sub ATripShownInTheCalendarIsAmongTheMeetingsCalendarTrips()
+            Dim meeting = Guid.NewGuid(), employment = Guid.NewGuid()
+            Dim trip As New Models.ServiceTrips.ServiceTrip With {.TripUID = Guid.NewGuid(), .Name = "Fahrt zum Kunden", .LinkTyp = DienstfahrtLinkTypen.Meeting, .LinkUID = meeting,
+                                                                  .DisplayInCalendar = DienstfahrtInKalenderAnzeigen.Anzeigen}
+            Dim trips As New Repositories.ServiceTrips.ServiceTripUnitOfWork(Contexts.ContextFactory)
+            trips.ServiceTrips.Add(trip)
+            trips.SaveChanges()
+            Store(New DienstfahrtTeilnehmer With {.TeilnehmerUID = Guid.NewGuid(), .FahrtUID = trip.TripUID, .BeschäftigungUID = employment})
+            Try
+                Dim shown = New Repositories.ServiceTrips.ServiceTripUnitOfWork(Contexts.ContextFactory).ServiceTrips.GetMeetingCalendarServiceTrips({meeting}, employment)
+                Assert.Equal({trip.TripUID}, shown.Select(Function(t) t.TripUID))
+            Finally
+                RemoveRows(Function(c) c.DienstfahrtTeilnehmerSet, Function(x) x.FahrtUID = trip.TripUID)
+                RemoveRows(Function(c) c.DienstfahrtenSet, Function(x) x.FahrtUID = trip.TripUID)
+            End Try
+        End Sub
     End Class
 End Namespace
