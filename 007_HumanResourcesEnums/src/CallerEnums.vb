@@ -987,7 +987,7 @@ Public Enum EinsatzübernahmeStatus
 End Enum
 
 Public Enum EinstellungenLinkTypen
-    Benutzer
+    Benutzer = 20
 End Enum
 
 Public Enum EmpfängerLinkTypen

@@ -104,5 +104,21 @@ Namespace DataTests
                 RemoveRows(Function(c) c.DienstfahrtenSet, Function(x) x.FahrtUID = trip.TripUID)
             End Try
         End Sub
+
+        <Fact>
+        Public Sub AUsersSavedOptionsAreAmongTheUsersSettings()
+            Dim user = Guid.NewGuid()
+            Store(New FST_Benutzer With {.BenutzerUID = user, .Rufname = "Jana"})
+            Dim options As New ViewModels.Users.UserOptionsViewModel(Contexts.ContextFactory, New Rethrowing(), Nothing, Nothing, Nothing)
+            options.LoadOptionsAsync(user).Wait()
+            options.SaveChangesAsync().Wait()
+            Try
+                Dim setting = New Repositories.Common.SettingsRepository(Contexts.ContextFactory).GetSetting(EinstellungenLinkTypen.Benutzer, user, CType(2, Einstellungstypen))
+                Assert.Contains(user.ToString(), setting.Value)
+            Finally
+                RemoveRows(Function(c) c.EinstellungenSet, Function(x) x.LinkUID = user)
+                RemoveRows(Function(c) c.FST_BenutzerSet, Function(x) x.BenutzerUID = user)
+            End Try
+        End Sub
     End Class
 End Namespace
