@@ -71,12 +71,12 @@ Public Enum AnsprechpartnerStatusInternals
 End Enum
 
 Public Enum AufgabenStatusInternals
-    InVorbereitung
-    Wartend
-    InArbeit
-    FertigFuerTest
-    Fertig
-    Archiv
+    InVorbereitung = 0
+    Wartend = 10
+    InArbeit = 20
+    FertigFuerTest = 35
+    Fertig = 30
+    Archiv = 40
     Einhängen
     Neu
     Aktiv
@@ -129,9 +129,9 @@ End Enum
 Public Enum Beschäftigungsstatus
     Alle
     Keine
-    OhneBeschäftigung
-    MitBeschäftigung
-    ZurProbe
+    OhneBeschäftigung = 3
+    MitBeschäftigung = 2
+    ZurProbe = 4
     Ruhend
     InBewerbung
     Archiv
@@ -623,10 +623,10 @@ Public Enum KontaktTypen
     MobilGeschäftlich
     Mobil
     Fax
-    Mail
-    SMSPlan
-    MailPlan
-    FacebookPosten
+    Mail = 10
+    SMSPlan = 6
+    MailPlan = 11
+    FacebookPosten = 12
     GooglePosten
     Telefon
     Sonstige
@@ -644,11 +644,11 @@ Public Enum KontoTageslosungen
 End Enum
 
 Public Enum KundenStatusInternals
-    ErfasstInteressent
-    VerkaufPruefung
-    Aktuell
-    NichtAktuell
-    Archiv
+    ErfasstInteressent = 0
+    VerkaufPruefung = 10
+    Aktuell = 20
+    NichtAktuell = 30
+    Archiv = 40
 End Enum
 
 Public Enum KundenVIPLevel
@@ -953,8 +953,8 @@ Public Enum BuchungLinkTypen
 End Enum
 
 Public Enum DienstfahrtInKalenderAnzeigen
-    NichtAnzeigen
-    Anzeigen
+    NichtAnzeigen = 1
+    Anzeigen = 0
 End Enum
 
 Public Enum DienstfahrtLinkTypen
@@ -987,7 +987,7 @@ Public Enum EinsatzübernahmeStatus
 End Enum
 
 Public Enum EinstellungenLinkTypen
-    Benutzer
+    Benutzer = 20
 End Enum
 
 Public Enum EmpfängerLinkTypen
@@ -998,7 +998,7 @@ End Enum
 Public Enum EmpfängerTypen
     Employee
     Team
-    Collegentreffen
+    Collegentreffen = Team
     Mitarbeiter = Employee
     Group = Employee
 End Enum
@@ -1022,12 +1022,12 @@ Public Enum FeedAntwortenSichtbarkeiten
 End Enum
 
 Public Enum FehlzeitenStatus
-    Angefragt
-    InBearbeitung
-    Genehmigt
-    Abgelehnt
-    Storniert
-    Alle
+    Angefragt = 0
+    InBearbeitung = 2
+    Genehmigt = 99
+    Abgelehnt = 1
+    Storniert = -1
+    Alle = 5
     Requested = Angefragt
     Approved = Genehmigt
     Declined = Abgelehnt
