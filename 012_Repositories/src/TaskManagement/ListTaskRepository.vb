@@ -70,7 +70,8 @@ Namespace TaskManagement
 
         ''' <summary>
         ''' The tasks of a smart view. Without chosen employments or teams the view shows the user's
-        ''' own tasks; each filter set that holds values narrows the result.
+        ''' own tasks; each filter set that holds values narrows the result, and so does the deadline
+        ''' range.
         ''' </summary>
         Friend Shared Function ViewFilter(view As SmartView, userEmploymentId As Guid) As Expression(Of Func(Of Tasks, Boolean))
             Dim editors = If(view.Employments, New HashSet(Of Guid)).Union(If(view.FilterEditors, New HashSet(Of Guid))).ToList
@@ -84,6 +85,8 @@ Namespace TaskManagement
             Dim sprints = If(view.FilterSprints, New HashSet(Of Guid)).ToList
             Dim types = If(view.FilterTypes, New HashSet(Of Guid)).ToList
             Dim customerProjects = If(view.FilterCustomerProjects, New HashSet(Of Guid)).ToList
+            Dim deadline = view.DeadlineRange?.GetDates
+            Dim deadlineFrom = deadline?.StartDate, deadlineTo = deadline?.EndDate
             Return Function(x) (editors.Contains(x.BearbeiterUID.Value) OrElse teams.Contains(x.BearbeiterTeamUID.Value)) AndAlso
                                (contexts.Count = 0 OrElse contexts.Contains(x.KontextUID.Value)) AndAlso
                                (creators.Count = 0 OrElse creators.Contains(x.ErstellerUID)) AndAlso
@@ -92,7 +95,8 @@ Namespace TaskManagement
                                (states.Count = 0 OrElse states.Contains(x.StatusUID.Value)) AndAlso
                                (sprints.Count = 0 OrElse sprints.Contains(x.SprintUID.Value)) AndAlso
                                (types.Count = 0 OrElse types.Contains(x.TypUID.Value)) AndAlso
-                               (customerProjects.Count = 0 OrElse customerProjects.Contains(x.KundenprojektUID.Value))
+                               (customerProjects.Count = 0 OrElse customerProjects.Contains(x.KundenprojektUID.Value)) AndAlso
+                               (Not deadlineFrom.HasValue OrElse (x.Fälligkeit >= deadlineFrom AndAlso x.Fälligkeit <= deadlineTo))
         End Function
 
         ''' <summary>

@@ -103,10 +103,12 @@ Namespace DataTests
 
         <Fact>
         Public Async Function MePagesOverdueBoardListsTheTasksOfItsStoredSmartView() As Task
-            Dim view As New SmartView With {.ViewUID = Guid.NewGuid(), .Name = "Überfällig", .TaskSelection = TaskSelectionListContents.OverdueTasks, .TaskGrouping = TaskGroupings.State}
+            Dim view As New SmartView With {.ViewUID = Guid.NewGuid(), .Name = "Überfällig", .TaskSelection = TaskSelectionListContents.OverdueTasks, .TaskGrouping = TaskGroupings.State,
+                                      .DeadlineRange = New TimeRange(TimeRangeActualities.Past, TimeRangeIntervals.Days, 30)}
+            Dim later As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Bericht schreiben", .Art = TaskArten.Task, .BearbeiterUID = _user, .Fälligkeit = Date.Today.AddDays(5), .ErstelltAm = Date.Now}
             Dim task As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Angebot senden", .Art = TaskArten.Task, .BearbeiterUID = _user, .Fälligkeit = Date.Today.AddDays(-3), .ErstelltAm = Date.Now}
             Dim person As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Name = "Brandt", .Vorname = "Ina"}
-            Store(person, New ADR_Beschäftigungen With {.BeschäftigungUID = _user, .MitarbeiterUID = person.MitarbeiterUID}, task,
+            Store(person, New ADR_Beschäftigungen With {.BeschäftigungUID = _user, .MitarbeiterUID = person.MitarbeiterUID}, task, later,
                   New Ansichten With {.AnsichtUID = view.ViewUID, .Bezeichnung = view.Name, .Typ = ViewTypes.SmartView, .Serialisierung = ViewSerializations.Json,
                                       .AnsichtsOptionen = Newtonsoft.Json.JsonConvert.SerializeObject(view), .BeschäftigungUID = _user})
             Try
@@ -117,7 +119,7 @@ Namespace DataTests
                 Assert.Empty(_errors)
             Finally
                 RemoveRows(Function(c) c.AnsichtenSet, Function(x) x.AnsichtUID = view.ViewUID)
-                RemoveRows(Function(c) c.TasksSet, Function(x) x.TaskUID = task.TaskUID)
+                RemoveRows(Function(c) c.TasksSet, Function(x) x.TaskUID = task.TaskUID OrElse x.TaskUID = later.TaskUID)
                 RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID = _user)
                 RemoveRows(Function(c) c.ADRSet, Function(x) x.MitarbeiterUID = person.MitarbeiterUID)
             End Try
