@@ -9,7 +9,7 @@ Namespace Roadmaps
     ''' the scores of these in their score cards and types.
     ''' </summary>
     Public Interface IRoadmapsDataComponentSystem
-        Inherits IDataComponentSystem, IRoadmapsDataComponent, IGoalsDataComponent, IChaptersDataComponentSystem, IUserStoryDataComponentSystem, ScoreSystem.IScoreCardsDataComponent, ScoreSystem.IScoreTypesDataComponent, ScoreSystem.IObjectScoresDataComponent
+        Inherits IDataComponentSystem, IRoadmapsDataComponent, IGoalsDataComponentSystem, IChaptersDataComponentSystem, IUserStoryDataComponentSystem, ScoreSystem.IScoreCardsDataComponent, ScoreSystem.IScoreTypesDataComponent, ScoreSystem.IObjectScoresDataComponent
 
         ''' <summary>
         ''' The settings the roadmap pages keep; the roadmaps page needs it.

@@ -5,6 +5,6 @@ Namespace TaskManagement
     ''' The data components that edit and list user stories, with their tasks, states, types and participants.
     ''' </summary>
     Public Interface IUserStoryDataComponentSystem
-        Inherits IDataComponentSystem, IUserStoryDataComponent, ITaskDataComponent, IStatesDataComponent, ITypesDataComponent, Participants.IParticipantsDataComponent
+        Inherits IDataComponentSystem, IUserStoryDataComponent, IFlatTaskDataComponentSystem, Participants.IParticipantsDataComponent
     End Interface
 End Namespace

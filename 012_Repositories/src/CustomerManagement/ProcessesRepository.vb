@@ -37,6 +37,22 @@ Namespace CustomerManagement
             End Using
         End Function
 
+        Private Function GetProcesses(context As Entities) As IQueryable(Of CustomerProcess)
+            Return From x In context.VorgängeSet
+                   Let positions = x.Vorgangspositionen.Where(Function(p) p.Zeilentyp = HumanResourcesEnums.VorgangspositionZeilentypen.Position)
+                   Select New CustomerProcess With {
+                       .ProcessUID = x.VorgangUID,
+                       .CustomerUID = x.KundeUID,
+                       .Day = x.Datum,
+                       .PaidAt = x.BezahltAm,
+                       .Title = x.Titel,
+                       .Type = CType(x.Typ, HumanResourcesEnums.Vorgangstypen),
+                       .StateIcon = x.Statuswerte.Symbole.SymbolKlein,
+                       .TotalPositions = positions.Count(),
+                       .TotalPrice = If(positions.Sum(Function(p) CType(p.Gesamt, Decimal?)), 0D),
+                       .TotalDiscount = If(positions.Sum(Function(p) CType(p.Rabattbetrag, Decimal?)), 0D)}
+        End Function
+
 #End Region
 
     End Class

@@ -104,6 +104,26 @@ Namespace CustomerManagement
             Return result
         End Function
 
+        ''' <summary>
+        ''' The creator is joined by hand, as the model maps no navigation from a folder to its
+        ''' creator's employment.
+        ''' </summary>
+        Private Function GetFolders(context As Entities) As IQueryable(Of SystemFolder)
+            Return From x In context.SystemOrdnerSet
+                   Group Join e In context.ADR_BeschäftigungenSet On x.ErfasserUID Equals e.BeschäftigungUID Into creators = Group
+                   From creator In creators.DefaultIfEmpty()
+                   Select New SystemFolder With {
+                       .FolderUID = x.OrdnerUID, .SystemUID = x.SystemUID, .AddressUID = x.KundenbetriebUID, .Folder = x.Ordner,
+                       .Name = x.Bezeichnung, .Note = x.Notiz, .ParentFolder = x.Oberordner, .ParentFolderType = x.OberordnerTyp,
+                       .Release = x.Freigabe, .SortId = x.SortId, .State = CType(x.Status, HumanResourcesEnums.SystemOrdnerStatuswerte),
+                       .ValidFrom = x.GültigAb, .ValidTo = x.GültigBis,
+                       .CategoryUID = x.KategorieUID, .CategoryName = x.Kategorien.Bezeichnung, .CategoryShortname = x.Kategorien.Kürzel,
+                       .CategoryColor = If(x.Kategorien Is Nothing, 0, x.Kategorien.Farbe),
+                       .CreatorUID = x.ErfasserUID, .CreatorName = creator.ADR.Rufname,
+                       .GroupUID = x.GruppeUID, .GroupName = x.Gruppen.Bezeichnung, .GroupShortname = x.Gruppen.Kürzel,
+                       .GroupColor = If(x.Gruppen Is Nothing, 0, x.Gruppen.Farbe)}
+        End Function
+
         Public Sub ClearChanges() Implements ISystemFoldersRepository.ClearChanges
             _changedFolders.Clear()
             _deletedFolders.Clear()

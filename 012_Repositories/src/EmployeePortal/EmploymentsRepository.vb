@@ -73,6 +73,36 @@ Namespace EmployeePortal
       End Using
     End Function
 
+    Private Function GetEmployments(context As Entities) As IQueryable(Of Employment)
+      Return From dbEmployment In context.ADR_BeschäftigungenSet
+             Let employee = dbEmployment.ADR
+             Let webLogins = dbEmployment.ADR_LoginCodes.Where(Function(l) l.Gültigkeitsbereich = 2)
+             Select New Employment With {
+               .EmploymentUID = dbEmployment.BeschäftigungUID,
+               .Birthday = employee.GebDat,
+               .Birthplace = employee.GBOT,
+               .Birthname = employee.GBNA,
+               .City = employee.Ort,
+               .Email = employee.Email,
+               .FirstName = employee.Vorname,
+               .Foto = employee.ADR_Fotos.FotoKlein,
+               .InsuranceCompanyName = dbEmployment.ADR_BeschäftigungenSVDaten.Krankenkasse,
+               .InsuranceNumber = employee.VSNR,
+               .LastName = employee.Name,
+               .Nickname = employee.Rufname,
+               .PostCode = employee.PLZ,
+               .Street = employee.Strasse,
+               .TaxId = dbEmployment.ADR_BeschäftigungenSTDaten.SteuerID,
+               .Telefone = employee.Telefon,
+               .Telefone2 = employee.Telefon2,
+               .Telefone3 = employee.Telefon3,
+               .WebPortalLogin = employee.OWAAnmeldename,
+               .WebPortalPassword = employee.OWAPasswort,
+               .WebsiteLogin = webLogins.Select(Function(l) l.Benutzer).FirstOrDefault(),
+               .WebsitePassword = webLogins.Select(Function(l) l.LoginCode).FirstOrDefault()
+             }
+    End Function
+
 #End Region 'Load Methods
 
 #Region "Save Methods"
@@ -123,9 +153,11 @@ Namespace EmployeePortal
                                    .Employment = dbEmployment,
                                    .Employee = dbEmployment.ADR,
                                    .TaxData = dbEmployment.ADR_BeschäftigungenSTDaten,
-                                   .Insurance = dbEmployment.ADR_BeschäftigungenSVDaten,
-                                   .WebLogin = dbEmployment.ADR_LoginCodes.FirstOrDefault(Function(l) l.Gültigkeitsbereich = 2)
+                                   .Insurance = dbEmployment.ADR_BeschäftigungenSVDaten
                                  }).ToList()
+      ' The web logins load on their own: MySql.Data.Entity can't translate a FirstOrDefault
+      ' inside the projection.
+      Dim webLogins = context.ADR_LoginCodesSet.Where(Function(l) changedEmploymentIds.Contains(l.BeschäftigungUID) AndAlso l.Gültigkeitsbereich = 2).ToList()
 
       For Each changedEmployment In _changedEmployments
         Dim dbEmployment = dbEmployments.FirstOrDefault(
@@ -140,8 +172,9 @@ Namespace EmployeePortal
 
           UpdateEmployeeData(dbEmployment.Employee, changedEmployment)
 
-          If (dbEmployment.WebLogin IsNot Nothing) Then
-            dbEmployment.WebLogin.LoginCode = changedEmployment.WebsitePassword
+          Dim webLogin = webLogins.FirstOrDefault(Function(l) l.BeschäftigungUID = changedEmployment.EmploymentUID)
+          If (webLogin IsNot Nothing) Then
+            webLogin.LoginCode = changedEmployment.WebsitePassword
           End If
         End If
       Next

@@ -98,9 +98,10 @@ Namespace Employees
                 ) As IEnumerable(Of Absence)
 
             If employmentIds Is Nothing Then Return New Absence() {}
-            ' A null filter means no filtering, but an empty one matches nothing. For example,
-            ' states Nothing returns every state, while an empty array returns no rows.
-            Dim filterByStates = states IsNot Nothing
+            ' A null filter, or one that holds Alle, means no filtering, but an empty one matches
+            ' nothing. For example, states Nothing returns every state, while an empty array
+            ' returns no rows.
+            Dim filterByStates = states IsNot Nothing AndAlso Not states.Contains(FehlzeitenStatus.Alle)
             Dim statesFilter = If(states, New FehlzeitenStatus() {}).ToList
             Dim filterByTypes = types IsNot Nothing
             Dim typesFilter = If(types, New FehlgrundTyp() {}).ToList

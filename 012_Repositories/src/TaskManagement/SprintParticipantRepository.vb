@@ -116,7 +116,8 @@ Partial Public Class SprintParticipantRepository
 			result.AddRange(_changedParticipants)
 
 			' Stored records with a pending edit are left out, so the edited copy replaces them.
-			Dim changes = GetParticipants(context).Where(Function(s) Not _changedParticipants.Select(Function(x) x.ParticipantUID).Contains(s.ParticipantUID) AndAlso s.SprintUID = sprintId).ToList
+			Dim changedUIDs = _changedParticipants.Select(Function(x) x.ParticipantUID).ToList
+			Dim changes = GetParticipants(context).Where(Function(s) Not changedUIDs.Contains(s.ParticipantUID) AndAlso s.SprintUID = sprintId).ToList
 			result.AddRange(changes)
 
 			Return result.Where(Function(s) s.SprintUID = sprintId).ToList
@@ -131,11 +132,26 @@ Partial Public Class SprintParticipantRepository
 			Dim result = _newParticipants.Where(Function(s) Not _deletedParticipants.Contains(s.ParticipantUID)).ToList
 			result.AddRange(_changedParticipants)
 
-			Dim changes = GetParticipants(context).Where(Function(s) Not _changedParticipants.Select(Function(x) x.ParticipantUID).Contains(s.ParticipantUID) AndAlso sprintIds.Contains(s.SprintUID)).ToList
+			Dim changedUIDs = _changedParticipants.Select(Function(x) x.ParticipantUID).ToList
+			Dim changes = GetParticipants(context).Where(Function(s) Not changedUIDs.Contains(s.ParticipantUID) AndAlso sprintIds.Contains(s.SprintUID)).ToList
 			result.AddRange(changes)
 
 			Return result.Where(Function(s) sprintIds.Contains(s.SprintUID)).ToList
 		End Using
+	End Function
+
+	Private Function GetParticipants(context As Source.Entities) As IQueryable(Of SprintParticipant)
+		Return From s In context.SprintteilnehmerSet
+			   Select New SprintParticipant With {
+				   .ParticipantUID = s.TeilnehmerUID,
+				   .SprintUID = s.SprintUID,
+				   .EmploymentUID = s.BeschäftigungUID,
+				   .EmploymentName = s.ADR_Beschäftigungen.ADR.Rufname,
+				   .EmploymentImage = s.ADR_Beschäftigungen.ADR.ADR_Fotos.FotoKlein,
+				   .Function = s.Funktion,
+				   .SortId = s.SortId,
+				   .Typ = CType(s.Typ, HumanResourcesEnums.SprintTeilnehmerTypen)
+			   }
 	End Function
 
 End Class

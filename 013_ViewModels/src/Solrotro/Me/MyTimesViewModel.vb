@@ -15,7 +15,9 @@ Namespace Solrotro.Me
         End Sub
 
         Protected Overrides Function GetItems(employmentId As Guid) As IList(Of DayTimesSummary)
-            Return Repository.EmployeeTimesSummaries.GetMonthDayTimes(employmentId, Date.Today, Nothing, Nothing).ToList
+            Return Repository.EmployeeTimesSummaries.GetMonthDayTimes(employmentId, Date.Today,
+                                                                      [Enum].GetValues(GetType(HumanResourcesEnums.ZeitenStatusEinsatz)).Cast(Of HumanResourcesEnums.ZeitenStatusEinsatz),
+                                                                      [Enum].GetValues(GetType(HumanResourcesEnums.FehlzeitenStatus)).Cast(Of HumanResourcesEnums.FehlzeitenStatus)).ToList
         End Function
     End Class
 End Namespace
