@@ -54,8 +54,11 @@ Namespace DataTests
         <Fact>
         Public Sub MyTimesListsEveryDayOfTheMonthWithItsWorkedHours()
             Dim services As New SignedIn()
-            Store(New ADR_Zeiten With {.ZeitUID = Guid.NewGuid(), .BeschäftigungUID = services.Employment, .Buchungsdatum = Date.Today, .ErfasstVon = Date.Today.AddHours(8),
-                                       .GerundetVon = Date.Today.AddHours(8), .GerundetBis = Date.Today.AddHours(16), .GerundetStd = 8, .Pausendauer = 0.5, .Status = ZeitenStatusEinsatz.Erfasst})
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Name = "Sommer"}
+            Dim workplace As New FST_Arbeitsplätze With {.ArbeitsplatzUID = Guid.NewGuid(), .Bezeichnung = "Theke", .Kürzel = "TH"}
+            Store(employee, workplace, New ADR_Beschäftigungen With {.BeschäftigungUID = services.Employment, .MitarbeiterUID = employee.MitarbeiterUID},
+                  New ADR_Zeiten With {.ZeitUID = Guid.NewGuid(), .BeschäftigungUID = services.Employment, .ArbeitsplatzUID = workplace.ArbeitsplatzUID, .Buchungsdatum = Date.Today, .ErfasstVon = Date.Today.AddHours(8),
+                                           .GerundetVon = Date.Today.AddHours(8), .GerundetBis = Date.Today.AddHours(16), .GerundetStd = 8, .Pausendauer = 0.5, .Status = ZeitenStatusEinsatz.Erfasst})
 
             Dim times As New ViewModels.Solrotro.[Me].MyTimesViewModel(New SolrotroUnitOfWork(Contexts.ContextFactory, Nothing), services)
             times.InitializeAsync().Wait()
