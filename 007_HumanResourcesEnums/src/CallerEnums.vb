@@ -727,9 +727,9 @@ End Enum
 
 Public Enum LoginCodeGültigkeitsbereiche
     Stempeluhr
-    Webseite
-    Zeiten
-    Team
+    Webseite = 2
+    Zeiten = 1
+    Team = 3
 End Enum
 
 Public Enum LoginCodeTauschen

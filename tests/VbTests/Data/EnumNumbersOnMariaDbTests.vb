@@ -28,6 +28,25 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub ALoginCodeSavedForTheWebsiteIsTheEmployeePortalsWebLogin()
+            Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Name = "Ost", .Vorname = "Jana", .Rufname = "Jana"}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID}
+            Store(employee, employment)
+            Dim administration As New Repositories.Employees.EmployeesUnitOfWork(Contexts.ContextFactory)
+            administration.LoginCodes.Add(New Models.Employees.LoginCode With {.Id = Guid.NewGuid(), .EmploymentId = employment.BeschäftigungUID, .IsActive = True,
+                                                                              .LoginName = "jost", .LoginCode = "4711", .Type = LoginCodeGültigkeitsbereiche.Webseite})
+            administration.SaveChanges()
+            Try
+                Dim portal As New Repositories.EmployeePortal.EmployeePortalUnitOfWork(Contexts.ContextFactory)
+                Assert.Equal("4711", portal.Employments.GetEmployment(employment.BeschäftigungUID).WebsitePassword)
+            Finally
+                RemoveRows(Function(c) c.ADR_LoginCodesSet, Function(x) x.BeschäftigungUID = employment.BeschäftigungUID)
+                RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID = employment.BeschäftigungUID)
+                RemoveRows(Function(c) c.ADRSet, Function(x) x.MitarbeiterUID = employee.MitarbeiterUID)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub ApprovedVacationDaysCountAsTaken()
             Dim employment = Guid.NewGuid()
             Dim vacation As New FST_Fehlgründe With {.FehlgrundUID = Guid.NewGuid(), .Typ = FehlgrundTyp.Urlaub, .Fehltag = 1, .Zeitkontofaktor = 1}
