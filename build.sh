@@ -20,7 +20,7 @@ services() {
 run_tests() {
   local out=.build/test-results; mkdir -p "$out"; rm -f "$out"/*.xml; local rc=0
   local portal=CsTests.Produktassistent.Portal.PortalPagesTests
-  run() { local name=$1; shift; xvfb-run -a mono "$RUNNER" "$@" -noappdomain -nologo -parallel none -xml "$out/$name.xml" || rc=1; }
+  run() { local name=$1; shift; mono "$RUNNER" "$@" -noappdomain -nologo -parallel none -xml "$out/$name.xml" || rc=1; }
   run VbTests tests/VbTests/bin/Debug/net48/VbTests.dll
   # The portal page tests run in a pass of their own: once the program's message loop has ended
   # in a process, Mono's WinForms processes no messages on a new UI thread.
@@ -39,7 +39,9 @@ PY
 
 case "${1:-build}" in
   build) build ;;
-  test) build; services; run_tests ;;
+  # One X server for every pass: xvfb-run started anew per pass at times ran a pass without one.
+  test) build; services; if [ -n "${DISPLAY:-}" ]; then run_tests; else xvfb-run -a "$0" tests; fi ;;
+  tests) run_tests ;;
   start) build; services
          exe="$ROOT/011_Produktassistent/src/bin/Debug/net48/Produktassistent.exe"
          # Under Mono the program keeps its settings and customer data below the working folder;
