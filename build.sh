@@ -39,8 +39,9 @@ PY
 
 case "${1:-build}" in
   build) build ;;
-  # One X server for every pass: xvfb-run started anew per pass at times ran a pass without one.
-  test) build; services; if [ -n "${DISPLAY:-}" ]; then run_tests; else xvfb-run -a "$0" tests; fi ;;
+  # One X server for every pass, kept from resetting between them: a pass that began while it reset
+  # or started found no display.
+  test) build; services; if [ -n "${DISPLAY:-}" ]; then run_tests; else xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" "$0" tests; fi ;;
   tests) run_tests ;;
   start) build; services
          exe="$ROOT/011_Produktassistent/src/bin/Debug/net48/Produktassistent.exe"
