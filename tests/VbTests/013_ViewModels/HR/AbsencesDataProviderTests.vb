@@ -32,8 +32,9 @@ Namespace ViewModelsHR
 
             Dim rows = New AbsencesDataProvider(contextFactory, day, day.AddDays(1)).GetExportData(definition, Sub(s, done, total) progress.Add(done))
 
-            Assert.Equal({employmentId.ToString(), "K", 4.5.ToString(), 1.0.ToString()}, rows.Single())
-            Assert.Equal({1}, progress)
+            ' The employment's rows alone: an earlier run's absences may fall on the same day of a database kept between runs.
+            Assert.Equal({employmentId.ToString(), "K", 4.5.ToString(), 1.0.ToString()}, rows.Single(Function(r) r(0) = employmentId.ToString()))
+            Assert.Equal(Enumerable.Range(1, rows.Count), progress)
         End Sub
 
     End Class

@@ -52,7 +52,8 @@ Namespace ViewModelsHR
 
             Dim rows = New ExportTimesDataProvider(ContextFactory, day, day.AddDays(1)).GetExportData(definition, Nothing)
 
-            Assert.Equal({name, "Theke", 7.5.ToString(), Nothing}, rows.Single())
+            ' The employee's rows alone: an earlier run's times may fall on the same day of a database kept between runs.
+            Assert.Equal({name, "Theke", 7.5.ToString(), Nothing}, rows.Single(Function(r) r(0) = name))
         End Sub
 
         <Fact>
