@@ -31,6 +31,14 @@ Namespace DataTests
             End Using
         End Sub
 
+        ''' <summary>Waits up to five seconds for what a view model loads after its call returns.</summary>
+        Friend Async Function WaitFor(condition As Func(Of Boolean)) As Task
+            For wait = 1 To 100
+                If condition() Then Return
+                Await Task.Delay(50)
+            Next
+        End Function
+
         ''' <summary>Removes a test's rows where its repository deletes none.</summary>
         Friend Sub RemoveRows(Of T As Class)(rows As Func(Of Entities, DbSet(Of T)), match As Expression(Of Func(Of T, Boolean)))
             Using context = Contexts.ContextFactory.Invoke()

@@ -58,13 +58,6 @@ Namespace DataTests
                 .ErstellerUID = employment.BeschäftigungUID, .BearbeiterUID = employment.BeschäftigungUID, .ErstelltAm = Date.Now}
         End Function
 
-        Private Shared Async Function WaitFor(condition As Func(Of Boolean)) As Task
-            For wait = 1 To 100
-                If condition() Then Return
-                Await Task.Delay(50)
-            Next
-        End Function
-
         Private Shared Function Shown(viewModel As ReservationBookViewModel, ids As List(Of Guid)) As List(Of Guid)
             Return ids.Where(Function(id) viewModel.Reservations.Any(Function(r) r.Id = id)).ToList()
         End Function

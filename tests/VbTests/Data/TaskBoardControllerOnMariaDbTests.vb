@@ -64,14 +64,6 @@ Namespace DataTests
             Return New TaskBoardControllerViewModel(_user, factory.Instance, services)
         End Function
 
-        ''' <summary>Waits up to five seconds for the link's bookings, loaded after the link changes, to select an account.</summary>
-        Private Shared Async Function AccountSelected(bookings As ViewModels.Cashbook.BookingsViewModelBase) As Task
-            For i = 1 To 100
-                If bookings.SelectedMoneyAccount IsNot Nothing Then Return
-                Await Task.Delay(50)
-            Next
-        End Function
-
         <Fact>
         Public Async Function TeamBookingsTabOpenedAfterTheProjectsOffersTheTeamsMoneyAccount() As Task
             Dim project As New Kundenprojekte With {.KundenprojektUID = Guid.NewGuid(), .Bezeichnung = "Umbau"}
@@ -87,12 +79,12 @@ Namespace DataTests
                 Dim board = NewBoard()
                 Await board.InitializeAsync(TaskSelectionListContents.CustomerProject)
                 Await board.SetTabVisible(ViewModels.TaskBoardTabs.Bookings)
-                Await AccountSelected(board.BookingsViewModel)
+                Await WaitFor(Function() board.BookingsViewModel.SelectedMoneyAccount IsNot Nothing)
                 Assert.Equal({account.AccountUID}, board.BookingsViewModel.MoneyAccounts.Select(Function(x) x.AccountUID))
 
                 Await board.InitializeAsync(TaskSelectionListContents.Teams)
                 Dim teamBookings = board.BookingsViewModel
-                Await AccountSelected(teamBookings)
+                Await WaitFor(Function() teamBookings.SelectedMoneyAccount IsNot Nothing)
                 Assert.Equal({account.AccountUID}, teamBookings.MoneyAccounts.Select(Function(x) x.AccountUID))
                 Assert.Equal(account.AccountUID, teamBookings.SelectedMoneyAccount.AccountUID)
                 Assert.Empty(_errors)

@@ -154,15 +154,9 @@ Namespace DataTests
                                                                                   Handler(), New InterfaceFake(Of IViewModelStringsService)().Instance)
                 Await viewModel.LoadProjectsAsync()
                 viewModel.SelectedBucketSetId = bucketSet.SetUID
-                For i = 1 To 100
-                    If viewModel.Buckets.Count = 2 Then Exit For
-                    Await Task.Delay(50)
-                Next
+                Await WaitFor(Function() viewModel.Buckets.Count = 2)
                 viewModel.SelectedTaskGroupMode = ViewModels.Solrotro.CustomerProjectsViewModel.TasksGroupMode.Bucket
-                For i = 1 To 100
-                    If viewModel.Tasks.All(Function(t) t.BucketUID.HasValue) AndAlso Not viewModel.IsBusy Then Exit For
-                    Await Task.Delay(50)
-                Next
+                Await WaitFor(Function() viewModel.Tasks.All(Function(t) t.BucketUID.HasValue) AndAlso Not viewModel.IsBusy)
                 Assert.Equal({"Zu tun", "Fertig"}, viewModel.Buckets.Select(Function(b) b.Name))
                 Assert.Equal({(tasks(0).TaskUID, buckets(0).BucketUID), (tasks(1).TaskUID, buckets(1).BucketUID)},
                              viewModel.Tasks.Select(Function(t) (t.TaskUID, t.BucketUID.GetValueOrDefault())).OrderBy(Function(t) t.Item2 = buckets(1).BucketUID))
@@ -198,10 +192,7 @@ Namespace DataTests
                 Dim shown = board.Tasks.Single(Function(t) t.TaskUID = task.TaskUID)
                 Assert.Equal("In Arbeit", shown.GroupName)
                 board.SelectedTask = shown
-                For i = 1 To 100
-                    If board.DetailTask IsNot Nothing Then Exit For
-                    Await Threading.Tasks.Task.Delay(50)
-                Next
+                Await WaitFor(Function() board.DetailTask IsNot Nothing)
                 Assert.Equal("Reifen wechseln", board.DetailTask.Name)
             Finally
                 RemoveRows(Function(c) c.TasksSet, Function(x) x.TaskUID = task.TaskUID)

@@ -56,10 +56,7 @@ Namespace ViewModelsEmployments
                 Dim viewModel As New EmploymentMultiSelectViewModel(Contexts.ContextFactory, {business}, {department}, Nothing, False, Modes.MultiSelect, Guid.Empty, exceptionHandler:=New Rethrowing())
                 Await viewModel.LoadDataAsync()
                 viewModel.SelectedTeam = team
-                For wait = 1 To 100
-                    If viewModel.HasSelectedEmployment Then Exit For
-                    Await Task.Delay(50)
-                Next
+                Await WaitFor(Function() viewModel.HasSelectedEmployment)
                 Assert.Equal({employments(2), employments(0)}, viewModel.Employments.Select(Function(e) e.EmploymentUID))
                 Assert.Equal({employments(2), employments(0)}, viewModel.GetSelectedEmploymentIds())
             Finally
