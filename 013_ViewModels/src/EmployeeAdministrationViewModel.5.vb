@@ -160,9 +160,9 @@ Partial Public Class EmployeeAdministrationViewModel
 
     Public Property ContactType As KontaktTypen
         Get
-            ' If(..., Nothing) turns a missing selection into the enum's default value instead
+            ' GetValueOrDefault turns a missing selection into the enum's default value instead
             ' of Nothing, because the property type is not nullable.
-            Return If(_employeeContact?.Type, Nothing)
+            Return (_employeeContact?.Type).GetValueOrDefault()
         End Get
         Set(ByVal value As KontaktTypen)
             If _employeeContact Is Nothing OrElse Equals(ContactType, value) Then Return
@@ -198,7 +198,7 @@ Partial Public Class EmployeeAdministrationViewModel
     Public Property ContactVisibilityLevel As Sichtbarkeitslevel
         Get
             ' As with ContactType, no selection yields the default Sichtbarkeitslevel value.
-            Return If(_employeeContact?.VisibilityLevel, Nothing)
+            Return (_employeeContact?.VisibilityLevel).GetValueOrDefault()
         End Get
         Set(ByVal value As Sichtbarkeitslevel)
             If _employeeContact Is Nothing OrElse Equals(ContactVisibilityLevel, value) Then Return

@@ -463,7 +463,7 @@ Public Class SolroTroSprintsViewModel
             Return If(_selectedParticipant?.SortId, 0)
         End Get
         Set(value As Integer)
-            If IsParticipantSelected And Not _selectedParticipant.SortId = value Then
+            If IsParticipantSelected AndAlso Not _selectedParticipant.SortId = value Then
                 _selectedParticipant.SortId = value
                 OnParticipantChanged()
             End If

@@ -7,6 +7,7 @@ Imports Repositories.EmployeesAdministration.Employee
 Imports Repositories.EmployeesAdministration.Employment
 Imports Repositories.Solrotro.Me
 Imports ViewModels
+Imports ViewModels.Holidays
 Imports ViewModels.Solrotro.Me
 Imports Xunit
 
@@ -21,19 +22,22 @@ Namespace DataTests
         Private Class Host
             Public ReadOnly Addresses As New EmployeeAddressRepository(Contexts.ContextFactory)
             Public ReadOnly Skills As New AttributeSkillRepository(Contexts.ContextFactory)
+            Public ReadOnly Contacts As New EmployeeContactRepository(Contexts.ContextFactory)
+            Public ReadOnly AnualDatas As New AnualDataRepository(Contexts.ContextFactory)
+            Public Holidays As IShowCalcHolidayCommand
             Public ReadOnly Companies As New List(Of Guid) From {Guid.NewGuid()}
             Public ReadOnly Departments As New List(Of Guid) From {Guid.NewGuid()}
 
             Public Function Open(employmentUID As Guid) As EmployeeAdministrationViewModel
                 Dim f = Contexts.ContextFactory
                 Dim viewModel As New EmployeeAdministrationViewModel(New EmploymentRepository(f), New EmployeeRepository(f), New EmployeePhotoRepository(f), Addresses,
-                    New EmployeeContactRepository(f), New EmployeeFamilyMemberRepository(f), New EmployeeFamilyMemberPropertyRepository(f), New EmployeeDegreeOfDisabilityRepository(f),
-                    New AttributeSkillRepository(f), New AnualDataRepository(f), New TaxDataRepository(f), New ContractDataRepository(f), New WorkingShiftModelRepository(f),
+                    Contacts, New EmployeeFamilyMemberRepository(f), New EmployeeFamilyMemberPropertyRepository(f), New EmployeeDegreeOfDisabilityRepository(f),
+                    New AttributeSkillRepository(f), AnualDatas, New TaxDataRepository(f), New ContractDataRepository(f), New WorkingShiftModelRepository(f),
                     New DefaultWorkingTimeExceptionRepository(f), Skills, New AssignedSettlementModelRepository(f), New DutyStrokeRepository(f),
                     New CompanyRepository(f), New TypesRepository(f), New StatesRepository(f), New Repositories.EmployeesAdministration.Employee.PersonPropertyRepository(f), New PropertyRepository(f),
                     New CompanyAttributeSkillRepository(f), New CompanyEmployeeSortGroupRepository(f), New CompanyEmployeeGroupRepository(f), New CompanyCostCenterRepository(f),
                     New CompanyDefaultWorkingShiftModelRepository(f), Companies, Departments, New Services.GermanEnumNamesService(), New Rethrowing(),
-                    Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+                    Holidays, Nothing, Nothing, Nothing, Nothing, Nothing)
                 viewModel.SetEmploymentUIDAsync(employmentUID).Wait()
                 Return viewModel
             End Function
@@ -54,6 +58,7 @@ Namespace DataTests
                 ' The employee's addresses and properties by query, so those the test added go too.
                 RemoveRows(Function(c) c.AdressenSet, Function(x) x.LinkUID = _employee.MitarbeiterUID)
                 RemoveRows(Function(c) c.ADR_PropertiesSet, Function(x) x.MitarbeiterUID = _employee.MitarbeiterUID)
+                RemoveRows(Function(c) c.KontaktwegeSet, Function(x) x.LinkUID = _employee.MitarbeiterUID)
                 Using context = Contexts.ContextFactory.Invoke()
                     For Each row In rows.Where(Function(r) TypeOf r IsNot ADR_Properties)
                         context.Entry(row).State = System.Data.Entity.EntityState.Deleted
@@ -141,6 +146,49 @@ Namespace DataTests
                     Dim shiftModel = GetType(EmployeeAdministrationViewModel).GetField("_workingShiftModel", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(viewModel)
                     Assert.Equal(latest.MitarbeitersollschichtenmodellUID, DirectCast(shiftModel, Models.EmployeesAdministration.Employment.WorkingShiftModel).WorkingShiftModelUID)
                 End Sub, attribute, skill, licence, english, child, childProperty, costCenter, group, sortGroup, earlier, latest)
+        End Sub
+
+        <Fact>
+        Public Sub AContactAddedForAnEmployeeWithoutContactsIsStored()
+            WithStored(
+                Sub()
+                    Dim host As New Host
+                    host.Open(_employment.BeschäftigungUID).AddContact()
+                    host.Contacts.SaveChanges()
+                    Assert.Single(New Host().Open(_employment.BeschäftigungUID).EmployeeContacts)
+                End Sub)
+        End Sub
+
+        <Fact>
+        Public Sub ANewYearlyEntryOpensTheHolidayDialogForAnEmployeeWithoutContacts()
+            WithStored(
+                Sub()
+                    Dim shown As Models.EmployeesAdministration.Employment.AnualData = Nothing
+                    Dim host As New Host With {.Holidays = New InterfaceFake(Of IShowCalcHolidayCommand)().Answer("ShowCalcHolidays",
+                        Function(args)
+                            shown = DirectCast(args(4), Models.EmployeesAdministration.Employment.AnualData)
+                            Return False
+                        End Function).Instance}
+                    host.Open(_employment.BeschäftigungUID).AddEditAnualData(Nothing)
+                    Assert.Equal(_employment.BeschäftigungUID, shown.EmploymentUID)
+                End Sub)
+        End Sub
+
+        <Fact>
+        Public Sub AnEditedYearlyEntryStoresItsDays()
+            Dim stored As New ADR_Beschäftigungsjahresdaten With {.BeschäftigungUID = _employment.BeschäftigungUID, .Jahr = 2026, .AnzahlUrlaubstage = 26}
+            WithStored(
+                Sub()
+                    Dim host As New Host With {.Holidays = New InterfaceFake(Of IShowCalcHolidayCommand)().Answer("ShowCalcHolidays",
+                        Function(args)
+                            DirectCast(args(4), Models.EmployeesAdministration.Employment.AnualData).AnualHolidays = 28
+                            Return True
+                        End Function).Instance}
+                    Dim viewModel = host.Open(_employment.BeschäftigungUID)
+                    viewModel.AddEditAnualData(viewModel.EmploymentAnualDatas.Single())
+                    host.AnualDatas.SaveChanges()
+                    Assert.Equal({28.0}, New Host().Open(_employment.BeschäftigungUID).EmploymentAnualDatas.Select(Function(y) y.AnualHolidays))
+                End Sub, stored)
         End Sub
     End Class
 End Namespace

@@ -37,6 +37,13 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub ASortIdWithNoParticipantSelectedIsIgnored()
+            Dim page As New SolroTroSprintsViewModel(New SolrotroUnitOfWork(Contexts.ContextFactory, Nothing), Guid.NewGuid(), enumNamesService:=New GermanEnumNamesService())
+            page.ParticipantSortId = 3
+            Assert.Equal(0, page.ParticipantSortId)
+        End Sub
+
+        <Fact>
         Public Sub SprintsPageShowsTheAbsencesOfEveryStateAsOneRange()
             Dim member = StoreEmployment("Ben")
             Dim reason As New FST_Fehlgründe With {.FehlgrundUID = Guid.NewGuid(), .Bezeichnung = "Urlaub", .Kürzel = "U", .Fehltag = 1}

@@ -93,7 +93,7 @@ Namespace EmployeesAdministration.Employment
             ' 2023 data becomes "<uid>|2023".
             Dim d = From x In _changed Select $"{x.EmploymentUID}|{x.Year}"
 
-            Dim dbChanges As Dictionary(Of String, ADR_Beschäftigungsjahresdaten) = (From x In context.ADR_BeschäftigungsjahresdatenSet
+            Dim dbChanges As Dictionary(Of String, ADR_Beschäftigungsjahresdaten) = (From x In context.ADR_BeschäftigungsjahresdatenSet.AsEnumerable()
                                                                                      Select x, key = $"{x.BeschäftigungUID}|{x.Jahr}"
                                                                                      Where d.Contains(key)
                                                                                      Select db = x, key).ToDictionary(Function(x) x.key, Function(x) x.db)
