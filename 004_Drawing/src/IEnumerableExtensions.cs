@@ -9,16 +9,24 @@ public static class IEnumerableExtensions
 {
     public static bool TryGetValue<T>(this IEnumerable<T> enumerable, Func<T, bool> predicate, out T val)
     {
-        // Count() enumerates the whole sequence once before FirstOrDefault enumerates it again.
+        // Count() enumerates the whole sequence once before the loop enumerates it again.
         if (enumerable == null || enumerable.Count() == 0)
         {
             val = default(T);
             return false;
         }
 
-        val = enumerable.FirstOrDefault(predicate);
-        // A match that equals default(T) is reported as not found. For value types this is never
-        // null, so the result is true whenever the sequence is non-empty, even with no match.
-        return val != null;
+        foreach (T item in enumerable)
+        {
+            if (predicate(item))
+            {
+                val = item;
+                return true;
+            }
+        }
+
+        // No element matched the predicate.
+        val = default(T);
+        return false;
     }
 }
