@@ -98,14 +98,17 @@ namespace Produktassistent.Products
 
         private void HandleDetailOverlay()
         {
-            // While the pane is collapsed, neither show nor close runs. If the pane collapses
-            // during loading, the handle from the last show is never closed here.
-            if (navPaneRight.State != NavigationPaneState.Collapsed)
+            // While the pane is collapsed, no overlay is shown. A shown overlay is closed when
+            // loading ends, whatever the pane state is by then.
+            if (vm.IsLoadingDetails)
             {
-                if (vm.IsLoadingDetails)
+                if (navPaneRight.State != NavigationPaneState.Collapsed)
                     detailSplashHandle = SplashScreenManager.ShowOverlayForm(pnlProductDetails, new OverlayWindowOptions(false, false));
-                else
-                    SplashScreenManager.CloseOverlayForm(detailSplashHandle);
+            }
+            else if (detailSplashHandle != null)
+            {
+                SplashScreenManager.CloseOverlayForm(detailSplashHandle);
+                detailSplashHandle = null;
             }
         }
 
