@@ -292,9 +292,9 @@ namespace Produktassistent.Products
         {
             if (data == null) return;
 
-            // OpenOrCreate does not truncate, so an existing longer file keeps its trailing bytes
-            // after the new data.
-            using (var writer = new FileStream(localPath, FileMode.OpenOrCreate))
+            // Create truncates an existing file, so no trailing bytes of an older, longer file
+            // remain after the new data.
+            using (var writer = new FileStream(localPath, FileMode.Create))
             {
                 await writer.WriteAsync(data, 0, data.Length);
             }
