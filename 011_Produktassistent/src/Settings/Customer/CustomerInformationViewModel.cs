@@ -22,7 +22,7 @@ namespace Produktassistent.Settings.Customer
 
             // With no saved settings it starts from an empty object, so every getter below can
             // read currentCustomerSettings without a null check.
-            currentCustomerSettings = Globals.CustomerSettings ?? new CustomerInformation();
+            currentCustomerSettings = Globals.CustomerSettings?.Copy() ?? new CustomerInformation();
         }
 
         public int CustomerId
