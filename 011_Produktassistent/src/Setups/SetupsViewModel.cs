@@ -221,7 +221,12 @@ namespace Produktassistent.Setups
 
                 client.DownloadFileCompleted += (s, e) =>
                     {
-                        AfterSetupDownloadHasCompleted(setup, client, localFile);
+                        if (e.Error != null)
+                            services?.GetExceptionHandler()?.HandleException(
+                                services?.GetLocalizationService()?.ErrorDownloadingFile,
+                                e.Error,
+                                nameof(DownloadSelectedSetup));
+                        AfterSetupDownloadHasCompleted(setup, client, e.Error == null && !e.Cancelled ? localFile : null);
                     };
 
                 client.DownloadFileAsync(new Uri(setup.DownloadUrl), localFile);
@@ -324,6 +329,12 @@ namespace Produktassistent.Setups
             try
             {
                 var startInfo = new ProcessStartInfo(selectedSetup.LocalUrl);
+                var securePassword = new System.Security.SecureString();
+                foreach (var c in password)
+                    securePassword.AppendChar(c);
+                startInfo.UserName = user;
+                startInfo.Password = securePassword;
+                startInfo.UseShellExecute = false;
 
                 Process.Start(startInfo);
             }
@@ -505,9 +516,9 @@ namespace Produktassistent.Setups
             var availableVersion = setup.AvailableVersion.Split('.').Select(x => int.Parse(x)).ToArray();
             return availableVersion == null || availableVersion.Length < 4
                 ? 0
-                : (availableVersion[0] << 16) +
-                    availableVersion[1] +
-                    (availableVersion[2] << 16) +
+                : ((long)availableVersion[0] << 48) +
+                    ((long)availableVersion[1] << 32) +
+                    ((long)availableVersion[2] << 16) +
                     (availableVersion[3]);
         }
 
@@ -541,9 +552,9 @@ namespace Produktassistent.Setups
             var fileVersion = FileVersionInfo.GetVersionInfo(path);
 
             var version = (long)(
-                (fileVersion.FileMajorPart << 16) +
-                fileVersion.FileMinorPart +
-                (fileVersion.FileBuildPart << 16) +
+                ((long)fileVersion.FileMajorPart << 48) +
+                ((long)fileVersion.FileMinorPart << 32) +
+                ((long)fileVersion.FileBuildPart << 16) +
                 fileVersion.FilePrivatePart);
 
             var state = string.Format("{0}.{1}.{2}.{3}", fileVersion.FileMajorPart, fileVersion.FileMinorPart, fileVersion.FileBuildPart, fileVersion.FilePrivatePart);
