@@ -92,7 +92,10 @@ namespace WinFormsHelpers.ControlDepenndencyLoader
             Dispatcher.CurrentDispatcher.Invoke(() =>
             {
                 Diagnostics.Debug.Log(control.GetType().Name + ": dependencies loaded...", Diagnostics.Debug.DebugColor.Orange);
-                InitializedControls[control] = true;
+                lock (InitializedControls)
+                {
+                    InitializedControls[control] = true;
+                }
                 ControlInitialized?.Invoke(this, new EventArgs());
             });
         }
