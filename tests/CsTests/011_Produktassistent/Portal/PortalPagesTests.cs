@@ -226,6 +226,24 @@ namespace CsTests.Produktassistent.Portal
         // Mono starts no non-executable file (it refuses with "Access denied"), and RunSetup keeps
         // that to itself.
         vm.RunSetup();
+
+        // A downloaded file of version 6.9.5.0 is older than the portal's 8.1.0.40.
+        File.Copy(Path.Combine(Path.GetDirectoryName(typeof(PortalPagesTests).Assembly.Location), "MySql.Data.dll"), Path.Combine(downloads, "ZeitenManager-8.1-Setup.txt"));
+        await vm.LoadSetupsAsync();
+        var older = vm.Setups.Single(setup => setup.Name == "Zeiten-Manager 8.1");
+        await Until(() => older.SetupVersion == "6.9.5.0");
+        Assert.Equal(InstallationStates.OldVersion, older.SetupState);
+
+        // A download that the portal refuses shows the error and leaves no file to run.
+        vm.SelectedSetup = older;
+        older.DownloadUrl += ".fehlt";
+        using (var boxes = new MessageBoxCloser())
+        {
+          vm.DownloadSelectedSetup();
+          await Until(() => !vm.IsSetupDownloading);
+          Assert.Equal(1, boxes.Closed);
+        }
+        Assert.False(vm.CanRunSetup);
         form.Close();
       }
     });
@@ -253,12 +271,16 @@ namespace CsTests.Produktassistent.Portal
         Assert.Equal("Handbuch Lohn-Manager", document.Name);
         Assert.Null(document.LocalPath);
         vm.SelectedDocument = document;
+        // An older, longer copy of the file is overwritten whole.
+        var file = Path.Combine(downloads, "Lohn-Manager-Handbuch.txt");
+        Directory.CreateDirectory(downloads);
+        File.WriteAllText(file, new string('-', 10000) + "alte Fassung");
         using (var boxes = new MessageBoxCloser())
           await vm.OpenSelectedDocumentAsync();
 
-        var file = Path.Combine(downloads, "Lohn-Manager-Handbuch.txt");
         Assert.Equal(file, document.LocalPath);
         Assert.Contains("Lohn-Manager", File.ReadAllText(file));
+        Assert.DoesNotContain("alte Fassung", File.ReadAllText(file));
         Assert.True(vm.CanShowDocumentInExplorer);
 
         vm.NavigateBackToStartDiagramm();
