@@ -12,7 +12,6 @@ public static class GuidExtensions
     public static Guid? GetNullGuid()
     {
         // Returns a Guid? with no value.
-        Guid? guid = null;
-        return guid;
+        return null;
     }
 }

@@ -9,8 +9,8 @@ public static class RectangleExtensions
         // Sizes are rounded, so cells may overrun the rectangle or fall short of it. For example,
         // width 10 in 3 columns gives 3 each and leaves a 1-pixel strip. Counts of zero or less
         // are treated as 1 so the division is defined.
-        var columnWidth = Convert.ToInt32((((double)rect.Width) / ((double)Math.Max(horizontal, 1))));
-        var rowHeight = Convert.ToInt32((((double)rect.Height) / ((double)Math.Max(vertical, 1))));
+        var columnWidth = Convert.ToInt32((double)rect.Width / Math.Max(horizontal, 1));
+        var rowHeight = Convert.ToInt32((double)rect.Height / Math.Max(vertical, 1));
         return Slice(rect, horizontal, vertical, columnWidth, rowHeight);
     }
 
@@ -26,10 +26,7 @@ public static class RectangleExtensions
 
         var result = new Rectangle[Math.Max(horizontal, 1), Math.Max(vertical, 1)];
 
-        var cWidth = columnWidth;
-        var rHeight = rowHeight;
-
-        var sizer = new Rectangle(rect.X, rect.Y, cWidth, rHeight);
+        var sizer = new Rectangle(rect.X, rect.Y, columnWidth, rowHeight);
 
         // With horizontal at zero or less, this loop never runs and the 1×N result stays all
         // Rectangle.Empty.
@@ -42,7 +39,7 @@ public static class RectangleExtensions
                     // Intersect clips cells that reach past the rectangle, and a cell wholly
                     // outside it becomes empty.
                     result[c, r] = Rectangle.Intersect(rect, sizer);
-                    sizer.Offset(0, rHeight);
+                    sizer.Offset(0, rowHeight);
                 }
 
                 // The row position is reset so the next column starts again at the top edge.
@@ -53,7 +50,7 @@ public static class RectangleExtensions
                 result[c, 0] = Rectangle.Intersect(rect, sizer);
             }
 
-            sizer.Offset(cWidth, 0);
+            sizer.Offset(columnWidth, 0);
         }
 
         return result;
@@ -61,9 +58,8 @@ public static class RectangleExtensions
 
     public static Rectangle[,] SliceRightToLeft(this Rectangle rect, int horizontal, int vertical)
     {
-        var columnWidth = Convert.ToInt32((((double)rect.Width)
-                                            / ((double)Math.Max(horizontal, 1))));
-        var rowHeight = Convert.ToInt32((((double)rect.Height) / ((double)Math.Max(vertical, 1))));
+        var columnWidth = Convert.ToInt32((double)rect.Width / Math.Max(horizontal, 1));
+        var rowHeight = Convert.ToInt32((double)rect.Height / Math.Max(vertical, 1));
         return SliceRightToLeft(rect, horizontal, vertical, columnWidth, rowHeight);
     }
 
@@ -77,11 +73,8 @@ public static class RectangleExtensions
 
         var result = new Rectangle[Math.Max(horizontal, 1), Math.Max(vertical, 1)];
 
-        var cWidth = columnWidth;
-        var rHeight = rowHeight;
-
         // The first column is flush with the right edge, so index 0 is the rightmost column.
-        var sizer = new Rectangle(rect.Right - cWidth, rect.Y, cWidth, rHeight);
+        var sizer = new Rectangle(rect.Right - columnWidth, rect.Y, columnWidth, rowHeight);
 
         for (var c = 0; c < horizontal; c++)
         {
@@ -90,7 +83,7 @@ public static class RectangleExtensions
                 for (var r = 0; r < vertical; r++)
                 {
                     result[c, r] = Rectangle.Intersect(rect, sizer);
-                    sizer.Offset(0, rHeight);
+                    sizer.Offset(0, rowHeight);
                 }
 
                 sizer.Y = rect.Y;
@@ -102,7 +95,7 @@ public static class RectangleExtensions
 
             // Moving left by the width can place columns left of rect.X, and Intersect then clips
             // them.
-            sizer.Offset(-cWidth, 0);
+            sizer.Offset(-columnWidth, 0);
         }
 
         return result;

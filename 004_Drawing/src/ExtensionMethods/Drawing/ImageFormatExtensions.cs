@@ -4,11 +4,11 @@ namespace ExtensionMethods.Drawing
 
     public static class ImageFormatExtensions
     {
-        public static ImageFormat GetImageFormatFromExtension(string @extension)
+        public static ImageFormat GetImageFormatFromExtension(string extension)
         {
             // Matching is case-sensitive and needs the leading dot, so ".PNG" or "png" fall to the
             // default.
-            switch (@extension)
+            switch (extension)
             {
                 case ".png":
                     return ImageFormat.Png;
