@@ -119,7 +119,7 @@ namespace Produktassistent.Setups
                         int index = 0;
                         foreach (var setup in value)
                         {
-                            setupIndices.Add(setup.Id, index); ;
+                            setupIndices.Add(setup.Id, index);
                             index++;
                         }
                     }
@@ -204,7 +204,7 @@ namespace Produktassistent.Setups
             var client = new WebClient();
             client.DownloadProgressChanged += (s, e) =>
             {
-                setup.DownloadPercent = (int)(((double)e.BytesReceived / (double)e.TotalBytesToReceive) * 100);
+                setup.DownloadPercent = (int)(((double)e.BytesReceived / e.TotalBytesToReceive) * 100);
                 SetupDownloadProgress?.Invoke(setup);
             };
 
@@ -213,8 +213,8 @@ namespace Produktassistent.Setups
                 downloadingSetups.Add(setup.Id);
                 OnPropertyChanged(nameof(CanDownloadSelectedSetup));
                 OnPropertyChanged(nameof(IsSetupDownloading));
-                var downLoadFloder = Helpers.GetDownloadsFolder(services);
-                var localFile = GetDownloadFilePath(setup.DownloadUrl, downLoadFloder);
+                var downloadFolder = Helpers.GetDownloadsFolder(services);
+                var localFile = GetDownloadFilePath(setup.DownloadUrl, downloadFolder);
 
                 setup.IsDownloading = true;
                 OnDownloadStateChanged();
@@ -551,11 +551,11 @@ namespace Produktassistent.Setups
 
             var fileVersion = FileVersionInfo.GetVersionInfo(path);
 
-            var version = (long)(
+            var version =
                 ((long)fileVersion.FileMajorPart << 48) +
                 ((long)fileVersion.FileMinorPart << 32) +
                 ((long)fileVersion.FileBuildPart << 16) +
-                fileVersion.FilePrivatePart);
+                fileVersion.FilePrivatePart;
 
             var state = string.Format("{0}.{1}.{2}.{3}", fileVersion.FileMajorPart, fileVersion.FileMinorPart, fileVersion.FileBuildPart, fileVersion.FilePrivatePart);
 
