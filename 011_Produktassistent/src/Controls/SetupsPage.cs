@@ -294,23 +294,21 @@ namespace Produktassistent.Controls
         private void tvSetups_ItemCustomize(object sender, TileViewItemCustomizeEventArgs e)
         {
             var setup = e.GetObjectRow<SetupData>();
-            // This value is computed but nothing below reads it.
-            Color stateColor = Color.FromArgb(setup.StateColor);
             e.Item.AppearanceItem.Normal.BackColor = Color.FromArgb(setup.BackColor);
             e.GetElementByName("elmColor").Appearance.Normal.BackColor = Color.FromArgb(setup.Color);
-            Color intensityColor = Color.FromArgb(setup.TextColor);
-            e.GetElementByName("elmName").Appearance.Normal.ForeColor = intensityColor;
-            e.GetElementByName("elmText").Appearance.Normal.ForeColor = intensityColor;            
+            Color textColor = Color.FromArgb(setup.TextColor);
+            e.GetElementByName("elmName").Appearance.Normal.ForeColor = textColor;
+            e.GetElementByName("elmText").Appearance.Normal.ForeColor = textColor;            
             // The element shows its text only while a download runs. Its text is still set every
             // time, so a value like "42 %" is ready as soon as the flag turns on.
             e.GetElementByName("elmDownloadPercent").TextVisible = setup.IsDownloading;
             e.GetElementByName("elmDownloadPercent").Text = $"{setup.DownloadPercent} %";
-            e.GetElementByName("elmAvailable").Appearance.Normal.ForeColor = intensityColor;
-            e.GetElementByName("elmDownloaded").Appearance.Normal.ForeColor = intensityColor;
-            e.GetElementByName("elmInstalled").Appearance.Normal.ForeColor = intensityColor;
-            e.GetElementByName("elmAvailableVersion").Appearance.Normal.ForeColor = intensityColor;
-            e.GetElementByName("elmDownloadedVersion").Appearance.Normal.ForeColor = intensityColor;
-            e.GetElementByName("elmInstalledVersion").Appearance.Normal.ForeColor = intensityColor;
+            e.GetElementByName("elmAvailable").Appearance.Normal.ForeColor = textColor;
+            e.GetElementByName("elmDownloaded").Appearance.Normal.ForeColor = textColor;
+            e.GetElementByName("elmInstalled").Appearance.Normal.ForeColor = textColor;
+            e.GetElementByName("elmAvailableVersion").Appearance.Normal.ForeColor = textColor;
+            e.GetElementByName("elmDownloadedVersion").Appearance.Normal.ForeColor = textColor;
+            e.GetElementByName("elmInstalledVersion").Appearance.Normal.ForeColor = textColor;
             e.GetElementByName("elmInstallState").Image = GetInstallationStateImage(setup);
             // This runs after the shared ForeColor loop. It overrides the installed-version colour
             // with dark red only when an older version is installed, so it has to stay after that
