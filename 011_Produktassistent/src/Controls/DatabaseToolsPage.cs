@@ -51,7 +51,7 @@ namespace Produktassistent.Controls
             {
                 // The check box is set here rather than by a binding, because its caption and
                 // colour have to follow the state as well.
-                UpdateSericeBrokerState();
+                UpdateServiceBrokerState();
             }
         }
         #region InputControls
@@ -181,7 +181,7 @@ namespace Produktassistent.Controls
             }
         }
 
-        private void UpdateSericeBrokerState()
+        private void UpdateServiceBrokerState()
         {
             chkServiceBrokerState.Checked = vm.IsServiceBrokerEnabled;
             if (vm.IsServiceBrokerEnabled)
