@@ -403,7 +403,7 @@ namespace Produktassistent.Controls
             this.cmdOpenFlyoutNews.ShowFocusRectangle = DevExpress.Utils.DefaultBoolean.False;
             this.cmdOpenFlyoutNews.Size = new System.Drawing.Size(38, 30);
             this.cmdOpenFlyoutNews.TabIndex = 13;
-            this.cmdOpenFlyoutNews.Click += new System.EventHandler(this.simpleButtonOpenFlyoutNews_Click);
+            this.cmdOpenFlyoutNews.Click += new System.EventHandler(this.cmdOpenFlyoutNews_Click);
             // 
             // pnlSetups
             // 

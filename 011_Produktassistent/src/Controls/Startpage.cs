@@ -180,7 +180,7 @@ namespace Produktassistent.Controls
             }
         }
 
-        private void simpleButtonOpenFlyoutNews_Click(object sender, EventArgs e)
+        private void cmdOpenFlyoutNews_Click(object sender, EventArgs e)
         {
             flyoutPanelNews.ShowBeakForm();
 

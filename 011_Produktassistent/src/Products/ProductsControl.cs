@@ -206,7 +206,7 @@ namespace Produktassistent.Products
             }
         }
 
-        private async void anzeigenToolStripMenuItem_Click(object sender, EventArgs e)
+        private async void ctxShowDocument_Click(object sender, EventArgs e)
         {
             await vm.OpenSelectedDocumentAsync();
         }
@@ -521,7 +521,7 @@ namespace Produktassistent.Products
             this.ctxShowDocument.Name = "ctxShowDocument";
             this.ctxShowDocument.Size = new System.Drawing.Size(180, 22);
             this.ctxShowDocument.Text = "Anzeigen";
-            this.ctxShowDocument.Click += new System.EventHandler(this.anzeigenToolStripMenuItem_Click);
+            this.ctxShowDocument.Click += new System.EventHandler(this.ctxShowDocument_Click);
             // 
             // ctxShowDocumentInExplorer
             // 
