@@ -160,17 +160,17 @@ namespace Produktassistent.Controls
         {
             // The only unbound column is colVisibleFrom, and every row is expected to be a
             // NewsEntry.
-            NewsEntry rw = (NewsEntry)e.Row;
+            NewsEntry newsEntry = (NewsEntry)e.Row;
             // Only calendar days are compared, so the time of day is ignored. For example, if
             // today is 05.03.2024, an entry from 04.03.2024 23:59 reads "Gestern", and one from
             // 03.03.2024 reads "03.03.2024".
-            DateTime now = DateTime.Now.Date;
-            DateTime visibleFromDate = rw.VisibleFrom.Date;
-            if (now == visibleFromDate)
+            DateTime today = DateTime.Now.Date;
+            DateTime visibleFromDate = newsEntry.VisibleFrom.Date;
+            if (today == visibleFromDate)
             {
                 e.Value = "Heute";
             }
-            else if (visibleFromDate == now.AddDays(-1))
+            else if (visibleFromDate == today.AddDays(-1))
             {
                 e.Value = "Gestern";
             }
