@@ -30,14 +30,13 @@ namespace Produktassistent.Tools
 
         private Page _selectedPage = null;
 
-        private ToolsPage.Page GetDatabaseToolsPage() {
-            Page result = new ToolsPage.Page() {
+        private Page GetDatabaseToolsPage() {
+            return new Page() {
                 Color = -1,
                 Icon = Resources.cloud_ok_16,
                 Name = "Datenbank-Tools",
                 SetContentAction = SetDatabaseToolsContent
             };
-            return result;
         }
         private DatabaseToolsPage databaseTools = null;
 
