@@ -59,7 +59,7 @@ Namespace DataUpdates
           ' The range [day, day+1) covers the whole calendar day. NULL values count as 0 in the
           ' sum but sort last through Integer.MaxValue, so the first row is the one with the
           ' smallest non-null value.
-          Using command1 As New SqlClient.SqlCommand($"SELECT 
+          Using entriesCommand As New SqlClient.SqlCommand($"SELECT 
                 [InfotypUID],
                 [Datum],
                 CASE
@@ -77,51 +77,51 @@ Namespace DataUpdates
                 [Datum] < {ToDBString(endDate).Replace("#"c, "'"c)} 
               ORDER BY 
                 Value", con)
-            Dim reader1 As SqlClient.SqlDataReader = command1.ExecuteReader
+            Dim entriesReader As SqlClient.SqlDataReader = entriesCommand.ExecuteReader
             ' The first row survives and holds the total. The grouping query guarantees at least
             ' two rows here.
-            reader1.Read()
-            Dim tempType1 As Integer = reader1.GetOrdinal("InfotypUID")
-            Dim tempDate1 As Integer = reader1.GetOrdinal("Datum")
-            Dim tempValue1 As Integer = reader1.GetOrdinal("Wert")
-            Dim tempType2 As Guid = reader1.GetFieldValue(Of Guid)(tempType1)
-            Dim tempDate2 As Date = reader1.GetFieldValue(Of Date)(tempDate1)
-            Dim totalValue As Double = reader1.GetFieldValue(Of Double?)(tempValue1).GetValueOrDefault(0)
-            While reader1.Read
-              totalValue += reader1.GetFieldValue(Of Double?)(tempValue1).GetValueOrDefault(0)
-              Dim tempType3 As Guid = reader1.GetFieldValue(Of Guid)(tempType1)
-              Dim tempDate3 As Date = reader1.GetFieldValue(Of Date)(tempDate1)
+            entriesReader.Read()
+            Dim typeOrdinal As Integer = entriesReader.GetOrdinal("InfotypUID")
+            Dim dateOrdinal As Integer = entriesReader.GetOrdinal("Datum")
+            Dim valueOrdinal As Integer = entriesReader.GetOrdinal("Wert")
+            Dim keptType As Guid = entriesReader.GetFieldValue(Of Guid)(typeOrdinal)
+            Dim keptDate As Date = entriesReader.GetFieldValue(Of Date)(dateOrdinal)
+            Dim totalValue As Double = entriesReader.GetFieldValue(Of Double?)(valueOrdinal).GetValueOrDefault(0)
+            While entriesReader.Read
+              totalValue += entriesReader.GetFieldValue(Of Double?)(valueOrdinal).GetValueOrDefault(0)
+              Dim duplicateType As Guid = entriesReader.GetFieldValue(Of Guid)(typeOrdinal)
+              Dim duplicateDate As Date = entriesReader.GetFieldValue(Of Date)(dateOrdinal)
               ' Every later row is deleted by its exact type and timestamp, because its value is
               ' already in totalValue.
-              Dim otherCommand As New SqlClient.SqlCommand($"DELETE
+              Dim deleteCommand As New SqlClient.SqlCommand($"DELETE
                   FROM [Info_Einträge]
                   WHERE 
-                    [InfotypUID] = {ToDBString(CObj(tempType3))} AND
-                    [Datum] = {ToDBString(tempDate3, tempDate3, EDateConvert.DateAndTime, False, "#"c, True).Replace("#"c, "'"c)}", con)
-              otherCommand.ExecuteNonQuery()
+                    [InfotypUID] = {ToDBString(CObj(duplicateType))} AND
+                    [Datum] = {ToDBString(duplicateDate, duplicateDate, EDateConvert.DateAndTime, False, "#"c, True).Replace("#"c, "'"c)}", con)
+              deleteCommand.ExecuteNonQuery()
             End While
             ' Example: values 2, NULL, 5 are read as 2, 5, NULL, so the row with 2 is kept and set
             ' to 7.
-            Dim lastcommand As New SqlClient.SqlCommand($"UPDATE
+            Dim updateCommand As New SqlClient.SqlCommand($"UPDATE
                     [Info_Einträge]
                   SET
                     [Wert] = {ToDBString(totalValue)}
                   WHERE 
-                    [InfotypUID] = {ToDBString(CObj(tempType2))} AND
-                    [Datum] = {ToDBString(tempDate2, tempDate2, EDateConvert.DateAndTime, False, "#"c, True).Replace("#"c, "'"c)}", con)
-            lastcommand.ExecuteNonQuery()
+                    [InfotypUID] = {ToDBString(CObj(keptType))} AND
+                    [Datum] = {ToDBString(keptDate, keptDate, EDateConvert.DateAndTime, False, "#"c, True).Replace("#"c, "'"c)}", con)
+            updateCommand.ExecuteNonQuery()
           End Using
         End While
       End Using
       ' Must run after the merge, because the merge matches rows by exact timestamp. If times were
       ' cut to midnight first, rows of one day would share a timestamp. This also runs when no
       ' duplicates were found.
-      Using command3 As New SqlClient.SqlCommand("UPDATE [Info_Einträge]
+      Using truncateDatesCommand As New SqlClient.SqlCommand("UPDATE [Info_Einträge]
           SET
             [Datum] = CONVERT(date, [Datum])
           WHERE
             [Datum] <> CONVERT(date, [Datum])", con)
-        command3.ExecuteNonQuery()
+        truncateDatesCommand.ExecuteNonQuery()
       End Using
     End Sub
 
