@@ -37,7 +37,7 @@ Public Class ResolveReservationLinkNamesCommand
                                  .FirstOrDefault,
                              Nothing)
 
-            Dim event_tmp = If(presets.EventId.HasValue,
+            Dim eventName = If(presets.EventId.HasValue,
                                db.EventsSet _
                                    .Where(Function(x) x.EventUID = presets.EventId.Value) _
                                    .Select(Function(x) x.Bezeichnung) _
@@ -55,7 +55,7 @@ Public Class ResolveReservationLinkNamesCommand
             Return New ReservationLinkNames With {
                 .CustomerName = customer,
                 .ContactName = contact,
-                .EventName = event_tmp,
+                .EventName = eventName,
                 .MeetingName = meeting
             }
         End Using
