@@ -111,7 +111,7 @@ Public Class GetEmployeeVacationSummaryCommand
     Private Function GetEmploymentTakenAbsenceDays(context As Entities, employmentId As Guid, from As Date, until As Date, absenceTyp As FehlgrundTyp) As Double
 
         ' Absences match by start date only, so one that starts before from is not counted even if
-        ' it runs into the period. Only status 99 counts.
+        ' it runs into the period. Only approved absences count.
         Dim absences = (
             From absence In context.ADR_FehlzeitenSet
             Join absenceReason In context.FST_FehlgründeSet
@@ -120,7 +120,7 @@ Public Class GetEmployeeVacationSummaryCommand
                   absence.StartDatum <= until AndAlso
                   absence.BeschäftigungUID = employmentId AndAlso
                   absenceReason.Typ = absenceTyp AndAlso
-                  absence.Status = 99
+                  absence.Status = FehlzeitenStatus.Genehmigt
             Select Fehltag = absenceReason.Fehltag,
                    Zeitkontofaktor = absenceReason.Zeitkontofaktor
             ).AsEnumerable
