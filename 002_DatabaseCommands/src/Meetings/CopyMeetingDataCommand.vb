@@ -50,7 +50,7 @@ Public Class CopyMeetingDataCommand
 
         Private _newParticipants As IEnumerable(Of TerminTeilnehmer)
 
-        Private _newForignParticipants As IEnumerable(Of TerminFremdteilnehmer)
+        Private _newForeignParticipants As IEnumerable(Of TerminFremdteilnehmer)
 
         Private _newCustomerParticipants As IEnumerable(Of TerminKundenTeilnehmer)
 
@@ -95,7 +95,7 @@ Public Class CopyMeetingDataCommand
             Dim sourceParticipants = GetSourceParticipants(context, sourceId)
 
             Return (GetNewParticipants(targetId, sourceParticipants.Item1),
-                    GetNewForignParticipants(targetId, sourceParticipants.Item2),
+                    GetNewForeignParticipants(targetId, sourceParticipants.Item2),
                     GetNewCustomerParticipants(targetId, sourceParticipants.Item3))
 
         End Function
@@ -110,7 +110,7 @@ Public Class CopyMeetingDataCommand
             ' database as an IN list of employment keys.
             Dim ids = Participants.Item1.Select(Function(s) s.BeschäftigungUID)
 
-            Dim emploments =
+            Dim employments =
                 (From employment In context.ADR_BeschäftigungenSet
                  Join employee In context.ADRSet On employment.MitarbeiterUID Equals employee.MitarbeiterUID
                  Let image = context.ADR_FotosSet.FirstOrDefault(Function(s) s.MitarbeiterUID = employee.MitarbeiterUID)
@@ -123,9 +123,9 @@ Public Class CopyMeetingDataCommand
 
             ' This is an inner join. A copied participant whose employment row is not found gets
             ' no display model, but it is still among the copies to save.
-            Dim partcipants =
+            Dim employeeParticipants =
                     (From participant In Participants.Item1
-                     Join employment In emploments On participant.BeschäftigungUID Equals employment.BeschäftigungUID
+                     Join employment In employments On participant.BeschäftigungUID Equals employment.BeschäftigungUID
                      Select
                          New Participant With
                          {
@@ -188,7 +188,7 @@ Public Class CopyMeetingDataCommand
 
             ' Union drops duplicates by Participant's own equality. All three inputs are already
             ' lists, so the deferred result stays usable after the context is disposed.
-            Return partcipants _
+            Return employeeParticipants _
                 .Union(foreigns) _
                 .Union(customers)
 
@@ -227,7 +227,7 @@ Public Class CopyMeetingDataCommand
 
         End Function
 
-        Private Function GetNewForignParticipants(targetId As Guid, ForignParticipants As IEnumerable(Of _
+        Private Function GetNewForeignParticipants(targetId As Guid, ForeignParticipants As IEnumerable(Of _
                                                   TerminFremdteilnehmer)) _
             As IEnumerable(Of TerminFremdteilnehmer)
 
@@ -242,7 +242,7 @@ Public Class CopyMeetingDataCommand
 
             Dim result = New List(Of TerminFremdteilnehmer)
 
-            For Each participant In ForignParticipants
+            For Each participant In ForeignParticipants
 
                 ' As for employees, the key and meeting set here are left out of props and survive
                 ' the copy loop.
@@ -310,18 +310,18 @@ Public Class CopyMeetingDataCommand
                                        Where participant.TerminUID = sourceMeetingId
                                        ).ToList()
 
-            Dim CostumerParticipants = (From participant In context.TerminKundenTeilnehmerSet
+            Dim CustomerParticipants = (From participant In context.TerminKundenTeilnehmerSet
                                         Where participant.TerminUID = sourceMeetingId
                                         ).ToList()
 
-            Return (Participants, ForeignParticipants, CostumerParticipants)
+            Return (Participants, ForeignParticipants, CustomerParticipants)
 
         End Function
 
         Private Sub ClearNewParticipants()
 
             _newParticipants = Nothing
-            _newForignParticipants = Nothing
+            _newForeignParticipants = Nothing
             _newCustomerParticipants = Nothing
 
         End Sub
@@ -331,7 +331,7 @@ Public Class CopyMeetingDataCommand
             ' Nothing means no copy was made since the last Clear. Saving then adds nothing for
             ' that group.
             If Not _newParticipants Is Nothing Then context.TerminTeilnehmerSet.AddRange(_newParticipants)
-            If Not _newForignParticipants Is Nothing Then context.TerminFremdteilnehmerSet.AddRange(_newForignParticipants)
+            If Not _newForeignParticipants Is Nothing Then context.TerminFremdteilnehmerSet.AddRange(_newForeignParticipants)
             If Not _newCustomerParticipants Is Nothing Then _
                 context.TerminKundenTeilnehmerSet.AddRange(_newCustomerParticipants)
 
@@ -441,18 +441,18 @@ Public Class CopyMeetingDataCommand
                 ' on a pool thread.
                 Dim result = Await Task.Factory.
                              StartNew(Function()
-                                          Dim newParticipands = GetNewParticipants(context, sourceId, targetId)
+                                          Dim newParticipants = GetNewParticipants(context, sourceId, targetId)
                                           ' The display models are built from the copies, not the
                                           ' source rows, so they show the new keys and the target
                                           ' meeting.
-                                          Dim participants = GetParticipants(context, newParticipands)
+                                          Dim participants = GetParticipants(context, newParticipants)
 
-                                          Return Tuple.Create(newParticipands, participants)
+                                          Return Tuple.Create(newParticipants, participants)
                                       End Function).
                              ConfigureAwait(False)
 
                 _newParticipants = result.Item1.Item1
-                _newForignParticipants = result.Item1.Item2
+                _newForeignParticipants = result.Item1.Item2
                 _newCustomerParticipants = result.Item1.Item3
                 Participants = result.Item2
 
