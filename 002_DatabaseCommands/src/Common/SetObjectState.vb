@@ -38,7 +38,7 @@ Namespace Common
 
                 ' Alle nicht stornierten Statuswerte für Aufträge
                 Dim statusQuery = From s As Statuswerte In ctx.StatuswerteSet
-                                  Where s.Typ = 1 AndAlso Not s.Storno
+                                  Where s.Typ = StatuswerteTypen.Task AndAlso Not s.Storno
 
                 ' Hole den gewünschten Status
                 Dim status As Statuswerte = statusQuery.FirstOrDefault(Function(s) s.IstStandard AndAlso s.InternerWert = state)
