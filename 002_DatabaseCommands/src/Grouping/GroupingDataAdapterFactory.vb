@@ -43,20 +43,20 @@ Namespace Grouping
     ''' share parents or include a parent.
     ''' </summary>
     Public Function GetTaskContextsWithParents(ids As IEnumerable(Of Guid)) As IEnumerable(Of TaskContext) Implements ITaskContextGroupingDataAdapter.GetTaskContextsWithParents
-      Dim allFolders = _repository.GetCurrentContexts(True)
-      Dim folders As New List(Of TaskContext)
-      If ids.Contains(Guid.Empty) Then folders.Add(New TaskContext() With {.Color = -1, .ContextUID = Guid.Empty, .Name = "Keiner"})
+      Dim allContexts = _repository.GetCurrentContexts(True)
+      Dim contexts As New List(Of TaskContext)
+      If ids.Contains(Guid.Empty) Then contexts.Add(New TaskContext() With {.Color = -1, .ContextUID = Guid.Empty, .Name = "Keiner"})
 
-      For Each context In allFolders.Where(Function(x) ids.Contains(x.ContextUID))
-        folders.Add(context)
+      For Each context In allContexts.Where(Function(x) ids.Contains(x.ContextUID))
+        contexts.Add(context)
         If context.ParentUID <> Guid.Empty Then
           Dim parentUID As Guid = context.ParentUID
           ' The walk stops at Guid.Empty or at a parent that is not loaded. ParentUID links must
           ' not form a cycle, or this loop never ends.
           While parentUID <> Guid.Empty
-            Dim parent = allFolders.FirstOrDefault(Function(x) x.ContextUID = parentUID)
+            Dim parent = allContexts.FirstOrDefault(Function(x) x.ContextUID = parentUID)
             If parent IsNot Nothing Then
-              folders.Add(parent)
+              contexts.Add(parent)
               parentUID = parent.ParentUID
             Else
               parentUID = Guid.Empty
@@ -64,7 +64,7 @@ Namespace Grouping
           End While
         End If
       Next
-      Return folders
+      Return contexts
     End Function
 
   End Class
