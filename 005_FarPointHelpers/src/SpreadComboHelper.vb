@@ -73,14 +73,14 @@ Public Class SpreadComboHelper
                 ' An empty list gives Nothing, not an empty array, so callers must check for
                 ' Nothing.
                 If Me.Count > 0 Then
-                    Dim dsps(Me.Count - 1) As String
+                    Dim texts(Me.Count - 1) As String
                     Dim i As Integer
                     ' The array follows list order, so text i belongs to Item(i).
                     For Each el As Element In List
-                        dsps(i) = el.DisplayText
+                        texts(i) = el.DisplayText
                         i = i + 1
                     Next
-                    Return dsps
+                    Return texts
                 End If
                 Return Nothing
             Catch ex As Exception
