@@ -22,8 +22,7 @@ Public Class Win32_LogicalDisk
     ''' point.
     ''' </summary>
     Public Sub New(ManagementObject As ManagementObject)
-        Dim Win32Class As Win32_ManagementObjectHelper.Win32ClassEnum = Win32_ManagementObjectHelper.Win32ClassEnum.Win32_LogicalDisk
-        Win32_ManagementObjectHelper.CreateWin32Instance(Me, ManagementObject, Win32Class)
+        Win32_ManagementObjectHelper.CreateWin32Instance(Me, ManagementObject, Win32_ManagementObjectHelper.Win32ClassEnum.Win32_LogicalDisk)
 
         ' Stored only here, after the copy, because Chkdsk, ExcludeFromAutochk and ScheduleAutoChk
         ' invoke WMI methods on it. An instance made with the parameterless constructor has no

@@ -16,8 +16,7 @@ Public Class Win32_MotherboardDevice
     Public Sub New(ManagementObject As ManagementObject)
         ' The member name is used as it stands and maps to the WMI class
         ' "Win32_MotherboardDevice".
-        Dim Win32Class As Win32_ManagementObjectHelper.Win32ClassEnum = Win32_ManagementObjectHelper.Win32ClassEnum.Win32_MatherboardDevice
-        Win32_ManagementObjectHelper.CreateWin32Instance(Me, ManagementObject, Win32Class)
+        Win32_ManagementObjectHelper.CreateWin32Instance(Me, ManagementObject, Win32_ManagementObjectHelper.Win32ClassEnum.Win32_MatherboardDevice)
     End Sub
 
 

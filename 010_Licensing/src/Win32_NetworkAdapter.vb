@@ -13,8 +13,7 @@ Public Class Win32_NetworkAdapter
     ''' no WMI methods are called here.
     ''' </summary>
     Public Sub New(ManagementObject As ManagementObject)
-        Dim Win32Class As Win32_ManagementObjectHelper.Win32ClassEnum = Win32_ManagementObjectHelper.Win32ClassEnum.Win32_NetworkAdapter
-        Win32_ManagementObjectHelper.CreateWin32Instance(Me, ManagementObject, Win32Class)
+        Win32_ManagementObjectHelper.CreateWin32Instance(Me, ManagementObject, Win32_ManagementObjectHelper.Win32ClassEnum.Win32_NetworkAdapter)
     End Sub
 
 

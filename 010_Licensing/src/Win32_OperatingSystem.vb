@@ -32,10 +32,9 @@ Public Class Win32_OperatingSystem
         ' This enum member names the class to the shared helper. It must stay the
         ' Win32_OperatingSystem member, because the helper fills Me, and this type's properties
         ' are the ones being set.
-        Dim TmpClassEnum As Win32_ManagementObjectHelper.Win32ClassEnum = Win32_ManagementObjectHelper.Win32ClassEnum.Win32_OperatingSystem
         ' Me is passed so the helper fills this instance in place, and the constructor returns no
         ' other object.
-        Win32_ManagementObjectHelper.CreateWin32Instance(Me, ManagementObject, TmpClassEnum)
+        Win32_ManagementObjectHelper.CreateWin32Instance(Me, ManagementObject, Win32_ManagementObjectHelper.Win32ClassEnum.Win32_OperatingSystem)
     End Sub
 
 #Region "WMI Properties"

@@ -24,8 +24,7 @@ Option Strict On
         MyBase.New()
         ' The enum value passed to the helper must name this class, or the object is filled as a
         ' different WMI class.
-        Dim Win32Class As Win32_ManagementObjectHelper.Win32ClassEnum = Win32_ManagementObjectHelper.Win32ClassEnum.Win32_Processor
-        Win32_ManagementObjectHelper.CreateWin32Instance(Me, ManagementObject, Win32Class)
+        Win32_ManagementObjectHelper.CreateWin32Instance(Me, ManagementObject, Win32_ManagementObjectHelper.Win32ClassEnum.Win32_Processor)
     End Sub
 #Region " Properties "
     Private _Architecture As UInt16

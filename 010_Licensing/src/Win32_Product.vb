@@ -21,8 +21,7 @@ Option Strict On
     ''' </summary>
     Public Sub New(ByVal ManagementObject As System.Management.ManagementObject)
         MyBase.New()
-        Dim Win32Class As Win32_ManagementObjectHelper.Win32ClassEnum = Win32_ManagementObjectHelper.Win32ClassEnum.Win32_Product
-        Win32_ManagementObjectHelper.CreateWin32Instance(Me, ManagementObject, Win32Class)
+        Win32_ManagementObjectHelper.CreateWin32Instance(Me, ManagementObject, Win32_ManagementObjectHelper.Win32ClassEnum.Win32_Product)
     End Sub
 #Region " Properties "
     Private _AssignmentType As UInt16
