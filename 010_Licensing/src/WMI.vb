@@ -22,7 +22,7 @@ Option Strict On
     ''' Manufacturer='X'".
     ''' </summary>
     Public Shared Function GetAllManagementObjects(Of T)(ByVal WhereClause As String) As List(Of T)
-        Dim O As List(Of T) = New List(Of T)
+        Dim objects As List(Of T) = New List(Of T)
 
         ' A bare condition gets " where " prepended, and the test ignores case and leading blanks.
         ' The clause is otherwise inserted verbatim, so callers must quote and escape their own
@@ -34,7 +34,7 @@ Option Strict On
             Using MOS As System.Management.ManagementObjectSearcher = New System.Management.ManagementObjectSearcher(String.Format("select * from {0}{1}", GetType(T).Name, WhereClause))
                 MOS.Get()
                 For Each MO As System.Management.ManagementBaseObject In MOS.Get()
-                    O.Add(CType(System.Activator.CreateInstance(GetType(T), MO), T))
+                    objects.Add(CType(System.Activator.CreateInstance(GetType(T), MO), T))
                 Next
             End Using
         Catch ex As Exception
@@ -42,7 +42,7 @@ Option Strict On
             ' the objects collected so far, possibly none.
             MessageBox.Show(ex.ToString, My.Application.Info.AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
-        Return O
+        Return objects
     End Function
 
     ''' <summary>
@@ -50,38 +50,38 @@ Option Strict On
     ''' here, so query errors reach the caller.
     ''' </summary>
     Public Shared Function GetAllManagementObjects_Win32_LogicalDisk() As Dictionary(Of String, Win32_LogicalDisk)
-        Dim RV As Dictionary(Of String, Win32_LogicalDisk) = New Dictionary(Of String, Win32_LogicalDisk)
+        Dim disks As Dictionary(Of String, Win32_LogicalDisk) = New Dictionary(Of String, Win32_LogicalDisk)
 
 
         Dim ClassName As String = Win32_ManagementObjectHelper.GetWin32ClassName(Win32_ManagementObjectHelper.Win32ClassEnum.Win32_LogicalDisk)
         Using MOS As System.Management.ManagementObjectSearcher = New System.Management.ManagementObjectSearcher(String.Format("select * from {0}", ClassName))
             For Each MO As System.Management.ManagementObject In MOS.Get()
-                Dim MObj As Win32_LogicalDisk = New Win32_LogicalDisk(MO)
-                RV.Add(MObj.DeviceID, MObj)
+                Dim disk As Win32_LogicalDisk = New Win32_LogicalDisk(MO)
+                disks.Add(disk.DeviceID, disk)
             Next
         End Using
-        Return RV
+        Return disks
     End Function
 
     ''' <summary>
     ''' Exceptions from the query are not caught here and reach the caller.
     ''' </summary>
     <Obsolete()> Public Shared Function GetAllManagementObjects_Win32_Product() As List(Of Win32_Product)
-        Dim RV As List(Of Win32_Product) = New List(Of Win32_Product)
+        Dim products As List(Of Win32_Product) = New List(Of Win32_Product)
 
 
         Dim ClassName As String = Win32_ManagementObjectHelper.GetWin32ClassName(Win32_ManagementObjectHelper.Win32ClassEnum.Win32_Product)
         Using MOS As System.Management.ManagementObjectSearcher = New System.Management.ManagementObjectSearcher(String.Format("select * from {0}", ClassName))
             For Each MO As System.Management.ManagementObject In MOS.Get()
-                Dim MObj As Win32_Product = New Win32_Product(MO)
-                RV.Add(MObj)
+                Dim product As Win32_Product = New Win32_Product(MO)
+                products.Add(product)
             Next
         End Using
-        Return RV
+        Return products
     End Function
 
     <Obsolete()> Public Shared Function GetAllManagementObjects_Win32_Product(ByVal Vendor As String) As List(Of Win32_Product)
-        Dim RV As List(Of Win32_Product) = New List(Of Win32_Product)
+        Dim products As List(Of Win32_Product) = New List(Of Win32_Product)
 
 
         Dim ClassName As String = Win32_ManagementObjectHelper.GetWin32ClassName(Win32_ManagementObjectHelper.Win32ClassEnum.Win32_Product)
@@ -91,11 +91,11 @@ Option Strict On
         Dim SafeVendor As String = If(Vendor, String.Empty).Replace("\", "\\").Replace("'", "\'")
         Using MOS As System.Management.ManagementObjectSearcher = New System.Management.ManagementObjectSearcher(String.Format("select * from {0} WHERE Vendor like '%{1}%'", ClassName, SafeVendor))
             For Each MO As System.Management.ManagementObject In MOS.Get()
-                Dim MObj As Win32_Product = New Win32_Product(MO)
-                RV.Add(MObj)
+                Dim product As Win32_Product = New Win32_Product(MO)
+                products.Add(product)
             Next
         End Using
-        Return RV
+        Return products
     End Function
 
 #End Region 'Get all Managementobject instances
