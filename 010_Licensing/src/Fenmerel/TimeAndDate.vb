@@ -30,13 +30,13 @@ Public NotInheritable Class TimeAndDate
 
         ' The fixed date is only an anchor. Any date gives the same seven days, starting with the
         ' culture's first day.
-        Dim days = GetFirstDayOfWeek(#1/1/2015#, cultureInfo)
+        Dim day = GetFirstDayOfWeek(#1/1/2015#, cultureInfo)
 
         Dim DayCollection As New List(Of DayOfWeek)
         Do While DayCollection.Count < 7
 
-            DayCollection.Add(days.DayOfWeek)
-            days = days.AddDays(1)
+            DayCollection.Add(day.DayOfWeek)
+            day = day.AddDays(1)
 
         Loop
         Return DayCollection
@@ -155,11 +155,11 @@ Public NotInheritable Class TimeAndDate
 
         ' If 1 January is in week 1, that week's Monday is on or before it. Otherwise 1 January
         ' belongs to the previous year's last week, so step forward.
-        Dim Step_V As Integer = If(CurrentWeek = 1, -1, 1)
+        Dim direction As Integer = If(CurrentWeek = 1, -1, 1)
 
         'goto Monday
         Do While TempDate.DayOfWeek <> System.DayOfWeek.Monday
-            TempDate = TempDate.AddDays(Step_V)
+            TempDate = TempDate.AddDays(direction)
         Loop
 
         'goto First Week
