@@ -216,15 +216,15 @@ Public Class SplashViewModel : Inherits ViewModelBase : Implements IDisposable
             ' Both sides must be positive. Width 200 with height 0 keeps the old size.
             If width > 0 And height > 0 Then .Size = New Size(width, height)
 
-            Dim tmpAlign As ContentAlignment = .TextAlign
-            sValue = Inifile.GetValue(Section, $"{Label}TextAlign", True, CInt(tmpAlign).ToString())
+            Dim previousAlign As ContentAlignment = .TextAlign
+            sValue = Inifile.GetValue(Section, $"{Label}TextAlign", True, CInt(previousAlign).ToString())
 
             ' CInt throws on non-numeric text such as "abc", and the catch restores the
             ' previous alignment.
             Try
                 .TextAlign = CType(CInt(sValue), ContentAlignment)
             Catch
-                .TextAlign = tmpAlign
+                .TextAlign = previousAlign
             End Try
         End With
 
