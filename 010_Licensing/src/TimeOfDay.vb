@@ -168,9 +168,7 @@ Public Class TimeOfDay
             Return True
         End If
 
-        Dim rhs As TimeOfDay = CType([TimeOfDay], TimeOfDay)
-
-        Return Me.Hour = rhs.Hour AndAlso Me.Minute = rhs.Minute
+        Return Me.Hour = [TimeOfDay].Hour AndAlso Me.Minute = [TimeOfDay].Minute
 
     End Function
 
