@@ -92,11 +92,10 @@ Namespace Plans
         sourcePlanIds.Add(plan.PlanId)
       Next
 
-      Dim l As New PlanListInformation With {.EmploymentIds = sourceEmployments,
+      Return New PlanListInformation With {.EmploymentIds = sourceEmployments,
                                              .MaxDate = sourceMaxDate,
                                              .MinDate = sourceMinDate,
                                              .PlanIds = sourcePlanIds}
-      Return l
 
     End Function
 
