@@ -106,9 +106,9 @@ Public Class FSpreadOutput
             .Header = .Header.Replace("%Tagesdatum%", Now.ToShortDateString)
             .Header = .Header.Replace("%Wochentag%", Now.DayOfWeek.ToString)
 
-            Dim w() As String = Application.ProductVersion.ToString.Split("."c)
-            ReDim Preserve w(w.Length - 2)
-            .Footer = Replace(.Footer, "%ProgName_ProgVersion%", String.Format("{0}, Version {1}", My.Application.Info.AssemblyName, Join(w, ".")))
+            Dim versionParts() As String = Application.ProductVersion.Split("."c)
+            ReDim Preserve versionParts(versionParts.Length - 2)
+            .Footer = Replace(.Footer, "%ProgName_ProgVersion%", String.Format("{0}, Version {1}", My.Application.Info.AssemblyName, Join(versionParts, ".")))
         End With
 
         cboStartColumn.Items.Clear()
@@ -179,9 +179,9 @@ Public Class FSpreadOutput
             .Header = .Header.Replace("%Tagesdatum%", DateAndTime.Now.ToShortDateString)
             .Header = .Header.Replace("%Wochentag%", DateAndTime.Now.DayOfWeek.ToString)
 
-            Dim w() As String = Application.ProductVersion.ToString.Split("."c)
-            ReDim Preserve w(w.Length - 2)
-            .Footer = .Footer.Replace("%ProgName_ProgVersion%", My.Application.Info.AssemblyName + ", Version " + String.Join("."c, w))
+            Dim versionParts() As String = Application.ProductVersion.Split("."c)
+            ReDim Preserve versionParts(versionParts.Length - 2)
+            .Footer = .Footer.Replace("%ProgName_ProgVersion%", My.Application.Info.AssemblyName + ", Version " + String.Join("."c, versionParts))
         End With
 
         cboStartColumn.Items.Clear()
