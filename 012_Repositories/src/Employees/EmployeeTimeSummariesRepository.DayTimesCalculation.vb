@@ -16,7 +16,6 @@ Namespace Employees
         ''' </summary>
         Private Shared Function GetDayTimes(context As Entities, employmentId As Guid, from As Date, until As Date, worktimesStates As IEnumerable(Of ZeitenStatusEinsatz), absenceStates As IEnumerable(Of FehlzeitenStatus), getDeletedTimes As Boolean) As IEnumerable(Of DayTimesSummary)
 
-            Dim totalDays = CInt(DateDiff("d", from, until))
             Dim dayList As New List(Of Date)
             Dim d = from
             ' The loop includes until, so both ends of the range get a row. If until is before
@@ -31,7 +30,7 @@ Namespace Employees
             ' integers first.
             Dim worktimesStatesList = worktimesStates.Cast(Of Integer).ToList
             'Zeiten nach Tag
-            Dim worktimeEntries1 = (From time In context.ADR_ZeitenSet.WithoutCorrections()
+            Dim worktimeEntries = (From time In context.ADR_ZeitenSet.WithoutCorrections()
                                     Where time.BeschäftigungUID = employmentId AndAlso
                                           time.Buchungsdatum >= from AndAlso time.Buchungsdatum <= until AndAlso
                                           worktimesStatesList.Contains(time.Status) AndAlso (getDeletedTimes OrElse Not time.Storno) AndAlso Not time.Pause
@@ -70,7 +69,7 @@ Namespace Employees
             Dim balanceHours As Double = 0
             ' Everything is loaded once and then filtered in memory for each day.
             For Each day As Date In dayList
-                Dim dayWorktimeTimes = worktimeEntries1.Where(Function(x) x.Bookingdate = day)
+                Dim dayWorktimeTimes = worktimeEntries.Where(Function(x) x.Bookingdate = day)
                 Dim dayAbsencePeriods = absenceEntries.Where(Function(x) x.StartDatum = day)
                 ' Only the first target row per day is used. With no row, the target is 0.
                 Dim dayTargetTimes = targetTimes.FirstOrDefault(Function(x) x.Datum = day)
@@ -78,8 +77,8 @@ Namespace Employees
                 ' Absence is the sum of Fehltag times FehlVorgabeStunden, for example (0.5 + 1) ×
                 ' 8 = 12. Without a target row, absences count as 0.
                 Dim absenceHours As Double = If(dayAbsencePeriods Is Nothing OrElse dayTargetTimes Is Nothing, 0, dayAbsencePeriods.Sum(Function(x) x.Fehltag) * dayTargetTimes.FehlVorgabeStunden)
-                ' Entries in state 5 add no hours, but their IDs still go into WorktimeIds.
-                Dim worktimeHours = dayWorktimeTimes.Where(Function(x) x.state <> 5).Sum(Function(x) CDbl(x.Hours))
+                ' Entries in state Bearbeitet add no hours, but their IDs still go into WorktimeIds.
+                Dim worktimeHours = dayWorktimeTimes.Where(Function(x) x.state <> ZeitenStatusEinsatz.Bearbeitet).Sum(Function(x) CDbl(x.Hours))
                 Dim compensationHours = compensations.Where(Function(x) x.Datum = day).Sum(Function(z) CDbl(z.Stunden))
                 Dim differenceHours = worktimeHours + absenceHours - targetHours
                 ' The balance starts at 0 on from and includes compensation, while the difference

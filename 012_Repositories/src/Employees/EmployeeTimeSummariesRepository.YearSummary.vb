@@ -108,7 +108,7 @@ Namespace Employees
                                       DebitHours = If(debit Is Nothing, 0.0, debit.FehlVorgabeStunden - debit.SollStunden),
                                       AllowanceHours = If(allowance Is Nothing, 0.0, allowance.Stunden)
 
-        Dim cumunator As Double
+        Dim runningBalance As Double
         Dim result = (From x In worktimesGrouped
                       Group By Year = x.Datum.Year
                       Into WorkHours = Sum(x.WorkHours),
@@ -128,10 +128,10 @@ Namespace Employees
 
         ' Running balance across years; it relies on result being sorted by year. For example,
         ' differences 5, -3 and 4 give BalanceHours 5, 2 and 6.
-        cumunator = 0.0
+        runningBalance = 0.0
         result.ForEach(Sub(s)
-                         cumunator += s.DifferenceHours
-                         s.BalanceHours = cumunator
+                         runningBalance += s.DifferenceHours
+                         s.BalanceHours = runningBalance
                        End Sub)
         Return result
 

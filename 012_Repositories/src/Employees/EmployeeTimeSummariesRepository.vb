@@ -20,7 +20,7 @@ Namespace Employees
         Public Function GetMonthlyTimesSummary(employmentId As Guid, intervalStart As Date, intervalEnd As Date, worktimesStates As IEnumerable(Of ZeitenStatusEinsatz), planStates As IEnumerable(Of PlanStatus), absenceStates As IEnumerable(Of FehlzeitenStatus), Optional getDeletedTimes As Boolean = False) As IEnumerable(Of MonthlyTimesSummary) Implements IEmployeeTimeSummariesRepository.GetMonthlyTimesSummary
             ' Wrapping the id in a one-element array hands it to the overload taking a list of
             ' employment ids, so one employment is summarized as a one-item list.
-            Return GetMonthlyTimesSummary(DirectCast(New Guid() {employmentId}, IEnumerable(Of Guid)), intervalStart, intervalEnd, worktimesStates, planStates, absenceStates, getDeletedTimes)
+            Return GetMonthlyTimesSummary(New Guid() {employmentId}, intervalStart, intervalEnd, worktimesStates, planStates, absenceStates, getDeletedTimes)
         End Function
 
     End Class
