@@ -184,11 +184,11 @@ Public Class BucketRepository
     End Function
 
     ''' <summary>
-    ''' Only LinkTyp 0 resolves a status: with an empty LinkUID the name is an empty string and the
+    ''' Only LinkTyp AufgabenStatus resolves a status: with an empty LinkUID the name is an empty string and the
     ''' icon Nothing, other link types get "Nicht zugewiesen".
     ''' </summary>
     Private Function FillLinks(context As Entities, buckets As List(Of Bucket)) As List(Of Bucket)
-        Dim stateIds = buckets.Where(Function(x) x.LinkTyp = 0 AndAlso Not x.LinkUID = Guid.Empty).Select(Function(x) x.LinkUID).Distinct().ToList()
+        Dim stateIds = buckets.Where(Function(x) x.LinkTyp = HumanResourcesEnums.ScrumBucketLinkTypen.AufgabenStatus AndAlso Not x.LinkUID = Guid.Empty).Select(Function(x) x.LinkUID).Distinct().ToList()
         Dim statusWerte = (From s In context.StatuswerteSet
                            Where stateIds.Contains(s.StatusUID)
                            Select New With {
@@ -197,11 +197,11 @@ Public Class BucketRepository
                              .Image = s.Symbole.SymbolMittel
                            }).ToList()
         For Each bucket In buckets
-            Dim state = If(bucket.LinkTyp = 0 AndAlso Not bucket.LinkUID = Guid.Empty,
+            Dim state = If(bucket.LinkTyp = HumanResourcesEnums.ScrumBucketLinkTypen.AufgabenStatus AndAlso Not bucket.LinkUID = Guid.Empty,
                            statusWerte.FirstOrDefault(Function(s) s.StatusUID = bucket.LinkUID),
                            Nothing)
             bucket.LinkIcon = If(state IsNot Nothing, state.Image, Nothing)
-            bucket.LinkName = If(bucket.LinkTyp = 0,
+            bucket.LinkName = If(bucket.LinkTyp = HumanResourcesEnums.ScrumBucketLinkTypen.AufgabenStatus,
                                  If(state IsNot Nothing, state.Bezeichnung, String.Empty),
                                  "Nicht zugewiesen")
         Next

@@ -17,7 +17,7 @@ Namespace Solrotro
             Dim setId As Guid = If(bucketSetUID, context.BucketSets.Where(Function(s) s.IstAktuell <> 0).Select(Function(s) s.SetUID).FirstOrDefault)
             Dim buckets = From b In context.Buckets
                           Join a In context.BucketSetBuckets On b.BucketUID Equals a.BucketUID
-                          Where a.SetUID = setId AndAlso b.LinkTyp = 0
+                          Where a.SetUID = setId AndAlso b.LinkTyp = ScrumBucketLinkTypen.AufgabenStatus
                           Select b
             Dim hidden As Integer = TaskAnzeigeStatus.Storniert
             Dim finished As Integer = AufgabenStatusInternals.Fertig

@@ -35,8 +35,8 @@ Namespace Solrotro.Tasks
             Dim subTasksCounts = GetSubTaskCounts(context, taskUids)
             Dim simpleListCounts = GetSimpleListItemCounts(context, taskUids)
             Dim feedsCounts = GetFeedCounts(context, taskUids)
-            Dim notesCoutns = GetNoteCounts(context, taskUids)
-            SetCounts(tasks, subTasksCounts, simpleListCounts, feedsCounts, notesCoutns)
+            Dim notesCounts = GetNoteCounts(context, taskUids)
+            SetCounts(tasks, subTasksCounts, simpleListCounts, feedsCounts, notesCounts)
             SetMissingTaskGroupingInformation(context, tasks)
         End Sub
 

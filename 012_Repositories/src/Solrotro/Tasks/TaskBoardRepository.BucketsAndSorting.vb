@@ -34,15 +34,15 @@ Namespace Solrotro.Tasks
             ' ToDictionary throws if two buckets in this set link the same state.
             Dim buckets = context.Buckets.Join(context.BucketSetBuckets, Function(x) x.BucketUID, Function(a) a.BucketUID,
                                                Function(x, a) New With {x, a}).
-                                         Where(Function(a) bucketSet.SetUID = a.a.SetUID AndAlso a.x.LinkTyp = 0 AndAlso allStates.Contains(a.x.LinkUID)).
+                                         Where(Function(a) bucketSet.SetUID = a.a.SetUID AndAlso a.x.LinkTyp = ScrumBucketLinkTypen.AufgabenStatus AndAlso allStates.Contains(a.x.LinkUID)).
                                          ToDictionary(Function(s) s.x.LinkUID, Function(s) s.x)
             Dim TaskIdsWithoutGroups As New List(Of Guid)
-            Dim tmpBucket As Buckets = Nothing
+            Dim bucket As Buckets = Nothing
             For Each item In tasks
-                If buckets.TryGetValue(item.StateUID.Value, tmpBucket) Then
-                    item.GroupName = tmpBucket.Bezeichnung
-                    item.GroupSortId = tmpBucket.SortId
-                    item.GroupUID = tmpBucket.BucketUID
+                If buckets.TryGetValue(item.StateUID.Value, bucket) Then
+                    item.GroupName = bucket.Bezeichnung
+                    item.GroupSortId = bucket.SortId
+                    item.GroupUID = bucket.BucketUID
                 Else
                     TaskIdsWithoutGroups.Add(item.TaskUID)
                 End If

@@ -26,7 +26,7 @@ Namespace Solrotro.Tasks
                         On listItem.SimpleListUID Equals list.ListenUID
                     Where list.LinkTyp = SimpleListLinkTypen.Aufgabe AndAlso taskIds.Contains(list.LinkUID) AndAlso list.TreeTyp = SimpleListTyp.TaskChecklists
                     Select New With {
-                        .TaskUID = CType(list.LinkUID, Guid),
+                        .TaskUID = list.LinkUID,
                         .State = listItem.Status
                     }).GroupBy(Function(x) x.TaskUID,
                              Function(TaskUID, state) New With {

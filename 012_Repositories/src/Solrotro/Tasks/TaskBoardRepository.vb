@@ -33,7 +33,7 @@ Partial Public Class TaskBoardRepository
         ' Opening the connection by hand keeps it open for the whole context, so the several
         ' queries below share one connection instead of reopening it each time.
         Using context = _contextFactory(): SetAsReadOnly(context.Configuration)
-            CType(context, DbContext).Database.Connection.Open()
+            context.Database.Connection.Open()
             Return GetBoardTask(context, id)
         End Using
 
@@ -56,7 +56,7 @@ Partial Public Class TaskBoardRepository
 
     Public Overloads Function GetTasks(ids As IEnumerable(Of Guid), view As SmartView) As IEnumerable(Of BoardTask) Implements ITaskBoardRepository.GetTasks
         Using context = _contextFactory(): SetAsReadOnly(context.Configuration)
-            CType(context, DbContext).Database.Connection.Open()
+            context.Database.Connection.Open()
             Dim tasks = GetTasks(ids).Select(Function(task) New With {.task = task, .boardTask = New BoardTask(task)}).Select(Function(a) a.boardTask).ToList
             SetBoardTaskInformation(context, tasks)
             SetTaskGrouping(tasks, view)
@@ -68,7 +68,7 @@ Partial Public Class TaskBoardRepository
 
     Public Function GetViewTasks(view As SmartView, userEmploymentId As Guid) As IList(Of BoardTask) Implements ITaskBoardRepository.GetViewTasks
         Using context = _contextFactory(): SetAsReadOnly(context.Configuration)
-            CType(context, DbContext).Database.Connection.Open()
+            context.Database.Connection.Open()
             ' SetInfos runs before SetTaskGrouping here, but after it in GetTasks. Keep each order
             ' as it is when changing either method.
             Dim tasks = GetTasks(context, view, userEmploymentId).Select(Function(task) New With {.task = task, .boardTask = New BoardTask(task)}).Select(Function(a) a.boardTask).ToList()
