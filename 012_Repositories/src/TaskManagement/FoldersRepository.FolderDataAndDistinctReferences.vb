@@ -45,7 +45,7 @@ Partial Public Class FoldersRepository
                 .projectsWithCategories = New HashSet(Of TaskFolder)(projectsWithCategories.Distinct),
                 .projectsWithFactories = New HashSet(Of TaskFolder)(projectsWithFactories.Distinct),
                 .projectsWithGroups = New HashSet(Of TaskFolder)(projectsWithGroups.Distinct),
-                .projectWithDepartments = New HashSet(Of TaskFolder)(projectWithDepartments.Distinct),
+                .projectsWithDepartments = New HashSet(Of TaskFolder)(projectsWithDepartments.Distinct),
                 .projectsWithContexts = New HashSet(Of TaskFolder)(projectsWithContexts.Distinct),
                 .projectsWithSymbols = New HashSet(Of TaskFolder)(projectsWithSymbols.Distinct),
                 .projectsWithParents = New HashSet(Of TaskFolder)(projectsWithParents.Distinct)

@@ -51,14 +51,14 @@ Namespace TaskManagement
         Private Sub SetParentFolders(context As Entities, parentIds As IEnumerable(Of Guid), allProjects As IEnumerable(Of TaskFolder), projectsWithParents As IEnumerable(Of TaskFolder))
             ' Only parent UIDs present in allProjects are kept, so each folder already in memory
             ' names its own parent without another database read.
-            Dim foldersALL = allProjects?.Where(Function(project) parentIds.Contains(project.ProjectUID)).ToDictionary(Function(project) project.ProjectUID, Function(project) project.Groupable_Name)
-            Dim foldersEXIST = parentIds.Except(foldersALL.Select(Function(project) project.Key))
+            Dim parentNamesInMemory = allProjects?.Where(Function(project) parentIds.Contains(project.ProjectUID)).ToDictionary(Function(project) project.ProjectUID, Function(project) project.Groupable_Name)
+            Dim parentIdsToLoad = parentIds.Except(parentNamesInMemory.Select(Function(project) project.Key))
             Dim folders = context.FST_ProjekteSet _
-                                 .Where(Function(folder) foldersEXIST.Contains(folder.ProjektUID)) _
+                                 .Where(Function(folder) parentIdsToLoad.Contains(folder.ProjektUID)) _
                                  .ToDictionary(Function(project) project.ProjektUID, Function(project) project.Bezeichnung)
 
             ' Parents not in memory are read from the database, so each UID comes from one side.
-            Dim allFolders = foldersALL.Union(folders).ToDictionary(Function(c) c.Key, Function(c) c.Value)
+            Dim allFolders = parentNamesInMemory.Union(folders).ToDictionary(Function(c) c.Key, Function(c) c.Value)
 
             For Each project In projectsWithParents
                 ' ParentFolderName is passed ByRef as a property, so VB writes the result back. On

@@ -15,13 +15,13 @@ Namespace TaskManagement
                 ' Only the employee's home site and home department are read from this record;
                 ' they decide which visibility entries match.
                 Dim employment = context.ADR_BeschäftigungenSet.FirstOrDefault(Function(s) s.BeschäftigungUID = employmentId)
-                ' Any folder whose ProjectUID appears among LinkTyp 2 entries is restricted; all
+                ' Any folder whose ProjectUID appears among AufgabenOrdner entries is restricted; all
                 ' other folders stay visible.
-                Dim visibleFoldersQuery = context.SichtbarkeitenSet.Where(Function(visibility) visibility.LinkTyp = 2).Select(Function(visibility) visibility.LinkUID)
+                Dim visibleFoldersQuery = context.SichtbarkeitenSet.Where(Function(visibility) visibility.LinkTyp = HumanResourcesEnums.SichtbarkeitLinkTypen.AufgabenOrdner).Select(Function(visibility) visibility.LinkUID)
                 ' Guid.Empty works as a wildcard in either column. An entry with site S and an
                 ' empty department matches every employee homed at S, whatever their department.
                 Dim visiblePersonalQuery = (From visibility In context.SichtbarkeitenSet
-                                            Where visibility.LinkTyp = 2 AndAlso (visibility.BetriebUID = Guid.Empty OrElse visibility.BetriebUID = employment.StammbetriebUID) AndAlso (visibility.AbteilungUID = Guid.Empty OrElse visibility.AbteilungUID = employment.StammabteilungUID)
+                                            Where visibility.LinkTyp = HumanResourcesEnums.SichtbarkeitLinkTypen.AufgabenOrdner AndAlso (visibility.BetriebUID = Guid.Empty OrElse visibility.BetriebUID = employment.StammbetriebUID) AndAlso (visibility.AbteilungUID = Guid.Empty OrElse visibility.AbteilungUID = employment.StammabteilungUID)
                                             Select visibility.LinkUID)
 
 
@@ -52,7 +52,7 @@ Namespace TaskManagement
             Public Property projectsWithCategories As HashSet(Of TaskFolder) = New HashSet(Of TaskFolder)
             Public Property projectsWithGroups As HashSet(Of TaskFolder) = New HashSet(Of TaskFolder)
             Public Property projectsWithFactories As HashSet(Of TaskFolder) = New HashSet(Of TaskFolder)
-            Public Property projectWithDepartments As HashSet(Of TaskFolder) = New HashSet(Of TaskFolder)
+            Public Property projectsWithDepartments As HashSet(Of TaskFolder) = New HashSet(Of TaskFolder)
             Public Property projectsWithContexts As HashSet(Of TaskFolder) = New HashSet(Of TaskFolder)
             Public Property projectsWithSymbols As HashSet(Of TaskFolder) = New HashSet(Of TaskFolder)
             Public Property projectsWithParents As HashSet(Of TaskFolder) = New HashSet(Of TaskFolder)

@@ -165,7 +165,7 @@ Namespace TaskManagement
             SetCategories(context, referencedEntities.categoryIds, referencedEntities.projectsWithCategories)
             SetGroups(context, referencedEntities.groupIds, referencedEntities.projectsWithGroups)
             SetFactories(context, referencedEntities.factoryIds, referencedEntities.projectsWithFactories)
-            SetDepartments(context, referencedEntities.departmentIds, referencedEntities.projectWithDepartments)
+            SetDepartments(context, referencedEntities.departmentIds, referencedEntities.projectsWithDepartments)
             SetContexts(context, referencedEntities.contextIds, referencedEntities.projectsWithContexts)
             SetSymbols(context, referencedEntities.symbolIds, referencedEntities.projectsWithSymbols)
             SetParentFolders(context, referencedEntities.parentIds, projects, referencedEntities.projectsWithParents)
@@ -208,7 +208,7 @@ Namespace TaskManagement
 
                 If project.DepartmentUID.HasValue Then
                     referencedEntities.departmentIds.Add(project.DepartmentUID.Value)
-                    referencedEntities.projectWithDepartments.Add(project)
+                    referencedEntities.projectsWithDepartments.Add(project)
                 End If
 
                 ' Guid.Empty means the folder has no factory.
