@@ -58,13 +58,13 @@ Partial Public Class AttachmentsRepository
     Public Function GetAttachment(id As Guid) As Models.Documents.Document Implements IAttachmentsRepository.GetAttachment
         ' Pending edited or new copies take precedence over the stored row. The database is only
         ' read when no pending copy has this id.
-        Dim foo = _changedAttachments.Union(_newAttachments).Where(Function(x) x.Id = id).FirstOrDefault()
-        If foo Is Nothing Then
+        Dim attachment = _changedAttachments.Union(_newAttachments).Where(Function(x) x.Id = id).FirstOrDefault()
+        If attachment Is Nothing Then
             Using entities = _contextFactory()
-                foo = GetAttachments(entities).FirstOrDefault(Function(x) x.Id = id)
+                attachment = GetAttachments(entities).FirstOrDefault(Function(x) x.Id = id)
             End Using
         End If
-        Return foo
+        Return attachment
     End Function
 
     Public Function GetAttachments(linkType As AnhangLinkTypen, linkUID As Guid,
@@ -154,28 +154,28 @@ Partial Public Class AttachmentsRepository
         ' All edited rows are loaded in one query and indexed by id for the copy below.
         Dim changedEntries = (From entry In context.AnhängeSet
             Where changedIds.Contains(entry.AnhangUID)).ToDictionary(Function(x) x.AnhangUID, Function(x) x)
-        Dim foo As Anhänge = Nothing
+        Dim storedEntry As Anhänge = Nothing
         For Each attachment In _changedAttachments
             ' An edited document with no stored row is skipped without error.
-            If changedEntries.TryGetValue(attachment.Id, foo) Then
-                foo.BasisordnerUID = attachment.BasefolderUID
-                foo.Bemerkung = attachment.Comment
-                foo.Datei = attachment.Filename
-                foo.DokumentTyp = attachment.DocumentType
-                foo.ErstellerUID = attachment.CreatorUID
-                foo.ErstelltAm = attachment.CreatedAt
-                foo.GruppeUID = attachment.GroupUID
-                foo.GültigBis = attachment.ValidTo
-                foo.GültigVon = attachment.ValidFrom
-                foo.KategorieUID = attachment.CategoryUID
-                foo.LinkTyp = attachment.LinkType
-                foo.LinkUID = attachment.LinkUID
-                foo.Notiz = attachment.Note
-                foo.ObjektUID = attachment.ObjectUID
-                foo.Passwort = attachment.Password
-                foo.SichtbarkeitsLevel = attachment.Visibility
-                foo.Titel = attachment.Name
-                foo.Unterordner = attachment.Subfolder
+            If changedEntries.TryGetValue(attachment.Id, storedEntry) Then
+                storedEntry.BasisordnerUID = attachment.BasefolderUID
+                storedEntry.Bemerkung = attachment.Comment
+                storedEntry.Datei = attachment.Filename
+                storedEntry.DokumentTyp = attachment.DocumentType
+                storedEntry.ErstellerUID = attachment.CreatorUID
+                storedEntry.ErstelltAm = attachment.CreatedAt
+                storedEntry.GruppeUID = attachment.GroupUID
+                storedEntry.GültigBis = attachment.ValidTo
+                storedEntry.GültigVon = attachment.ValidFrom
+                storedEntry.KategorieUID = attachment.CategoryUID
+                storedEntry.LinkTyp = attachment.LinkType
+                storedEntry.LinkUID = attachment.LinkUID
+                storedEntry.Notiz = attachment.Note
+                storedEntry.ObjektUID = attachment.ObjectUID
+                storedEntry.Passwort = attachment.Password
+                storedEntry.SichtbarkeitsLevel = attachment.Visibility
+                storedEntry.Titel = attachment.Name
+                storedEntry.Unterordner = attachment.Subfolder
             End If
         Next
     End Sub
