@@ -20,11 +20,11 @@ Namespace Employees
         ''' </summary>
         Private Const MAXIMUM_WORK_HOURS As Integer = 10
         Private Shared _correctionTimeEntryTypes As Integer() = New Integer() {
-            21
+            ADREinsatztyp.AdministrativeBuchung
         }
         Private Shared _correctionStates As Integer() = New Integer() {
-            38,
-            39
+            ZeitenStatusEinsatz.KorrekturAngepasstÜbernommen,
+            ZeitenStatusEinsatz.KorrekturÜbernommen
         }
 
         Public Sub New(contextFactory As Func(Of Lorvator.DataModels.HumanResources.Entities))
@@ -150,15 +150,15 @@ Namespace Employees
 
             ' Corrections are time entries of the listed types and states whose parent is one of
             ' the listed entries. An empty parent UID never matches.
-            Dim x = From correction In context.ADR_ZeitenSet
+            Dim correctionQuery = From correction In context.ADR_ZeitenSet
                 Where _correctionTimeEntryTypes.Contains(correction.Einsatztyp) _
                     AndAlso (correction.ParentUID <> Guid.Empty _
                     AndAlso timeUIDs.Contains(correction.ParentUID)) _
                     AndAlso _correctionStates.Contains(correction.Status)
                 Select TimeUID = correction.ParentUID, CorrectionUID = correction.ZeitUID
-            Dim y = x.ToList()
+            Dim corrections = correctionQuery.ToList()
             ' Each time UID maps to the UIDs of its pending corrections.
-            Return y.GroupBy(
+            Return corrections.GroupBy(
                       Function(s) s.TimeUID).ToDictionary(Function(k) k.Key, Function(v) v.Select(Function(s) s.CorrectionUID))
         End Function
 
