@@ -60,15 +60,13 @@ Public Class YearsWithMovingDataRepository
             ' Nothing runs until ToList, which sends all subqueries to the database as one query.
             ' It must stay inside the Using block while the context is open. Years come back once
             ' each, newest first: {2021, 2023} and {2023} give 2023, 2021.
-            Dim result = yearsFromTurnoverForecasts.
+            Return yearsFromTurnoverForecasts.
                 Union(yearsFromPlans).
                 Union(yearsFromWorkHours).
                 Union(yearsFromMatching).
                 Distinct().
                 OrderByDescending(Function(x) x).
                 ToList()
-
-            Return result
         End Using
     End Function
 

@@ -32,10 +32,9 @@ Namespace Assignments
                     Return GetAllActivities(deleted).Where(Function(s) s.ActivityUID <> Guid.Empty).ToList()
                 End If
 
-                Dim activities = GetActivitites(context) _
+                Return GetActivitites(context) _
                     .Where(Function(s) ids.Contains(s.ActivityUID) AndAlso (If(deleted, True, s.IsDeleted = False))) _
                     .ToList()
-                Return activities
             End Using
         End Function
 

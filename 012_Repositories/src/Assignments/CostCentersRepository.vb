@@ -27,9 +27,7 @@ Namespace Assignments
                 Function(x) x.FST_Betriebe.Select(Function(y) y.BetriebUID).Contains(Guid.Empty) OrElse
                     x.FST_Betriebe.Select(Function(y) y.BetriebUID).Any(Function(id) businesses.Contains(id))
 
-            Dim result = Await GetCostCentersAsync(query)
-
-            Return result
+            Return Await GetCostCentersAsync(query)
         End Function
 
         Private Async Function GetCostCentersAsync(ByVal query As Expression(Of Func(Of FST_Kostenstellen, Boolean))) _
@@ -37,8 +35,7 @@ Namespace Assignments
             ' Each call gets its own context, which is disposed only after the awaited query has
             ' loaded the whole list.
             Using context = _contextFactory()
-                Dim result = Await GetCostCentersAsync(context, query).ConfigureAwait(False)
-                Return result
+                Return Await GetCostCentersAsync(context, query).ConfigureAwait(False)
             End Using
         End Function
 

@@ -178,8 +178,7 @@ Namespace Common
         ' Pending categories are not merged here, and ids marked as changed are excluded by the
         ' shared query.
         Dim qry = GetCategories(context).Where(Function(s) ids.Contains(s.CategoryUID))
-        Dim list = qry.ToList()
-        Return list
+        Return qry.ToList()
       End Using
     End Function
 
@@ -205,8 +204,7 @@ Namespace Common
                   .SortId = category.SortId
                 }
 
-      Dim result = qry.ToDictionary(Function(k) k.Id, Function(v) v)
-      Return result
+      Return qry.ToDictionary(Function(k) k.Id, Function(v) v)
     End Function
 
 #End Region

@@ -487,7 +487,7 @@ Namespace CustomerManagement
                 ' result, so if the tables hold different towns for the same postcode, which one
                 ' comes back is not defined. With no match the result is Nothing, not
                 ' String.Empty, so callers must handle both.
-                Dim query = context.LebenslaufStationenSet.Where(Function(x) x.PLZ = postCode).Select(Function(x) x.Ort).
+                Return context.LebenslaufStationenSet.Where(Function(x) x.PLZ = postCode).Select(Function(x) x.Ort).
                     Union(context.ADRSet.Where(Function(x) x.PLZ = postCode).Select(Function(x) x.Ort)).
                     Union(context.LocationsSet.Where(Function(x) x.PLZ = postCode).Select(Function(x) x.Ort)).
                     Union(context.FSTSet.Where(Function(x) x.Plz = postCode).Select(Function(x) x.Ort)).
@@ -500,8 +500,6 @@ Namespace CustomerManagement
                     Union(context.KundenfirmenSet.Where(Function(x) x.PLZ = postCode).Select(Function(x) x.Ort)).
                     Union(context.TermineSet.Where(Function(x) x.PLZ = postCode).Select(Function(x) x.Ort)).
                     Distinct.FirstOrDefault
-
-                Return query
             End Using
         End Function
     End Class

@@ -30,10 +30,9 @@ Namespace CustomerManagement
 
             Using context = _contextFactory()
                 ' ToList runs the query before the context is disposed.
-                Dim q = GetProcesses(context) _
+                Return GetProcesses(context) _
                         .Where(Function(x) customerIds.Contains(x.CustomerUID)) _
                         .ToList()
-                Return q
             End Using
         End Function
 

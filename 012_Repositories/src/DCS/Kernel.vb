@@ -142,8 +142,7 @@ Namespace DCS
         Private Function GetSystemRepositoriesInterfaces(Of TComponentSystem)() As IEnumerable(Of Type)
             Dim compSystemType = GetType(TComponentSystem)
             Dim systemInterfaces = compSystemType.GetInterfaces().Concat({compSystemType})
-            Dim subProperties = systemInterfaces.SelectMany(Function(s) s.GetProperties()).Where(Function(s) s.PropertyType.IsInterface).Select(Function(s) s.PropertyType).Distinct()
-            Return subProperties
+            Return systemInterfaces.SelectMany(Function(s) s.GetProperties()).Where(Function(s) s.PropertyType.IsInterface).Select(Function(s) s.PropertyType).Distinct()
         End Function
 
         ''' <summary>

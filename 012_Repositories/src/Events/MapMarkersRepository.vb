@@ -107,7 +107,7 @@ Namespace Events
         End Function
 
         Private Shared Function GetMarkers(context As Entities, query As Expression(Of Func(Of MapMarker, Boolean))) As List(Of LocationAssignmentMapMarker)
-            Dim markers = (From mark In context.MapMarkerSet.Where(query) Select New LocationAssignmentMapMarker With {.EventId = mark.EventUID,
+            Return (From mark In context.MapMarkerSet.Where(query) Select New LocationAssignmentMapMarker With {.EventId = mark.EventUID,
                                                                                                                        .Id = mark.MarkerUID,
                                                                                                                        .Latitude = mark.Latitude,
                                                                                                                        .LocationId = mark.LocationUID,
@@ -116,7 +116,6 @@ Namespace Events
                                                                                                                        .Note = mark.Notiz,
                                                                                                                        .TypeIcon = mark.Typen.Symbole.SymbolKlein,
                                                                                                                        .TypeId = mark.TypUID}).ToList
-            Return markers
         End Function
 
         Public Sub ClearChanges() Implements IEventMapMarkersRepository.ClearChanges

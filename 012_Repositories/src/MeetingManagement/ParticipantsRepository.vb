@@ -106,12 +106,11 @@ Namespace MeetingManagement
                 ' enumerating after it is disposed still works. The union itself stays deferred:
                 ' the pending part is read from the sets when the caller enumerates, and Union
                 ' drops duplicates by Participant equality.
-                Dim result = empParticipants _
+                Return empParticipants _
                                 .Union(foreignParticipants) _
                                 .Union(newParticipants) _
                                 .Union(contactPersonParticipants) _
                                 .Select(Function(x) x)
-                Return result
             End Using
         End Function
 

@@ -192,9 +192,7 @@ Namespace Notifications
 
             ' Every post here is in filteredFeeds, so FirstOrDefault always finds a tuple. If a
             ' post has several log rows in range, the first timestamp wins.
-            Dim result = _feedRepository.GetFeeds(employmentUID, Function(x) feedIds.Contains(x.FeedUID) AndAlso filteredFeeds.Contains(x.FeedUID) AndAlso x.CreatorUID <> employmentUID).Select(Function(x) New Notification With {.NotificationUID = Guid.NewGuid, .EmploymentUID = employmentUID, .LinkedObject = x, .LinkTyp = HumanResourcesEnums.NotificationLinkTyp.Feed, .LinkUID = x.FeedUID, .ShownAt = shownFeeds.FirstOrDefault(Function(s) s.Item1 = x.FeedUID).Item2}).ToList
-
-            Return result
+            Return _feedRepository.GetFeeds(employmentUID, Function(x) feedIds.Contains(x.FeedUID) AndAlso filteredFeeds.Contains(x.FeedUID) AndAlso x.CreatorUID <> employmentUID).Select(Function(x) New Notification With {.NotificationUID = Guid.NewGuid, .EmploymentUID = employmentUID, .LinkedObject = x, .LinkTyp = HumanResourcesEnums.NotificationLinkTyp.Feed, .LinkUID = x.FeedUID, .ShownAt = shownFeeds.FirstOrDefault(Function(s) s.Item1 = x.FeedUID).Item2}).ToList
         End Function
 
     End Class

@@ -228,10 +228,9 @@ Partial Public Class TeamMemberRepository
             context.Database.Connection.Open()
             ' ToList loads the rows before the context is disposed at End Using. A deferred query
             ' could not run after that.
-            Dim result = GetTeamMembers(context).
+            Return GetTeamMembers(context).
                         Where(Function(s) s.TeamId = teamId).
                         ToList
-            Return result
         End Using
     End Function
 

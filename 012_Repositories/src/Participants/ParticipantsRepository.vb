@@ -143,8 +143,7 @@ Namespace Participants
                 ' objects keep whatever TypeName and TypeColor they already carry.
                 Dim newAndchanged = _new.Union(_changed).Where(Function(n) n.ObjectTyp = objectTyp AndAlso n.ObjectId = objectId)
                 ' Union drops entries that Participant equality treats as duplicates.
-                Dim result = dbParticipants.Union(newAndchanged).ToList
-                Return result
+                Return dbParticipants.Union(newAndchanged).ToList
             End Using
         End Function
 

@@ -60,9 +60,7 @@ Namespace Planning
 
         Private Function GetEmploymentGroupedPlans(context As Lorvator.DataModels.HumanResources.Entities, filter As Models.Planning.FilterParameter) As IList(Of Models.Planning.EmploymentGroupedPlans)
             Dim plans = GetPlans(context, filter)
-            Dim employments = GetEmploymentGroupedPlans(context, plans, filter)
-
-            Return employments
+            Return GetEmploymentGroupedPlans(context, plans, filter)
         End Function
         Private Function GetEmploymentGroupedPlans(context As Lorvator.DataModels.HumanResources.Entities, plans As IList(Of Models.Planning.Plan), filter As Models.Planning.FilterParameter) As IList(Of Models.Planning.EmploymentGroupedPlans)
             ' A missing list becomes empty, and Contains on an empty list matches nothing, so all

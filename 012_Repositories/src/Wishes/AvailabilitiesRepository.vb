@@ -154,8 +154,7 @@ Namespace Wishes
         ' connection.
         context.Database.Connection.Open()
 
-        Dim availabilities = GetAvailabilities(context, query)
-        Return availabilities
+        Return GetAvailabilities(context, query)
       End Using
     End Function
 

@@ -33,9 +33,7 @@ Public Class TargetDifferencesRepository
             Dim salesData = GetSales(context, intervalStart, intervalEnd, businesses)
             Dim hourData = GetHours(context, intervalStart, intervalEnd, businesses)
 
-            Dim result = GetData(context, intervalStart, intervalEnd, businesses, forecastData, planData, salesData, hourData)
-
-            Return result
+            Return GetData(context, intervalStart, intervalEnd, businesses, forecastData, planData, salesData, hourData)
         End Using
     End Function
 

@@ -27,9 +27,7 @@ Namespace Plans.Planning
         ' Opening the connection explicitly keeps it open for every query in this block, rather
         ' than having it opened and closed per query.
         context.Database.Connection.Open()
-        Dim list = GetEmployments(context, filter).ToList()
-
-        Return list
+        Return GetEmployments(context, filter).ToList()
       End Using
     End Function
 

@@ -166,8 +166,7 @@ Namespace Roadmaps.Chapters
                 ' Unsaved new or changed chapters take precedence over the stored row. A chapter
                 ' queued for deletion returns Nothing.
                 If Not Union(_new, _changed).TryGetValue(Function(s) s.Id = id, ret) Then
-                    Dim result = GetChapters(context, Function(s) Not _deleted.Contains(s.Id) AndAlso s.Id = id).FirstOrDefault
-                    Return result
+                    Return GetChapters(context, Function(s) Not _deleted.Contains(s.Id) AndAlso s.Id = id).FirstOrDefault
                 Else
                     Return ret
                 End If
