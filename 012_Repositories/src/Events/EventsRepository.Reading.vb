@@ -84,26 +84,26 @@ Namespace Events
             Dim stateIds As New HashSet(Of Guid)
             ' These lists hold only events whose id has a value, so the Add methods can read
             ' .Value without a null check.
-            Dim allCategoryIds As New List(Of ListEvent)
-            Dim allGroupIds As New List(Of ListEvent)
-            Dim allStateIds As New List(Of ListEvent)
+            Dim eventsWithCategory As New List(Of ListEvent)
+            Dim eventsWithGroup As New List(Of ListEvent)
+            Dim eventsWithState As New List(Of ListEvent)
             For Each ev In events
                 If ev.CategoryUID.HasValue Then
                     categoryIds.Add(ev.CategoryUID.Value)
-                    allCategoryIds.Add(ev)
+                    eventsWithCategory.Add(ev)
                 End If
                 If ev.GroupUID.HasValue Then
                     groupIds.Add(ev.GroupUID.Value)
-                    allGroupIds.Add(ev)
+                    eventsWithGroup.Add(ev)
                 End If
                 If ev.StateUID.HasValue Then
                     stateIds.Add(ev.StateUID.Value)
-                    allStateIds.Add(ev)
+                    eventsWithState.Add(ev)
                 End If
             Next
-            AddCategories(context, categoryIds, allCategoryIds)
-            AddGroups(context, groupIds, allGroupIds)
-            AddStates(context, stateIds, allStateIds)
+            AddCategories(context, categoryIds, eventsWithCategory)
+            AddGroups(context, groupIds, eventsWithGroup)
+            AddStates(context, stateIds, eventsWithState)
         End Sub
 
         Private Sub AddCategories(context As Entities,

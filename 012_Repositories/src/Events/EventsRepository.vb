@@ -113,8 +113,8 @@ Partial Public Class EventsRepository
     Public Function GetSubEvents(ByVal id As Guid) As IList(Of [Event]) Implements IEventsRepository.GetSubEvents
         ' Every in-memory event, changed or marked for deletion, is kept out of the database query
         ' so stored rows never duplicate or override the in-memory versions.
-        Dim deleted = _changedEvents.Select(Function(x) x.EventUID).Union(_deletedEvents)
-        Dim result = GetEvents(Function(x) Not deleted.Contains(x.EventUID) AndAlso x.RootUID IsNot Nothing AndAlso x.RootUID.Value = id)
+        Dim changedOrDeletedIds = _changedEvents.Select(Function(x) x.EventUID).Union(_deletedEvents)
+        Dim result = GetEvents(Function(x) Not changedOrDeletedIds.Contains(x.EventUID) AndAlso x.RootUID IsNot Nothing AndAlso x.RootUID.Value = id)
         ' Unsaved new and changed events under the same root are appended, except those whose UID
         ' is marked for deletion.
         result.AddRange(_newEvents.Union(_changedEvents).Where(Function(x) Not _deletedEvents.Contains(x.EventUID) AndAlso x.RootUID IsNot Nothing AndAlso x.RootUID.Value = id))

@@ -84,12 +84,12 @@ Namespace TaskManagement
             Using context = _contextFactory.Invoke()
                 ' Pending edits replace their database rows, and pending deletes hide them. New
                 ' folders are not excluded because they are only added from memory.
-                Dim existingIds = (From folder In _changedProjects
+                Dim changedOrDeletedIds = (From folder In _changedProjects
                                    Select folder.ProjectUID).Union(_deletedProjects)
 
                 Dim folders = (From folder In GetProjects(context)
                                Where ids.Contains(folder.ProjectUID) _
-                                   AndAlso Not existingIds.Contains(folder.ProjectUID)).ToList()
+                                   AndAlso Not changedOrDeletedIds.Contains(folder.ProjectUID)).ToList()
 
                 ' Unsaved folders are matched against the requested ids too, so one that was both
                 ' added and changed appears once through Union.
@@ -141,10 +141,10 @@ Namespace TaskManagement
 
             ' Changed and deleted folders are filtered out of the database rows. Changed ones come
             ' back from memory below, and deleted ones stay gone.
-            Dim existingIds = (From folder In _changedProjects
+            Dim changedOrDeletedIds = (From folder In _changedProjects
                                Select folder.ProjectUID).Union(_deletedProjects)
             Dim folders = (From folder In GetProjects(context)
-                           Where Not existingIds.Contains(folder.ProjectUID)).Where(query).ToList()
+                           Where Not changedOrDeletedIds.Contains(folder.ProjectUID)).Where(query).ToList()
 
             ' AsQueryable runs the same expression in memory over the unsaved folders. The
             ' expression must therefore also work as plain .NET code, not only as SQL.

@@ -57,7 +57,7 @@ Partial Public Class TaskBoardRepository
     Public Overloads Function GetTasks(ids As IEnumerable(Of Guid), view As SmartView) As IEnumerable(Of BoardTask) Implements ITaskBoardRepository.GetTasks
         Using context = _contextFactory(): SetAsReadOnly(context.Configuration)
             context.Database.Connection.Open()
-            Dim tasks = GetTasks(ids).Select(Function(task) New With {.task = task, .boardTask = New BoardTask(task)}).Select(Function(a) a.boardTask).ToList
+            Dim tasks = GetTasks(ids).Select(Function(task) New BoardTask(task)).ToList
             SetBoardTaskInformation(context, tasks)
             SetTaskGrouping(tasks, view)
             SetInfos(tasks)
@@ -71,7 +71,7 @@ Partial Public Class TaskBoardRepository
             context.Database.Connection.Open()
             ' SetInfos runs before SetTaskGrouping here, but after it in GetTasks. Keep each order
             ' as it is when changing either method.
-            Dim tasks = GetTasks(context, view, userEmploymentId).Select(Function(task) New With {.task = task, .boardTask = New BoardTask(task)}).Select(Function(a) a.boardTask).ToList()
+            Dim tasks = GetTasks(context, view, userEmploymentId).Select(Function(task) New BoardTask(task)).ToList()
             SetBoardTaskInformation(context, tasks)
             SetInfos(tasks)
             SetTaskGrouping(tasks, view)
@@ -87,7 +87,7 @@ Partial Public Class TaskBoardRepository
     Public Function GetSprintTasks(ids As IEnumerable(Of Guid), view As SmartView, userEmploymentId As Guid) As IList(Of BoardTask) Implements ITaskBoardRepository.GetSprintTasks
         ' A missing view yields an empty list rather than an error.
         If view Is Nothing Then Return {}
-        Dim templates = view.FilterSprints
+        Dim originalFilter = view.FilterSprints
         ' An empty id list becomes a set holding only Guid.Empty, so the filter set is never
         ' empty.
         If Not ids.Any Then ids = {Guid.Empty}
@@ -97,7 +97,7 @@ Partial Public Class TaskBoardRepository
         Catch exception As Exception
             Throw exception
         Finally
-            view.FilterSprints = templates
+            view.FilterSprints = originalFilter
         End Try
     End Function
 
@@ -140,7 +140,7 @@ Partial Public Class TaskBoardRepository
     ''' </summary>
     Public Function GetCustomerProjectTasks(projectIds As IEnumerable(Of Guid), view As SmartView, userEmploymentId As Guid) As IList(Of BoardTask) Implements ITaskBoardRepository.GetCustomerProjectTasks
         If view Is Nothing Then Return {}
-        Dim templates = view.FilterCustomerProjects
+        Dim originalFilter = view.FilterCustomerProjects
         If Not projectIds.Any Then projectIds = {Guid.Empty}
         view.FilterCustomerProjects = New HashSet(Of Guid)(projectIds)
         Try
@@ -148,7 +148,7 @@ Partial Public Class TaskBoardRepository
         Catch exception As Exception
             Throw exception
         Finally
-            view.FilterCustomerProjects = templates
+            view.FilterCustomerProjects = originalFilter
         End Try
     End Function
 
@@ -157,7 +157,7 @@ Partial Public Class TaskBoardRepository
     ''' </summary>
     Public Function GetTeamTasks(teamIds As IEnumerable(Of Guid), view As SmartView, userEmploymentId As Guid) As IList(Of BoardTask) Implements ITaskBoardRepository.GetTeamTasks
         If view Is Nothing Then Return {}
-        Dim templates = view.FilterTeams
+        Dim originalFilter = view.FilterTeams
         If Not teamIds.Any Then teamIds = {Guid.Empty}
         view.FilterTeams = New HashSet(Of Guid)(teamIds)
         Try
@@ -165,7 +165,7 @@ Partial Public Class TaskBoardRepository
         Catch exception As Exception
             Throw exception
         Finally
-            view.FilterTeams = templates
+            view.FilterTeams = originalFilter
         End Try
     End Function
 
@@ -175,7 +175,7 @@ Partial Public Class TaskBoardRepository
     ''' </summary>
     Public Function GetEmploymentViewTasks(employmentIds As IEnumerable(Of Guid), view As SmartView, userEmploymentId As Guid) As IList(Of BoardTask) Implements ITaskBoardRepository.GetEmploymentViewTasks
         If view Is Nothing Then Return {}
-        Dim templates = view.FilterEditors
+        Dim originalFilter = view.FilterEditors
         If Not employmentIds.Any Then employmentIds = {Guid.Empty}
         view.FilterEditors = New HashSet(Of Guid)(employmentIds)
         Try
@@ -183,7 +183,7 @@ Partial Public Class TaskBoardRepository
         Catch exception As Exception
             Throw exception
         Finally
-            view.FilterEditors = templates
+            view.FilterEditors = originalFilter
         End Try
     End Function
 
@@ -211,7 +211,7 @@ Partial Public Class TaskBoardRepository
     ''' </summary>
     Public Function GetSprintTaskObserver(ids As IEnumerable(Of Guid), view As SmartView, userEmploymentId As Guid) As IObserver(Of BoardTask) Implements ITaskBoardRepository.GetSprintTaskObserver
         If view Is Nothing Then Return Nothing
-        Dim templates = view.FilterSprints
+        Dim originalFilter = view.FilterSprints
         If Not ids.Any Then ids = {Guid.Empty}
         view.FilterSprints = New HashSet(Of Guid)(ids)
         Try
@@ -221,7 +221,7 @@ Partial Public Class TaskBoardRepository
         Catch exception As Exception
             Throw exception
         Finally
-            view.FilterSprints = templates
+            view.FilterSprints = originalFilter
         End Try
     End Function
 
@@ -230,7 +230,7 @@ Partial Public Class TaskBoardRepository
     ''' </summary>
     Public Function GetCustomerProjectTasksObserver(projectIds As IEnumerable(Of Guid), view As SmartView, userEmploymentId As Guid) As IObserver(Of BoardTask) Implements ITaskBoardRepository.GetCustomerProjectTasksObserver
         If view Is Nothing Then Return Nothing
-        Dim templates = view.FilterCustomerProjects
+        Dim originalFilter = view.FilterCustomerProjects
         If Not projectIds.Any Then projectIds = {Guid.Empty}
         view.FilterCustomerProjects = New HashSet(Of Guid)(projectIds)
         Try
@@ -240,7 +240,7 @@ Partial Public Class TaskBoardRepository
         Catch exception As Exception
             Throw exception
         Finally
-            view.FilterCustomerProjects = templates
+            view.FilterCustomerProjects = originalFilter
         End Try
     End Function
 
@@ -249,7 +249,7 @@ Partial Public Class TaskBoardRepository
     ''' </summary>
     Public Function GetTeamTasksObserver(teamIds As IEnumerable(Of Guid), view As SmartView, userEmploymentId As Guid) As IObserver(Of BoardTask) Implements ITaskBoardRepository.GetTeamTasksObserver
         If view Is Nothing Then Return Nothing
-        Dim templates = view.FilterTeams
+        Dim originalFilter = view.FilterTeams
         If Not teamIds.Any Then teamIds = {Guid.Empty}
         view.FilterTeams = New HashSet(Of Guid)(teamIds)
         Try
@@ -259,7 +259,7 @@ Partial Public Class TaskBoardRepository
         Catch exception As Exception
             Throw exception
         Finally
-            view.FilterTeams = templates
+            view.FilterTeams = originalFilter
         End Try
     End Function
 
@@ -268,7 +268,7 @@ Partial Public Class TaskBoardRepository
     ''' </summary>
     Public Function GetEmploymentViewTasksObserver(employmentIds As IEnumerable(Of Guid), view As SmartView, userEmploymentId As Guid) As IObserver(Of BoardTask) Implements ITaskBoardRepository.GetEmploymentViewTasksObserver
         If view Is Nothing Then Return Nothing
-        Dim templates = view.FilterEditors
+        Dim originalFilter = view.FilterEditors
         If Not employmentIds.Any Then employmentIds = {Guid.Empty}
         view.FilterEditors = New HashSet(Of Guid)(employmentIds)
         Try
@@ -278,7 +278,7 @@ Partial Public Class TaskBoardRepository
         Catch exception As Exception
             Throw exception
         Finally
-            view.FilterEditors = templates
+            view.FilterEditors = originalFilter
         End Try
     End Function
 
