@@ -39,9 +39,9 @@ Public Class MeetingsRepository
                                                                                     .Von = meeting.Von
                                                                                     }).ToList()
 
-        ' Typ 1 category colours are loaded once and matched in memory rather than looked up for
+        ' Termine category colours are loaded once and matched in memory rather than looked up for
         ' each meeting.
-        Dim catColors = context.KategorienSet.Where(Function(cat) cat.Typ = 1).Select(Function(cat) New With {
+        Dim catColors = context.KategorienSet.Where(Function(cat) cat.Typ = HumanResourcesEnums.KategorieTypen.Termine).Select(Function(cat) New With {
                                                                                 .KategorieUID = cat.KategorieUID,
                                                                                 .Farbe = cat.Farbe
                                                                             }).ToDictionary(Function(x) x.KategorieUID, Function(x) x.Farbe)

@@ -114,8 +114,8 @@ Public Class CustomerListDataAccess
 		Dim telefone = StringMethods.Conversion.GetCleanedTelefoneNumber(searchOptions?.Telefone)
 		Return From way In context.AnsprechpartnerKontakteSet
 			   Join contact In context.AnsprechpartnerSet On way.AnsprechpartnerUID Equals contact.AnsprechpartnerUID
-			   Where (Not String.IsNullOrEmpty(mail) AndAlso (way.Typ = 10 OrElse way.Typ = 11) AndAlso way.Kontakt.IndexOf(mail) >= 0) OrElse
-					 (Not String.IsNullOrEmpty(telefone) AndAlso way.Typ <> 10 AndAlso way.Typ <> 11 AndAlso context.GetCleanInternationalTelefone(way.Kontakt).IndexOf(telefone) >= 0)
+			   Where (Not String.IsNullOrEmpty(mail) AndAlso (way.Typ = KontaktTypen.Mail OrElse way.Typ = KontaktTypen.MailPlan) AndAlso way.Kontakt.IndexOf(mail) >= 0) OrElse
+					 (Not String.IsNullOrEmpty(telefone) AndAlso way.Typ <> KontaktTypen.Mail AndAlso way.Typ <> KontaktTypen.MailPlan AndAlso context.GetCleanInternationalTelefone(way.Kontakt).IndexOf(telefone) >= 0)
 			   Select New ContactWayMatch With {.way = way, .contact = contact}
 	End Function
 

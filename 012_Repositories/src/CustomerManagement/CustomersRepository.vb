@@ -91,7 +91,7 @@ Public Class CustomersRepository
 			context.SetAsReadOnly()
 			Dim customerIds = From way In context.AnsprechpartnerKontakteSet
 								 Join contact In context.AnsprechpartnerSet On way.AnsprechpartnerUID Equals contact.AnsprechpartnerUID
-								 Where way.Typ <> 10 AndAlso way.Typ <> 11 AndAlso context.GetCleanInternationalTelefone(way.Kontakt) = number
+								 Where way.Typ <> HumanResourcesEnums.KontaktTypen.Mail AndAlso way.Typ <> HumanResourcesEnums.KontaktTypen.MailPlan AndAlso context.GetCleanInternationalTelefone(way.Kontakt) = number
 								 Select contact.KundeUID
 			Dim customerTelefoneIds = From customer In context.KundenSet
 										  Where context.GetCleanInternationalTelefone(customer.Telefon1) = number
@@ -108,7 +108,7 @@ Public Class CustomersRepository
 			context.SetAsReadOnly()
 			Dim customerPrivatIds = (From way In context.AnsprechpartnerKontakteSet
 										Join contact In context.AnsprechpartnerSet On way.AnsprechpartnerUID Equals contact.AnsprechpartnerUID
-										Where (way.Typ = 10 OrElse way.Typ = 11) AndAlso way.Kontakt = mail
+										Where (way.Typ = HumanResourcesEnums.KontaktTypen.Mail OrElse way.Typ = HumanResourcesEnums.KontaktTypen.MailPlan) AndAlso way.Kontakt = mail
 										Select contact.KundeUID).Distinct
 			Dim customerBetriebIds = (From address In context.KundenbetriebeSet
 										 Where address.LeiterEmail = mail

@@ -142,7 +142,7 @@ Namespace Feeds
         ''' feeds of the thread.
         ''' </summary>
         Private Function GetFeeds(employmentUID As Guid, context As Entities) As IQueryable(Of Feed)
-            Dim feeds = context.TasksSet.Where(Function(x) x.Art = 30)
+            Dim feeds = context.TasksSet.Where(Function(x) x.Art = HumanResourcesEnums.TaskArten.Feed)
             Dim marks = context.LesevermerkeSet
             Return From t In feeds
                    Group Join e In context.ADR_BeschäftigungenSet On t.ErstellerUID Equals e.BeschäftigungUID Into creators = Group
@@ -379,7 +379,7 @@ Namespace Feeds
                 If dbTasks.TryGetValue(changedFeed.FeedUID, dbTask) Then
                     ' Kept equal to the type value SaveNewFeeds writes. EventUID and Prio are set
                     ' only on insert and are left as stored here.
-                    dbTask.Art = 30
+                    dbTask.Art = HumanResourcesEnums.TaskArten.Feed
                     dbTask.ErstellerUID = changedFeed.CreatorUID
                     dbTask.ErstelltAm = changedFeed.CreatedAt
                     dbTask.Fälligkeit = changedFeed.Deadline
@@ -434,7 +434,7 @@ Namespace Feeds
 
             For Each feed In _newFeeds
                 newTasks.Add(New Tasks With {
-                             .Art = 30,
+                             .Art = HumanResourcesEnums.TaskArten.Feed,
                              .ErstellerUID = feed.CreatorUID,
                              .ErstelltAm = feed.CreatedAt,
                              .EventUID = feed.EventUID,

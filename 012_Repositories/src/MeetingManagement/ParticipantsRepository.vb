@@ -227,13 +227,13 @@ Namespace MeetingManagement
         End Function
 
         ''' <summary>
-        ''' Sets each contact person participant's e-mail address: one contact row with Typ 10 for
+        ''' Sets each contact person participant's e-mail address: one contact row with Typ Mail for
         ''' that person, or Nothing when there is none. It is loaded after the participants, as the
         ''' MySQL provider can't translate a FirstOrDefault inside their projection.
         ''' </summary>
         Private Shared Function WithEmailAddresses(context As Entities, participants As List(Of Participant)) As List(Of Participant)
             Dim contactIds = participants.Select(Function(x) x.TypeItemUID).ToList()
-            Dim emails = context.AnsprechpartnerKontakteSet.Where(Function(cont) cont.Typ = 10 AndAlso contactIds.Contains(cont.AnsprechpartnerUID)).
+            Dim emails = context.AnsprechpartnerKontakteSet.Where(Function(cont) cont.Typ = KontaktTypen.Mail AndAlso contactIds.Contains(cont.AnsprechpartnerUID)).
                 Select(Function(cont) New With {cont.AnsprechpartnerUID, cont.Kontakt}).ToList()
             For Each participant In participants
                 participant.EmailAddress = emails.Where(Function(x) x.AnsprechpartnerUID = participant.TypeItemUID).Select(Function(x) x.Kontakt).FirstOrDefault()

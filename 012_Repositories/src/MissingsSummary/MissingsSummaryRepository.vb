@@ -95,7 +95,7 @@ Namespace MissingsSummary
                                   .Where(Function(missing) employmentIds.Contains(missing.BeschäftigungUID) _
                                                            AndAlso missing.StartDatum >= startDate _
                                                            AndAlso missing.StartDatum <= endDate _
-                                                           AndAlso missing.Status = 99) _
+                                                           AndAlso missing.Status = HumanResourcesEnums.FehlzeitenStatus.Genehmigt) _
                                   .Select(Function(missing) New With {missing.FehlzeitUID,
                                                                       .Typ = CType(missing.FST_Fehlgründe.Typ, HumanResourcesEnums.FehlgrundTyp),
                                                                       missing.BeschäftigungUID}) _

@@ -43,7 +43,7 @@ Namespace PeriodEndClosing
                 .Von = cl.From,
                 .Bis = cl.Until,
                 .Anzeigestatus = cl.State,
-                .Art = 40
+                .Art = HumanResourcesEnums.TaskArten.Periodenabschluss
             }))
         End Sub
 
@@ -114,7 +114,7 @@ Namespace PeriodEndClosing
                 ' A closing is returned only if both its business and its department are in the
                 ' lists. ToList must run inside the Using, before the context is disposed.
                 Return context.TasksSet _
-                    .Where(Function(closing) closing.Art = 40 AndAlso businessIds.Contains(closing.BetriebUID) AndAlso departmentIds.Contains(closing.AbteilungUID)) _
+                    .Where(Function(closing) closing.Art = HumanResourcesEnums.TaskArten.Periodenabschluss AndAlso businessIds.Contains(closing.BetriebUID) AndAlso departmentIds.Contains(closing.AbteilungUID)) _
                     .Select(Function(closing) New Models.PeriodEndClosing.PeriodEndClosing With
                     {
                         .BusinessId = closing.BetriebUID,

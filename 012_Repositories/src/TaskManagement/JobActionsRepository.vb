@@ -206,7 +206,7 @@ Namespace TaskManagement
             For Each item In _newActions.Where(Function(x) x.JobUID = Guid.Empty)
                 Dim job = New Tasks With {
                 .AnsprechpartnerUID = item.CustomerContactPersonUID,
-                .Art = 10,
+                .Art = HumanResourcesEnums.TaskArten.Job,
                 .BearbeiterUID = item.EditorUID,
                 .Bis = item.ActionEnd,
                 .ErinnerungAm = item.RemindAt,

@@ -100,7 +100,7 @@ Public Class BusinessDaysRepository : Implements IBusinessDaysRepository
         Dim worktimes = context.ADR_ZeitenSet.
             WithoutCorrections.
             Join(context.FST_ArbeitsplätzeSet, Function(time) time.ArbeitsplatzUID, Function(workplace) workplace.ArbeitsplatzUID, Function(time, workplace) New With {.time = time, .workplace = workplace}).
-            Where(Function(info) Not info.time.Storno AndAlso Not info.time.Pause AndAlso businesses.Contains(info.workplace.BetriebUID) AndAlso departments.Contains(info.workplace.AbteilungUID) AndAlso info.time.Status = 99 AndAlso info.time.Buchungsdatum >= intervalStart AndAlso info.time.Buchungsdatum <= intervalEnd).
+            Where(Function(info) Not info.time.Storno AndAlso Not info.time.Pause AndAlso businesses.Contains(info.workplace.BetriebUID) AndAlso departments.Contains(info.workplace.AbteilungUID) AndAlso info.time.Status = ZeitenStatusEinsatz.Genehmigt AndAlso info.time.Buchungsdatum >= intervalStart AndAlso info.time.Buchungsdatum <= intervalEnd).
             Select(Function(info) New With {.BetriebUID = info.workplace.BetriebUID, .Buchungsdatum = info.time.Buchungsdatum, .Stunden = info.time.GerundetStd - info.time.Pausendauer}).
             ToList
         ' An empty list gives -1, so the loop does not run.
