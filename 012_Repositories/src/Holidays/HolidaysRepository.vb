@@ -23,7 +23,7 @@ Public Class HolidaysRepository
         Using context = _contextFactory.Invoke
             context.SetAsReadOnly
             'Verbindung sofort öffnen / kein Lazy loading
-            CType(context, System.Data.Entity.DbContext).Database.Connection.Open()
+            context.Database.Connection.Open()
 
             Dim factoriesLocal As IEnumerable(Of Guid) = factories
             If factoriesLocal Is Nothing Then factoriesLocal = New Guid() {}
@@ -38,8 +38,8 @@ Public Class HolidaysRepository
                            AndAlso holiday.Datum >= startDate AndAlso holiday.Datum <= endDate
                           Select New With {holidayAssociation.BetriebUID, holiday.Datum}).ToList
             'Für alle Unternehmen
-            Dim orig = New Dictionary(Of Guid, HashSet(Of DateTime))
-            Dim last = New Dictionary(Of Guid, HashSet(Of DateTime))
+            Dim regularHolidays = New Dictionary(Of Guid, HashSet(Of DateTime))
+            Dim specialHolidays = New Dictionary(Of Guid, HashSet(Of DateTime))
 
             ' Each HashSet removes duplicate dates, e.g. when the same date is assigned twice to
             ' one business.
@@ -47,42 +47,42 @@ Public Class HolidaysRepository
                 ' Sorting goes by day and month only, ignoring the year: any 24 December goes to
                 ' Holidays2 and any 1 January to Holidays1.
                 If IsSpecialHoliday(result(i).Datum) Then
-                    If Not last.ContainsKey(result(i).BetriebUID) Then
-                        last.Add(result(i).BetriebUID, New HashSet(Of Date))
+                    If Not specialHolidays.ContainsKey(result(i).BetriebUID) Then
+                        specialHolidays.Add(result(i).BetriebUID, New HashSet(Of Date))
                     End If
-                    last(result(i).BetriebUID).Add(result(i).Datum)
+                    specialHolidays(result(i).BetriebUID).Add(result(i).Datum)
                 Else
-                    If Not orig.ContainsKey(result(i).BetriebUID) Then
-                        orig.Add(result(i).BetriebUID, New HashSet(Of Date))
+                    If Not regularHolidays.ContainsKey(result(i).BetriebUID) Then
+                        regularHolidays.Add(result(i).BetriebUID, New HashSet(Of Date))
                     End If
-                    orig(result(i).BetriebUID).Add(result(i).Datum)
+                    regularHolidays(result(i).BetriebUID).Add(result(i).Datum)
                 End If
             Next
 
             'Feiertage aller Unternehmen einem Unternehmensfeiertag zuordnen
-            If orig.ContainsKey(Guid.Empty) Then
-                Dim holidaysAll = orig(Guid.Empty)
-                ' The keys are copied with ToList because assigning orig(key) changes the
+            If regularHolidays.ContainsKey(Guid.Empty) Then
+                Dim holidaysAll = regularHolidays(Guid.Empty)
+                ' The keys are copied with ToList because assigning regularHolidays(key) changes the
                 ' dictionary while it is being looped over.
-                For Each key In orig.Keys.ToList
+                For Each key In regularHolidays.Keys.ToList
                     If key = Guid.Empty Then Continue For
-                    orig(key) = New HashSet(Of Date)(orig(key).Union(holidaysAll))
+                    regularHolidays(key) = New HashSet(Of Date)(regularHolidays(key).Union(holidaysAll))
                 Next
                 ' Guid.Empty is removed, so the result only has real business keys.
-                orig.Remove(Guid.Empty)
+                regularHolidays.Remove(Guid.Empty)
             End If
-            If last.ContainsKey(Guid.Empty) Then
-                Dim holidaysAll = last(Guid.Empty)
-                For Each key In last.Keys.ToList
+            If specialHolidays.ContainsKey(Guid.Empty) Then
+                Dim holidaysAll = specialHolidays(Guid.Empty)
+                For Each key In specialHolidays.Keys.ToList
                     If key = Guid.Empty Then Continue For
-                    last(key) = New HashSet(Of Date)(last(key).Union(holidaysAll))
+                    specialHolidays(key) = New HashSet(Of Date)(specialHolidays(key).Union(holidaysAll))
                 Next
-                last.Remove(Guid.Empty)
+                specialHolidays.Remove(Guid.Empty)
             End If
 
             Return New Models.Holidays.HolidaysResult With {
-               .Holidays1 = orig,
-               .Holidays2 = last
+               .Holidays1 = regularHolidays,
+               .Holidays2 = specialHolidays
             }
         End Using
     End Function
