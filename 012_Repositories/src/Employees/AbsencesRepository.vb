@@ -55,7 +55,7 @@ Namespace Employees
                 .FehlzeitUID = Guid.NewGuid,
                 .StartDatum = day,
                 .StartZeit = day.TimeOfDay,
-                .Status = 0,
+                .Status = FehlzeitenStatus.Angefragt,
                 .ZeitkontofaktorEnde = request.AbsenceReasonTimeAccountFactor,
                 .ZeitkontofaktorStart = request.AbsenceReasonTimeAccountFactor
             })

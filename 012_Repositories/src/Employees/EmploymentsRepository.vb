@@ -93,11 +93,11 @@ Namespace Employees
                         departments.Contains(emp.StammabteilungUID) AndAlso
                         Not emp.Storno AndAlso
                         (
-                            (emp.Status = 2 AndAlso
+                            (emp.Status = HumanResourcesEnums.Beschäftigungsstatus.Aktiv AndAlso
                              (emp.Von Is Nothing OrElse emp.Von.Value <= day) AndAlso
                              (emp.Bis Is Nothing OrElse emp.Bis.Value >= day)
                             ) OrElse
-                            (emp.Status = 4 AndAlso
+                            (emp.Status = HumanResourcesEnums.Beschäftigungsstatus.Probezeit AndAlso
                              (emp.ProbeVon Is Nothing OrElse emp.ProbeVon.Value <= day) AndAlso
                              (emp.ProbeBis Is Nothing OrElse emp.ProbeBis.Value >= day)
                             )

@@ -153,7 +153,7 @@ Namespace MeetingManagement
             Private Shared Function GetArchivedFilterQuery(context As Entities, getArchived As Boolean?) As Expression(Of Func(Of Termine, Boolean))
                 ' Nothing or True applies no archive filter.
                 If Not getArchived.HasValue OrElse getArchived.Value Then Return EmptyQuery
-                Dim archivedTypes = context.StatuswerteSet.Where(Function(state) state.Typ = 2 AndAlso state.InternerWert = 40).Select(Function(state) state.StatusUID)
+                Dim archivedTypes = context.StatuswerteSet.Where(Function(state) state.Typ = HumanResourcesEnums.StatuswerteTypen.Termin AndAlso state.InternerWert = HumanResourcesEnums.TerminStatusInternals.Archiv).Select(Function(state) state.StatusUID)
                 Return Function(s) s.StatusUID IsNot Nothing AndAlso archivedTypes.Contains(s.StatusUID.Value)
             End Function
 

@@ -26,8 +26,8 @@ Namespace Wishes
                 context.SetAsReadOnly()
                 Return (From e In context.ADR_BeschäftigungenSet
                         Where businessIds.Contains(e.StammbetriebUID) AndAlso departmentIds.Contains(e.StammabteilungUID) AndAlso Not e.Storno AndAlso
-                              ((e.Status = 2 AndAlso (e.Von Is Nothing OrElse e.Von.Value <= day) AndAlso (e.Bis Is Nothing OrElse e.Bis.Value >= day)) OrElse
-                               (e.Status = 4 AndAlso (e.ProbeVon Is Nothing OrElse e.ProbeVon.Value <= day) AndAlso (e.ProbeBis Is Nothing OrElse e.ProbeBis.Value >= day)) OrElse
+                              ((e.Status = HumanResourcesEnums.Beschäftigungsstatus.Aktiv AndAlso (e.Von Is Nothing OrElse e.Von.Value <= day) AndAlso (e.Bis Is Nothing OrElse e.Bis.Value >= day)) OrElse
+                               (e.Status = HumanResourcesEnums.Beschäftigungsstatus.Probezeit AndAlso (e.ProbeVon Is Nothing OrElse e.ProbeVon.Value <= day) AndAlso (e.ProbeBis Is Nothing OrElse e.ProbeBis.Value >= day)) OrElse
                                (includeEmploymentsWithWishes AndAlso context.ADR_WünscheSet.Any(Function(w) w.BeschäftigungUID = e.BeschäftigungUID AndAlso w.Datum = day)))
                         Order By e.SortId
                         Select New Employment With {
