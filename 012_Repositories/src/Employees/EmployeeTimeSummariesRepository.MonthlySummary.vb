@@ -117,7 +117,7 @@ Namespace Employees
           ' Fehlzeit, Sollzeit und Zeitkontoausgleich zugeordnet,
           ' danach je Monat summiert
 
-          Dim concentrate =
+          Dim monthlySummaries =
             (From currentDay In dateList
              Group Join worktime In employmentWorktimeData On currentDay Equals worktime.Buchungsdatum Into DayWorktime = Sum(worktime.Stunden)
              Group Join plan In employmentPlanData On currentDay Equals plan.Buchungsdatum Into DayPlan = Sum(plan.Stunden)
@@ -150,18 +150,18 @@ Namespace Employees
 
           ' The balance restarts at zero for each employment and at the interval start, so earlier
           ' months are not included.
-          Dim balanceSumState = 0.0
+          Dim runningBalance = 0.0
 
           ' This depends on the month ordering. Sorting by year * 100 + month puts December 2023
           ' (202312) before January 2024 (202401).
-          For Each item In concentrate
+          For Each item In monthlySummaries
             ' For example, a difference of 5 with a compensation of -2 gives 3, and a following
             ' month with a difference of 4 gives 7.
-            balanceSumState += item.DifferenceHours + item.CompensationHours
-            item.BalanceHours = balanceSumState
+            runningBalance += item.DifferenceHours + item.CompensationHours
+            item.BalanceHours = runningBalance
           Next
 
-          result.AddRange(concentrate)
+          result.AddRange(monthlySummaries)
 
         Next
 

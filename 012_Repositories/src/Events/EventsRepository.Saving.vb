@@ -123,7 +123,7 @@ Namespace Events
 		Private Sub SaveNewEvents(context As Entities)
 			' EventUID comes from the model, so callers must supply new, unused keys. The Select
 			' is lazy and AddRange enumerates it once.
-			Dim dbEvent = _newEvents.Select(Function([event] As [Event]) New Lorvator.DataModels.HumanResources.Events() With {
+			Dim dbEvents = _newEvents.Select(Function([event] As [Event]) New Lorvator.DataModels.HumanResources.Events() With {
 					.Ansprechpartner1UID = [event].ContactUID,
 					.AnzahlGästeBis = [event].MaximumNumberOfPersons,
 					.AnzahlKinder = [event].AmountChildren,
@@ -159,7 +159,7 @@ Namespace Events
 					.StatusUID = [event].StateUID,
 					.WunschDeadline = [event].WishesUntil}
 			)
-			context.EventsSet.AddRange(dbEvent)
+			context.EventsSet.AddRange(dbEvents)
 		End Sub
 
 		Public Sub SaveChanges() Implements IEventsRepository.SaveChanges, IRepository.SaveChanges
