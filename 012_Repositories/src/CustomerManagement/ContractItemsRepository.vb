@@ -158,10 +158,9 @@ Namespace CustomerManagement
 			' The pending sets are cleared only after context.SaveChanges returns, so a failed
 			' save leaves every change queued for another attempt or for ClearChanges.
 			Using context = _contextFactory()
-				Dim dbContext As DbContext = context
 				' An explicitly opened connection stays open for the whole context, so all queries
 				' and the final save use one connection.
-				dbContext.Database.Connection.Open
+				context.Database.Connection.Open
 				SaveChanges(context)
 				context.SaveChanges()
 				ClearChanges()

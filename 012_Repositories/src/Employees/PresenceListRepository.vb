@@ -88,11 +88,9 @@ Namespace Employees
             Dim worktimes = GetWorktimes(context, day, _businesses, _departments, getDeleted)
             Dim plans = GetPlans(context, day, _businesses, _departments, worktimes.Where(Function(x) x.PlanUID.HasValue).Select(Function(x) x.PlanUID.Value).ToList)
 
-            ' Result is the work time list itself, so plans are appended after the work times.
-            Dim Result = worktimes
-
-            Result.AddRange(plans)
-            Return Result
+            ' Plans are appended to the work time list itself, after the work times.
+            worktimes.AddRange(plans)
+            Return worktimes
         End Function
 
         Private Function GetMessageCounts(context As Entities, employmentUIDs As IEnumerable(Of Guid), day As Date) As Dictionary(Of Guid, Integer())
