@@ -57,7 +57,7 @@ Public Class DocumentsUnitOfWork
         Using context = _contextFactory()
             ' Opening the connection up front keeps one connection for every write in this save;
             ' the Using block closes it when the context is disposed.
-            Call DirectCast(CObj(context), Entity.DbContext).Database.Connection.Open()
+            context.Database.Connection.Open()
             SaveChanges(context)
         End Using
     End Sub

@@ -15,7 +15,7 @@ Namespace Planning
         Public Function GetPlansGroupedByActivity(filter As Models.Planning.FilterParameter) As IList(Of Models.Planning.Group) Implements Models.Planning.IPlanningRepository.GetPlansGroupedByActivity
             ' The connection is opened explicitly so the several queries below share one
             ' connection instead of Entity Framework opening and closing it per query.
-            Using context = DirectCast(_contextFactory.Invoke(), Lorvator.DataModels.HumanResources.Entities).SetAsReadOnly()
+            Using context = _contextFactory.Invoke().SetAsReadOnly()
                 context.Database.Connection.Open()
 
                 Return GetPlansGroupedByActivity(context, filter)

@@ -114,7 +114,7 @@ Namespace SimpleList
                                                                  .PartnerUID = x.CustomerUID,
                                                                  .Sort = x.Sort,
                                                                  .Status = CInt(x.State),
-                                                                 .TreeTyp = 0
+                                                                 .TreeTyp = HumanResourcesEnums.SimpleListTyp.TaskChecklists
                                                              }))
         End Sub
 
