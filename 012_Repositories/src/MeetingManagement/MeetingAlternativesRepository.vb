@@ -95,9 +95,9 @@ Public Class MeetingAlternativesRepository
 
 				' Changed alternatives are left out of the database rows because their in-memory
 				' versions are added below, so each one appears once with its unsaved values.
-				Dim deleted = _changedAlternatives.Select(Function(x) x.AlternativeUID).Union(_deletedAlternatives)
+				Dim changedOrDeletedIds = _changedAlternatives.Select(Function(x) x.AlternativeUID).Union(_deletedAlternatives)
 
-				Dim result = (From x In GetAlternatives(context) Where (Not deleted.Contains(x.AlternativeUID)) AndAlso meetingIds.Contains(x.MeetingUID)).ToList
+				Dim result = (From x In GetAlternatives(context) Where (Not changedOrDeletedIds.Contains(x.AlternativeUID)) AndAlso meetingIds.Contains(x.MeetingUID)).ToList
 
 				Dim filteredNew = (From x In _changedAlternatives.Union(_newAlternatives) Where (Not _deletedAlternatives.Contains(x.AlternativeUID)) AndAlso meetingIds.Contains(x.MeetingUID))
 

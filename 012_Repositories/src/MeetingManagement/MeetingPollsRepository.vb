@@ -90,12 +90,12 @@ Namespace MeetingManagement
 
                 ' Stored rows that are changed, new or deleted are left out, so the in-memory
                 ' version replaces them and deleted polls do not come back.
-                Dim deleted = _changedPolls.Select(Function(p) p.PollUID).
+                Dim pendingIds = _changedPolls.Select(Function(p) p.PollUID).
                               Union(_newPolls.Select(Function(p) p.PollUID)).
                               Union(_deletedPolls)
 
                 result = (From x In GetPolls(context)
-                         Where Not deleted.Contains(x.PollUID) AndAlso
+                         Where Not pendingIds.Contains(x.PollUID) AndAlso
                                x.MeetingUID = meetingId
                          ).
                          ToList
