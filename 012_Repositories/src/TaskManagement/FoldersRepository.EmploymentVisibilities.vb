@@ -23,12 +23,12 @@ Partial Public Class FoldersRepository
                                               ).Select(Function(assignment) New With {assignment.ProjektUID, assignment.BeschäftigungUID})
 
             ' Ignores dates, so expired memberships still mark a project as restricted.
-            Dim AllowedProjectsQuery = context.ProjektMitgliederSet.Select(Function(assignment) assignment.ProjektUID)
+            Dim restrictedProjectsQuery = context.ProjektMitgliederSet.Select(Function(assignment) assignment.ProjektUID)
 
             ' Projects with any membership row are restricted: the folder shows only if this
             ' employment is among that project's date-filtered rows. If every row fails the date
             ' filter, nobody sees the folder. Projects without rows stay visible to all.
-            Return Function(folder) If(AllowedProjectsQuery.Where(Function(pid) pid = folder.ProjectUID).Any(),
+            Return Function(folder) If(restrictedProjectsQuery.Where(Function(pid) pid = folder.ProjectUID).Any(),
                                       VisibleForMembershipEndDateQuery.Where(Function(s) s.ProjektUID = folder.ProjectUID).Select(Function(a) a.BeschäftigungUID).Contains(employmentId),
                                       True)
         End Function

@@ -17,7 +17,7 @@ Namespace TaskManagement
                 Dim employment = context.ADR_BeschäftigungenSet.FirstOrDefault(Function(s) s.BeschäftigungUID = employmentId)
                 ' Any folder whose ProjectUID appears among AufgabenOrdner entries is restricted; all
                 ' other folders stay visible.
-                Dim visibleFoldersQuery = context.SichtbarkeitenSet.Where(Function(visibility) visibility.LinkTyp = HumanResourcesEnums.SichtbarkeitLinkTypen.AufgabenOrdner).Select(Function(visibility) visibility.LinkUID)
+                Dim restrictedFoldersQuery = context.SichtbarkeitenSet.Where(Function(visibility) visibility.LinkTyp = HumanResourcesEnums.SichtbarkeitLinkTypen.AufgabenOrdner).Select(Function(visibility) visibility.LinkUID)
                 ' Guid.Empty works as a wildcard in either column. An entry with site S and an
                 ' empty department matches every employee homed at S, whatever their department.
                 Dim visiblePersonalQuery = (From visibility In context.SichtbarkeitenSet
@@ -27,7 +27,7 @@ Namespace TaskManagement
 
                 ' Both queries stay deferred, so the filter can run as subqueries inside the
                 ' folder query rather than loading entries into memory.
-                Return Function(s) If(visibleFoldersQuery.Where(Function(pid) pid = s.ProjectUID).Any(), visiblePersonalQuery.Contains(s.ProjectUID), True)
+                Return Function(s) If(restrictedFoldersQuery.Where(Function(pid) pid = s.ProjectUID).Any(), visiblePersonalQuery.Contains(s.ProjectUID), True)
             End Function
         End Class
 
