@@ -15,7 +15,7 @@ Namespace Planning
         Public Function GetPlansGroupedByActivity(filter As Models.Planning.FilterParameter) As IList(Of Models.Planning.Group) Implements Models.Planning.IPlanningRepository.GetPlansGroupedByActivity
             ' The connection is opened explicitly so the several queries below share one
             ' connection instead of Entity Framework opening and closing it per query.
-            Using context = DirectCast(_contextFactory.Invoke(), Lorvator.DataModels.HumanResources.Entities).SetAsReadOnly()
+            Using context = _contextFactory.Invoke().SetAsReadOnly()
                 context.Database.Connection.Open()
 
                 Return GetPlansGroupedByActivity(context, filter)
@@ -60,9 +60,7 @@ Namespace Planning
 
         Private Function GetEmploymentGroupedPlans(context As Lorvator.DataModels.HumanResources.Entities, filter As Models.Planning.FilterParameter) As IList(Of Models.Planning.EmploymentGroupedPlans)
             Dim plans = GetPlans(context, filter)
-            Dim employments = GetEmploymentGroupedPlans(context, plans, filter)
-
-            Return employments
+            Return GetEmploymentGroupedPlans(context, plans, filter)
         End Function
         Private Function GetEmploymentGroupedPlans(context As Lorvator.DataModels.HumanResources.Entities, plans As IList(Of Models.Planning.Plan), filter As Models.Planning.FilterParameter) As IList(Of Models.Planning.EmploymentGroupedPlans)
             ' A missing list becomes empty, and Contains on an empty list matches nothing, so all
