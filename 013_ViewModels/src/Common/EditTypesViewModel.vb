@@ -165,14 +165,14 @@ Public Class EditTypesViewModel
     End Sub
 
     Public Sub DeleteSelectedType()
-        Dim temp As Type = _selectedType
-        _repository.Delete(temp)
+        Dim deletedType As Type = _selectedType
+        _repository.Delete(deletedType)
         HasChanges = True
-        _types.Remove(temp)
+        _types.Remove(deletedType)
         OnSaveChanges()
         ' Selection is cleared only if it still points at the deleted type after the collection
         ' changed.
-        If Object.Equals(temp, _selectedType) Then
+        If Object.Equals(deletedType, _selectedType) Then
             SelectedType = Nothing
         End If
     End Sub

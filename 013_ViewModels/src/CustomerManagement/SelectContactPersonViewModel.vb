@@ -223,10 +223,10 @@ Namespace CustomerManagement
             End If
             Try
                 BusyOperations += 1
-                Dim tmp = Await Task.Run(Function() Me._repository.Contacts.GetContact(contact.ContactUID))
+                Dim freshContact = Await Task.Run(Function() Me._repository.Contacts.GetContact(contact.ContactUID))
                 ' The fresh data is copied into the existing instance, so the list item and the
                 ' current contact keep the same object.
-                contact.CopyFrom(tmp)
+                contact.CopyFrom(freshContact)
             Catch ex As Exception
                 Me._services.GetExceptionHandler?.HandleException(Me._services.GetLocalizationService?.ErrorLoadingContacts, ex, NameOf(EditContactAsync))
             Finally

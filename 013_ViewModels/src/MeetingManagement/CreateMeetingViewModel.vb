@@ -752,10 +752,10 @@ Namespace MeetingManagement
 				' All three lookups run inside one StartNew task and are only assigned after the
 				' Await.
 				Dim loadData = Await Task.Factory.StartNew(Function()
-					Dim l1 = GetMeetingCategorys()
-					Dim l2 = GetMeetingGroups()
-					Dim l3 = GetMeetingStates()
-					Return Tuple.Create(l1, l2, l3)
+					Dim categorys = GetMeetingCategorys()
+					Dim groups = GetMeetingGroups()
+					Dim states = GetMeetingStates()
+					Return Tuple.Create(categorys, groups, states)
 				End Function)
 				' The lists are replaced, not filled in place, and they are plain Lists. The
 				' PropertyChanged calls below are the only thing that makes bound controls pick up

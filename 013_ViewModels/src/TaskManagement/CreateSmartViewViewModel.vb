@@ -1096,14 +1096,14 @@ Namespace TaskManagement
         Private Function GetContexts() As List(Of Models.TaskManagement.FilterData)
 
             Dim ids As HashSet(Of Guid) = If(_createdSmartView?.FilterContexts, New HashSet(Of Guid))
-            Dim temp As New List(Of Models.TaskManagement.FilterData)
+            Dim result As New List(Of Models.TaskManagement.FilterData)
             ' For an existing view with no saved contexts, this row is still checked while every
             ' real context is unchecked. The real rows test whether _createdSmartView is Nothing,
             ' not whether ids is empty. UseContexts is False in that case, so this selection is
             ' not saved unless the flag is switched on.
-            temp.Add(New Models.TaskManagement.FilterData With {.UID = Guid.Empty, .IsSelected = ids.Count = 0 OrElse ids.Contains(Guid.Empty), .Name = "Ohne", .LongName = "Ohne Kontext"})
+            result.Add(New Models.TaskManagement.FilterData With {.UID = Guid.Empty, .IsSelected = ids.Count = 0 OrElse ids.Contains(Guid.Empty), .Name = "Ohne", .LongName = "Ohne Kontext"})
             Dim data = _repository.TaskContext.GetCurrentContexts(False)
-            temp.AddRange(data.OrderBy(Function(cont) cont.SortId).ThenBy(Function(cont) cont.Name).
+            result.AddRange(data.OrderBy(Function(cont) cont.SortId).ThenBy(Function(cont) cont.Name).
                     Select(Function(cont) New Models.TaskManagement.FilterData With {
                     .Color = cont.Color,
                     .Icon = cont.Icon,
@@ -1114,7 +1114,7 @@ Namespace TaskManagement
                     .SymbolUID = cont.SymbolUID,
                     .UID = cont.ContextUID
                         }))
-            Return temp
+            Return result
         End Function
 
         Private Function GetActualities() As List(Of NameValuePair(Of TimeRangeActualities))
@@ -1135,12 +1135,12 @@ Namespace TaskManagement
         Private Function GetPinTypes() As List(Of Models.TaskManagement.FilterData)
 
             Dim ids As HashSet(Of Guid) = If(_createdSmartView?.FilterPinTypes, New HashSet(Of Guid))
-            Dim temp As New List(Of Models.TaskManagement.FilterData)
+            Dim result As New List(Of Models.TaskManagement.FilterData)
             ' Contexts, states and types start checked for a new view, but the pin "Ohne" row and
             ' all pin rows start unchecked. A pin row is checked only when its UID is in the saved
             ' FilterPinTypes.
-            temp.Add(New Models.TaskManagement.FilterData With {.UID = Guid.Empty, .IsSelected = ids.Contains(Guid.Empty), .Name = "Ohne", .LongName = "Ohne Pin"})
-            temp.AddRange(_repository.Types.GetTypes(HumanResourcesEnums.TypTypen.BPForYou, False, Nothing).OrderBy(Function(t) t.SortId).ThenBy(Function(t) t.Name).
+            result.Add(New Models.TaskManagement.FilterData With {.UID = Guid.Empty, .IsSelected = ids.Contains(Guid.Empty), .Name = "Ohne", .LongName = "Ohne Pin"})
+            result.AddRange(_repository.Types.GetTypes(HumanResourcesEnums.TypTypen.BPForYou, False, Nothing).OrderBy(Function(t) t.SortId).ThenBy(Function(t) t.Name).
                     Select(Function(t) New Models.TaskManagement.FilterData With {
                     .Color = t.Color,
                     .Icon = t.Icon,
@@ -1149,22 +1149,22 @@ Namespace TaskManagement
                     .Name = t.Shortname,
                     .SymbolUID = t.SymbolUID,
                     .UID = t.TypeUID}))
-            Return temp
+            Return result
         End Function
 
         Private Function GetStates() As List(Of Models.TaskManagement.FilterData)
 
             Dim ids As HashSet(Of Guid) = If(_createdSmartView?.FilterStates, New HashSet(Of Guid))
-            Dim temp As New List(Of Models.TaskManagement.FilterData)
+            Dim result As New List(Of Models.TaskManagement.FilterData)
             ' The "Ohne" row is checked when nothing was saved or when Guid.Empty was saved. A new
             ' view has an empty saved set, so this row starts checked along with the active
             ' states.
-            temp.Add(New Models.TaskManagement.FilterData With {.UID = Guid.Empty, .IsSelected = ids.Count = 0 OrElse ids.Contains(Guid.Empty), .Name = "Ohne", .LongName = "Ohne Status"})
+            result.Add(New Models.TaskManagement.FilterData With {.UID = Guid.Empty, .IsSelected = ids.Count = 0 OrElse ids.Contains(Guid.Empty), .Name = "Ohne", .LongName = "Ohne Status"})
             ' For a new view, states whose InternalValue is 30 or 40 start unchecked and every
             ' other state starts checked. For an existing view only the saved StateUIDs are
             ' checked, whatever their InternalValue.
             Dim deactivatedIDs As New HashSet(Of Integer) From {30, 40}
-            temp.AddRange(_repository.States.GetStates(HumanResourcesEnums.StatuswerteTypen.BPForYou, False).OrderBy(Function(x) x.SortId).ThenBy(Function(x) x.Name).
+            result.AddRange(_repository.States.GetStates(HumanResourcesEnums.StatuswerteTypen.BPForYou, False).OrderBy(Function(x) x.SortId).ThenBy(Function(x) x.Name).
                     Select(Function(x) New Models.TaskManagement.FilterData With {
                         .Hotkey = x.Hotkey,
                         .HotkeyModifiers = x.HotkeyModifiers,
@@ -1174,15 +1174,15 @@ Namespace TaskManagement
                         .SymbolUID = x.SymbolUID,
                         .UID = x.StateUID,
                         .Icon = x.Icon}))
-            Return temp
+            Return result
         End Function
 
         Private Function GetTags() As List(Of Models.TaskManagement.FilterData)
-            Dim temp As New List(Of Models.TaskManagement.FilterData)
+            Dim result As New List(Of Models.TaskManagement.FilterData)
             ' Every tag row starts checked and no saved selection is read. LoadDataAsync does not
             ' copy the tags to any property.
-            temp.Add(New Models.TaskManagement.FilterData With {.UID = Guid.Empty, .IsSelected = True, .Name = "Ohne", .LongName = "Ohne Tags"})
-            temp.AddRange(_repository.Tags.GetTags(False, New Guid() {}).Select(
+            result.Add(New Models.TaskManagement.FilterData With {.UID = Guid.Empty, .IsSelected = True, .Name = "Ohne", .LongName = "Ohne Tags"})
+            result.AddRange(_repository.Tags.GetTags(False, New Guid() {}).Select(
                           Function(x) New Models.TaskManagement.FilterData With {
                               .UID = x.TagUID,
                               .IsSelected = True,
@@ -1191,20 +1191,20 @@ Namespace TaskManagement
                               .ParentUID = x.ParentUID
                               }).ToList
             )
-            Return temp
+            Return result
         End Function
 
         Private Function GetTypes() As List(Of Models.TaskManagement.FilterData)
 
             Dim ids As HashSet(Of Guid) = If(_createdSmartView?.FilterTypes, New HashSet(Of Guid))
-            Dim temp As New List(Of Models.TaskManagement.FilterData)
+            Dim result As New List(Of Models.TaskManagement.FilterData)
             ' The "Keiner" row follows the same rule as the other "Ohne" rows. It is checked when
             ' nothing was saved or Guid.Empty was saved.
-            temp.Add(New Models.TaskManagement.FilterData With {.UID = Guid.Empty, .IsSelected = ids.Count = 0 OrElse ids.Contains(Guid.Empty), .Name = "Keiner", .LongName = "Kein Typ"})
+            result.Add(New Models.TaskManagement.FilterData With {.UID = Guid.Empty, .IsSelected = ids.Count = 0 OrElse ids.Contains(Guid.Empty), .Name = "Keiner", .LongName = "Kein Typ"})
             ' Every task type gets this same fixed ParentUID, so all types hang under one shared
             ' parent key. The "Keiner" row gets no ParentUID.
             Dim MACCID As Guid = New Guid("11111111-1111-1111-1111-111111111111")
-            temp.AddRange(_repository.Types.GetTypes(HumanResourcesEnums.TypTypen.Aufgabe, False, Nothing).OrderBy(Function(x) x.SortId).ThenBy(Function(x) x.Name).
+            result.AddRange(_repository.Types.GetTypes(HumanResourcesEnums.TypTypen.Aufgabe, False, Nothing).OrderBy(Function(x) x.SortId).ThenBy(Function(x) x.Name).
                     Select(Function(x) New Models.TaskManagement.FilterData With {
                         .Icon = x.Icon,
                         .IsSelected = _createdSmartView Is Nothing OrElse ids.Contains(x.TypeUID),
@@ -1214,7 +1214,7 @@ Namespace TaskManagement
                         .SymbolUID = x.SymbolUID,
                         .UID = x.TypeUID
                             }))
-            Return temp
+            Return result
         End Function
 
         Private Sub SetTimeRanges()

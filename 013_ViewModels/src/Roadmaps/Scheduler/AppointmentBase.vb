@@ -97,14 +97,14 @@ Namespace Roadmaps.Scheduler
 
         Public Overridable ReadOnly Property PointsCompletedPercentage As Integer
             Get
-                Dim tmp As Integer = PointsOnHold + PointsInWork + PointsCompleted
+                Dim totalPoints As Integer = PointsOnHold + PointsInWork + PointsCompleted
                 ' Guards the division against a zero total; no completed points also gives 0.
-                If tmp = 0 OrElse PointsCompleted = 0 Then Return 0
+                If totalPoints = 0 OrElse PointsCompleted = 0 Then Return 0
 
                 ' "/" on Integers yields a Double, and CInt rounds half to even: 3 of 8 gives 37.5
                 ' → 38, 1 of 8 gives 12.5 → 12. PointsCompleted above 21474836 overflows the
                 ' Integer product.
-                Return CInt((PointsCompleted * 100) / tmp)
+                Return CInt((PointsCompleted * 100) / totalPoints)
             End Get
         End Property
 

@@ -868,7 +868,7 @@ Namespace Solrotro.Me
             Try
                 BusyOperations += 1
 
-                Dim tmp = Await Task.Factory.StartNew(Function()
+                Dim employeeData = Await Task.Factory.StartNew(Function()
                                                           Dim emp = _repository.EditEmployee.GetEmployeeByEmploymentId(employmentId)
                                                           If emp Is Nothing Then
                                                               Return Nothing
@@ -881,10 +881,10 @@ Namespace Solrotro.Me
                 ' The assignments after Await run on the captured context, not inside the
                 ' background task. Employee is set first so IsEmployeeSet and the Can* actions are
                 ' current before the lists arrive. Each collection setter selects its first item.
-                If tmp IsNot Nothing Then
-                    Employee = tmp.Item1
-                    Contacts = New ObjectModel.ObservableCollection(Of Contact)(tmp.Item2)
-                    Addresses = New ObjectModel.ObservableCollection(Of Address)(tmp.Item3)
+                If employeeData IsNot Nothing Then
+                    Employee = employeeData.Item1
+                    Contacts = New ObjectModel.ObservableCollection(Of Contact)(employeeData.Item2)
+                    Addresses = New ObjectModel.ObservableCollection(Of Address)(employeeData.Item3)
 
                     ' Each collection setter has already raised ItemsChanged, so one load raises
                     ' it three times.

@@ -200,11 +200,11 @@ Namespace Solrotro.Tasks
                 ' The lookup uses the selected instance itself, so it matches only views from the
                 ' latest load. An empty Guid is treated as not found.
                 If _viewKeys.TryGetValue(_smartView, smartViewID) AndAlso smartViewID <> Nothing Then
-                    Dim tmp As View = _repository.GetView(smartViewID)
-                    If tmp Is Nothing Then
+                    Dim storedView As View = _repository.GetView(smartViewID)
+                    If storedView Is Nothing Then
                         Return
                     End If
-                    _repository.Delete(tmp)
+                    _repository.Delete(storedView)
                     ' Changes are saved before reloading so the deleted view is not read back.
                     OnSaveChanges()
                     Await LoadSmartViewsAsync(_lastViewMode, True)
