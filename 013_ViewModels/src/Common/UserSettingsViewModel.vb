@@ -250,9 +250,7 @@ Namespace Common
 
                 If (Me.UserSet = True) Then
 
-                    Dim _setting As String = Await Task.Factory.StartNew(Function() Me._repository.GetSetting(EinstellungenLinkTypen.Benutzer, Me._userUID.Value, type)?.Value)
-
-                    Return _setting
+                    Return Await Task.Factory.StartNew(Function() Me._repository.GetSetting(EinstellungenLinkTypen.Benutzer, Me._userUID.Value, type)?.Value)
 
                 Else
 

@@ -168,8 +168,7 @@ Public Class EventCheckInViewModel : Inherits AutoSaveViewModelBase
     End Property
 
     Private Function GetWorktimePlanIds() As IEnumerable(Of Guid)
-        Dim worktimeIds = _worktimes.Where(Function(s) s.PlanId.HasValue).Select(Function(s) s.PlanId.Value)
-        Return worktimeIds
+        Return _worktimes.Where(Function(s) s.PlanId.HasValue).Select(Function(s) s.PlanId.Value)
     End Function
 
     Public Event SelectedWorktimeChanged(sender As Object, worktime As Worktime)

@@ -503,9 +503,7 @@ Partial Public Class MyDayViewModel
         Dim tempResult As IEnumerable(Of ListEntry) = tasks.Union(groups)
 
         Dim result As List(Of ListEntry) = (From s In tempResult Order By s.Sort).ToList()
-        Dim observableEntries As ObservableCollection(Of ListEntry) = New ObservableCollection(Of ListEntry)(result)
-
-        Return observableEntries
+        Return New ObservableCollection(Of ListEntry)(result)
     End Function
 
     ''' <summary>
@@ -548,9 +546,7 @@ Partial Public Class MyDayViewModel
         ' and requests are kept.
         Dim result2 = (From s In result Where s.StartDate <= s.EndDate)
 
-        Dim observableEntries As ObservableCollection(Of Appointment) = New ObservableCollection(Of Appointment)(result2)
-
-        Return observableEntries
+        Return New ObservableCollection(Of Appointment)(result2)
     End Function
 #End Region
 

@@ -535,7 +535,7 @@ Namespace Roadmaps.Chapters.Edit
                                         .GoalName = preset?.GoalName,
                                         .Id = Guid.NewGuid(),
                                         .Name = ena?.GetLocalizationService()?.NewChapter,
-                                        .Shortname = CStr(.Name).TruncateToShortname(3),
+                                        .Shortname = .Name.TruncateToShortname(3),
                                         .TypeId = metaData.Item2?.TypeUID,
                                         .StateId = metaData.Item1?.StateUID,
                                         .ParentId = preset?.ParentId,
