@@ -65,7 +65,7 @@ Partial Public Class EmployeeAdministrationViewModel : Inherits ViewModelBase
 
     Public Property AddressVisibilityLevel As Sichtbarkeitslevel
         Get
-            Return If(_employeeAddress?.VisibilityLevel, CType(0, Sichtbarkeitslevel))
+            Return If(_employeeAddress?.VisibilityLevel, Sichtbarkeitslevel.Jeder)
         End Get
         Set
             If _employeeAddress IsNot Nothing AndAlso
@@ -129,7 +129,7 @@ Partial Public Class EmployeeAdministrationViewModel : Inherits ViewModelBase
     ''' </summary>
     Public Property EmployeeSalutation As AnredeEnum
         Get
-            Return If(Employee?.Salutation, CType(0, AnredeEnum))
+            Return If(Employee?.Salutation, AnredeEnum.Keine)
         End Get
         Set
             If Employee IsNot Nothing AndAlso
@@ -242,7 +242,7 @@ Partial Public Class EmployeeAdministrationViewModel : Inherits ViewModelBase
     Public Property EmployeeGender As Geschlecht
         Get
             ' Unlike the other enum wrappers, the fallback here is 1, not 0.
-            Return If(Employee?.Gender, CType(1, Geschlecht))
+            Return If(Employee?.Gender, Geschlecht.Männlich)
         End Get
         Set
             If Employee IsNot Nothing AndAlso
@@ -371,10 +371,10 @@ Partial Public Class EmployeeAdministrationViewModel : Inherits ViewModelBase
             ' The country is stored as the text of the enum's integer value, which the setter
             ' writes with CStr(CInt(Value)). A missing employee, a Nothing indicator or unparsable
             ' text all read as -1.
-            Dim _Ländercodes As Ländercodes = CType(-1, Ländercodes)
+            Dim _Ländercodes As Ländercodes = Ländercodes.Empty
 
             If Not System.Enum.TryParse(Employee?.NativeCountryIndicator, _Ländercodes) Then
-                _Ländercodes = CType(-1, Ländercodes)
+                _Ländercodes = Ländercodes.Empty
             End If
 
             Return _Ländercodes
@@ -510,7 +510,7 @@ Partial Public Class EmployeeAdministrationViewModel : Inherits ViewModelBase
     Public ReadOnly Property EmployeeDefaultAddressCountry As String
         Get
             ' With no default address, -1 is passed to the name service.
-            Return _enumNameService.GetName(If(_employeeDefaultAddress?.CountryCode, CType(-1, Ländercodes)))
+            Return _enumNameService.GetName(If(_employeeDefaultAddress?.CountryCode, Ländercodes.Empty))
         End Get
     End Property
 
@@ -528,7 +528,7 @@ Partial Public Class EmployeeAdministrationViewModel : Inherits ViewModelBase
 
     Public ReadOnly Property EmployeeDefaultAddressVisibilityLevel() As String
         Get
-            Dim sichtbarkeit As Sichtbarkeitslevel = If(_employeeDefaultAddress?.VisibilityLevel, CType(0, Sichtbarkeitslevel))
+            Dim sichtbarkeit As Sichtbarkeitslevel = If(_employeeDefaultAddress?.VisibilityLevel, Sichtbarkeitslevel.Jeder)
 
             Return _enumNameService.GetName(sichtbarkeit)
         End Get

@@ -518,9 +518,9 @@ Partial Public Class EmployeeAdministrationViewModel
 
     Public Property EmploymentTimeAccountType As Zeitkontoart
         Get
-            ' With no employment loaded this returns -1 cast to Zeitkontoart instead of a default
+            ' With no employment loaded this returns KeinZeitkonto (-1) instead of the default
             ' member. The setter ignores writes in that state.
-            Return If(Employment?.TimeAccountType, CType(-1, Zeitkontoart))
+            Return If(Employment?.TimeAccountType, Zeitkontoart.KeinZeitkonto)
         End Get
         Set(value As Zeitkontoart)
             If Employment IsNot Nothing AndAlso Not Object.Equals(EmploymentTimeAccountType, value) Then

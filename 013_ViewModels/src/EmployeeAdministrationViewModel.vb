@@ -147,7 +147,7 @@ Partial Public Class EmployeeAdministrationViewModel
 
     Public ReadOnly Property AttributeSkillTypeAsString As String
         Get
-            Return _enumNameService.GetName(If(_employeeAttributeSkill?.CompanyAttributeSkillType, CType(0, PropertyTyp)))
+            Return _enumNameService.GetName(If(_employeeAttributeSkill?.CompanyAttributeSkillType, PropertyTyp.Eigenschaft))
         End Get
     End Property
 
@@ -504,7 +504,7 @@ Partial Public Class EmployeeAdministrationViewModel
         Get
             ' Returns -1 cast to Ländercodes when nothing is selected; the setter returns
             ' early in that case.
-            Return If(_employeeAddress?.CountryCode, CType(-1, Ländercodes))
+            Return If(_employeeAddress?.CountryCode, Ländercodes.Empty)
         End Get
         Set(value As Ländercodes)
             If _employeeAddress Is Nothing OrElse Equals(AddressCountryCode, value) Then Return

@@ -364,7 +364,7 @@ Public Class MoneyAccountsViewModel
 
   Public Property AccountDayCloseType As GeldkontoAbschlussTypen
     Get
-      Return If(_selectedAccount?.TerminalCloseType, CType(0, GeldkontoAbschlussTypen))
+      Return If(_selectedAccount?.TerminalCloseType, GeldkontoAbschlussTypen.Keiner)
     End Get
     Set
       If _selectedAccount Is Nothing OrElse _selectedAccount.TerminalCloseType = Value Then Return
@@ -425,7 +425,7 @@ Public Class MoneyAccountsViewModel
 
   Public Property AccountFinalStockType As GeldkontoEndbestandTypen
     Get
-      Return If(_selectedAccount?.TerminalResultType, CType(0, GeldkontoEndbestandTypen))
+      Return If(_selectedAccount?.TerminalResultType, GeldkontoEndbestandTypen.Keiner)
     End Get
     Set
       If _selectedAccount Is Nothing OrElse _selectedAccount.TerminalResultType = Value Then Return
@@ -516,7 +516,7 @@ Public Class MoneyAccountsViewModel
 
   Public Property AccountTerminalCloseType As GeldkontoKassensturzTypen
     Get
-      Return If(_selectedAccount?.TerminalEndType, CType(0, GeldkontoKassensturzTypen))
+      Return If(_selectedAccount?.TerminalEndType, GeldkontoKassensturzTypen.Keiner)
     End Get
     Set
       If _selectedAccount Is Nothing OrElse _selectedAccount.TerminalEndType = Value Then Return
@@ -564,7 +564,7 @@ Public Class MoneyAccountsViewModel
 
   Public Property AccountVisibilityLevel As Sichtbarkeitslevel
     Get
-      Return If(_selectedAccount?.Visibility, CType(0, Sichtbarkeitslevel))
+      Return If(_selectedAccount?.Visibility, Sichtbarkeitslevel.Jeder)
     End Get
     Set
       If _selectedAccount Is Nothing OrElse _selectedAccount.Visibility = Value Then Return

@@ -225,7 +225,7 @@ Public Class ProtocolsViewModel
   ''' Must stay the same value that GetWriter tests and GetEmptyWriter sets. It is not a key of
   ''' _writers, so GetWriter has to return before indexing the dictionary.
   ''' </summary>
-  Private _writerTyp As ProtokollVerfasserTypen = CType(99, ProtokollVerfasserTypen)
+  Private _writerTyp As ProtokollVerfasserTypen = ProtokollVerfasserTypen.Keine
   Private _writerUID As Guid?
 
 
@@ -283,7 +283,7 @@ Public Class ProtocolsViewModel
     Dim result As ProtocolWriter = New ProtocolWriter
     result.WriterUID = Nothing
     result.Name = _localizationService?.None
-    result.WriterTyp = 99
+    result.WriterTyp = ProtokollVerfasserTypen.Keine
     Return result
   End Function
 
@@ -466,7 +466,7 @@ Public Class ProtocolsViewModel
     ' The writer is looked up only when a current writer UID exists. Otherwise the type is forced
     ' to 99 so the stored type and UID agree.
     Dim writer As ProtocolWriter = If(_writerUID.HasValue, Await GetWriter(_writerTyp, _writerUID.Value), Nothing)
-    Dim writerTyp As ProtokollVerfasserTypen = If(_writerUID.HasValue, _writerTyp, CType(99, ProtokollVerfasserTypen))
+    Dim writerTyp As ProtokollVerfasserTypen = If(_writerUID.HasValue, _writerTyp, ProtokollVerfasserTypen.Keine)
 
     Dim protocol As New Protocol With {.CreatedAt = Date.Now, .CreatorUID = _userEmploymentUID,
       .LinkType = linkTyp, .LinkUID = linkId, .LinkName = linkName, .ProtocolUID = Guid.NewGuid,

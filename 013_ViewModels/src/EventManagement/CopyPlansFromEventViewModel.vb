@@ -32,8 +32,8 @@ Namespace EventManagement
 		Private _UnmannedPlanStates As IList(Of NameValuePair(Of PlanFreierEinsatzStatus))
 		Private _States As IList(Of NameValuePair(Of PlanStatus))
 
-		Private _selectedUnmannedState As PlanFreierEinsatzStatus = CType(0, PlanFreierEinsatzStatus)
-		Private _selectedState As PlanStatus = CType(10, PlanStatus)
+		Private _selectedUnmannedState As PlanFreierEinsatzStatus = PlanFreierEinsatzStatus.KeinFreierEinsatz
+		Private _selectedState As PlanStatus = PlanStatus.InPlanung
 
 		Private _events As IList(Of ListEvent)
 		Private _selectedEvent As ListEvent

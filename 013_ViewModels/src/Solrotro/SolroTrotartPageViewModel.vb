@@ -144,8 +144,8 @@ Public Class SolroTrotartPageViewModel
         ' A missing visibility level falls back to its type's default.
         result.CustomerProjectCount = _repository.CustomerProjects.GetCustomerProjects(employmentId.Value, sichtbarkeit.GetValueOrDefault(), False).Count
         result.SprintCount = _repository.Sprints.GetEmploymentSprints(employmentId.Value, Date.Today).Count
-        result.CompletedTaskCount = tasks.Where(Function(s) s.StateType = 30 OrElse s.StateType = 35).Count
-        result.WorkingTasksCount = tasks.Where(Function(s) s.StateType = 0 OrElse s.StateType = 20 OrElse s.StateType = 10).Count
+        result.CompletedTaskCount = tasks.Where(Function(s) s.StateType = HumanResourcesEnums.AufgabenStatusInternals.Fertig OrElse s.StateType = HumanResourcesEnums.AufgabenStatusInternals.FertigFuerTest).Count
+        result.WorkingTasksCount = tasks.Where(Function(s) s.StateType = HumanResourcesEnums.AufgabenStatusInternals.InVorbereitung OrElse s.StateType = HumanResourcesEnums.AufgabenStatusInternals.InArbeit OrElse s.StateType = HumanResourcesEnums.AufgabenStatusInternals.Wartend).Count
         Return result
     End Function
     ''' <summary>

@@ -35,7 +35,7 @@ Namespace TaskManagement
         Private _localizationService As Services.IViewModelStringsService
         Private _notesViewModel As NotesViewModel
         Private _reminder As Common.EditReminderViewModel
-        Private _typesType As TypTypen = CType(6, TypTypen)
+        Private _typesType As TypTypen = TypTypen.Tasks
         Private _feedsCounts As Feeds.FeedsCountViewModel
 
         ''' <summary>
@@ -595,7 +595,7 @@ Namespace TaskManagement
         Public Property TaskMarker As TaskMarkierungen
             Get
                 ' Without a task the marker reads as enum value 0.
-                Return If(_task?.Marker, CType(0, TaskMarkierungen))
+                Return If(_task?.Marker, TaskMarkierungen.Keine)
             End Get
             Set(value As TaskMarkierungen)
                 If _task IsNot Nothing AndAlso _task.Marker <> value Then
@@ -623,7 +623,7 @@ Namespace TaskManagement
         ''' </summary>
         Public Property TaskPriority As TaskPrioritäten
             Get
-                Return If(_task?.Priority, CType(-1, TaskPrioritäten))
+                Return If(_task?.Priority, TaskPrioritäten.Keine)
             End Get
             Set(value As TaskPrioritäten)
                 If _task IsNot Nothing AndAlso _task.Priority <> value Then
@@ -645,7 +645,7 @@ Namespace TaskManagement
 
         Public Property TaskPrivacy As PrivatStatus
             Get
-                Return If(_task?.Privacy, CType(0, PrivatStatus))
+                Return If(_task?.Privacy, PrivatStatus.Öffentlich)
             End Get
             Set(value As PrivatStatus)
                 If _task IsNot Nothing AndAlso _task.Privacy <> value Then

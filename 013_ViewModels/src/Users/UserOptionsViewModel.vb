@@ -200,7 +200,7 @@ Partial Public Class UserOptionsViewModel : Inherits ViewModelBase
         ' These LinkTyp and Typ values must match the ones written in SaveNewOptions, or saved
         ' options are never found again.
         Dim settings = (From es In context.EinstellungenSet
-                        Where (es.LinkTyp = 20) AndAlso
+                        Where (es.LinkTyp = EinstellungenLinkTypen.Benutzer) AndAlso
                               (es.LinkUID = userId) AndAlso
                               (es.Typ = 2)).FirstOrDefault
         Return If(settings Is Nothing,
@@ -294,7 +294,7 @@ Partial Public Class UserOptionsViewModel : Inherits ViewModelBase
         For Each uo In _newOptions
             settings.Add(New Lorvator.DataModels.HumanResources.Einstellungen With {
                     .EinstellungUID = uo.OptionUID,
-                    .LinkTyp = 20,
+                    .LinkTyp = EinstellungenLinkTypen.Benutzer,
                     .LinkUID = uo.UserUID,
                     .Typ = 2,
                     .Wert = JsonConvert.SerializeObject(uo)

@@ -396,7 +396,7 @@ Namespace WageElements
 
         Private Async Function GetWageElements() As Task(Of List(Of WageElement))
             ' With no environment provider, visibility level 0 is used for the query.
-            Dim visibility As HumanResourcesEnums.Sichtbarkeitslevel = If(_services.GetEnvironmentProvider()?.GetVisibilityLevel(), CType(0, HumanResourcesEnums.Sichtbarkeitslevel))
+            Dim visibility As HumanResourcesEnums.Sichtbarkeitslevel = If(_services.GetEnvironmentProvider()?.GetVisibilityLevel(), HumanResourcesEnums.Sichtbarkeitslevel.Jeder)
             Dim elements As IList(Of WageElement) = Await _repository.Elements.GetWageElementsAsync(visibility).ConfigureAwait(False)
 
             ' Elements with the same SortId are ordered by Name.

@@ -231,7 +231,7 @@ Partial Public Class RechnungsManagerImportViewModel
         Dim newNote As New HumanResources.Notizen With {
             .ErstellerUID = _userEmploymentUID,
             .ErstelltDatum = Date.Now.Date,
-            .LinkTyp = 23,
+            .LinkTyp = HumanResourcesEnums.NotizenLinkTypen.Vertrag,
             .LinkUID = id,
             .Notiz = note,
             .NotizRTF = rtfNote,

@@ -28,7 +28,7 @@ Namespace Importe.RechnungsManager
                 .BuchungskontoUID = Guid.NewGuid(),
                 .Farbe = rnd.Next(Int32.MinValue, Int32.MaxValue),
                 .KontoNr = accountId,
-                .Sichtbarkeitslevel = 0,
+                .Sichtbarkeitslevel = HumanResourcesEnums.Sichtbarkeitslevel.Jeder,
                 .StandardTyp = 0
             }
         End Function
@@ -58,7 +58,7 @@ Namespace Importe.RechnungsManager
                 .MwSt = Math.Round(contract.AmountTax, 2),
                 .MwStProzent = taxPercent,
                 .NettoAbgang = Math.Round(.Abgang - (.Abgang * (taxPercent / 100)), 2),
-                .Sichtbarkeitslevel = 0,
+                .Sichtbarkeitslevel = HumanResourcesEnums.Sichtbarkeitslevel.Jeder,
                 .StatusUID = If(contract.IsPaid, statePaid, stateUnpaid),
                 .VertragUID = contractData.ContractUID,
                 .Zugang = Math.Round(If(contract.PayBrutto > 0, contract.PayBrutto, 0), 2),

@@ -499,7 +499,7 @@ Namespace Solrotro.Me
         ''' </summary>
         Public Property AddressCountryCode As Ländercodes
             Get
-                Return If(_selectedAddress Is Nothing, CType(-1, Ländercodes), _selectedAddress.CountryCode)
+                Return If(_selectedAddress Is Nothing, Ländercodes.Empty, _selectedAddress.CountryCode)
             End Get
             Set(ByVal value As Ländercodes)
                 If IsAddressSelected Then

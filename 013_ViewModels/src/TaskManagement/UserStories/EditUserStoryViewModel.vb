@@ -452,7 +452,7 @@ Partial Public Class EditUserStoryViewModel : Inherits AutoSaveViewModelBase : I
         Get
             ' Without a story this returns -1 cast to the enum, unlike Marker and StoryTyp, which
             ' return the enum's zero value.
-            Return If(_story?.Priority, CType(-1, UserStoryPriority))
+            Return If(_story?.Priority, UserStoryPriority.Keine)
         End Get
         Set(value As UserStoryPriority)
             If Not HasStory OrElse _story.Priority = value Then Exit Property
