@@ -276,8 +276,8 @@ Namespace Documents
             Get
                 ' A missing CategoryUID, which includes the case of no selection, shows the
                 ' localized "no category" text instead of the stored name.
-                Dim z = _selectedDocument?.CategoryUID
-                If z Is Nothing Then
+                Dim categoryId = _selectedDocument?.CategoryUID
+                If categoryId Is Nothing Then
                     Return _services?.GetLocalizationService()?.NoCategoryLongName
                 End If
                 Return _selectedDocument?.CategoryName
@@ -288,8 +288,8 @@ Namespace Documents
             Get
                 ' Same rule as for the category: a missing GroupUID shows the localized "no group"
                 ' text.
-                Dim z = _selectedDocument?.GroupUID
-                If z Is Nothing Then
+                Dim groupId = _selectedDocument?.GroupUID
+                If groupId Is Nothing Then
                     Return _services?.GetLocalizationService()?.NoGroupLongName
                 End If
                 Return _selectedDocument?.GroupName

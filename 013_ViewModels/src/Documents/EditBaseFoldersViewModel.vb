@@ -257,11 +257,11 @@ Namespace Documents
     Public Sub CreateNewFolder()
       ' One above the highest number, e.g. folders 3 and 7 give 8. With no folders the number is
       ' 1.
-      Dim maxNummber As Integer = If(_baseFolders.Count <> 0, _baseFolders.Max(Function(x) x.Number) + 1, 1)
+      Dim nextNumber As Integer = If(_baseFolders.Count <> 0, _baseFolders.Max(Function(x) x.Number) + 1, 1)
       Dim newFolder = New BaseFolder With {
         .BaseFolderUID = Guid.NewGuid(),
         .Name = "Neuer Basisordner",
-        .Number = maxNummber
+        .Number = nextNumber
       }
       ' Adding to both the repository and the shown list keeps them in step.
       _repository.Add(newFolder)

@@ -68,14 +68,14 @@ Namespace Solrotro.Calendar
 			If _items.TryGetValue(day, itemSet) Then
 
 
-				Dim vb As New System.Text.StringBuilder
+				Dim itemList As New System.Text.StringBuilder
 				' Same order as GetVisibleItem. Each entry adds "-", its name and a line break.
 				For Each item In itemSet.OrderBy(Function(s) s.Typ).ThenBy(Function(s) s.Priority)
 
-					vb.Append("-")
-					vb.AppendLine(item.Name)
+					itemList.Append("-")
+					itemList.AppendLine(item.Name)
 				Next
-				Return vb.ToString
+				Return itemList.ToString
 			End If
 			Return Nothing
 		End Function
