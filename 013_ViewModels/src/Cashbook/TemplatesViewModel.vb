@@ -473,13 +473,12 @@ Public Class TemplatesViewModel
 		Dim moneyAccountIDs = moneyAccounts.Select(Function(x) x.AccountUID)
 		Dim templateSets = GetBookingTemplateSets(moneyAccountIDs)
 		Dim setIDs = templateSets.Select(Function(x) x.SetUID)
-		Dim result = New Metadata With {
+		Return New Metadata With {
 			.Accounts = GetAccounts(),
 			.MoneyAccounts = GetMoneyAccounts(),
 			.Templates = GetBookingTemplates(setIDs),
 			.TemplateSets = templateSets
 		}
-		Return result
 	End Function
 
 	''' <summary>

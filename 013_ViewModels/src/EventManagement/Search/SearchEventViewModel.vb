@@ -298,7 +298,7 @@ Partial Public Class SearchEventViewModel
         ' Without services or resolved rights, BusinessIds and DepartmentIds stay Nothing.
         Dim userRights = _services?.GetEnvironmentProvider?.GetUserEmploymentRightsResolver?.GetRights
         Dim employmentId = _services?.GetEnvironmentProvider?.GetUserEmploymentId
-        Dim parameters As New EventSearchParameters With {
+        Return New EventSearchParameters With {
             .Day = _baseDay,
             .IncludePreparing = _includePreparing,
             .SearchRangeFrom = _searchFrom,
@@ -309,7 +309,6 @@ Partial Public Class SearchEventViewModel
             .BusinessIds = If(userRights Is Nothing, Nothing, userRights.Value.Item1),
             .DepartmentIds = If(userRights Is Nothing, Nothing, userRights.Value.Item3)
         }
-        Return parameters
     End Function
 
     Private Function GetOrderedEvents(events As IEnumerable(Of SearchEventResult)) As IEnumerable(Of SearchEventResult)

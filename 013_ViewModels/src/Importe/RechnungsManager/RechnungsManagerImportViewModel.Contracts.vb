@@ -147,7 +147,7 @@ Partial Public Class RechnungsManagerImportViewModel
         ' IsNettoAmount decides whether Amount is net or gross. For example, Amount 100 and tax 19
         ' gives gross 119 and net 100 when net. Amount 119 and tax 19 gives net 100 when gross.
         ' The values are stored as Single.
-        Dim newContract As New HumanResources.Verträge With {
+        Return New HumanResources.Verträge With {
             .AusgegebenAm = contract.StartDate,
             .BetragBrutto = Convert.ToSingle(If(contract.IsNettoAmount, contract.Amount + contract.TaxAmount, contract.Amount)),
             .BetragMwSt = Convert.ToSingle(contract.TaxAmount),
@@ -169,8 +169,6 @@ Partial Public Class RechnungsManagerImportViewModel
             .Verwendungszweck1 = ViewModelBase.GetCuttedString(contract.BankUsage1?.Trim, 50),
             .Verwendungszweck2 = ViewModelBase.GetCuttedString(contract.BankUsage2?.Trim, 50)
         }
-
-        Return newContract
 
     End Function
 
@@ -228,7 +226,7 @@ Partial Public Class RechnungsManagerImportViewModel
         Dim rtfNote As String =
 "{\rtf1\deff0{\fonttbl{\f0 Calibri;}}{\colortbl ;\red0\green0\blue255 ;}{\*\defchp \fs22}{\stylesheet {\ql\fs22 Normal;}{\*\cs1\fs22 Default Paragraph Font;}{\*\cs2\sbasedon1\fs22 Line Number;}{\*\cs3\ul\fs22\cf1 Hyperlink;}{\*\ts4\tsrowd\fs22\ql\tscellpaddfl3\tscellpaddl108\tscellpaddfb3\tscellpaddfr3\tscellpaddr108\tscellpaddft3\tsvertalt\cltxlrtb Normal Table;}{\*\ts5\tsrowd\sbasedon4\fs22\ql\trbrdrt\brdrs\brdrw10\trbrdrl\brdrs\brdrw10\trbrdrb\brdrs\brdrw10\trbrdrr\brdrs\brdrw10\trbrdrh\brdrs\brdrw10\trbrdrv\brdrs\brdrw10\tscellpaddfl3\tscellpaddl108\tscellpaddfr3\tscellpaddr108\tsvertalt\cltxlrtb Table Simple 1;}}{\*\listoverridetable}{\info{\author Import}{\creatim\yr2016\mo12\dy15\hr13\min14}{\version1}}\nouicompat\splytwnine\htmautsp\sectd\pard\plain\ql{\lang1031\langfe1031\fs22\cf0 " + note + "}{\lang1031\langfe1031\fs22\cf0 .}\fs22\par}"
 
-        Dim newNote As New HumanResources.Notizen With {
+        Return New HumanResources.Notizen With {
             .ErstellerUID = _userEmploymentUID,
             .ErstelltDatum = Date.Now.Date,
             .LinkTyp = HumanResourcesEnums.NotizenLinkTypen.Vertrag,
@@ -237,8 +235,6 @@ Partial Public Class RechnungsManagerImportViewModel
             .NotizRTF = rtfNote,
             .NotizUID = Guid.NewGuid
         }
-
-        Return newNote
 
     End Function
 

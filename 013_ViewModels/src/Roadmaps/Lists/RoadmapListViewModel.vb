@@ -221,7 +221,7 @@ Namespace Roadmaps.Lists
                         ' Each group row reuses the group's id as its own Id, or Guid.Empty if the
                         ' group has none. That way the roadmaps whose ParentId was set above nest
                         ' under it.
-                        Dim vm As New Roadmap() With {
+                        Return New Roadmap() With {
                             .Groupable_Color = groupItem.Groupable_Color,
                             .Groupable_Icon = groupItem.Groupable_Icon,
                             .Groupable_Id = groupItem.Groupable_Id,
@@ -233,8 +233,6 @@ Namespace Roadmaps.Lists
                             .SortId = groupItem.Groupable_Sort,
                             .IsGroup = True
                         }
-
-                        Return vm
                     End Function)
             End If
         End Function
@@ -265,8 +263,8 @@ Namespace Roadmaps.Lists
 
             ' Only parents assigned by grouping match here, since they equal the roadmap's own
             ' Groupable_Id.
-            For Each oldgv In _roadmaps.Where(Function(s) Equals(s.ParentId, s.Groupable_Id))
-                oldgv.ParentId = Nothing
+            For Each groupedRoadmap In _roadmaps.Where(Function(s) Equals(s.ParentId, s.Groupable_Id))
+                groupedRoadmap.ParentId = Nothing
             Next
         End Sub
 
