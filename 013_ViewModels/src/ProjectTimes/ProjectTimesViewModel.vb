@@ -588,13 +588,13 @@ Namespace ProjectTimes
                 ' targetDay defaults to the selected day.
                 Dim timeEnd As Date = AddTimeToDate(If(targetDay, Me._day), lastEnd)
                 Dim newTime As Worktime = Await Task.Factory.StartNew(Function() As Worktime
-                                                                          Dim newTime1 As Worktime = Me._repository.Stamping.StampNewTime(GetNewTimePreset(base), timeEnd)
+                                                                          Dim stampedTime As Worktime = Me._repository.Stamping.StampNewTime(GetNewTimePreset(base), timeEnd)
                                                                           ' A manual entry always gets a length of one hour: a
                                                                           ' start of 14:30 ends at 15:30. If no start is
                                                                           ' returned, the hour is added to timeEnd.
-                                                                          Dim timeEnd1 = If(newTime1?.WorkStart, timeEnd).AddHours(1)
-                                                                          Me._repository.Stamping.StampEndTime(newTime1, timeEnd1)
-                                                                          Return newTime1
+                                                                          Dim stampEnd = If(stampedTime?.WorkStart, timeEnd).AddHours(1)
+                                                                          Me._repository.Stamping.StampEndTime(stampedTime, stampEnd)
+                                                                          Return stampedTime
                                                                       End Function)
                 Me._worktimes.Add(newTime)
                 OnListContentChanged(NameOf(Worktimes))

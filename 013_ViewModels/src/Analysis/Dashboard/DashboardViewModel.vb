@@ -701,7 +701,7 @@ Namespace Analysis.Dashboard
             Dim summaries = _repository.BusinessDays.GetDaySummaries(businesses, departments, beginOfYear, endOfYear, True)
             ' Businesses are ordered by SortId and then Name, which sets the order of
             ' BusinessSummaries.
-            Dim businesses2 = _repository.Businesses.GetBusinesses(businesses, False, False).
+            Dim sortedBusinesses = _repository.Businesses.GetBusinesses(businesses, False, False).
                 OrderBy(Function(x) x.SortId).
                 ThenBy(Function(x) x.Name).
                 ToList()
@@ -710,12 +710,12 @@ Namespace Analysis.Dashboard
 
             ' Sorted by ValidFrom so that the LastOrDefault lookups pick the newest threshold that
             ' is not later than the date.
-            Dim thresholds2 = thresholds.OrderBy(Function(x) x.ValidFrom).ToList()
+            Dim sortedThresholds = thresholds.OrderBy(Function(x) x.ValidFrom).ToList()
 
             Return New Tuple(Of IList(Of BusinessDaySummary), IList(Of Business),
-                    IList(Of Threshold))(DirectCast(summaries, IList(Of BusinessDaySummary)), 
-                    businesses2, 
-                    DirectCast(thresholds2, IList(Of Threshold)))
+                    IList(Of Threshold))(summaries, 
+                    sortedBusinesses, 
+                    sortedThresholds)
         End Function
 
 #End Region

@@ -544,9 +544,9 @@ Partial Public Class MyDayViewModel
         Dim result = appointments.Union(tasks).Union(tripappointments).Union(meetingAlternativeAppointments).Union(useRequestAppointments)
         ' Other appointment types only need StartDate <= EndDate, so zero-length meetings, trips
         ' and requests are kept.
-        Dim result2 = (From s In result Where s.StartDate <= s.EndDate)
+        Dim validAppointments = (From s In result Where s.StartDate <= s.EndDate)
 
-        Return New ObservableCollection(Of Appointment)(result2)
+        Return New ObservableCollection(Of Appointment)(validAppointments)
     End Function
 #End Region
 
