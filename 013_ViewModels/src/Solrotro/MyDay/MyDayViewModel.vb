@@ -503,9 +503,7 @@ Partial Public Class MyDayViewModel
         Dim tempResult As IEnumerable(Of ListEntry) = tasks.Union(groups)
 
         Dim result As List(Of ListEntry) = (From s In tempResult Order By s.Sort).ToList()
-        Dim observableEntries As ObservableCollection(Of ListEntry) = New ObservableCollection(Of ListEntry)(result)
-
-        Return observableEntries
+        Return New ObservableCollection(Of ListEntry)(result)
     End Function
 
     ''' <summary>
@@ -546,11 +544,9 @@ Partial Public Class MyDayViewModel
         Dim result = appointments.Union(tasks).Union(tripappointments).Union(meetingAlternativeAppointments).Union(useRequestAppointments)
         ' Other appointment types only need StartDate <= EndDate, so zero-length meetings, trips
         ' and requests are kept.
-        Dim result2 = (From s In result Where s.StartDate <= s.EndDate)
+        Dim validAppointments = (From s In result Where s.StartDate <= s.EndDate)
 
-        Dim observableEntries As ObservableCollection(Of Appointment) = New ObservableCollection(Of Appointment)(result2)
-
-        Return observableEntries
+        Return New ObservableCollection(Of Appointment)(validAppointments)
     End Function
 #End Region
 
