@@ -226,7 +226,7 @@ Public Class Entities
         Catch ex As DbUpdateConcurrencyException
             ' Client wins: each entry named in the conflict is reconciled with the row as it
             ' now stands in the database, and the pending values are then written over it.
-            For Each entry As DbEntityEntry In CType(ex, DbUpdateException).Entries
+            For Each entry As DbEntityEntry In ex.Entries
                 Dim newValues = entry.GetDatabaseValues()
                 ' Nothing means the row was deleted in the meantime. Marking the entry Added
                 ' makes the retry insert it again with its current values, instead of updating
