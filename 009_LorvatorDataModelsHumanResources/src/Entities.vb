@@ -162,13 +162,13 @@ Public Class Entities
         ' TypeOf on Nothing is False, so a missing inner exception at either level ends here
         ' without a NullReferenceException.
         If Not TypeOf ex.InnerException Is UpdateException OrElse Not TypeOf ex.InnerException.InnerException Is SqlException Then Return Nothing
-        Dim ex2 = DirectCast(ex.InnerException.InnerException, SqlException)
+        Dim innerSqlException = DirectCast(ex.InnerException.InnerException, SqlException)
         Dim result = New List(Of ValidationResult)
         ' A SqlException can carry several SqlError entries. Each one whose Number is in the
         ' dictionary adds one message, and unmapped numbers are skipped. The same number
         ' appearing twice gives its message twice.
-        For i As Integer = 0 To ex2.Errors.Count - 1
-            Dim errorNumber = ex2.Errors(i).Number
+        For i As Integer = 0 To innerSqlException.Errors.Count - 1
+            Dim errorNumber = innerSqlException.Errors(i).Number
             Dim errorText = String.Empty
             If sqlErrorTextDict.TryGetValue(errorNumber, errorText) Then
                 result.Add(New ValidationResult(errorText))
