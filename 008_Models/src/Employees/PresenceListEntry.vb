@@ -185,15 +185,13 @@ Public Class PresenceListEntry
 
 	Public ReadOnly Property PresenceState As PresenceStates
 		Get
-			' Bit 1 is stamped in and bit 2 stamped out, so a stamp-out wins over a stamp-in; the
-			' cast in case 1 relies on PresenceStates having value 2 for an open break and 1
-			' otherwise.
+			' Bit 1 is stamped in and bit 2 stamped out, so a stamp-out wins over a stamp-in.
 			Select Case If(HasStampedIn, 1, 0) Or If(HasStampedOut, 2, 0)
 				Case 0
 					Return PresenceStates.Expected
 
 				Case 1
-					Return CType(If(HasOpenBreak, 2, 1), PresenceStates)
+					Return If(HasOpenBreak, PresenceStates.InBreak, PresenceStates.Present)
 				Case 2, 3
 					Return PresenceStates.StampedOut
 			End Select
