@@ -46,7 +46,7 @@ Public Class WeeklyRepeatCalculator : Implements IRepeatDateCalculator
 
             ' At each Monday, jump from the week's Monday by interval weeks; 2 skips every other
             ' week. The first week starts at startDate, not at its Monday.
-            If CInt(x.DayOfWeek) = 1 Then
+            If x.DayOfWeek = DayOfWeek.Monday Then
                 weekDate = weekDate.AddDays(_interval * 7)
                 x = weekDate
             End If
