@@ -460,16 +460,16 @@ Public Class ADR_Beschäftigungen
         ' When Status is 4, the range comes only from ProbeVon and ProbeBis, and Von and Bis are
         ' ignored even if set. Any other Status uses only Von and Bis, and the probation dates
         ' play no part.
-        Dim tmpStartDate As Nullable(Of Date) = If(Me.Status = 4, Me.ProbeVon, Me.Von)
+        Dim startDate As Nullable(Of Date) = If(Me.Status = HumanResourcesEnums.Beschäftigungsstatus.Probezeit, Me.ProbeVon, Me.Von)
         ' The end is picked by the same Status test as the start, so both bounds always come from
         ' the same pair. With Status 4 and an empty ProbeBis, the range stays open-ended even when
         ' Bis holds a date.
-        Dim tmpEndDate As Nullable(Of Date) = If(Me.Status = 4, Me.ProbeBis, Me.Bis)
+        Dim endDate As Nullable(Of Date) = If(Me.Status = HumanResourcesEnums.Beschäftigungsstatus.Probezeit, Me.ProbeBis, Me.Bis)
 
         ' Both bounds are inclusive: a day equal to the start or the end counts as inside. A
         ' missing start leaves the range open into the past, and a missing end leaves it open into
         ' the future, so with both dates empty every day returns True.
-        Return ((Not tmpStartDate.HasValue OrElse day >= tmpStartDate.Value) AndAlso (Not tmpEndDate.HasValue OrElse Not day > tmpEndDate.Value))
+        Return ((Not startDate.HasValue OrElse day >= startDate.Value) AndAlso (Not endDate.HasValue OrElse Not day > endDate.Value))
     End Function
 
 End Class
