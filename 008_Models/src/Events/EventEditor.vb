@@ -19,8 +19,7 @@ Public Class EventEditor
     ''' original too.
     ''' </summary>
     Public Function Copy() As EventEditor
-        Dim clone As EventEditor = Me.MemberwiseClone()
-        Return clone
+        Return Me.MemberwiseClone()
     End Function
 End Class
 End Namespace

@@ -56,8 +56,7 @@ Public Class EventFunction
     ''' value, string or nullable copied as is.
     ''' </summary>
     Public Function Copy() As EventFunction
-        Dim clone As EventFunction = Me.MemberwiseClone()
-        Return clone
+        Return Me.MemberwiseClone()
     End Function
 End Class
 End Namespace
