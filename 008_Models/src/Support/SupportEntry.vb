@@ -126,9 +126,7 @@ Public Class SupportEntry
     ''' </summary>
     ReadOnly Property DurationTime As TimeSpan
         Get
-            Dim dateDiff = (If(EndDate.HasValue, EndDate.Value, Date.Now)).Subtract((If(StartDate.HasValue, StartDate.Value, Date.Now)))
-
-            Return dateDiff
+            Return (If(EndDate.HasValue, EndDate.Value, Date.Now)).Subtract((If(StartDate.HasValue, StartDate.Value, Date.Now)))
 
 
         End Get

@@ -227,9 +227,7 @@ Namespace TaskManagement
                 Case ProjektRechteLesen.Ganzes_Projekt
                     Return True
                 Case ProjektRechteLesen.Nur_zugeteilte_Aufträge
-                    Dim f As Boolean = isEditor OrElse isTeamMember OrElse isObserver OrElse isAssistent
-
-                    Return f
+                    Return isEditor OrElse isTeamMember OrElse isObserver OrElse isAssistent
             End Select
 
             ' Any ReadRight value other than the two handled above denies reading.
