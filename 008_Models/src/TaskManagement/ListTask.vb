@@ -600,14 +600,12 @@ Namespace TaskManagement
         Private _rootUID As Guid?
         Public Property RootUID() As Guid?
             Get
-                Dim instance As ListTask = Me._base
                 ' Uses the base's value only when it has one. A base holding no value falls back
                 ' to this instance's field, just as the reference-type getters do on Nothing. The
                 ' loop runs at most once: it returns the base value or exits to the local field.
-                Dim value As Guid? = If(instance IsNot Nothing, instance.RootUID, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.RootUID, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -627,11 +625,9 @@ Namespace TaskManagement
         Private _editorUID As Guid?
         Public Property EditorUID() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.EditorUID, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.EditorUID, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -650,11 +646,9 @@ Namespace TaskManagement
 
         Public Property StateUID() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.StateUID, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.StateUID, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -673,11 +667,9 @@ Namespace TaskManagement
 
         Public Property TypeUID() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.TypeUID, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.TypeUID, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -723,11 +715,9 @@ Namespace TaskManagement
         Private _assistentUID As Guid?
         Public Property AssistentUID() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.AssistentUID, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.AssistentUID, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -745,11 +735,9 @@ Namespace TaskManagement
         Private _contextUID As Guid?
         Public Property ContextUID() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.ContextUID, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.ContextUID, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -782,11 +770,9 @@ Namespace TaskManagement
         Private _customerId As Guid?
         Public Property CustomerId() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.CustomerId, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.CustomerId, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -804,11 +790,9 @@ Namespace TaskManagement
         Private _customerContactPersonId As Guid?
         Public Property CustomerContactPersonId() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.CustomerContactPersonId, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.CustomerContactPersonId, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -826,11 +810,9 @@ Namespace TaskManagement
         Private _customerProjectId As Guid?
         Public Property CustomerProjectId() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.CustomerProjectId, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.CustomerProjectId, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -848,11 +830,9 @@ Namespace TaskManagement
         Private _observerUID As Guid?
         Public Property ObserverUID() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.ObserverUID, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.ObserverUID, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -870,11 +850,9 @@ Namespace TaskManagement
         Private _teamUID As Guid?
         Public Property TeamUID() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.TeamUID, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.TeamUID, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -906,11 +884,9 @@ Namespace TaskManagement
         Private _roomReservationUID As Guid?
         Public Property RoomReservationUID() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.RoomReservationUID, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.RoomReservationUID, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -929,11 +905,9 @@ Namespace TaskManagement
         Private _sprintUID As Guid?
         Public Property SprintUID() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.SprintUID, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.SprintUID, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -951,11 +925,9 @@ Namespace TaskManagement
         Private _eventUID As Guid?
         Public Property EventUID() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.EventUID, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.EventUID, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -973,11 +945,9 @@ Namespace TaskManagement
         Private _repeatUID As Guid?
         Public Property RepeatUID() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.RepeatUID, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.RepeatUID, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -995,11 +965,9 @@ Namespace TaskManagement
         Private _storyId As Guid?
         Public Property StoryId() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.StoryId, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.StoryId, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -1017,11 +985,9 @@ Namespace TaskManagement
         Private _chapterId As Guid?
         Public Property ChapterId() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.ChapterId, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.ChapterId, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -1039,11 +1005,9 @@ Namespace TaskManagement
         Private _goalId As Guid?
         Public Property GoalId() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.GoalId, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.GoalId, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
@@ -1061,11 +1025,9 @@ Namespace TaskManagement
         Private _roadmapId As Guid?
         Public Property RoadmapId() As Guid?
             Get
-                Dim instance As ListTask = Me._base
-                Dim value As Guid? = If(instance IsNot Nothing, instance.RoadmapId, New Guid?())
+                Dim value As Guid? = If(_base IsNot Nothing, _base.RoadmapId, New Guid?())
                 Do
-                    Dim val As Guid? = value
-                    If Not val.HasValue Then
+                    If Not value.HasValue Then
                         Exit Do
                     End If
                     Return value
