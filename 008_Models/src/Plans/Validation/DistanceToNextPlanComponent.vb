@@ -43,19 +43,19 @@ Namespace Plans.Validation
 					planInfo.NextPlan.From < plan.Until Then Return False
 			' Gap in hours between this end and the next start, e.g. end 22:00 and next start
 			' 06:00 the following day give 8.
-			Dim res = (CType(planInfo.NextPlan.From, Date) - CType(plan.Until, Date)).TotalHours
+			Dim gapHours = (CType(planInfo.NextPlan.From, Date) - CType(plan.Until, Date)).TotalHours
 			Select Case [Operator]
 				Case ComponentOperators.Equals
 					' Exact Double comparison; a gap of 7 h 59 min is not equal to 8.
-					Return Hours = res
+					Return Hours = gapHours
 				Case ComponentOperators.GreaterThan
-					Return res > Hours
+					Return gapHours > Hours
 				Case ComponentOperators.GreaterThanOrEquals
-					Return res >= Hours
+					Return gapHours >= Hours
 				Case ComponentOperators.LessThan
-					Return res < Hours
+					Return gapHours < Hours
 				Case ComponentOperators.LessThanOrEqual
-					Return res <= Hours
+					Return gapHours <= Hours
 			End Select
 			' An operator outside the five handled values never applies.
 			Return False

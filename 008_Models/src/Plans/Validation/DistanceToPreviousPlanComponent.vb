@@ -42,21 +42,21 @@ Namespace Plans.Validation
 			   plan.From < planInfo.PreviousPlan.Until Then Return False
 			' Rest in hours since the previous plan ended, e.g. previous end 23:00 and this start
 			' 07:00 the next day give 8.
-			Dim res = (CType(plan.From, Date) - CType(planInfo.PreviousPlan.Until, Date)).TotalHours
+			Dim gapHours = (CType(plan.From, Date) - CType(planInfo.PreviousPlan.Until, Date)).TotalHours
 			Select Case [Operator]
 
 				Case ComponentOperators.Equals
 					' Exact Double comparison; fractional gaps such as 7.5 only match an equal
 					' Hours.
-					Return Hours = res
+					Return Hours = gapHours
 				Case ComponentOperators.GreaterThan
-					Return res > Hours
+					Return gapHours > Hours
 				Case ComponentOperators.GreaterThanOrEquals
-					Return res >= Hours
+					Return gapHours >= Hours
 				Case ComponentOperators.LessThan
-					Return res < Hours
+					Return gapHours < Hours
 				Case ComponentOperators.LessThanOrEqual
-					Return res <= Hours
+					Return gapHours <= Hours
 			End Select
 			' An operator outside the five handled values never applies.
 			Return False
