@@ -186,16 +186,16 @@ Namespace WorktimesStamping
 
         ' Open when the relevant end is missing or IsOpen is set. Which end counts depends only on
         ' whether StampedStart was stamped.
-        Dim ic As Boolean = If((Me.StampedStart = Date.MinValue), Not Me.WorkEnd.HasValue, Not Me.StampedEnd.HasValue) Or Me.IsOpen
+        Dim openEnded As Boolean = If((Me.StampedStart = Date.MinValue), Not Me.WorkEnd.HasValue, Not Me.StampedEnd.HasValue) Or Me.IsOpen
 
         ' Nicht Pause, ohne Endzeit: einfach offen
-        Return If(Not Me.IsBreak AndAlso ic,
+        Return If(Not Me.IsBreak AndAlso openEnded,
                   WorktimeTypeState.Open,
-                  If(Not Me.IsBreak AndAlso Not ic,
+                  If(Not Me.IsBreak AndAlso Not openEnded,
                      WorktimeTypeState.Stopped,
-                     If(Me.IsBreak AndAlso ic,
+                     If(Me.IsBreak AndAlso openEnded,
                         WorktimeTypeState.OpenBreak,
-                        If(Me.IsBreak AndAlso Not ic,
+                        If(Me.IsBreak AndAlso Not openEnded,
                            WorktimeTypeState.StoppedBreak,
                            WorktimeTypeState.Open))))
 
