@@ -37,8 +37,8 @@ Namespace Analysis.BusinessDiary
         ''' </summary>
         Public ReadOnly Property RealBudgetHours As Double
             Get
-                Dim p = If(ForecastBudgetHours > 0, ForecastSales / ForecastBudgetHours, 0)
-                Return Math.Round(If(p > 0, Sales / p, 0), 2)
+                Dim forecastRate = If(ForecastBudgetHours > 0, ForecastSales / ForecastBudgetHours, 0)
+                Return Math.Round(If(forecastRate > 0, Sales / forecastRate, 0), 2)
             End Get
         End Property
 
