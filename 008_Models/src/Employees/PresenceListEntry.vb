@@ -335,17 +335,17 @@ Public Class PresenceListEntry
     ''' </summary>
     Private Sub SetDaysToBirthday()
         If _birthday.HasValue Then
-            Dim _AaktualYear As Integer = Day.Year
-            Dim _BmonatGTA As Integer = _birthday.Value.Month
-            Dim _CtagGTA As Integer = _birthday.Value.Day
+            Dim currentYear As Integer = Day.Year
+            Dim birthdayMonth As Integer = _birthday.Value.Month
+            Dim birthdayDay As Integer = _birthday.Value.Day
             ' A 29 February birthday counts as 1 March in non-leap years; otherwise the Date
             ' constructor would throw.
-            If Not Date.IsLeapYear(_AaktualYear) AndAlso _BmonatGTA = 2 And _CtagGTA = 29 Then
-                _BmonatGTA = 3
-                _CtagGTA = 1
+            If Not Date.IsLeapYear(currentYear) AndAlso birthdayMonth = 2 And birthdayDay = 29 Then
+                birthdayMonth = 3
+                birthdayDay = 1
             End If
-            Dim _dGTADate = New Date(_AaktualYear, _BmonatGTA, _CtagGTA)
-            _daysToBirthday = Day.Subtract(_dGTADate).TotalDays
+            Dim birthdayThisYear = New Date(currentYear, birthdayMonth, birthdayDay)
+            _daysToBirthday = Day.Subtract(birthdayThisYear).TotalDays
         Else
             ' Marks "no birthday known" with a value outside any real distance.
             _daysToBirthday = 999
