@@ -140,27 +140,27 @@ Namespace Settlements
                 ' the file.
                 Dim absences As List(Of AbsenceResult) = modelResult.UsedAbsences.Where(Function(a) Not String.IsNullOrWhiteSpace(a.AbsenceTypeExportName) AndAlso a.Value <> 0 AndAlso a.AbsenceTypeExportId.HasValue).OrderBy(Function(a) a.AbsenceTypeExportId.Value).ThenBy(Function(a) a.AbsenceDay).Select(Function(a) a).ToList()
                 Dim groupedAbsences As New List(Of List(Of AbsenceResult))
-                Dim temp As New List(Of AbsenceResult)
+                Dim currentPeriod As New List(Of AbsenceResult)
                 Dim currentAbsence As AbsenceResult
                 Dim previousAbsence As AbsenceResult
                 While absences.Count > 0
                     currentAbsence = absences.First
-                    previousAbsence = temp.LastOrDefault
+                    previousAbsence = currentPeriod.LastOrDefault
                     ' A new period starts when the type changes or a calendar day is skipped. For
                     ' example, type 10 on days 3, 4 and 5 and again on day 7 gives two periods,
                     ' 3–5 and 7–7.
                     If previousAbsence IsNot Nothing AndAlso (previousAbsence.AbsenceTypeExportId.Value <> currentAbsence.AbsenceTypeExportId.Value OrElse previousAbsence.AbsenceDay.AddDays(1) <> currentAbsence.AbsenceDay) Then
-                        groupedAbsences.Add(temp)
-                        temp = New List(Of AbsenceResult)
+                        groupedAbsences.Add(currentPeriod)
+                        currentPeriod = New List(Of AbsenceResult)
                     End If
-                    temp.Add(currentAbsence)
+                    currentPeriod.Add(currentAbsence)
                     ' Entries are taken from the front of the list, and the loop ends when the
                     ' list is empty.
                     absences.RemoveAt(0)
                 End While
-                ' This adds the last open period. If there are no absences, temp stays empty and
+                ' This adds the last open period. If there are no absences, currentPeriod stays empty and
                 ' no line is written.
-                If temp.Count > 0 Then groupedAbsences.Add(temp)
+                If currentPeriod.Count > 0 Then groupedAbsences.Add(currentPeriod)
 
                 For Each absences_ In groupedAbsences
 
