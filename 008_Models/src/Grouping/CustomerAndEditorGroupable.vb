@@ -1,6 +1,3 @@
-' Written by the 013 helper because 013's IGroupServiceFactory, which every view model reaches
-' through IServicesFactory, names these two and no 008 file declares them yet: only what 013
-' calls. The 008 owner may move them beside the other groupables.
 Namespace Grouping
 
 	''' <summary>
