@@ -24,13 +24,13 @@ Namespace Validation
             ' Only states 2 and 4 can pass; every other state returns False. Each state checks
             ' only its own pair of dates.
             Select Case state
-                Case 2 'angestellt
+                Case HumanResourcesEnums.Beschäftigungsstatus.Aktiv 'angestellt
 
                     If employmentFromOkay AndAlso employmentUntilOkay Then
                         Return True
                     End If
 
-                Case 4  'probezeit
+                Case HumanResourcesEnums.Beschäftigungsstatus.Probezeit  'probezeit
 
                     If trialFromOkay AndAlso trialUntilOkay Then Return True
 
