@@ -16,7 +16,7 @@ Public Class NewMeetingData
     Public MeetingUID As Guid
     Public StartTime As Date = Date.Now
     Public TaskUID As Guid?
-    Public Type As TerminArten = 0
+    Public Type As TerminArten = TerminArten.Termin
 
 End Class
 End Namespace
