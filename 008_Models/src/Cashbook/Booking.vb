@@ -234,7 +234,7 @@ Namespace Cashbook
 
         Public ReadOnly Property PlanRealDifference As Decimal
             Get
-                Return RealValue - CDec(PlannedValue)
+                Return RealValue - PlannedValue
             End Get
 
         End Property
