@@ -185,15 +185,13 @@ Public Class PresenceListEntry
 
 	Public ReadOnly Property PresenceState As PresenceStates
 		Get
-			' Bit 1 is stamped in and bit 2 stamped out, so a stamp-out wins over a stamp-in; the
-			' cast in case 1 relies on PresenceStates having value 2 for an open break and 1
-			' otherwise.
+			' Bit 1 is stamped in and bit 2 stamped out, so a stamp-out wins over a stamp-in.
 			Select Case If(HasStampedIn, 1, 0) Or If(HasStampedOut, 2, 0)
 				Case 0
 					Return PresenceStates.Expected
 
 				Case 1
-					Return CType(If(HasOpenBreak, 2, 1), PresenceStates)
+					Return If(HasOpenBreak, PresenceStates.InBreak, PresenceStates.Present)
 				Case 2, 3
 					Return PresenceStates.StampedOut
 			End Select
@@ -337,17 +335,17 @@ Public Class PresenceListEntry
     ''' </summary>
     Private Sub SetDaysToBirthday()
         If _birthday.HasValue Then
-            Dim _AaktualYear As Integer = Day.Year
-            Dim _BmonatGTA As Integer = _birthday.Value.Month
-            Dim _CtagGTA As Integer = _birthday.Value.Day
+            Dim currentYear As Integer = Day.Year
+            Dim birthdayMonth As Integer = _birthday.Value.Month
+            Dim birthdayDay As Integer = _birthday.Value.Day
             ' A 29 February birthday counts as 1 March in non-leap years; otherwise the Date
             ' constructor would throw.
-            If Not Date.IsLeapYear(_AaktualYear) AndAlso _BmonatGTA = 2 And _CtagGTA = 29 Then
-                _BmonatGTA = 3
-                _CtagGTA = 1
+            If Not Date.IsLeapYear(currentYear) AndAlso birthdayMonth = 2 And birthdayDay = 29 Then
+                birthdayMonth = 3
+                birthdayDay = 1
             End If
-            Dim _dGTADate = New Date(_AaktualYear, _BmonatGTA, _CtagGTA)
-            _daysToBirthday = Day.Subtract(_dGTADate).TotalDays
+            Dim birthdayThisYear = New Date(currentYear, birthdayMonth, birthdayDay)
+            _daysToBirthday = Day.Subtract(birthdayThisYear).TotalDays
         Else
             ' Marks "no birthday known" with a value outside any real distance.
             _daysToBirthday = 999
