@@ -15,7 +15,7 @@ Public MustInherit Class Win32_ManagementObjectHelper
     Public Enum Win32ClassEnum
         Win32_BIOS
         Win32_LogicalDisk
-        Win32_MotherboardDevice
+        Win32_MatherboardDevice
         Win32_OperatingSystem
         Win32_Processor
         Win32_Product
@@ -67,6 +67,7 @@ Public MustInherit Class Win32_ManagementObjectHelper
     End Function
     ''' <summary>
     ''' Path.ClassName is compared with the returned string, not with the enum member name.
+    ''' Win32_MatherboardDevice maps to "Win32_MotherboardDevice".
     ''' </summary>
     Public Shared Function GetWin32ClassName(Win32Class As Win32ClassEnum) As String
         Select Case Win32Class
@@ -74,7 +75,7 @@ Public MustInherit Class Win32_ManagementObjectHelper
                 Return "Win32_BIOS"
             Case Win32ClassEnum.Win32_LogicalDisk
                 Return "Win32_LogicalDisk"
-            Case Win32ClassEnum.Win32_MotherboardDevice
+            Case Win32ClassEnum.Win32_MatherboardDevice
                 Return "Win32_MotherboardDevice"
             Case Win32ClassEnum.Win32_OperatingSystem
                 Return "Win32_OperatingSystem"

@@ -14,7 +14,9 @@ Public Class Win32_MotherboardDevice
     ''' class still raises ArgumentException from the helper.
     ''' </summary>
     Public Sub New(ManagementObject As ManagementObject)
-        Win32_ManagementObjectHelper.CreateWin32Instance(Me, ManagementObject, Win32_ManagementObjectHelper.Win32ClassEnum.Win32_MotherboardDevice)
+        ' The member name is used as it stands and maps to the WMI class
+        ' "Win32_MotherboardDevice".
+        Win32_ManagementObjectHelper.CreateWin32Instance(Me, ManagementObject, Win32_ManagementObjectHelper.Win32ClassEnum.Win32_MatherboardDevice)
     End Sub
 
 
