@@ -168,7 +168,7 @@ Namespace Plans
       ElseIf intervalStart.HasValue And Not intervalEnd.HasValue Then
         ' timeEnd.Value is safe here and on the next branch. The first branch already returned if
         ' the time plan has neither bound.
-        Return If(intervalStart.Value <= If(timeStart, timeEnd.Value), OverlappingTypes.OverlappingAtStart, OverlappingTypes.None)
+        Return If(intervalStart.Value <= If(timeStart, timeEnd.Value), OverlappingTypes.OverlappingAtStart, If(Not timeEnd.HasValue OrElse timeEnd.Value > intervalStart.Value, OverlappingTypes.OverlappingAtEnd, OverlappingTypes.None))
       ElseIf Not intervalStart.HasValue And intervalEnd.HasValue Then
         Return If(If(timeStart, timeEnd.Value) < intervalEnd.Value, OverlappingTypes.OverlappingAtEnd, OverlappingTypes.None)
       ElseIf timeStart.HasValue And timeEnd.HasValue Then
