@@ -64,7 +64,7 @@ Public Class ServiceBrokerCommands
         Catch ex As Exception
             Throw ex
         End Try
-        Return False
+        Return True
     End Function
 End Class
 End Namespace
