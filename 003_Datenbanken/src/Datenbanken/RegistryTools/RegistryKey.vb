@@ -70,7 +70,9 @@ Namespace Datenbanken.RegistryTools
                     lbuff = 1024
                     regValue = New StringBuilder(1024)
                     'Read the value
-                    RegistryKey.RegQueryValueEx(hKey, inPropertyName, 0, lValueType, regValue, lbuff)
+                    If RegistryKey.RegQueryValueEx(hKey, inPropertyName, 0, lValueType, regValue, lbuff) <> 0 Then
+                        Return Nothing
+                    End If
                     Return regValue.ToString
                 Else
                     Return Nothing
@@ -220,8 +222,11 @@ Namespace Datenbanken.RegistryTools
                 Dim regsubkey = Me.OpenCreateSubKey(Me._MainRegistryHive, Me._strBasisPath, strSubKey, True, True)
 
                 If regsubkey IsNot Nothing Then
-                    regsubkey.SetValue(strValueName, strDefaultValue)
-                    regsubkey.Close()
+                    Try
+                        regsubkey.SetValue(strValueName, strDefaultValue)
+                    Finally
+                        regsubkey.Close()
+                    End Try
 
                     blnIsValid = True
                 End If
@@ -329,7 +334,11 @@ Namespace Datenbanken.RegistryTools
             If regsubkey Is Nothing Then
                 Return Nothing
             Else
-                Return regsubkey.GetSubKeyNames()
+                Try
+                    Return regsubkey.GetSubKeyNames()
+                Finally
+                    regsubkey.Close()
+                End Try
             End If
         End Function
 
@@ -353,13 +362,17 @@ Namespace Datenbanken.RegistryTools
             If regsubkey Is Nothing Then
                 Return Nothing
             Else
-                Return regsubkey.GetValueNames()
+                Try
+                    Return regsubkey.GetValueNames()
+                Finally
+                    regsubkey.Close()
+                End Try
             End If
         End Function
 
         ''' <summary>
         ''' The registry has no rename operation, so the whole tree is copied under the new name and
-        ''' the old one is then deleted. Errors go to a message box, and the result is True on every
+        ''' the old one is then deleted if the copy succeeded. Errors go to a message box, and the result is True on every
         ''' path.
         ''' </summary>
         Public Shared Function RenameSubKey(ByVal parentKey As Microsoft.Win32.RegistryKey, _
@@ -368,8 +381,9 @@ Namespace Datenbanken.RegistryTools
             Try
                 ' The copy must run before the delete, because the source tree no longer exists
                 ' afterwards.
-                CopyKey(parentKey, subKeyName, newSubKeyName)
-                parentKey.DeleteSubKeyTree(subKeyName)
+                If CopyKey(parentKey, subKeyName, newSubKeyName) Then
+                    parentKey.DeleteSubKeyTree(subKeyName)
+                End If
             Catch ex As Exception
                 MessageBox.Show(ex.Message, My.Application.Info.AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
@@ -378,13 +392,16 @@ Namespace Datenbanken.RegistryTools
 
         ''' <summary>
         ''' Creates or opens the destination under the same parent, then copies all values and
-        ''' subkeys. The source is opened read-only. Errors raised inside the recursion are shown
-        ''' there and do not change the result.
+        ''' subkeys. The source is opened read-only. Errors raised inside the recursion are passed
+        ''' up, shown here and make the result False.
         ''' </summary>
         Public Shared Function CopyKey(ByVal ParentRegistryKey As Microsoft.Win32.RegistryKey, ByVal strKeyNameToCopy As String, ByVal strNewKeyName As String) As Boolean
             Try
-                Dim DestinationRegistryKey As Microsoft.Win32.RegistryKey = ParentRegistryKey.CreateSubKey(strNewKeyName)
-                RecurseCopyKey(ParentRegistryKey.OpenSubKey(strKeyNameToCopy), DestinationRegistryKey)
+                Using DestinationRegistryKey As Microsoft.Win32.RegistryKey = ParentRegistryKey.CreateSubKey(strNewKeyName)
+                    Using SourceRegistryKey As Microsoft.Win32.RegistryKey = ParentRegistryKey.OpenSubKey(strKeyNameToCopy)
+                        RecurseCopyKey(SourceRegistryKey, DestinationRegistryKey)
+                    End Using
+                End Using
             Catch ex As Exception
                 MessageBox.Show(ex.Message, My.Application.Info.AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return False
@@ -404,15 +421,17 @@ Namespace Datenbanken.RegistryTools
                 Next
                 'Iterate Subkeys, Creating and Copying
                 For Each subKeyName As String In SourceRegistryKey.GetSubKeyNames()
-                    Dim subSource As Microsoft.Win32.RegistryKey = SourceRegistryKey.OpenSubKey(subKeyName)
-                    'Create subkey
-                    Dim subDestination As Microsoft.Win32.RegistryKey = DestinationRegistryKey.CreateSubKey(subKeyName)
-                    ' Recursion depth follows the source tree. CreateSubKey opens a destination
-                    ' subkey that already exists, so its contents are merged into.
-                    RecurseCopyKey(subSource, subDestination)     ' Recursive Call
+                    Using subSource As Microsoft.Win32.RegistryKey = SourceRegistryKey.OpenSubKey(subKeyName)
+                        'Create subkey
+                        Using subDestination As Microsoft.Win32.RegistryKey = DestinationRegistryKey.CreateSubKey(subKeyName)
+                            ' Recursion depth follows the source tree. CreateSubKey opens a destination
+                            ' subkey that already exists, so its contents are merged into.
+                            RecurseCopyKey(subSource, subDestination)     ' Recursive Call
+                        End Using
+                    End Using
                 Next
             Catch ex As Exception
-                MessageBox.Show(ex.Message, My.Application.Info.AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Throw
             End Try
         End Sub
 
@@ -462,6 +481,7 @@ Namespace Datenbanken.RegistryTools
             ' Zuerst einmal mit den höchsten Permissions versuchen, falls möglich
             Try
                 regKey = strKeyBase.OpenSubKey(strKeyPath, rp)
+                If regKey IsNot Nothing Then regKey.Close()
             Catch ex As Exception
             End Try
 
