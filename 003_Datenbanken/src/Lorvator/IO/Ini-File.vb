@@ -466,10 +466,11 @@ Public Class IniFile
         If String.IsNullOrEmpty(KeyName) Then Throw New KeyNotFoundException(Nothing)
         Dim SectionObj As Section = Me.FindSection(SectionName, False)
 
-        ' A missing section is appended after all existing ones.
+        ' A missing section is appended after all existing ones. A missing nameless section is
+        ' put first instead.
         If SectionObj Is Nothing Then
             SectionObj = New Section(SectionName)
-            Me.Sections.Add(SectionObj)
+            If SectionName Is Nothing Then Me.Sections.Insert(0, SectionObj) Else Me.Sections.Add(SectionObj)
         End If
 
         Dim KeyObj As Key = SectionObj.FindKey(KeyName, False)
@@ -547,7 +548,7 @@ Public Class IniFile
                 ' A nameless section is written without a header, so it has to stay first to read
                 ' back as itself. If one already leads the list, the keys are merged into it;
                 ' otherwise this section moves to the front before its name is cleared.
-                If Sections(0).Name Is Nothing Then
+                If Sections(0).Name Is Nothing AndAlso Sections(0) IsNot SectionObj Then
                     Sections(0).Keys.AddRange(SectionObj.Keys)
                     Me.Sections.Remove(SectionObj)
                     Me.Status = EStatus.Changes
