@@ -85,7 +85,7 @@ Public Class FSpreadOutput
         ' so this substitutes today.
         If Now = Nothing Then Now = Date.Now.Date
         If String.IsNullOrEmpty(Titel) Then Titel = String.Empty
-        If String.IsNullOrEmpty(Name) Then Name = String.Empty
+        If String.IsNullOrEmpty(Notiz) Then Notiz = String.Empty
         ' With no period given, the date's month and year are used, e.g. "Mär 2024" under a German
         ' culture.
         If String.IsNullOrEmpty(Zeitraum) Then Zeitraum = Now.ToString("MMM yyyy")
@@ -101,7 +101,7 @@ Public Class FSpreadOutput
             _strOldFooter = .Footer
 
             .Header = .Header.Replace("%Titel%", Titel)
-            .Header = .Header.Replace("%Name%", Name)
+            .Header = .Header.Replace("%Name%", Notiz)
             .Header = .Header.Replace("%Zeitraum%", Zeitraum)
             .Header = .Header.Replace("%Tagesdatum%", Now.ToShortDateString)
             .Header = .Header.Replace("%Wochentag%", Now.DayOfWeek.ToString)
@@ -162,7 +162,7 @@ Public Class FSpreadOutput
         If String.IsNullOrEmpty(Name) Then Name = String.Empty
         If String.IsNullOrEmpty(Straße) Then Straße = String.Empty
         If String.IsNullOrEmpty(PLZOrt) Then PLZOrt = String.Empty
-        If String.IsNullOrEmpty(Zeitraum) Then Zeitraum = DateAndTime.Now.ToString("MMM yyyy")
+        If String.IsNullOrEmpty(Zeitraum) Then Zeitraum = Now.ToString("MMM yyyy")
 
         With _SheetView.PrintInfo
             If .Header = Nothing Then .Header = String.Empty
@@ -176,8 +176,8 @@ Public Class FSpreadOutput
             .Header = .Header.Replace("%Fa_Straße%", Straße)
             .Header = .Header.Replace("%Fa_PLZ-Ort%", PLZOrt)
             .Header = .Header.Replace("%Zeitraum%", Zeitraum)
-            .Header = .Header.Replace("%Tagesdatum%", DateAndTime.Now.ToShortDateString)
-            .Header = .Header.Replace("%Wochentag%", DateAndTime.Now.DayOfWeek.ToString)
+            .Header = .Header.Replace("%Tagesdatum%", Now.ToShortDateString)
+            .Header = .Header.Replace("%Wochentag%", Now.DayOfWeek.ToString)
 
             Dim versionParts() As String = Application.ProductVersion.Split("."c)
             ReDim Preserve versionParts(versionParts.Length - 2)
@@ -278,6 +278,7 @@ Public Class FSpreadOutput
                 .SmartPrintRules = rules
                 .UseSmartPrint = SmartPrint
             Else
+                .UseSmartPrint = False
                 .Orientation = CType(cboOrientation.SelectedIndex, FarPoint.Win.Spread.PrintOrientation)
                 .ZoomFactor = Convert.ToSingle(nudZoom.Value / 100)
             End If
