@@ -170,7 +170,7 @@ Public Class MoveToNextEditableCell
             ' After this, an empty block size is replaced by the sheet's column and row count;
             ' for example, 10 columns by 50 rows gives Size(10, 50). The value is kept in the
             ' field, so later changes to the sheet size are not picked up.
-            Spread.SuspendLayout()
+            If Not blnLayoutWasSuspended Then Spread.SuspendLayout()
 
             ' Init stuff
             If _BlockSize = Nothing OrElse _BlockSize.IsEmpty Then
@@ -192,22 +192,16 @@ Public Class MoveToNextEditableCell
             intCol = celFirst.Column.Index
             intRow = celFirst.Row.Index
 
-            ' The loop stops without moving when the block-relative position returns to this
-            ' start.
+            ' The loop stops without moving when the block and block-relative position return
+            ' to this start.
             Dim intCurCol As Integer = intCol
             Dim intCurRow As Integer = intRow
+            Dim intCurBlock As Integer = intBlockIndex
 
             Dim blnNewCell As Boolean = False
             Do
                 ' Next column
                 intCol += 1
-
-                ' Did we make a complete rotation through the available blocks and cells
-                If intCol = intCurCol And intRow = intCurRow Then
-                    ' Leaving here keeps blnNewCell False, so no events are raised and the
-                    ' active cell does not change.
-                    Exit Do
-                End If
 
                 ' Step events are only flagged here and raised once a target is found. Each
                 ' one fires at most once per action, however many rows or blocks are crossed,
@@ -254,6 +248,13 @@ Public Class MoveToNextEditableCell
 
                 End If
 
+                ' Did we make a complete rotation through the available blocks and cells
+                If intCol = intCurCol And intRow = intCurRow And intBlockIndex = intCurBlock Then
+                    ' Leaving here keeps blnNewCell False, so no events are raised and the
+                    ' active cell does not change.
+                    Exit Do
+                End If
+
                 ' Get the offset of this block
                 ptOffset = BlockIndexToOffset(intBlockIndex)
 
@@ -282,7 +283,7 @@ Public Class MoveToNextEditableCell
                 If blnNextBlock Then
                     RaiseEvent OnNextBlock(Spread, ActiveSheet, LastCellAffectedByEventOnNextBlock)
                 End If
-                If blnWrapBlock Then
+                If blnWrapBlock AndAlso _blnRaiseEventOnWrap Then
                     RaiseEvent OnWrapBlock(Spread, ActiveSheet, LastCellAffectedByEventOnWrapBlock)
                 End If
 
@@ -318,25 +319,16 @@ Public Class MoveToNextEditableCell
         Select Case _Direction
             Case EDirection.FirstRowsThenColumns
 
-                ' Each step past block 1 adds one block width plus the column gap. A total
-                ' beyond raster width times block width restarts at 0. Example: width 3, gap 1
-                ' and raster width 2 give 4 for block 2 and 0 for block 3, since 8 > 6.
-                For i As Integer = 2 To BlockIndex
-                    intHorizontalOffset += _BlockSize.Width + _intColumnsBetweenBlocks
-
-                    ' Reached the end/bottom of the block?
-                    If intHorizontalOffset > _BlockRaster.Width * _BlockSize.Width Then
-                        intHorizontalOffset = 0
-                    End If
-                Next
-
-                ' Same for the row offset, using block height, the row gap and raster height.
+                ' Each step past block 1 adds one block height plus the row gap. Past the last
+                ' raster row the row offset restarts at 0 and the column offset grows by one
+                ' block width plus the column gap.
                 For i As Integer = 2 To BlockIndex
                     intVerticalOffset += _BlockSize.Height + _intRowsBetweenBlocks
 
-                    ' Reached the end/bottom of the block?
-                    If intVerticalOffset > _BlockRaster.Height * _BlockSize.Height Then
+                    ' Reached the end/bottom of the raster?
+                    If intVerticalOffset >= _BlockRaster.Height * (_BlockSize.Height + _intRowsBetweenBlocks) Then
                         intVerticalOffset = 0
+                        intHorizontalOffset += _BlockSize.Width + _intColumnsBetweenBlocks
                     End If
                 Next
             Case EDirection.FirstColumnsThenRows
@@ -344,36 +336,20 @@ Public Class MoveToNextEditableCell
                 For i As Integer = 2 To BlockIndex
                     intHorizontalOffset += _BlockSize.Width + _intColumnsBetweenBlocks
 
-                    ' Reached the end/bottom of the block?
-                    If intHorizontalOffset > _BlockRaster.Width * _BlockSize.Width Then
+                    ' Reached the end/bottom of the raster?
+                    If intHorizontalOffset >= _BlockRaster.Width * (_BlockSize.Width + _intColumnsBetweenBlocks) Then
                         intHorizontalOffset = 0
-                    End If
-                Next
-
-                For i As Integer = 2 To BlockIndex
-                    intVerticalOffset += _BlockSize.Height + _intRowsBetweenBlocks
-
-                    ' Reached the end/bottom of the block?
-                    If intVerticalOffset > _BlockRaster.Height * _BlockSize.Height Then
-                        intVerticalOffset = 0
+                        intVerticalOffset += _BlockSize.Height + _intRowsBetweenBlocks
                     End If
                 Next
             Case Else
                 For i As Integer = 2 To BlockIndex
                     intHorizontalOffset += _BlockSize.Width + _intColumnsBetweenBlocks
 
-                    ' Reached the end/bottom of the block?
-                    If intHorizontalOffset > _BlockRaster.Width * _BlockSize.Width Then
+                    ' Reached the end/bottom of the raster?
+                    If intHorizontalOffset >= _BlockRaster.Width * (_BlockSize.Width + _intColumnsBetweenBlocks) Then
                         intHorizontalOffset = 0
-                    End If
-                Next
-
-                For i As Integer = 2 To BlockIndex
-                    intVerticalOffset += _BlockSize.Height + _intRowsBetweenBlocks
-
-                    ' Reached the end/bottom of the block?
-                    If intVerticalOffset > _BlockRaster.Height * _BlockSize.Height Then
-                        intVerticalOffset = 0
+                        intVerticalOffset += _BlockSize.Height + _intRowsBetweenBlocks
                     End If
                 Next
         End Select
@@ -395,8 +371,8 @@ Public Class MoveToNextEditableCell
         ' last block. A raster with a zero side makes the count 0, and then 0 is returned.
         For i As Integer = 1 To _intBlockCount
             Dim ptOffset = BlockIndexToOffset(i)
-            ptOffset.X = ptOffset.X + (_BlockRaster.Width + _intColumnsBetweenBlocks)
-            ptOffset.Y = ptOffset.Y + (_BlockRaster.Height + _intRowsBetweenBlocks)
+            ptOffset.X = ptOffset.X + (_BlockSize.Width + _intColumnsBetweenBlocks) - 1
+            ptOffset.Y = ptOffset.Y + (_BlockSize.Height + _intRowsBetweenBlocks) - 1
 
             If Offset.X <= ptOffset.X And Offset.Y <= ptOffset.Y Then
                 Return i
