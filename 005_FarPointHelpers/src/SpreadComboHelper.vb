@@ -102,8 +102,8 @@ Public Class SpreadComboHelper
             For Each el As SpreadComboHelper.Element In List
                 ' Matching uses the stored value's Equals, so a boxed Integer 5 finds an
                 ' Integer 5 but not a Long 5, and the first match wins. An element whose
-                ' InternalValue is Nothing ends the search with -1.
-                If el.InternalValue.Equals(InternalValue) Then
+                ' InternalValue is Nothing is skipped.
+                If el.InternalValue IsNot Nothing AndAlso el.InternalValue.Equals(InternalValue) Then
                     Return IndexOf(el)
                 End If
             Next
