@@ -977,6 +977,8 @@ Public Class EnumNames
                 Return "Abgelehnt"
             Case NotwendigeUnterlageStatus.OK
                 Return "OK"
+            Case Else
+                Return Status.ToString
         End Select
     End Function
 
