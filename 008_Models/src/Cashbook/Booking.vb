@@ -251,9 +251,11 @@ Namespace Cashbook
 
                     ' When the amount leaves 1, the current total is kept and the unit price is
                     ' derived from it. For example, RealValue 12 with the amount going from 1 to 3
-                    ' gives Factor 4. The factor is stored unsigned.
+                    ' gives Factor 4. The factor keeps the sign of the total.
                     If oldAmount = 1 Then
-                        _factor = Math.Abs(RealValue / value)
+                        If value <> 0 Then
+                            _factor = RealValue / value
+                        End If
                         OnPropertyChanged("Factor")
                     Else
                         ' For any other old amount, the unit price is kept and the total is
@@ -308,7 +310,7 @@ Namespace Cashbook
                     ' previous planned factor, so no division takes place.
                     If oldAmount = 1 Then
                         If value <> 0 Then
-                            _plannedFactor = Math.Abs(CSng(PlannedValue) / value)
+                            _plannedFactor = CSng(PlannedValue) / value
                         End If
                         OnPropertyChanged("PlannedFactor")
                     Else
