@@ -1,5 +1,6 @@
 Imports System.Collections.ObjectModel
 Imports System.Collections.Specialized
+Imports System.ComponentModel
 
 Namespace Common.Collections
 
@@ -56,17 +57,20 @@ Namespace Common.Collections
         Public Overloads Sub RemoveAll(items As IEnumerable(Of T))
             If items IsNot Nothing Then
                 ' The HashSet snapshot lets the loop remove from Items without breaking its own
-                ' enumeration. Duplicates collapse, so a value present twice loses only its first
-                ' occurrence.
+                ' enumeration. Duplicates collapse, so every occurrence of a value is removed in
+                ' one pass.
                 Dim removed As HashSet(Of T) = New HashSet(Of T)(Me.Items)
 
                 For Each i As T In removed.Where(Function(s) items.Contains(s))
                     ' Writing to Items directly skips the per-item change events.
-                    Me.Items.Remove(i)
+                    Do While Me.Items.Remove(i)
+                    Loop
                 Next
 
-                ' One Reset is raised even when nothing matched. Only CollectionChanged fires,
-                ' with no PropertyChanged for Count.
+                ' One Reset is raised even when nothing matched, along with PropertyChanged
+                ' for Count and the indexer.
+                OnPropertyChanged(New PropertyChangedEventArgs("Count"))
+                OnPropertyChanged(New PropertyChangedEventArgs("Item[]"))
                 OnCollectionChanged(New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Reset))
             End If
         End Sub
@@ -82,6 +86,8 @@ Namespace Common.Collections
                     Me.Items.Add(i)
                 Next
 
+                OnPropertyChanged(New PropertyChangedEventArgs("Count"))
+                OnPropertyChanged(New PropertyChangedEventArgs("Item[]"))
                 OnCollectionChanged(New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Reset))
             End If
         End Sub
