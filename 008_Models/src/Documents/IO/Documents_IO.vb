@@ -46,9 +46,14 @@ Namespace Documents.IO
             _depth = depth
             _parent = parent
             ' This runs before the subfolders are loaded. Each descendant created afterwards
-            ' overwrites this node and its ancestors with its own depth, so the last-created node
-            ' decides the final value.
-            Me.MaxDepth = depth
+            ' raises this node and its ancestors to its own depth when that is deeper, so the
+            ' final value is the greatest depth in the tree.
+            _maxDepth = depth
+            Dim ancestor = parent
+            While ancestor IsNot Nothing AndAlso ancestor._maxDepth < depth
+                ancestor._maxDepth = depth
+                ancestor = ancestor._parent
+            End While
             Try
                 Dim directoryInfo = New System.IO.DirectoryInfo(directoryPath)
                 _name = directoryInfo.Name
@@ -71,10 +76,13 @@ Namespace Documents.IO
                 End If
             Catch ex As Exception
                 ' Any failure ends up here, including a blank or invalid path or denied access
-                ' while listing subfolders. The real folder name is then replaced, and this node
-                ' keeps no children.
-                _name = "Not Found"
-                _exists = False
+                ' while listing subfolders. If the folder could not be read at all, its name is
+                ' replaced; otherwise its real name and existence are kept. This node keeps no
+                ' children.
+                If _name Is Nothing Then
+                    _name = "Not Found"
+                    _exists = False
+                End If
                 _subDirectories = New LocalDirectory() {}
             End Try
         End Sub
