@@ -25,5 +25,9 @@ Public Class Wish
         End If
         Return [RETURN]
     End Function
+
+    Public Overrides Function GetHashCode() As Integer
+        Return Day.GetHashCode() Xor EmploymentUID.GetHashCode()
+    End Function
 End Class
 End Namespace
