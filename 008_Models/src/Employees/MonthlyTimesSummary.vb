@@ -25,13 +25,13 @@ Namespace Employees
         Public Property Month As Integer
 
         ''' <summary>
-        ''' Erster Tag des Monats im laufenden Jahr
+        ''' Erster Tag des Monats im Jahr Year
         ''' </summary>
         Public ReadOnly Property DayOfMonth() As Date
             Get
-                ' Takes the year from Today and never reads Year. Month must be 1 to 12, otherwise
+                ' Takes the year from Year. Month must be 1 to 12, otherwise
                 ' the Date constructor throws ArgumentOutOfRangeException.
-                Return New Date(Today.Year, Me.Month, 1)
+                Return New Date(Me.Year, Me.Month, 1)
             End Get
         End Property
 
