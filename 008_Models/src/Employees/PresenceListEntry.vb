@@ -290,7 +290,7 @@ Public Class PresenceListEntry
 			If Break > 0 Then
 				If (WorkHours >= 9 AndAlso Break < 0.75) OrElse (WorkHours >= 6 AndAlso Break < 0.5) Then
 					Return BreakStates.ToShort
-				ElseIf (WorkHours >= 6 AndAlso FirstBreakAt.HasValue) OrElse (FirstBreakAt.HasValue AndAlso (FirstBreakAt.Value - WorkStart.Value).TotalHours > 6) Then
+				ElseIf (WorkHours >= 6 AndAlso Not FirstBreakAt.HasValue) OrElse (FirstBreakAt.HasValue AndAlso (FirstBreakAt.Value - WorkStart.Value).TotalHours > 6) Then
 					Return BreakStates.ToLate
 				Else
                     Return BreakStates.Ok
