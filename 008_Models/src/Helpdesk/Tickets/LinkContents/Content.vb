@@ -279,7 +279,7 @@ Namespace Helpdesk.Tickets.LinkContents
 
     Public Property CreatorId As Guid Implements ICreatorContent.CreatorId
       Get
-        Return contentBase.CreatorId
+        Return If(contentBase?.CreatorId, Guid.Empty)
       End Get
       Set(value As Guid)
         If BaseSet AndAlso Not Object.Equals(contentBase.CreatorId, value) Then
