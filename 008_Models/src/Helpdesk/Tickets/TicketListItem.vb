@@ -40,6 +40,7 @@ Public MustInherit Class TicketListItem
         ' With a base item, this copy's wrappers read and write the base's data, and their change
         ' events are raised by the base, not by this copy.
         Dim b As TicketListItem = If(base, Me)
+        listenerOwner = b
         If base IsNot Nothing Then
             Id = base.Id
             ParentId = base.ParentId
@@ -121,6 +122,7 @@ Public MustInherit Class TicketListItem
     End Function
 
     Private disposedValue As Boolean
+    Private ReadOnly listenerOwner As TicketListItem
     Protected Overridable Sub Dispose(disposing As Boolean)
         If Not Me.disposedValue Then
             If disposing Then
@@ -134,7 +136,7 @@ Public MustInherit Class TicketListItem
                                                 FolderData,
                                                 StateData,
                                                 TypeData},
-                                                AddressOf Content_PropertyChanged)
+                                                AddressOf listenerOwner.Content_PropertyChanged)
             End If
         End If
         ' Set on every call, so a second Dispose does nothing.
