@@ -26,15 +26,15 @@ Namespace Planning
             Dim dayGroups = New ObservableCollection(Of DayPlans)()
             Dim day As Date = intervalStart
             Dim index As Integer = 0
-            While day <= intervalEnd
+            While day.Date <= intervalEnd.Date
                 dayGroups.Add(New DayPlans() With { _
                      .GroupId = id, _
                      .Day = day, _
                      .Index = index _
                  })
 
-                ' AddDays keeps the time of day. With a start of 1 March 10:00 and an end of 3
-                ' March 08:00, only two entries are built.
+                ' AddDays keeps the time of day, so the loop compares calendar dates only. With a
+                ' start of 1 March 10:00 and an end of 3 March 08:00, three entries are built.
                 day = day.AddDays(1)
                 index += 1
             End While
