@@ -804,11 +804,14 @@ Public Class Plan
             Me.BusinessDayChangeType = other.BusinessDayChangeType
             Me.BusinessId = other.BusinessId
             Me.BusinessName = other.BusinessName
+            Me.BusinessShortname = other.BusinessShortname
             Me.BusinessSortId = other.BusinessSortId
             Me.ChangedAt = other.ChangedAt
             Me.ChangedBy = other.ChangedBy
+            Me.CostcenterColor = other.CostcenterColor
             Me.CostcenterId = other.CostcenterId
             Me.CostcenterName = other.CostcenterName
+            Me.CostcenterSortId = other.CostcenterSortId
             Me.Costs = other.Costs
             Me.CostsModelId = other.CostsModelId
             Me.CreatedAt = other.CreatedAt
@@ -824,6 +827,7 @@ Public Class Plan
             Me.EmploymentCategory = other.EmploymentCategory
             Me.EmploymentCompanyId = other.EmploymentCompanyId
             Me.EmploymentCompanyName = other.EmploymentCompanyName
+            Me.EmploymentCode = other.EmploymentCode
             Me.EmploymentId = other.EmploymentId
             Me.EmploymentNickname = other.EmploymentNickname
             Me.EmploymentState = other.EmploymentState
