@@ -18,10 +18,9 @@ Namespace Rooms
                 Return _validFrom
             End Get
             Set(value As Date?)
-                ' A start later than the stored end moves the end forward by exactly one day, not
-                ' up to the new start.
+                ' A start later than the stored end moves the end forward up to the new start.
                 If Not value Is Nothing AndAlso Not _validUntil Is Nothing AndAlso value > _validUntil Then
-                    _validUntil = _validUntil.Value.AddDays(1)
+                    _validUntil = value
                 End If
                 _validFrom = value
                 RaiseEvent ValiditySpanChanged(Me)
@@ -32,10 +31,10 @@ Namespace Rooms
                 Return _validUntil
             End Get
             Set(value As Date?)
-                ' An end before the start is shifted one day later, so an end on the 9th against a
+                ' An end before the start is moved up to the start, so an end on the 9th against a
                 ' start on the 10th is stored as the 10th.
                 If Not value Is Nothing AndAlso Not _validFrom Is Nothing AndAlso value < _validFrom Then
-                    value = value.Value.AddDays(1)
+                    value = _validFrom
                 End If
                 _validUntil = value
                 RaiseEvent ValiditySpanChanged(Me)
