@@ -72,10 +72,14 @@ Public Class RoomReservation
         Me.EditorName = other.EditorName
         Me.EventId = other.EventId
         Me.EventName = other.EventName
+        Me.EventFrom = other.EventFrom
+        Me.EventUntil = other.EventUntil
         Me.From = other.From
         Me.Id = other.Id
         Me.MeetingId = other.MeetingId
         Me.MeetingName = other.MeetingName
+        Me.MeetingFrom = other.MeetingFrom
+        Me.MeetingUntil = other.MeetingUntil
         Me.Note = other.Note
         Me.Persons = other.Persons
         Me.PreparationFrom = other.PreparationFrom
@@ -86,6 +90,7 @@ Public Class RoomReservation
         Me.RoomName = other.RoomName
         Me.RoomColor = other.RoomColor
         Me.StateId = other.StateId
+        Me.StateColor = other.StateColor
         Me.TimeIntervals = other.TimeIntervals
         Me.Title = other.Title
         Me.TypeId = other.TypeId
@@ -102,7 +107,7 @@ Public Class RoomReservation
             From = .StartDate
             Until = .EndDate
             StateId = .StateId
-            StateColor = Me.StateColor
+            StateColor = .StateColor
             Title = .Titel
         End With
     End Sub
