@@ -66,8 +66,8 @@ Namespace Settlements
         Private _absences As IList(Of Absence) = New List(Of Absence)
 
         ''' <summary>
-        ''' A list passed in is stored as is, so later changes to it show up here. Any other
-        ''' sequence is copied into a new List. Nothing is replaced by an empty array.
+        ''' A writable list passed in is stored as is, so later changes to it show up here. Any other
+        ''' sequence is copied into a new List. Nothing is replaced by an empty List.
         ''' </summary>
         Public Property Absences As IEnumerable(Of Absence)
             Get
@@ -75,10 +75,10 @@ Namespace Settlements
             End Get
             Set(value As IEnumerable(Of Absence))
                 If value Is Nothing Then
-                    _absences = New Absence() {}
+                    _absences = New List(Of Absence)
                 Else
                     Dim list As IList(Of Absence) = TryCast(value, IList(Of Absence))
-                    _absences = If(list, New List(Of Absence)(value))
+                    _absences = If(list IsNot Nothing AndAlso Not list.IsReadOnly, list, New List(Of Absence)(value))
                 End If
             End Set
         End Property
