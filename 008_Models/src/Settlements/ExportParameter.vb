@@ -194,10 +194,10 @@ Public Property FirmUID As System.Guid
  End Function
 
  Friend Function AppendField(value As Double) As String
-  ' Formats with two decimals and no group separator in the current culture, then swaps only a '.'
+  ' Formats with two decimals and no group separator in the invariant culture, then swaps only a '.'
   ' for DecimalPointDelimiter. Example: 1234.5 becomes "1234.50", which with ',' turns into
   ' "1234,50".
-  Return value.ToString("0.00").Replace("."c, DecimalPointDelimiter)
+  Return value.ToString("0.00", System.Globalization.CultureInfo.InvariantCulture).Replace("."c, DecimalPointDelimiter)
  End Function
 
  Friend Function AppendField(value As Integer) As String
