@@ -72,7 +72,7 @@ Namespace Settlements
             definition.AppendLine("Fixed = 0")
             Dim filename = Path.Combine(OutputFolder, "Imp_LBW.ini")
             ' False overwrites any existing definition file rather than appending to it.
-            Using stream As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(filename, False)
+            Using stream As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(filename, False, ConfigurationFileEncoding)
                 stream.WriteLine(definition.ToString)
                 stream.Close()
             End Using
