@@ -130,8 +130,7 @@ Namespace Settlements
                 _lines.Append("kostenstelle#bwd;")
                 _lines.Append("kostentraeger#bwd;")
                 _lines.Append("la_eigene#bwd;")
-                ' Only layout 1 switches to pnr_betriebliche when external ids are used. Layout 2
-                ' always declares pnr#bwd.
+                ' Both layouts switch to pnr_betriebliche when external ids are used.
                 _lines.Append(String.Format("{0}", If(UseExternalEmployeeIds, "pnr_betriebliche#psd;", "pnr#bwd;")))
                 _lines.AppendLine()
                 _lines.AppendLine()
@@ -147,7 +146,7 @@ Namespace Settlements
                 _lines.Append("kostenstelle#bwd;")
                 _lines.Append("kostentraeger#bwd;")
                 _lines.Append("la_eigene#bwd;")
-                _lines.Append("pnr#bwd;")
+                _lines.Append(String.Format("{0}", If(UseExternalEmployeeIds, "pnr_betriebliche#psd;", "pnr#bwd;")))
                 _lines.Append("stunden_pro_tag#bwd;")
                 _lines.AppendLine()
 
