@@ -99,7 +99,7 @@ Namespace Settlements
                 For Each field As String In _fields
                     ' Is compares references. Since each list entry is its own string, only the
                     ' last column gets no delimiter after it.
-                    _lines.Append(String.Format("{0}{1}", field, If(field Is _fields.Last, GetChar(DelimiterEnum.None), GetChar(DelimiterEnum.Semicolon))))
+                    _lines.Append(String.Format("{0}{1}", field, If(field Is _fields.Last, GetChar(DelimiterEnum.None), GetChar(FieldDelimiter))))
                 Next
                 _lines.AppendLine()
 
@@ -128,7 +128,7 @@ Namespace Settlements
             If Not CreateDefinitionFile() Then Throw New Exception("Definition file could not be created.")
             If Not CreateHeader() Then Throw New Exception("Header could not be created.")
 
-            Dim linesWageTypes As New StringBuilder
+            Dim linesWageTypes As New StringBuilder(_lines.ToString())
 
             For Each settlement In settlements
 
