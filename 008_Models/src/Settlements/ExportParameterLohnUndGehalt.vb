@@ -464,6 +464,25 @@ Public Class ExportParameterLohnUndGehalt
             End Try
         Next
 
+        ' EnterReturn is trimmed as the CR and LF pair, because AppendLine ends each row with both
+        ' characters.
+        Dim recordDelimiters As Char() = If(RecordDelimiter = DelimiterEnum.EnterReturn,
+            New Char() {ControlChars.Cr, ControlChars.Lf},
+            New Char() {GetChar(RecordDelimiter)})
+
+        ' Strips trailing record delimiter characters from the end of the whole buffer once all
+        ' settlements are written. The loop also ends when the buffer is empty, so nothing is
+        ' indexed at length zero.
+        While _lines.Length > 0
+            Dim c = _lines(_lines.Length - 1)
+
+            If Not recordDelimiters.Contains(c) Then
+                Exit While
+            End If
+
+            _lines.Length -= 1
+        End While
+
         Return ExportParameter.Save(fileName, _lines, DataFileEncoding)
     End Function
 
@@ -477,25 +496,6 @@ Public Class ExportParameterLohnUndGehalt
         ' For each employee, all absence rows are written before that employee's wage type rows.
         ExportAbsences(employeeId, results)
         ExportWageTypes(employeeId, results, exportOptions)
-
-        ' EnterReturn is trimmed as the CR and LF pair, because AppendLine ends each row with both
-        ' characters.
-        Dim recordDelimiters As Char() = If(RecordDelimiter = DelimiterEnum.EnterReturn,
-            New Char() {ControlChars.Cr, ControlChars.Lf},
-            New Char() {GetChar(RecordDelimiter)})
-
-        ' Strips trailing record delimiter characters from the end of the whole buffer, not only
-        ' this settlement's rows. The loop also ends when the buffer is empty, so nothing is
-        ' indexed at length zero.
-        While _lines.Length > 0
-            Dim c = _lines(_lines.Length - 1)
-
-            If Not recordDelimiters.Contains(c) Then
-                Exit While
-            End If
-
-            _lines.Length -= 1
-        End While
 
         Return True
     End Function
@@ -613,7 +613,7 @@ Public Class ExportParameterLohnUndGehalt
                     ' passes, 1.25 fails, and 0.999 rounds to "1.00" and passes. Together with the
                     ' hours check, holiday values can run from 0.50 to 24.00 in half steps.
                     Dim valueText As String = absence.Value.ToString("0.00")
-                    If AbsenceKey.IsHoliday(absence.AbsenceTypeShortname) Then
+                    If AbsenceKey.IsHoliday(absence.AbsenceTypeExportName) Then
                         If Not valueText.EndsWith("50") AndAlso Not valueText.EndsWith("00") Then
                             Throw New Exception($"Urlaubstage ({absence.Value:0.00}) dürfen nur ganze oder halbe Tage sein.")
                         End If
