@@ -100,6 +100,10 @@ Namespace Settlements
             ' employee's name. Files are saved only after every settlement has succeeded, so a
             ' failure leaves no partial file.
             For Each settlement In settlements
+                If Not IsNumeric(ClientNumber) Then
+                    Throw New InvalidCastException("Die Mandatennummer muss bei Sage-Exporten numerisch sein!")
+                End If
+
                 Try
                     If Not ExportAbsences(settlement, modelResults, linesAbsences) Then
                         Throw New Exception(String.Format("Error while exporting absence data {0} {1}", settlement.EmployeeFirstName, settlement.EmployeeLastName))
