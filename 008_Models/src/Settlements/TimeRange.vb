@@ -88,9 +88,9 @@ Public Structure TimeRange
         ElseIf Me.Start >= higher.Start AndAlso Me.End <= higher.End Then
             Return EMPTY_RANGES
         ElseIf Me.Start >= higher.Start AndAlso Me.End >= higher.End Then
-            ' E.g. 08:00-16:00 minus 06:00-12:00 leaves 12:00-16:00. Pieces are rebuilt from
-            ' Me.Day and times of day.
-            Return {New TimeRange(Me.Day, higher.EndTime, Me.EndTime)}
+            ' E.g. 08:00-16:00 minus 06:00-12:00 leaves 12:00-16:00. The piece runs from
+            ' higher.End to Me.End.
+            Return {New TimeRange(higher.End, Me.End)}
         ElseIf Me.Start <= higher.Start AndAlso Me.End <= higher.End Then
             Return {New TimeRange(Me.Day, Me.StartTime, higher.StartTime)}
         Else
@@ -98,7 +98,7 @@ Public Structure TimeRange
             ' 12:00-16:00.
             Return {
                 New TimeRange(Me.Day, Me.StartTime, higher.StartTime),
-                New TimeRange(Me.Day, higher.EndTime, Me.EndTime)
+                New TimeRange(higher.End, Me.End)
             }
         End If
     End Function
