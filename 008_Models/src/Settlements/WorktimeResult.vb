@@ -67,9 +67,9 @@ Public Class WorktimeResult
     End Sub
 
     Public Sub UpdateFromTime(time As Worktime)
-        ' Day takes WorkStart including its time of day. Value and FactoredValue keep their
+        ' Day takes only the date part of WorkStart. Value and FactoredValue keep their
         ' previous values.
-        Day = time.WorkStart
+        Day = time.WorkStart.Date
         TimeBreak = time.Break
         TimeEnd = time.WorkEnd
         TimeHours = time.WorkedHours
