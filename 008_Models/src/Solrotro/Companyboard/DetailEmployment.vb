@@ -29,6 +29,7 @@ Namespace Solrotro.Companyboard
                 MyBase.EmploymentId = .EmploymentId
                 MyBase.EmployeeId = .EmployeeId
                 MyBase.Name = .Name
+                MyBase.EmploymentDescription = .EmploymentDescription
                 MyBase.Color = .Color
                 MyBase.SortPrefix = .SortPrefix
                 MyBase.SortId = .SortId
