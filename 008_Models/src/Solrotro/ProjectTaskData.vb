@@ -140,6 +140,7 @@ Namespace Solrotro
             Me.SimpleListItemCountTotal = data.SimpleListItemCountTotal
             Me.SortID = data.SortID
             Me.SortPrefix = data.SortPrefix
+            Me.SprintUID = data.SprintUID
             Me.StateIcon = data.StateIcon
             Me.StateInternal = data.StateInternal
             Me.StateName = data.StateName
@@ -202,6 +203,7 @@ Namespace Solrotro
                 _newData.SimpleListItemCountTotal = .SimpleListItemCountTotal
                 _newData.SortID = .SortID
                 _newData.SortPrefix = .SortPrefix
+                _newData.SprintUID = .SprintUID
                 _newData.StateIcon = .StateIcon
                 _newData.StateInternal = .StateInternal
                 _newData.StateName = .StateName
