@@ -232,6 +232,7 @@ Public Class SupportEntry
                 ' The TaskUID is copied as well, so the copy carries the source's identity.
                 Me.TaskUID = .TaskUID
                 Me.Text = .Text
+                Me.TicketID = .TicketID
                 Me.Titel = .Titel
 
 
