@@ -745,9 +745,9 @@ Namespace TaskManagement
                 Return Me._contextUID
             End Get
             Set(value As Guid?)
-                ' Compares against the local field rather than the effective value. With a base,
-                ' the write to both therefore depends on what this instance last held.
-                If Not Object.Equals(Me._contextUID, value) Then
+                ' Compares against the effective value, which includes the base, like the other
+                ' setters.
+                If Not Object.Equals(Me.ContextUID, value) Then
                     _contextUID = value
                     If Me.HasBase Then _base.ContextUID = value
                 End If
