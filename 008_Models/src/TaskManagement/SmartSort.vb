@@ -83,7 +83,7 @@ Namespace TaskManagement
             ' first match moves, and only one step. For example, [A, B, C] with B becomes [B, A,
             ' C].
             For i = 1 To _sortFields.Count - 1
-                If _sortFields(i).Equals(field) Then
+                If Equals(_sortFields(i), field) Then
                     Dim prev As SortField = _sortFields(i - 1)
                     _sortFields(i - 1) = field
                     _sortFields(i) = prev
@@ -103,7 +103,7 @@ Namespace TaskManagement
             ' The scan runs backwards from Count - 2 because the last index has no successor. When
             ' a field occurs twice, the later occurrence is the one that moves.
             For i = _sortFields.Count - 2 To 0 Step -1
-                If _sortFields(i).Equals(field) Then
+                If Equals(_sortFields(i), field) Then
                     Dim prev As SortField = _sortFields(i + 1)
                     _sortFields(i + 1) = field
                     _sortFields(i) = prev
@@ -120,9 +120,11 @@ Namespace TaskManagement
             If tasks Is Nothing OrElse _sortFields Is Nothing OrElse _sortFields.Count = 0 Then Return tasks
 
             Dim _orderedTasks As IOrderedEnumerable(Of TaskData) = Nothing
-            ' Only the first field may start the ordering with OrderBy. Using OrderBy again for a
-            ' later field would discard all earlier keys instead of refining them.
-            Dim sortField As SortField = _sortFields.First()
+            ' Only the first non-Nothing field may start the ordering with OrderBy. Using OrderBy
+            ' again for a later field would discard all earlier keys instead of refining them.
+            Dim firstIndex As Integer = _sortFields.FindIndex(Function(f) f IsNot Nothing)
+            If firstIndex < 0 Then Return tasks
+            Dim sortField As SortField = _sortFields(firstIndex)
             Select Case sortField.Order
                 Case SortOrders.Ascending
                     _orderedTasks = GetTasksSortedAscendingByField(tasks, sortField)
@@ -133,10 +135,10 @@ Namespace TaskManagement
             ' Later fields are chained with ThenBy, so they only decide among tasks still tied.
             ' For example, with [Priority descending, Name ascending], tasks (3,"b"), (1,"a"),
             ' (3,"a") come out as (3,"a"), (3,"b"), (1,"a").
-            For i As Integer = 1 To _sortFields.Count - 1
+            For i As Integer = firstIndex + 1 To _sortFields.Count - 1
                 sortField = _sortFields(i)
                 Dim field As SortField = sortField
-                ' Nothing entries after the first are skipped, and the remaining fields still
+                ' Nothing entries are skipped, and the remaining fields still
                 ' apply.
                 If field Is Nothing Then Continue For
 
