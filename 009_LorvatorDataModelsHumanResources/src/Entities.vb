@@ -228,11 +228,12 @@ Public Class Entities
             ' now stands in the database, and the pending values are then written over it.
             For Each entry As DbEntityEntry In ex.Entries
                 Dim newValues = entry.GetDatabaseValues()
-                ' Nothing means the row was deleted in the meantime. Marking the entry Added
-                ' makes the retry insert it again with its current values, instead of updating
-                ' a row that no longer exists.
+                ' Nothing means the row was deleted in the meantime. A pending delete is then
+                ' already done, so that entry is detached. Any other entry is marked Added,
+                ' which makes the retry insert it again with its current values, instead of
+                ' updating a row that no longer exists.
                 If newValues Is Nothing Then
-                    entry.State = EntityState.Added
+                    entry.State = If(entry.State = EntityState.Deleted, EntityState.Detached, EntityState.Added)
                 Else
                     ' Setting the original values to the stored ones makes the retry's
                     ' concurrency check match the current row. The client's current values
