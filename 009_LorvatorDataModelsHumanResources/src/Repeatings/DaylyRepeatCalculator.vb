@@ -41,7 +41,7 @@ Public Class DaylyRepeatCalculator : Implements IRepeatDateCalculator
         ' Both bounds are inclusive; an endDate before startDate gives an empty list.
         While date_ <= endDate
             If _weekdays(CInt(date_.DayOfWeek)) Then count.Add(date_)
-            date_ = date_.AddDays(1)
+            date_ = date_.AddDays(If(_interval > 1, _interval, 1))
         End While
 
         Return count
