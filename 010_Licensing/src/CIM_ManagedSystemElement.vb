@@ -119,7 +119,7 @@ Public Class CIM_ManagedSystemElement
                 ' Parse is case-sensitive and also accepts a numeric string, so "2" reads as
                 ' Degraded. Nothing, an empty string or an unknown name throws, which shows a
                 ' message box and reads as Error.
-                Return [Enum].Parse(GetType(StatusEnum), Me.Status)
+                Return [Enum].Parse(GetType(StatusEnum), Me.Status.Replace(" ", ""))
             Catch ex As Exception
                 MessageBox.Show(ex.ToString, My.Application.Info.AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return StatusEnum.Error
