@@ -141,9 +141,9 @@ Public NotInheritable Class TimeAndDate
             ThursdayOfWeek = ThursdayOfWeek.AddDays(3)
         End If
 
-        ' This uses the culture's own week rule and first weekday, so the result is only ISO week
-        ' numbering when the culture uses FirstFourDayWeek with Monday.
-        Return cultureInfo.Calendar.GetWeekOfYear(ThursdayOfWeek, cultureInfo.DateTimeFormat.CalendarWeekRule, cultureInfo.DateTimeFormat.FirstDayOfWeek)
+        ' This uses the ISO week rule and first weekday (FirstFourDayWeek with Monday), whatever
+        ' the culture's own settings are.
+        Return cultureInfo.Calendar.GetWeekOfYear(ThursdayOfWeek, CalendarWeekRule.FirstFourDayWeek, DayOfWeek.Monday)
 
     End Function
 
