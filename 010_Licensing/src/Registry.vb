@@ -69,7 +69,8 @@ Public Class Registry
     Public Sub CreateNewSubKey(ByVal strSubKey As String)
         ' Goes through the key opened in the constructor, so that key must have been opened
         ' writable.
-        mRegistryKey.CreateSubKey(strSubKey)
+        Dim objNewKey As RegistryKey = mRegistryKey.CreateSubKey(strSubKey)
+        If objNewKey IsNot Nothing Then objNewKey.Close()
     End Sub
 
     ''' <summary>
@@ -188,7 +189,11 @@ Public Class Registry
         If objKey Is Nothing Then
             Return Nothing
         Else
-            Return objKey.GetSubKeyNames
+            Try
+                Return objKey.GetSubKeyNames
+            Finally
+                objKey.Close()
+            End Try
         End If
 
     End Function
@@ -208,7 +213,11 @@ Public Class Registry
         If objKey Is Nothing Then
             Return Nothing
         Else
-            Return objKey.GetValueNames
+            Try
+                Return objKey.GetValueNames
+            Finally
+                objKey.Close()
+            End Try
         End If
 
     End Function
@@ -227,6 +236,10 @@ Public Class Registry
         Dim strBasedPath As String = mstrBasisPath & strSubkey
         Dim pType As RegistryKeyPermissionCheck
         objResult = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(strBasedPath, pType)
+        If objResult IsNot Nothing Then
+            objResult.Close()
+            objResult = Nothing
+        End If
 
         ' Under HKEY_CURRENT_USER and HKEY_LOCAL_MACHINE a missing key is created and then
         ' reopened. The caller then gets the access it asked for rather than the always-writable
@@ -249,6 +262,7 @@ Public Class Registry
                 objResult = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(strBasedPath, blnWriteable)
                 If objResult Is Nothing Then
                     objResult = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(strBasedPath)
+                    If objResult IsNot Nothing Then objResult.Close()
                     objResult = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(strBasedPath, blnWriteable)
 
                 End If
@@ -256,6 +270,7 @@ Public Class Registry
                 objResult = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(strBasedPath, blnWriteable)
                 If objResult Is Nothing Then
                     objResult = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(strBasedPath)
+                    If objResult IsNot Nothing Then objResult.Close()
                     objResult = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(strBasedPath, blnWriteable)
                 End If
             Case EMainRegistryBranch.HKEY_PERFORMANCE_DATA
