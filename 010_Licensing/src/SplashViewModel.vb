@@ -78,8 +78,8 @@ Public Class SplashViewModel : Inherits ViewModelBase : Implements IDisposable
             If Me.Header Is Nothing Then Me.Header = Header
             If Me.Body Is Nothing Then Me.Body = Body
             If Me.Footer Is Nothing Then Me.Footer = Footer
-            If Me.ApplicationImage Is Nothing Then Me.ApplicationImage = ApplicationImage
-            If Me.ApplicationIcon Is Nothing Then Me.ApplicationIcon = ApplicationIcon
+            If _ApplicationImage Is Nothing Then Me.ApplicationImage = ApplicationImage
+            If _ApplicationIcon Is Nothing Then Me.ApplicationIcon = ApplicationIcon
         End Try
 
         ' These thresholds are stored outside the Try, so they are set even when the settings
@@ -309,13 +309,17 @@ Public Class SplashViewModel : Inherits ViewModelBase : Implements IDisposable
     End Class
 
     ''' <summary>
-    ''' Disposes whatever image is current, including a bitmap the caller passed to Initialize.
-    ''' The caller must not use that bitmap afterwards.
+    ''' Disposes whatever image and icon are current, including bitmaps the caller passed to
+    ''' Initialize. The caller must not use those bitmaps afterwards.
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         If _ApplicationImage IsNot Nothing Then
             _ApplicationImage.Dispose()
             _ApplicationImage = Nothing
+        End If
+        If _ApplicationIcon IsNot Nothing Then
+            _ApplicationIcon.Dispose()
+            _ApplicationIcon = Nothing
         End If
     End Sub
 
