@@ -55,9 +55,9 @@ Public Class TimeRangeBoundViewModelBase
     Private _selectedFilterSpan As FilterTimeSpans = FilterTimeSpans.Week
 
     ''' <summary>
-    ''' Defaults to PreviousToLast, the first enum member.
+    ''' Defaults to Last, matching the initial dates.
     ''' </summary>
-    Private _selectedFilterTime As FilterTimeSpanActualities
+    Private _selectedFilterTime As FilterTimeSpanActualities = FilterTimeSpanActualities.Last
 
     Public ReadOnly Property FilterSpans As IEnumerable(Of NameValuePair(Of FilterTimeSpans))
         Get
