@@ -31,7 +31,7 @@ Option Strict On
             WhereClause = " where " & WhereClause
         End If
         Try
-            Using MOS As System.Management.ManagementObjectSearcher = New System.Management.ManagementObjectSearcher(String.Format("select * from {0}{1}", GetType(T).Name, WhereClause))
+            Using MOS As System.Management.ManagementObjectSearcher = New System.Management.ManagementObjectSearcher(String.Format("select * from {0} {1}", GetType(T).Name, WhereClause))
                 MOS.Get()
                 For Each MO As System.Management.ManagementBaseObject In MOS.Get()
                     objects.Add(CType(System.Activator.CreateInstance(GetType(T), MO), T))
