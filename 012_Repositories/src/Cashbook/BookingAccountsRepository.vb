@@ -58,11 +58,11 @@ Namespace Cashbook
 
         Public Function GetAccount(id As Guid) As BookingAccount Implements IBookingAccountsRepository.GetAccount
             ' Pending edits take precedence: changed first, then new. The store is queried only
-            ' when neither matches.
+            ' when neither matches and the id is not pending deletion.
             Dim result = Me._changedAccounts.FirstOrDefault(Function(x) x.AccountUID = id)
             If result Is Nothing Then result = Me._newAccounts.FirstOrDefault(Function(x) x.AccountUID = id)
 
-            If result Is Nothing Then
+            If result Is Nothing AndAlso Not Me._deletedAccounts.Contains(id) Then
                 Using context As HumanResources.Entities = Me._contextFactory.Invoke()
                     result = Me.GetAccounts(context).FirstOrDefault(Function(x) x.AccountUID = id)
                 End Using
