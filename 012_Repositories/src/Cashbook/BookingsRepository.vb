@@ -84,7 +84,7 @@ Namespace Cashbook
             ' batchId is matched against the run (LaufUID) of the booking's settlement, not
             ' against AbrechnungUID itself; locally the same run is read from SettlementBatchId.
             Dim result = GetBookings(Function(x) x.AbrechnungUID IsNot Nothing AndAlso x.Abrechnungen.LaufUID = batchId AndAlso Not x.Storniert)
-            HandleLocalChanges(result, Function(x) x.BookingUID, Function(x) x.SettlementBatchId IsNot Nothing AndAlso x.SettlementBatchId.Value = batchId)
+            HandleLocalChanges(result, Function(x) x.BookingUID, Function(x) x.SettlementBatchId IsNot Nothing AndAlso x.SettlementBatchId.Value = batchId AndAlso Not x.IsDeleted)
             Return result
         End Function
 
@@ -129,6 +129,7 @@ Namespace Cashbook
                 .Factor = x.Faktor,
                 .AccountUID = x.KontoUID,
                 .CostcenterUID = x.KostenstelleUID,
+                .CustomerUID = x.KundeUID,
                 .LinkType = x.LinkTyp,
                 .LinkUID = x.LinkUID,
                 .TaxAmount = x.MwSt,
@@ -429,6 +430,7 @@ Namespace Cashbook
                                .Faktor = c.Factor,
                                .KontoUID = c.AccountUID,
                                .KostenstelleUID = c.CostcenterUID,
+                               .KundeUID = c.CustomerUID,
                                .LinkTyp = c.LinkType,
                                .LinkUID = c.LinkUID,
                                .MwSt = c.TaxAmount,
