@@ -23,10 +23,10 @@ Partial Public Class LorvatorAccountsRepository
     End Sub
 
     Public Sub Add(ByVal account As LorvatorAccount) Implements ILorvatorAccountsRepository.Add
-        ' An account already marked as changed is not queued for insert. Adding first and then
+        ' An account already marked as changed is queued for insert too. Adding first and then
         ' marking it puts it in both sets: the update pass finds no row for it, and the insert
         ' carries its current values.
-        If account Is Nothing OrElse _changedAccounts.Contains(account) Then Exit Sub
+        If account Is Nothing Then Exit Sub
         _newAccounts.Add(account)
     End Sub
 
