@@ -54,6 +54,7 @@ Public Class SplitBookingsRepository
 
     Public Function GetItem(id As Guid) As SplitBooking Implements IGenericRepository(Of SplitBooking).GetItem
         ' Pending changed copies take precedence over new ones, and both over stored rows.
+        If _deletedBookings.Contains(id) Then Return Nothing
         Dim result As SplitBooking = _changedBookings.FirstOrDefault(Function(x) x.SplitBookingUID = id)
         If result Is Nothing Then result = _newBookings.FirstOrDefault(Function(x) x.SplitBookingUID = id)
         If result Is Nothing Then
