@@ -70,7 +70,7 @@ Namespace Common
             Dim holidays As List(Of Holiday) = (From x In context.FST_FeiertageZuordnungenSet
                                                 Join y In context.FST_FeiertageSet
                                                 On x.FeiertagUID Equals y.FeiertagUID
-                                                Where businessUID = x.BetriebUID AndAlso
+                                                Where (x.BetriebUID = businessUID OrElse x.BetriebUID = Guid.Empty) AndAlso
                                                       x.Aktiv AndAlso
                                                       y.Datum >= intervalStart AndAlso
                                                       y.Datum <= intervalEnd
@@ -136,13 +136,17 @@ Namespace Common
 
                     Dim h As HashSet(Of Date) = holidaysResult(Guid.Empty)
 
-                    ' Keys are copied with ToList because entries are reassigned inside the loop,
-                    ' and changing a Dictionary while enumerating its live Keys collection throws
-                    ' in .NET Framework.
-                    For Each betriebUID As Guid In holidaysResult.Keys.ToList()
+                    ' The requested businesses are enumerated instead of the live Keys collection,
+                    ' because entries are added or reassigned inside the loop, and changing a
+                    ' Dictionary while enumerating its Keys collection throws in .NET Framework.
+                    For Each betriebUID As Guid In businessList.Distinct()
 
                         If betriebUID <> Guid.Empty Then
-                            holidaysResult(betriebUID) = New HashSet(Of Date)(holidaysResult(betriebUID).Union(h))
+                            If holidaysResult.ContainsKey(betriebUID) Then
+                                holidaysResult(betriebUID) = New HashSet(Of Date)(holidaysResult(betriebUID).Union(h))
+                            Else
+                                holidaysResult(betriebUID) = New HashSet(Of Date)(h)
+                            End If
                         End If
                     Next
 
@@ -154,10 +158,14 @@ Namespace Common
                 If holidays2Result.ContainsKey(Guid.Empty) Then
                     Dim h As HashSet(Of Date) = holidays2Result(Guid.Empty)
 
-                    For Each betriebUID As Guid In holidays2Result.Keys.ToList()
+                    For Each betriebUID As Guid In businessList.Distinct()
 
                         If betriebUID <> Guid.Empty Then
-                            holidays2Result(betriebUID) = New HashSet(Of Date)(holidays2Result(betriebUID).Union(h))
+                            If holidays2Result.ContainsKey(betriebUID) Then
+                                holidays2Result(betriebUID) = New HashSet(Of Date)(holidays2Result(betriebUID).Union(h))
+                            Else
+                                holidays2Result(betriebUID) = New HashSet(Of Date)(h)
+                            End If
                         End If
                     Next
 
