@@ -28,6 +28,7 @@ Namespace Common
 			If layout IsNot Nothing Then
 				If _newLayouts.Contains(layout) Then
 					_newLayouts.Remove(layout)
+					_changedLayouts.Remove(layout)
 				Else
 					layout.IsDeleted = True
 					MarkAsChanged(layout)
