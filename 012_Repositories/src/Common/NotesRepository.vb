@@ -96,15 +96,15 @@ Namespace Common
                                                       (Not x.IsPrivate OrElse x.CreatorUID = employmentUID) AndAlso
                                                       (day Is Nothing OrElse (day IsNot Nothing AndAlso x.NoteDay IsNot Nothing AndAlso x.NoteDay.Value = day.Value))).ToList
 
-                ' This query is deferred, so it reads the pending lists when the caller enumerates
-                ' the result, after the context is disposed, not at call time.
-                Dim changed = From x In _changedNotes.Union(_newNotes) Where x.LinkType = linkType AndAlso x.LinkUID = linkId AndAlso
+                ' This query is materialized with ToList, so it reads the pending lists at call
+                ' time and later edits to them do not affect the result.
+                Dim changed = (From x In _changedNotes.Union(_newNotes) Where x.LinkType = linkType AndAlso x.LinkUID = linkId AndAlso
                                          Not _deletedNotes.Contains(x.NoteUID) AndAlso
                                          states.Contains(x.State) AndAlso
                                          (Not x.IsPrivate OrElse x.CreatorUID = employmentUID) AndAlso
-                                         (day Is Nothing OrElse (day IsNot Nothing AndAlso x.NoteDay IsNot Nothing AndAlso x.NoteDay.Value = day.Value))
-                ' Only the database part is materialized with ToList, so that part no longer needs
-                ' the disposed context when the result is enumerated later.
+                                         (day Is Nothing OrElse (day IsNot Nothing AndAlso x.NoteDay IsNot Nothing AndAlso x.NoteDay.Value = day.Value))).ToList
+                ' Both parts are materialized with ToList, so the result needs neither the disposed
+                ' context nor the pending lists when it is enumerated later.
                 result = all.Union(changed)
             End Using
             Return result
@@ -122,9 +122,9 @@ Namespace Common
                 Dim all = GetNotes(context).Where(Function(x) x.LinkType = linkTyp AndAlso x.LinkUID = linkId AndAlso
                                                       Not changedIDs.Contains(x.NoteUID) AndAlso
                                                       Not x.IsPrivate).ToList
-                Dim changed = From x In _changedNotes.Union(_newNotes) Where x.LinkType = linkTyp AndAlso x.LinkUID = linkId AndAlso
+                Dim changed = (From x In _changedNotes.Union(_newNotes) Where x.LinkType = linkTyp AndAlso x.LinkUID = linkId AndAlso
                                          Not _deletedNotes.Contains(x.NoteUID) AndAlso
-                                         Not x.IsPrivate
+                                         Not x.IsPrivate).ToList
                 result = all.Union(changed)
             End Using
             Return result
@@ -264,14 +264,16 @@ Namespace Common
                 context.SetAsReadOnly()
                 If states Is Nothing Then states = GetDefaultStates()
 
+                Dim changedIDs = (From x In _changedNotes Select x.NoteUID).Union(_deletedNotes)
                 Dim all = GetNotes(context).Where(Function(x) x.CreatorUID = employmentUID AndAlso
+                                                      Not changedIDs.Contains(x.NoteUID) AndAlso
                                                       states.Contains(x.State) AndAlso
                                                       ((Not x.MyDayDate.HasValue AndAlso x.ShowIn = NotizAnzeigenIn.MyDay) OrElse
                                                        (x.MyDayDate.HasValue AndAlso x.MyDayDate.Value >= MyDayStartDate AndAlso x.MyDayDate.Value <= MyDayEndDate AndAlso x.ShowIn = NotizAnzeigenIn.MyDay))).ToList
 
-                Dim changed = From x In _changedNotes.Union(_newNotes) Where x.CreatorUID = employmentUID AndAlso states.Contains(x.State) AndAlso
+                Dim changed = (From x In _changedNotes.Union(_newNotes) Where x.CreatorUID = employmentUID AndAlso states.Contains(x.State) AndAlso
                                                         ((Not x.MyDayDate.HasValue AndAlso x.ShowIn = NotizAnzeigenIn.MyDay) OrElse
-                                                         (x.MyDayDate.HasValue AndAlso x.MyDayDate.Value >= MyDayStartDate AndAlso x.MyDayDate.Value <= MyDayEndDate AndAlso x.ShowIn = NotizAnzeigenIn.MyDay))
+                                                         (x.MyDayDate.HasValue AndAlso x.MyDayDate.Value >= MyDayStartDate AndAlso x.MyDayDate.Value <= MyDayEndDate AndAlso x.ShowIn = NotizAnzeigenIn.MyDay))).ToList
 
                 result = (all.Union(changed))
             End Using
