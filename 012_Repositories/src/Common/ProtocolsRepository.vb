@@ -66,6 +66,8 @@ Namespace Common
 		Public Function GetProtocol(id As Guid) As Protocol Implements IProtocolsRepository.GetProtocol
 			Dim protocol As Protocol
 
+			If _deletedProtocols.Contains(id) Then Return Nothing
+
 			' Pending changed or new entries are returned without a database trip, and they take
 			' precedence over the stored row.
 			protocol = _changedProtocols.Union(_newProtocols).Where(Function(x) x.ProtocolUID = id).FirstOrDefault()
