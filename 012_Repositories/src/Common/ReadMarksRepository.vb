@@ -73,6 +73,8 @@ Namespace Common
 
             If result IsNot Nothing Then Return result
 
+            If _deletedMarks.Contains(id) Then Return Nothing
+
             Using context = _contextFactory.Invoke
 
                 result = GetMarks(context) _
