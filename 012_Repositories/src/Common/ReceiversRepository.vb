@@ -82,7 +82,7 @@ Namespace Common
 
             ' A receiver read from the database here is returned without SetReceiverInfo, so its
             ' name, short name, icon and colour are not filled.
-            If item Is Nothing Then
+            If item Is Nothing AndAlso Not _deletedReceivers.Contains(id) Then
                 Using context = _contextFactory.Invoke()
                     Return GetReceivers(context).FirstOrDefault(Function(x) x.AssignmentUID = id)
                 End Using
@@ -108,7 +108,7 @@ Namespace Common
 
                     ' Only a receiver read from the database gets its info filled here; one found
                     ' in the pending sets is returned as it is held.
-                    receiver = GetReceivers(context).FirstOrDefault(Function(x) x.LinkType = linkType AndAlso x.LinkUID = linkUID AndAlso
+                    receiver = GetReceivers(context).FirstOrDefault(Function(x) Not _deletedReceivers.Contains(x.AssignmentUID) AndAlso x.LinkType = linkType AndAlso x.LinkUID = linkUID AndAlso
                                                                                 x.ReceiverType = receiverType AndAlso x.ReceiverUID = receiverUID)
                     If receiver IsNot Nothing Then
                         SetReceiverInfo(context, New List(Of Receiver) From {receiver})
