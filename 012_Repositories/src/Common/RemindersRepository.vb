@@ -61,7 +61,7 @@ Namespace Common
 
             If reminder Is Nothing Then
                 Using context = _contextFactory()
-                    reminder = GetReminders(context).FirstOrDefault(predicate)
+                    reminder = GetReminders(context).Where(Function(x) Not _deletedReminders.Contains(x.ReminderUID)).FirstOrDefault(predicate)
                 End Using
             End If
 
