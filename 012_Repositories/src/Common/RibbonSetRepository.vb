@@ -89,11 +89,11 @@ Public Class [RibbonSetRepository]
             ' Changed sets are dropped from the stored results and appended again from memory, so
             ' their unsaved edits win. Sets appended here skip the role and user filter and the
             ' sort order.
-            Dim deletedRibbonSets = _changedRibbonSets.Select(Function(x) x.RibbonSetUID).Union(_deletedRibbonSets)
+            Dim deletedRibbonSets = _changedRibbonSets.Select(Function(x) x.RibbonSetUID)
 
-            Dim result As List(Of RibbonSet) = GetRibbonSets(context, roleUID, UserUID).Where(Function(x) deletedRibbonSets.Contains(x.RibbonSetUID) = False).ToList
+            Dim result As List(Of RibbonSet) = GetRibbonSets(context, roleUID, UserUID).Where(Function(x) deletedRibbonSets.Contains(x.RibbonSetUID) = False AndAlso _deletedRibbonSets.Contains(x.SettingUID) = False).ToList
 
-            Dim newColl = _changedRibbonSets.Union(_newRibbonSets).Where(Function(x) _deletedRibbonSets.Contains(x.RibbonSetUID) = False)
+            Dim newColl = _changedRibbonSets.Union(_newRibbonSets).Where(Function(x) _deletedRibbonSets.Contains(x.SettingUID) = False)
             result.AddRange(newColl)
 
             Return result
