@@ -50,6 +50,8 @@ Namespace Common
 
             Dim states = GetStates(Function(x) x.Typ = CInt(type) AndAlso (getDeleted OrElse Not x.Storno))
 
+            states.RemoveAll(Function(s) _changedStates.Any(Function(c) c.StateUID = s.StateUID) OrElse (Not getDeleted AndAlso _deletedStates.Contains(s.StateUID)))
+
             ' Pending additions and edits are appended after the sorted database rows. Their
             ' Storno flag is only written on save, so pending deletions are filtered by id here.
             localStates =
@@ -67,6 +69,8 @@ Namespace Common
             Dim localStates As IEnumerable(Of State)
 
             Dim states = GetStates(Function(x) x.Typ = CInt(type) AndAlso (getDeleted OrElse Not x.Storno) AndAlso x.InternerWert = internalState)
+
+            states.RemoveAll(Function(s) _changedStates.Any(Function(c) c.StateUID = s.StateUID) OrElse (Not getDeleted AndAlso _deletedStates.Contains(s.StateUID)))
 
             localStates =
                 From x In _changedStates.Union(_newStates)
