@@ -61,7 +61,7 @@ Namespace Common
       If (result Is Nothing) Then
         result = (From symbol In _changed Where (symbol.SymbolUID = id)).FirstOrDefault
       End If
-      If (result Is Nothing) Then
+      If (result Is Nothing) AndAlso Not _deleted.Any(Function(x) x.SymbolUID = id) Then
         result = GetSymbols(Function(x) (x.SymbolUID = id)).FirstOrDefault
       End If
 
