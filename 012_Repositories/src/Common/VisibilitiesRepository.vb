@@ -55,6 +55,8 @@ Public Class VisibilitiesRepository
         If (visibility Is Nothing) Then Exit Sub
         ' Queued new items are written in full by SaveNew, so they never also need an update.
         If (_new.Contains(visibility)) Then Exit Sub
+        ' Deleted items stay deleted, so they are never queued for an update.
+        If (_deleted.Contains(visibility.VisibilityUID)) Then Exit Sub
 
         _changed.Add(visibility)
     End Sub
