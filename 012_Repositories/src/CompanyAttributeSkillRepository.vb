@@ -151,7 +151,7 @@ Public Class CompanyAttributeSkillRepository
 
     Private Sub SaveDeletedCompanyAttributesSkills(context As Lorvator.DataModels.HumanResources.Entities)
         Dim deletedAttributesSkills = _deleted.Select(Function(id As Guid)
-                                                          Return New Models.EmployeesAdministration.Company.AttributeSkill With {.AttributeSkillUID = id}
+                                                          Return New Lorvator.DataModels.HumanResources.FST_Properties With {.PropertyUID = id}
                                                       End Function).ToList()
 
         For Each attributeSkill In deletedAttributesSkills
