@@ -313,10 +313,10 @@ Public Class CompanyDefaultWorkingShiftModelRepository
                                                                                                                  .SunAbsenceDays = c.FehlTagSO,
                                                                                                                  .Storno = c.Storno}).ToList
 
-            ' Union is lazy, so the result reflects the pending sets when it is enumerated,
-            ' not when this call returns. Only the stored list was run inside the Using, so
-            ' enumerating after the context is disposed does not touch it.
-            Return _changed.Union(_added).Union(companyDefaultWorkingShiftModels)
+            ' The union is copied to a list, so the result reflects the pending sets when this
+            ' call returns, not when it is enumerated. Only the stored list was run inside the
+            ' Using, so enumerating after the context is disposed does not touch it.
+            Return _changed.Union(_added).Union(companyDefaultWorkingShiftModels).ToList
         End Using
     End Function
 
