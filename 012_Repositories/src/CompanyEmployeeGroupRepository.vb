@@ -93,7 +93,7 @@ Public Class CompanyEmployeeGroupRepository
     End Sub
 
     Private Sub SaveDeletedCompanyEmployeeGroups(context As Lorvator.DataModels.HumanResources.Entities)
-        Dim deletedEmployeeGroups = _deleted.Select(Function(uid) New EmployeeGroup With {.EmployeeGroupUID = uid}).ToList
+        Dim deletedEmployeeGroups = _deleted.Select(Function(uid) New Lorvator.DataModels.HumanResources.FST_Mitarbeitergruppen With {.MitarbeitergruppeUID = uid}).ToList
 
         For Each group In deletedEmployeeGroups
             context.Entry(group).State = Data.Entity.EntityState.Deleted
@@ -131,11 +131,11 @@ Public Class CompanyEmployeeGroupRepository
                    .Storno = g.Storno
                    }).ToList
 
-            ' The result is lazy, so the pending sets are read when it is enumerated, not when
-            ' this method returns.
+            ' The result is built as a list here, so the pending sets are read when this method
+            ' returns, not when it is enumerated.
             Return _changed.
                 Union(_added).
-                Union(dbEmployeeGroups)
+                Union(dbEmployeeGroups).ToList
         End Using
     End Function
 End Class
