@@ -103,7 +103,7 @@ Public Class CompanyEmployeeSortGroupRepository
     End Sub
 
     Private Sub SaveDeletedCompanyEmployeeSortGroups(context As Entities)
-        Dim EmployeeSortGroups = _deleted.Select(Function(d) New EmployeeSortGroup() With {.EmployeeSortGroupUID = d}).ToList
+        Dim EmployeeSortGroups = _deleted.Select(Function(d) New FST_MitarbeiterSortiergruppen() With {.MitarbeiterSortiergruppeUID = d}).ToList
         For Each EmployeeSortGroup In EmployeeSortGroups
             context.Entry(EmployeeSortGroup).State = EntityState.Deleted
         Next
