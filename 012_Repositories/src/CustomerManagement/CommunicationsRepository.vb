@@ -75,9 +75,9 @@ Namespace CustomerManagement
                                      .TypeShortname = type.Kürzel,
                                      .TypeUID = x.TypUID}).ToList
 
-            ' Pending new and changed records are appended without checking customerIds. Deletions
+            ' Pending new and changed records for the requested customerIds are appended. Deletions
             ' still win over both.
-            Dim l = _changedCommunications.Union(_newCommunications).Where(Function(x) Not _deletedCommunications.Contains(x.CommunicationUID))
+            Dim l = _changedCommunications.Union(_newCommunications).Where(Function(x) Not _deletedCommunications.Contains(x.CommunicationUID) AndAlso customerIds.Contains(x.CustomerUID))
             communications.AddRange(l)
 
             Return communications
