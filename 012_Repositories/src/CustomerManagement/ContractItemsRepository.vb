@@ -108,7 +108,7 @@ Namespace CustomerManagement
 								contractIds.Contains(x.ContractUID)
 						)
 				).Union(_changedItems).Union(_newItems).
-						Where(Function(x) Not _deletedItems.Contains(x.ItemUID))
+						Where(Function(x) Not _deletedItems.Contains(x.ItemUID) AndAlso contractIds.Contains(x.ContractUID))
 			End Using
 		End Function
 
@@ -194,9 +194,9 @@ Namespace CustomerManagement
 				dto.Anzahl = item.Amount
 				dto.BetragBrutto = item.Price
 				dto.BetragMwSt = 19
-				' Net is gross minus 19 % of gross, rounded to two places; a price of 100 gives
-				' 81.00.
-				dto.BetragNetto = CSng(Math.Round(item.Price - item.Price * .19, 2))
+				' Net is gross divided by 1.19, rounded to two places; a price of 100 gives
+				' 84.03.
+				dto.BetragNetto = CSng(Math.Round(item.Price / 1.19, 2))
 				dto.GültigAb = item.ValidFrom
 				dto.GültigBis = item.ValidTo
 			Next
@@ -225,7 +225,7 @@ Namespace CustomerManagement
 							.ArtikelUID = x.ArticleUID,
 							.BetragBrutto = CSng(Math.Round(CDbl(x.Price), 2)),
 							.BetragMwSt = 19,
-							.BetragNetto = CSng(Math.Round(x.Price - x.Price * .19, 2)),
+							.BetragNetto = CSng(Math.Round(x.Price / 1.19, 2)),
 							.GültigAb = x.ValidFrom,
 							.GültigBis = x.ValidTo,
 							.VertragsObjektUID = x.ItemUID,
