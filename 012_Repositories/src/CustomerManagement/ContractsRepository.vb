@@ -38,6 +38,7 @@ Namespace CustomerManagement
             ' the database for it.
             If _newContracts.Contains(contract) Then
                 _newContracts.Remove(contract)
+                _changedContracts.Remove(contract)
                 Exit Sub
             End If
 
