@@ -58,10 +58,10 @@ Namespace CustomerManagement
 
         Public Function GetAddress(id As Guid) As CustomerAddress Implements ICustomerAddressesRepository.GetAddress
             ' Pending edits win over pending additions, and both win over the database. The
-            ' database is queried only when neither set holds the id.
+            ' database is queried only when neither set holds the id and it is not queued for deletion.
             Dim address = _changedAddresses.FirstOrDefault(Function(x) x.CustomerAddressUID = id)
             If address Is Nothing Then address = _newAddresses.FirstOrDefault(Function(x) x.CustomerAddressUID = id)
-            If address Is Nothing Then
+            If address Is Nothing AndAlso Not _deletedAddresses.Contains(id) Then
                 Using context = _contextFactory()
                     address = GetAddresses(context).FirstOrDefault(Function(x) x.CustomerAddressUID = id)
                 End Using
