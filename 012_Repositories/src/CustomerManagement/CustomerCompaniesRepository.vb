@@ -50,6 +50,8 @@ Namespace CustomerManagement
         Public Function GetCompany(id As Guid) As Models.CustomerManagement.CustomerCompany Implements Models.CustomerManagement.ICustomerCompaniesRepository.GetCompany
             ' Pending in-memory companies take precedence over the stored row. Returns Nothing
             ' when the id is found nowhere.
+            If _deletdCompanies.Contains(id) Then Return Nothing
+
             Dim result = _changedCompanies.FirstOrDefault(Function(x) x.CompanyUID = id)
             If result Is Nothing Then result = _newCompanies.FirstOrDefault(Function(x) x.CompanyUID = id)
 
