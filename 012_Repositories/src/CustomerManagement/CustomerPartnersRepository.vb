@@ -113,6 +113,7 @@ Namespace CustomerManagement
                                                .KundeUID = x.CustomerUID,
                                                .Notiz = x.Note,
                                                .PartnerUID = x.PartnerUID,
+                                               .SortId = x.SortId,
                                                .StatusUID = x.StateUID,
                                                .ZuweisungUID = x.CustomerPartnerUID})
 
