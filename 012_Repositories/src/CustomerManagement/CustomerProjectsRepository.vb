@@ -90,7 +90,7 @@ Namespace CustomerManagement
         Public Function GetItem(id As Guid) As CustomerProject Implements ICustomerProjectRepository.GetProject, IGenericRepository(Of CustomerProject).GetItem
             Dim item = _changedProjects.FirstOrDefault(Function(x) x.ProjectUID = id)
             If item Is Nothing Then item = _newProjects.FirstOrDefault(Function(x) x.ProjectUID = id)
-            If item Is Nothing Then
+            If item Is Nothing AndAlso Not _deletedProjects.Contains(id) Then
                 Using context = _contextFactory.Invoke
                     Return GetProjects(context).FirstOrDefault(Function(x) x.ProjectUID = id)
                 End Using
