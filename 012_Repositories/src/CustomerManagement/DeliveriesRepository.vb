@@ -58,6 +58,7 @@ Namespace CustomerManagement
                 If(_changedDeliveries.FirstOrDefault(Function(x) x.DeliveryUID = id),
                    _newDeliveries.FirstOrDefault(Function(x) x.DeliveryUID = id))
             If item IsNot Nothing Then Return item
+            If _deletedDeliveries.Contains(id) Then Return Nothing
             Using context = _contextFactory.Invoke
                 Return GetDeliveries(context).FirstOrDefault(Function(x) x.DeliveryUID = id)
             End Using
