@@ -91,7 +91,7 @@ Namespace CustomerManagement
             Dim entry As LicenseEntry = Enumerable.FirstOrDefault(Enumerable.Where(Enumerable.Union(Of LicenseEntry)(_changedEntries, _newEntries),
                                                                                    Function(x) x.LicenseEntryUID = id))
 
-            If entry Is Nothing Then
+            If entry Is Nothing AndAlso Not _deletedEntries.Contains(id) Then
 
                 Using context As Entities = _contextFactory.Invoke()
 
