@@ -34,6 +34,7 @@ Public Class LicenseKeysRepository
         ' A key that was never saved is simply dropped, so nothing is written for it.
         If (_newKeys.Contains(key)) Then
             _newKeys.Remove(key)
+            _changedKeys.Remove(key)
             Return
         End If
 
