@@ -78,12 +78,12 @@ Namespace CustomerManagement
 
                 Dim p_LoadedParticipations = (From x In context.KundenTeilnahmenSet Join y In context.KundenaktionenSet _
                                                On x.AktionUID Equals y.AktionUID _
-                                                    Where customerIds.Contains(x.KundeUID) _
+                                                    Where customerIds.Contains(x.KundeUID) AndAlso Not p_LoadedIDs.Contains(x.TeilnahmeUID) _
                                                     Select New CustomerParticipation With {.ActionDay = y.Datum, .ActionName = y.Bezeichnung, .ActionUID = x.AktionUID, .CustomerUID = x.KundeUID, .Note = x.Notiz, .ParticipationUID = x.TeilnahmeUID}).ToList
 
                 ' Pending participations exist only in memory, so they are appended to the loaded
                 ' rows for the requested customers.
-                Dim p_newParticipations = (From x In _changedParticipations.Union(_newParticipations) Where customerIds.Contains(x.CustomerUID) AndAlso Not _deletedParticipations.Contains(x.CustomerUID))
+                Dim p_newParticipations = (From x In _changedParticipations.Union(_newParticipations) Where customerIds.Contains(x.CustomerUID) AndAlso Not _deletedParticipations.Contains(x.ParticipationUID))
 
                 p_LoadedParticipations.AddRange(p_newParticipations)
 
