@@ -56,7 +56,7 @@ Public Class ProjectPartnersRepository
 
         If partner Is Nothing Then partner = _newPartners.FirstOrDefault(Function(x) x.PartnerUID = id)
 
-        If partner Is Nothing Then
+        If partner Is Nothing AndAlso Not _deletedPartners.Contains(id) Then
             Using context = _contextFactory.Invoke
                 partner = GetPartners(context).FirstOrDefault(Function(x) x.PartnerUID = id)
             End Using
