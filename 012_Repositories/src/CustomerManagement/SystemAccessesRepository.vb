@@ -87,7 +87,7 @@ Namespace CustomerManagement
                     AndAlso Not forbiddenUIDs.Contains(x.AccessUID)).ToList()
 
                 fromDb.AddRange(_changedAccesses.Union(_newAccesses).Where(Function(x) systemIds.Contains(x.SystemUID) _
-                    AndAlso Not _deletedAccesses.Contains(x.SystemUID)))
+                    AndAlso Not _deletedAccesses.Contains(x.AccessUID)))
 
                 Return fromDb
             End Using
