@@ -85,7 +85,7 @@ Namespace CustomerManagement
 
       If result Is Nothing Then result = _newUsers.FirstOrDefault(Function(x) x.UserUID = id)
 
-      If result Is Nothing Then
+      If result Is Nothing AndAlso Not _deletedUsers.Contains(id) Then
         Using context As Entities = _contextFactory()
           result = GetUsers(context).FirstOrDefault(Function(x) x.UserUID = id)
         End Using
