@@ -57,7 +57,7 @@ Public Class SystemsRepository
             system = _newSystems.FirstOrDefault(Function(x) x.SystemUID = id)
         End If
 
-        If system Is Nothing Then
+        If system Is Nothing AndAlso Not _deletedSystems.Contains(id) Then
             Using context = _contextFactory.Invoke
                 Return GetSystems(context).FirstOrDefault(Function(x) x.SystemUID = id)
             End Using
