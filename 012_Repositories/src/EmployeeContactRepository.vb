@@ -126,9 +126,9 @@ Public Class EmployeeContactRepository
     Public Function GetEmployeeContacts(employeeUID As Guid) As IEnumerable(Of Employee.Contact) Implements Employee.IContactRepository.GetEmployeeContacts
         Using context As Entities = _contextFactory.Invoke().SetAsReadOnly
             Dim contacts = (From x In _changed.Union(_added) Where x.EmployeeUID = employeeUID)
-            Dim contactUIDs = (From c In contacts Select c.ContactUID).ToList
+            Dim contactUIDs = (From c In contacts Select c.ContactUID).Concat(_deleted).ToList
             ' Rows that also exist as pending edits or additions are excluded here, so the
-            ' in-memory version wins in the result.
+            ' in-memory version wins in the result. Rows pending deletion are excluded too.
             Dim savedContacts = (From a In context.KontaktwegeSet
                                     Where a.LinkTyp = KontaktLinkTypen.Mitarbeiter AndAlso a.LinkUID = employeeUID AndAlso Not contactUIDs.Contains(a.KontaktwegUID)
                                     Select New Employee.Contact With {
@@ -153,7 +153,7 @@ Public Class EmployeeContactRepository
     Public Function GetEmployeeContacts(employeeUIDs As IEnumerable(Of Guid)) As IList(Of Employee.Contact) Implements Employee.IContactRepository.GetEmployeeContacts
         Using context As Entities = _contextFactory.Invoke().SetAsReadOnly
             Dim contacts = (From x In _changed.Union(_added) Where employeeUIDs.Contains(x.EmployeeUID))
-            Dim contactUIDs = (From c In contacts Select c.ContactUID).ToList
+            Dim contactUIDs = (From c In contacts Select c.ContactUID).Concat(_deleted).ToList
             Dim savedContacts = (From a In context.KontaktwegeSet
                                  Where a.LinkTyp = KontaktLinkTypen.Mitarbeiter AndAlso employeeUIDs.Contains(a.LinkUID) AndAlso Not contactUIDs.Contains(a.KontaktwegUID)
                                  Select New Employee.Contact With {
