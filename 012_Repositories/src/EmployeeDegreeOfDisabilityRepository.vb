@@ -155,7 +155,7 @@ Public Class EmployeeDegreeOfDisabilityRepository
             Dim changedEmployeeGraduations = _changed.Union(_added).Where(Function(x) x.EmployeeUID = employeeUID)
 
             ' A materialised UID list lets the query send the UIDs as constants.
-            Dim changedUlds = changedEmployeeGraduations.Select(Function(x) x.DegreeOfDisabilityUID).ToList
+            Dim changedUlds = changedEmployeeGraduations.Select(Function(x) x.DegreeOfDisabilityUID).Union(_deleted).ToList
 
             ' ToList runs the query before the context is disposed. Stored rows whose UID is
             ' pending are skipped.
