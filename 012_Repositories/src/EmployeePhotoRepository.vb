@@ -170,6 +170,10 @@ Public Class EmployeePhotoRepository : Implements Employee.IPhotoRepository
             Return model
         End If
 
+        If _deleted.Contains(id) Then
+            Return Nothing
+        End If
+
         Using context = _contextFactory.Invoke.SetAsReadOnly
 
             Dim value As ADR_Fotos = Await context.ADR_FotosSet.FindAsync(id)
