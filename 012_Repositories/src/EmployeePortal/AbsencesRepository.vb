@@ -61,7 +61,7 @@ Public Class AbsencesRepository
 
         If item Is Nothing Then item = _newAbsences.FirstOrDefault(Function(x) x.AbsenceUID = id)
 
-        If item Is Nothing Then
+        If item Is Nothing AndAlso Not _deletedAbsences.Contains(id) Then
             Using context = _contextFactory.Invoke
                 item = GetAbsences(context).FirstOrDefault(Function(x) x.AbsenceUID = id)
             End Using
@@ -159,6 +159,7 @@ Public Class AbsencesRepository
                 persistedAbsence.FehlzeitUID = absence.AbsenceUID
                 persistedAbsence.StartDatum = absence.Day
                 persistedAbsence.Status = absence.State
+                persistedAbsence.Statusnotiz = absence.StateNote
             End If
         Next
     End Sub
@@ -178,7 +179,8 @@ Public Class AbsencesRepository
                                                                                              .FehlzeitGruppeUID = x.GroupUID,
                                                                                              .FehlzeitUID = x.AbsenceUID,
                                                                                              .StartDatum = x.Day,
-                                                                                             .Status = x.State})
+                                                                                             .Status = x.State,
+                                                                                             .Statusnotiz = x.StateNote})
         context.ADR_FehlzeitenSet.AddRange(newAbsences)
     End Sub
 End Class
