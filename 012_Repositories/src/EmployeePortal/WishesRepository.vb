@@ -63,7 +63,7 @@ Namespace EmployeePortal
                 ' show up in results. Rows that equal queued wishes are merged by Union, and
                 ' queued deletes are hidden.
                 Dim staticWishModels = _changedWishes.Union(_newWishes).Select(Function(x) x).AsQueryable.Where(query.AsExpression)
-                Return loadedWishes.Union(staticWishModels) _
+                Return staticWishModels.Union(loadedWishes) _
                                    .Where(Function(x) Not _deletedWishes.Contains(x)) _
                                    .ToList
             End Using
