@@ -159,7 +159,7 @@ Public Class EmployeeRepository
 
         ' Wahlgeschlecht is set only when a row is inserted. Updates leave it unchanged.
         Dim dbEntries = _added.Select(Function(e) New HumanResources.ADR With {
-                                   .MitarbeiterUID = Guid.NewGuid,
+                                   .MitarbeiterUID = e.EmployeeUID,
                                    .SuchcodePräfix = e.SearchCodePrefix,
                                    .Suchcode = e.SearchCode,
                                    .Name = e.FamilyName,
