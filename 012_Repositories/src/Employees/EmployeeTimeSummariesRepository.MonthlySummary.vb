@@ -123,7 +123,7 @@ Namespace Employees
              Group Join plan In employmentPlanData On currentDay Equals plan.Buchungsdatum Into DayPlan = Sum(plan.Stunden)
              Let absence = employmentAbsenceData.FirstOrDefault(Function(z) z.StartDatum = currentDay)
              Let target = employmentTargetData.FirstOrDefault(Function(z) z.Datum = currentDay)
-             Let compensation = timeAccountCompensationData.FirstOrDefault(Function(z) z.Datum = currentDay)
+             Let compensation = timeAccountCompensationData.FirstOrDefault(Function(z) z.BeschäftigungUID = employment AndAlso z.Datum = currentDay)
              Select BookingDate = currentDay,
                     DayWorktime,
                     DayPlan,
