@@ -145,7 +145,7 @@ Namespace Employees
                 ' Only employments with no end date, or an end strictly after today, are kept; one
                 ' ending today is already dropped. Deleted rows and any state other than 2 are
                 ' also filtered out.
-                Return query.Where(Function(s) (Not s.EmploymentEnd.HasValue OrElse s.EmploymentEnd.HasValue AndAlso s.EmploymentEnd.Value > Date.Today) AndAlso Not s.IsDeleted AndAlso CInt(s.State) = 2 AndAlso (Not hasExcludes OrElse hasExcludes AndAlso exclude.Contains(s.EmploymentUID))).ToList()
+                Return query.Where(Function(s) (Not s.EmploymentEnd.HasValue OrElse s.EmploymentEnd.HasValue AndAlso s.EmploymentEnd.Value > Date.Today) AndAlso Not s.IsDeleted AndAlso CInt(s.State) = 2 AndAlso (Not hasExcludes OrElse hasExcludes AndAlso Not exclude.Contains(s.EmploymentUID))).ToList()
             End Using
         End Function
 
