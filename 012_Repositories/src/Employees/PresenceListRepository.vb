@@ -103,7 +103,8 @@ Namespace Employees
                 ' or has no expiry, is not done, and its read count is below its display count.
                 Dim relevantMessages = (From NE In context.NachrichtenempfängerSet
                                         Group Join LV In context.NachrichtenLesevermerkeSet
-                                            On NE.EmpfängerBeschäftigungUID Equals LV.BeschäftigungUID
+                                            On NE.EmpfängerBeschäftigungUID Equals LV.BeschäftigungUID _
+                                            And NE.NachrichtUID Equals LV.NachrichtUID
                                         Into Gelesen = Count()
                                         Where NE.EmpfängerBeschäftigungUID.HasValue _
                                             AndAlso NE.Nachrichten.Typ = communicationType _
