@@ -107,9 +107,11 @@ Public Class WorktimesRepository
         Dim filter = Function(x As Worktime) x.EventUID.HasValue AndAlso
                                              x.EventUID.Value = eventId AndAlso
                                              Not x.IsDeleted
+        Dim changedIds = New HashSet(Of Guid)(_changedTimes.Select(Function(x) x.TimeUID))
+        result.RemoveAll(Function(x) changedIds.Contains(x.TimeUID))
         result.AddRange(_changedTimes.Where(filter))
 
-        result.AddRange(_newTimes.Where(filter))
+        result.AddRange(_newTimes.Where(Function(x) filter(x) AndAlso Not changedIds.Contains(x.TimeUID)))
         Return result
     End Function
 
