@@ -202,7 +202,7 @@ Namespace EmployeesAdministration.Employment
             ' try local cache
             Dim assignedSettlementModel = _changed.Union(_added).Where(Function(x) x.AssignedSettlementModelUID = assignedSettlementModelUID).FirstOrDefault
 
-            If assignedSettlementModel Is Nothing Then
+            If assignedSettlementModel Is Nothing AndAlso Not _deleted.Contains(assignedSettlementModelUID) Then
 
                 Using context = _contextFactory.Invoke().SetAsReadOnly()
 
