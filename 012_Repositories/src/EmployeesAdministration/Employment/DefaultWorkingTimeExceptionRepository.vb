@@ -201,6 +201,7 @@ Namespace EmployeesAdministration.Employment
 			Dim entities = _added.Select(
 				Function(t)
 					Return New ADR_SollzeitenAusnahmen With {
+						.SollzeitenAusnahmeUID = t.DefaultWorkingTimeExceptionUID,
 						.BeschäftigungUID = t.EmploymentUID,
 						.ArbeitsplatzUID = t.WorkplaceUID,
 						.TätigkeitUID = t.ActivityUID,
