@@ -112,7 +112,7 @@ Public Class DutyStrokeRepository
     Public Function GetDutyStroke(dutyStrokeUID As Guid) As DutyStroke Implements IDutyStrokeRepository.GetDutyStroke
         ' Pending added or changed strokes take precedence over the stored row with the same UID.
         Dim dutyStroke = _changed.Union(_added).Where(Function(x) x.DutyStrokeUID = dutyStrokeUID).FirstOrDefault
-        If dutyStroke Is Nothing Then
+        If dutyStroke Is Nothing AndAlso Not _deleted.Contains(dutyStrokeUID) Then
             Using context = _contextFactory.Invoke.SetAsReadOnly
                 dutyStroke = GetDutyStrokes(context).FirstOrDefault(Function(x) x.DutyStrokeUID = dutyStrokeUID)
             End Using
@@ -126,7 +126,7 @@ Public Class DutyStrokeRepository
             Dim overriddenIDs = overridden.Select(Function(x) x.DutyStrokeUID).Distinct.ToList
             ' The stored rows are materialized first, so the union with pending strokes runs in
             ' memory. Stored rows that are overridden by a pending stroke are left out.
-            Return GetDutyStrokes(context).Where(Function(t) t.EmploymentUID = employmentUID AndAlso Not overriddenIDs.Contains(t.DutyStrokeUID)).ToList.Union(overridden).ToList
+            Return GetDutyStrokes(context).Where(Function(t) t.EmploymentUID = employmentUID AndAlso Not overriddenIDs.Contains(t.DutyStrokeUID)).ToList.Where(Function(t) Not _deleted.Contains(t.DutyStrokeUID)).Union(overridden).ToList
         End Using
     End Function
 
