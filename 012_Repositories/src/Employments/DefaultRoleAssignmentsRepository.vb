@@ -118,7 +118,9 @@ Partial Public Class DefaultRoleAssignmentsRepository
 		If _changed.Count > 0 OrElse _new.Count > 0 Then
 			Dim filterChanged = Function(ass As DefaultAssignment) companies.Contains(ass.CompanyId) AndAlso
 										businesses.Contains(ass.BusinessId) AndAlso
-										departments.Contains(ass.DepartmentId)
+										departments.Contains(ass.DepartmentId) AndAlso
+										(Not ass.EmploymentCategory.HasValue OrElse CInt(ass.EmploymentCategory.Value).Equals(entry.Mitarbeiterkategorie)) AndAlso
+										(Not ass.EmploymentGroupId.HasValue OrElse ass.EmploymentGroupId.Value.Equals(entry.MitarbeitergruppeUID))
 			' Changed Ones: When an entitiy got changed from the Database (from OUTSIDE this Repository) it would possibly no longer have the correct Role Selected.
 			' This has to be checked here & fixed.
 			assignments.AddRange(_changed.Where(filterChanged))
