@@ -63,7 +63,7 @@ Namespace Employments
         assignment = _newAssignments.FirstOrDefault(Function(x) x.AssignmentUID = id)
       End If
 
-      If assignment Is Nothing Then
+      If assignment Is Nothing AndAlso Not _deletedAssignments.Contains(id) Then
         Using context = _contextFactory.Invoke()
           assignment = GetAssignments(context).FirstOrDefault(Function(x) x.AssignmentUID = id)
         End Using
