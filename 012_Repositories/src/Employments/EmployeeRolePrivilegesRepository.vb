@@ -84,7 +84,7 @@ Namespace Employments
                 result = _newPrivileges.FirstOrDefault(Function(x) x.PrivilegeUID = id)
             End If
 
-            If result Is Nothing Then
+            If result Is Nothing AndAlso Not _deletedPrivileges.Contains(id) Then
                 Using context = _contextFactory.Invoke
                     result = GetPrivileges(context).FirstOrDefault(Function(x) x.PrivilegeUID = id)
                 End Using
