@@ -58,7 +58,7 @@ Namespace Employments
             Dim result = _changedRoles.FirstOrDefault(Function(x As EmployeeRole) x.RoleUID = id)
             ' Try to get the item from the added items that have not yet been saved
             If result Is Nothing Then result = _newRoles.FirstOrDefault(Function(x As EmployeeRole) x.RoleUID = id)
-            If result Is Nothing Then
+            If result Is Nothing AndAlso Not _deletedRoles.Contains(id) Then
                 ' Get the item directly from the database.
                 Using context = _contextFactory()
 
