@@ -70,7 +70,7 @@ Partial Public Class EmploymentsRepository
 
         ' New items are written in full on insert, so marking them as changed would only produce a
         ' second write for the same row.
-        If item Is Nothing OrElse _changedEmployments.Contains(item) OrElse _newEmployments.Contains(item) Then Return
+        If item Is Nothing OrElse _changedEmployments.Contains(item) OrElse _newEmployments.Contains(item) OrElse _deletedEmployments.Contains(item.EmploymentUID) Then Return
 
         _changedEmployments.Add(item)
 
@@ -81,12 +81,12 @@ Partial Public Class EmploymentsRepository
         Dim result As Employment
 
         ' Pending in-memory versions take precedence over the stored row. The database is queried
-        ' only when neither set holds the id.
+        ' only when neither set holds the id and the id is not pending deletion.
         result = _changedEmployments.FirstOrDefault(Function(x) x.EmploymentUID = id)
 
         If result Is Nothing Then result = _newEmployments.FirstOrDefault(Function(x) x.EmploymentUID = id)
 
-        If result Is Nothing Then
+        If result Is Nothing AndAlso Not _deletedEmployments.Contains(id) Then
             Using context = _contextFactory.Invoke()
                 result = GetEmployments(context).FirstOrDefault(Function(x) x.EmploymentUID = id)
             End Using
@@ -253,6 +253,7 @@ Partial Public Class EmploymentsRepository
 
         ' This query is deferred and is enumerated by AddRange.
         Dim employmentEntities = employments.Select(Function(x) New ADR_Beschäftigungen() With {
+                                                        .BeschäftigungUID = x.employment.EmploymentUID,
                                                         .BeschäftigungId = x.employment.EmploymentNumber,
                                                         .Bezeichnung = x.employment.Name,
                                                         .Bis = x.employment.EmploymentEnd,
