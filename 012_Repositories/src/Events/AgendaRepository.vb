@@ -59,7 +59,7 @@ Namespace Events
 
       If top Is Nothing Then top = _newTops.FirstOrDefault(Function(x) x.AgendaTopUID = id)
 
-      If top Is Nothing Then
+      If top Is Nothing AndAlso Not _deletedTops.Contains(id) Then
         Using context = _contextFactory.Invoke
           top = GetTops(context).FirstOrDefault(Function(x) x.AgendaTopUID = id)
         End Using
