@@ -55,10 +55,10 @@ Partial Public Class EventsRepository
                 _newEvents.Remove([event])
             Else
                 _deletedEvents.Add([event].EventUID)
+                ' Deleted events also stay in the changed set, which GetSubEvents uses to hide their
+                ' stored copies.
+                _changedEvents.Add([event])
             End If
-            ' Deleted events also stay in the changed set, which GetSubEvents uses to hide their
-            ' stored copies.
-            _changedEvents.Add([event])
         End If
     End Sub
 
