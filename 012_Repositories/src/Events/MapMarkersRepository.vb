@@ -45,7 +45,8 @@ Namespace Events
 
         Public Sub MarkAsChanged(marker As LocationAssignmentMapMarker) Implements IEventMapMarkersRepository.MarkAsChanged
             ' Pending new markers are skipped because SaveNew writes their current values anyway.
-            If marker IsNot Nothing AndAlso Not _new.Contains(marker) Then
+            ' Deleted markers are skipped so they stay out of the pending edits.
+            If marker IsNot Nothing AndAlso Not _new.Contains(marker) AndAlso Not _deleted.Contains(marker.Id) Then
                 _changed.Add(marker)
             End If
         End Sub
