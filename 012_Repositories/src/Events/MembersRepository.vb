@@ -114,6 +114,7 @@ Namespace Events
                 .VIPLevel = member.VIPLevel,
                 .LinkUID = member.TeilnehmerUID,
                 .ChangedAt = member.GeändertAm,
+                .CreatorUID = member.ErstellerUID,
                 .CreatedAt = member.ErstelltAm,
                 .EnterCode = member.ZutrittsCode,
                 .EnterDate = member.ZutrittUm,
