@@ -63,7 +63,7 @@ Namespace Feeds
                 Dim unchangedChangedAssignmentUIDs As IEnumerable(Of Guid) = _changedStickers.Select(Function(x) x.AssignmentUID).Union(_deletedStickers)
                 ' The list is materialized here, before the context is disposed.
                 Dim result As List(Of FeedSticker) = GetStickers(context).Where(
-                Function(x) feedIds.Contains(x.FeedUID)
+                Function(x) feedIds.Contains(x.FeedUID) AndAlso Not unchangedChangedAssignmentUIDs.Contains(x.AssignmentUID)
                 ).ToList
                 ' Pending changed and new stickers for the requested feeds are appended, except
                 ' those queued for deletion.
