@@ -82,7 +82,7 @@ Namespace Feeds
                 feed = _newFeeds.FirstOrDefault(Function(x) x.FeedUID = id)
             End If
 
-            If feed Is Nothing Then
+            If feed Is Nothing AndAlso Not _deletedFeeds.Contains(id) Then
                 Using context As Entities = _contextFactory()
                     feed = GetFeeds(employmentUID, context).FirstOrDefault(Function(x) x.FeedUID = id)
                     feed = SetAdditionalFeedData(context, New List(Of Feed) From {feed}).First()
