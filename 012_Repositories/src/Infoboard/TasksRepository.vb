@@ -54,6 +54,7 @@ Partial Public Class TasksRepository
     ''' none match.
     ''' </summary>
     Private Function GetItem(id As Guid) As Task Implements IGenericRepository(Of Task).GetItem
+        If _deletedTasks.Contains(id) Then Return Nothing
         Dim result = _changedTasks.FirstOrDefault(Function(x) x.TaskUID = id)
         If result Is Nothing Then result = _newTasks.FirstOrDefault(Function(x) x.TaskUID = id)
         If result Is Nothing Then
