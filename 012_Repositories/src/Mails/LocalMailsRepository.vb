@@ -145,7 +145,10 @@ Public Class LocalMailsRepository
                            Where(Function(mail)
                                      ' Pending mails with no server id never match.
                                      Return mail.ReceivedFromServerId.HasValue AndAlso
-                                         mail.ReceivedFromServerId.Value = serverId
+                                         mail.ReceivedFromServerId.Value = serverId AndAlso
+                                         (Not search OrElse
+                                          mail.Subject.Contains(searchText) OrElse
+                                          mail.Sender.Contains(searchText))
                                  End Function))
 
             Return found
