@@ -150,6 +150,7 @@ Namespace Mails
                         .Text = changedMail.HTMLBody
                         .Titel = changedMail.Titel
                         .Notiz = changedMail.Note
+                        .ParentUID = changedMail.ParentId
                         .Sichtbarkeitslevel = changedMail.Visibility
                         .Status = changedMail.State
                     End With
@@ -184,6 +185,7 @@ Namespace Mails
                                .Text = mail.HTMLBody,
                                .Titel = mail.Titel,
                                .Notiz = mail.Note,
+                               .ParentUID = mail.ParentId,
                                .Sichtbarkeitslevel = mail.Visibility,
                                .Status = mail.State}
 
@@ -198,7 +200,7 @@ Namespace Mails
                 ' sees its own unsaved edits.
                 Dim mail = _new.Union(_changed).FirstOrDefault(Function(s) s.Id = id)
 
-                If mail Is Nothing Then mail = GetMails(context, Function(s) s.MailUID = id).FirstOrDefault
+                If mail Is Nothing AndAlso Not _deleted.Contains(id) Then mail = GetMails(context, Function(s) s.MailUID = id).FirstOrDefault
 
                 Return mail
             End Using
@@ -209,7 +211,7 @@ Namespace Mails
                 context.Database.Connection.Open()
 
                 Dim mails = _new.Union(_changed)
-                Dim mailIds = mails.Select(Function(m) m.Id)
+                Dim mailIds = mails.Select(Function(m) m.Id).Concat(_deleted)
 
                 Dim query As Expressions.Expression(Of Func(Of Lorvator.DataModels.HumanResources.Mails, Boolean)) = Function(s) Not mailIds.Contains(s.MailUID)
 
@@ -225,7 +227,7 @@ Namespace Mails
                 context.Database.Connection.Open()
 
                 Dim mails = _new.Union(_changed)
-                Dim mailIds = mails.Select(Function(m) m.Id)
+                Dim mailIds = mails.Select(Function(m) m.Id).Concat(_deleted)
 
                 Dim query As Expressions.Expression(Of Func(Of Lorvator.DataModels.HumanResources.Mails, Boolean)) = Function(s) Not mailIds.Contains(s.MailUID)
 
@@ -330,8 +332,8 @@ Namespace Mails
 
         Private Function GetAddressesFromString(addresses As String) As IEnumerable(Of String)
             ' Splits on ";". For example, "a@x;b@y" gives two entries, and an empty string gives
-            ' one empty entry.
-            Return addresses.Split(AddressesSeperator)
+            ' no entries.
+            Return addresses.Split({AddressesSeperator}, StringSplitOptions.RemoveEmptyEntries)
         End Function
 
 #End Region 'Private Methods
