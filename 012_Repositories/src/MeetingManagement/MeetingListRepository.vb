@@ -154,7 +154,7 @@ Namespace MeetingManagement
                 ' Nothing or True applies no archive filter.
                 If Not getArchived.HasValue OrElse getArchived.Value Then Return EmptyQuery
                 Dim archivedTypes = context.StatuswerteSet.Where(Function(state) state.Typ = HumanResourcesEnums.StatuswerteTypen.Termin AndAlso state.InternerWert = HumanResourcesEnums.TerminStatusInternals.Archiv).Select(Function(state) state.StatusUID)
-                Return Function(s) s.StatusUID IsNot Nothing AndAlso archivedTypes.Contains(s.StatusUID.Value)
+                Return Function(s) s.StatusUID Is Nothing OrElse Not archivedTypes.Contains(s.StatusUID.Value)
             End Function
 
         End Class
