@@ -40,6 +40,7 @@ Namespace MeetingManagement
         End Sub
 
         Public Function GetOption(id As Guid) As PollOption Implements IMeetingPollOptionsRepository.GetOption
+            If _deletedOptions.Contains(id) Then Return Nothing
             Dim result As PollOption = _changedOptions.FirstOrDefault(Function(x) x.OptionUID = id)
             If result Is Nothing Then result = _newOptions.FirstOrDefault(Function(x) x.OptionUID = id)
 
