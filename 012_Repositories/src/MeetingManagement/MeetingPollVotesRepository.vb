@@ -63,7 +63,7 @@ Namespace MeetingManagement
         result = _changedVotes.FirstOrDefault(Function(x) x.VoteUID = id)
       End If
 
-      If result Is Nothing Then
+      If result Is Nothing AndAlso Not _deletedVotes.Contains(id) Then
         Using context = _contextFactory.Invoke()
           result = (GetContactVotes(context).Union(GetEmploymentVotes(context)).Union(GetForeignVotes(context))).FirstOrDefault(Function(x) x.VoteUID = id)
         End Using
