@@ -70,7 +70,7 @@ Namespace MeetingManagement
                 result = _newPolls.FirstOrDefault(Function(x) x.PollUID = id)
             End If
 
-            If result Is Nothing Then
+            If result Is Nothing AndAlso Not _deletedPolls.Contains(id) Then
                 Using context = _contextFactory()
                     result = (From x In GetPolls(context)
                               Where x.PollUID = id).
@@ -180,6 +180,7 @@ Namespace MeetingManagement
                     dbPoll.SortId = poll.SortId
                     dbPoll.Titel = poll.Name
                     dbPoll.TopUID = poll.TopUID
+                    dbPoll.TerminUID = poll.MeetingUID
                 End If
 
             Next
