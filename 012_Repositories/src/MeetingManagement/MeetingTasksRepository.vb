@@ -97,7 +97,7 @@ Namespace MeetingManagement
 			Dim result = _newAssignments.FirstOrDefault(Function(x) x.AssignmentUID = id)
 			If result Is Nothing Then
 				Using context = _contextFactory.Invoke()
-					result = GetAssignments(context).FirstOrDefault(Function(x) x.AssignmentUID = id)
+					result = GetAssignments(context).FirstOrDefault(Function(x) x.AssignmentUID = id AndAlso Not _deletedAssignments.Contains(x.AssignmentUID))
 				End Using
 			End If
 			Return result
@@ -118,9 +118,9 @@ Namespace MeetingManagement
 				Dim databaseResult = (From x In GetAssignments(context)
 														Where x.MeetingUID = meetingId _
 														AndAlso Not _deletedAssignments.Contains(x.AssignmentUID)).ToList
-				Dim newEntries = From x In _newAssignments
-												 Where x.MeetingUID = meetingId
-				' newEntries stays lazy and reads _newAssignments when the caller enumerates the
+				Dim newEntries = (From x In _newAssignments
+												 Where x.MeetingUID = meetingId).ToList
+				' newEntries is copied now, so later changes to _newAssignments do not affect the
 				' result. Union drops duplicates by MeetingTask equality.
 				result = databaseResult.Union(newEntries)
 			End Using
@@ -137,7 +137,7 @@ Namespace MeetingManagement
 			Dim result = _newAssignments.FirstOrDefault(Function(x) x.TaskUID = taskId)
 			If result Is Nothing Then
 				Using context = _contextFactory.Invoke()
-					result = GetAssignments(context).FirstOrDefault(Function(x) x.TaskUID = taskId)
+					result = GetAssignments(context).FirstOrDefault(Function(x) x.TaskUID = taskId AndAlso Not _deletedAssignments.Contains(x.AssignmentUID))
 				End Using
 			End If
 			Return result
