@@ -100,7 +100,9 @@ Namespace MeetingManagement
                     .Where(Function(x) x.MeetingUID = meetingId AndAlso Not updatedParticipants.Contains(x.ParticipantUID)).ToList())
 
                 'Add new Entities in current context
-                Dim newParticipants = _newParticipants.Union(_changedParticipants).Where(Function(x) x.MeetingUID = meetingId AndAlso Not _deletedParticipants.Contains(x.ParticipantUID))
+                Dim newParticipants = _newParticipants.Union(_changedParticipants) _
+                    .Union(_newForeignParticipants.Select(AddressOf ToForeignParticipantDto)) _
+                    .Where(Function(x) x.MeetingUID = meetingId AndAlso Not _deletedParticipants.Contains(x.ParticipantUID))
 
                 ' The database lists were read with ToList while the context was open, so
                 ' enumerating after it is disposed still works. The union itself stays deferred:
@@ -198,6 +200,29 @@ Namespace MeetingManagement
                               .Type = ParticipantType.ForeignParticipant,
                               .MeetingUID = p.TerminUID
                           })
+        End Function
+
+        Private Shared Function ToForeignParticipantDto(foreign As ForeignParticipant) As Participant
+            ' Same fixed values as GetForeignParticipants, for a foreign participant not yet saved.
+            Return New Participant With
+            {
+                .DepartmentColor = -1,
+                .DepartmentName = "Extern",
+                .EmailAddress = foreign.Email,
+                .TypeItemFoto = Nothing,
+                .SortId = 99,
+                .TypeItemName = foreign.LastName + ", " + foreign.FirstName,
+                .TypeItemUID = foreign.ParticipantUID,
+                .FactoryColor = -1,
+                .FactoryName = "Extern",
+                .[Function] = foreign.Function,
+                .NumberOfTasks = 0,
+                .ParticipantUID = foreign.ParticipantUID,
+                .ParticipationType = foreign.Type,
+                .State = foreign.State,
+                .Type = ParticipantType.ForeignParticipant,
+                .MeetingUID = foreign.MeetingUID
+            }
         End Function
 
         Private Function GetContactPersonParticipants(context As Entities) As IQueryable(Of Participant)
