@@ -113,7 +113,7 @@ Namespace MeetingManagement
 				Union(_newTops).
 				Where(Function(x) x.TopUID = id).
 				FirstOrDefault()
-			If result Is Nothing Then
+			If result Is Nothing AndAlso Not _deletedTops.Contains(id) Then
 				Using context = _contextFactory()
 					Dim query = GetTops(context)
 					result = query.FirstOrDefault(Function(x) x.TopUID = id)
