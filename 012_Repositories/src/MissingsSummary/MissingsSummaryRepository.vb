@@ -138,9 +138,9 @@ Namespace MissingsSummary
                     ' one year both bounds come from them.
                     Dim yearStartDate As Date = If(yearVacationSummary.Jahr > startYear, New Date(yearVacationSummary.Jahr, 1, 1), startDate) 'Startdatum ermitteln
                     Dim yearEndDate As Date = If(yearVacationSummary.Jahr < endYear, New Date(yearVacationSummary.Jahr, 12, 31), endDate) 'Enddatum ermitteln
-                    ' The end day is not counted, so a full year from 1 Jan to 31 Dec gives 364
-                    ' days, and a range that starts and ends on the same day gives 0.
-                    Dim yearDaysCount As Integer = CInt(yearEndDate.Subtract(yearStartDate).TotalDays) 'Zeitraum ermitteln
+                    ' The end day is counted, so a full year from 1 Jan to 31 Dec gives 365
+                    ' days, and a range that starts and ends on the same day gives 1.
+                    Dim yearDaysCount As Integer = CInt(yearEndDate.Subtract(yearStartDate).TotalDays) + 1 'Zeitraum ermitteln
 
                     'Übertrag hinzufügen
                     employment.PreviousYearVacationDays += yearVacationSummary.Resturlaub - yearVacationSummary.Verfallen
@@ -148,7 +148,7 @@ Namespace MissingsSummary
                     'Hinzutretenden Anspruch berechnen (genau) -> Ausgangswert x Tage/365, auf halbe Tage gerundet
                     Dim dueVactionDays As Double = (yearVacationSummary.AnzahlUrlaubstage / 365 * yearDaysCount) 'Genauer Wert, hier ermittelt das Sytem je nach Zeitraum den Anspruch. Daher wird er nicht gerundet!
                     ' Each year is rounded to half days before it is added. For example, 25 days
-                    ' over a full year gives 25 / 365 * 364 = 24.93, doubled 49.86, rounded 50,
+                    ' over a full year gives 25 / 365 * 365 = 25.0, doubled 50.0, rounded 50,
                     ' halved 25.0. Both vacation totals are added to, so any value already on the
                     ' object is kept.
                     employment.DueVacationDays += Math.Round(dueVactionDays * 2, MidpointRounding.AwayFromZero) / 2
@@ -166,12 +166,12 @@ Namespace MissingsSummary
 
             Dim employmentIds As IEnumerable(Of Guid) = employments.Select(Function(s) s.EmploymentId)
 
-            ' Here endDate is excluded, while the absence query includes it, so a planned entry on
-            ' endDate is not summed.
+            ' Here endDate is included, as in the absence query, so a planned entry on
+            ' endDate is summed.
             Dim budgetHoursByEmployment = (From employment In context.ADR_BeschäftigungenSet
                                Let employmentBudgetHours = employment.ADR_Sollzeiten
                                From sz In employmentBudgetHours
-                               Where sz.Datum >= startDate AndAlso sz.Datum < endDate AndAlso employmentIds.Contains(employment.BeschäftigungUID)
+                               Where sz.Datum >= startDate AndAlso sz.Datum <= endDate AndAlso employmentIds.Contains(employment.BeschäftigungUID)
                                Group By employment.BeschäftigungUID Into Group
                                Select EmploymentId = BeschäftigungUID,
                                       BudgetHours = Group.Sum(Function(x) x.sz.SollStunden),
