@@ -41,8 +41,8 @@ Namespace Notifications
                 ' employee has one row per post. If several rows match, only the first is changed.
                 Dim ProtocollToAlter = db.NotificationsProtokolleSet.FirstOrDefault(Function(s) s.LinkUID = Notification.LinkUID AndAlso s.BeschäftigungUID = Notification.EmploymentUID)
                 If ProtocollToAlter IsNot Nothing Then
-                    ' Clearing the reminder date makes the row count as shown, because the shown
-                    ' query skips rows that still have a reminder. An existing row keeps its first
+                    ' Clearing the reminder date stops the row from coming back as a due
+                    ' reminder, so the post stays shown. An existing row keeps its first
                     ' type and timestamp, so ShownAs only applies to new rows.
                     ProtocollToAlter.ErneutErinnernAm = Nothing
                 Else
@@ -73,7 +73,7 @@ Namespace Notifications
         End Sub
 
         ''' <summary>
-        ''' Gets a list of all Ids of Notifications that were shown for an employment and for a certain Notificationtype without a pending reminder
+        ''' Gets a list of all Ids of Notifications that were shown or postponed for an employment and for a certain Notificationtype
         ''' </summary>
         ''' <param name="type">Notificationtype</param>
         ''' <param name="employmentUID">Id of employment</param>
@@ -83,7 +83,7 @@ Namespace Notifications
                 db.Database.Connection.Open()
                 ' ToList runs the query before the context is disposed. A lazy result would fail
                 ' once the Using block ends.
-                Return db.NotificationsProtokolleSet.Where(Function(x) x.BeschäftigungUID = employmentUID AndAlso Not x.ErneutErinnernAm.HasValue AndAlso x.LinkTyp = type).Select(Function(x) x.LinkUID).ToList
+                Return db.NotificationsProtokolleSet.Where(Function(x) x.BeschäftigungUID = employmentUID AndAlso x.LinkTyp = type).Select(Function(x) x.LinkUID).ToList
             End Using
         End Function
 
@@ -157,7 +157,7 @@ Namespace Notifications
             Dim feedReminder As IEnumerable(Of Tuple(Of Guid, Guid)) = GetEmploymentReminderNotifications(HumanResourcesEnums.NotificationLinkTyp.Feed, emplyomentUID)
 
             ' A post counts as new when the employee's team or the employee is a receiver, no
-            ' reminder-free log row exists for it, and the employee did not write it. Each call
+            ' log row exists for it, and the employee did not write it. Each call
             ' gives these entries a fresh NotificationUID, so the IDs are not stable between
             ' calls.
             Dim result = _feedRepository.GetFeeds(emplyomentUID, Function(x) feedIds.Contains(x.FeedUID) AndAlso Not shownFeeds.Contains(x.FeedUID) AndAlso x.CreatorUID <> emplyomentUID).Select(Function(x) New Notification With {.NotificationUID = Guid.NewGuid, .EmploymentUID = emplyomentUID, .LinkedObject = x, .LinkTyp = HumanResourcesEnums.NotificationLinkTyp.Feed, .LinkUID = x.FeedUID}).ToList
