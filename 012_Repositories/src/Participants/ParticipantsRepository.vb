@@ -79,7 +79,10 @@ Namespace Participants
 
         Private Sub SaveNewParticipants(context As Entities)
             ' The projection is lazy and runs once inside AddRange. An empty Id gets a fresh key
-            ' on the entity only, and p.Id keeps Guid.Empty.
+            ' first, so the participant and the entity share the same key.
+            For Each p In _new
+                If p.Id = Guid.Empty Then p.Id = Guid.NewGuid()
+            Next
             Dim newItems = _new.Select(Function(p) New ObjektTeilnehmer With {
                                            .Funktion = p.Function,
                                            .ObjektTyp = p.ObjectTyp,
