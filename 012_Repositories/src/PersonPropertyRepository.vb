@@ -134,6 +134,7 @@ Public Class PersonPropertyRepository : Implements IPersonPropertyRepository
                                                                                 .PropertyKategorieUID = p.CategoryUID,
                                                                                 .Farbe = p.Color,
                                                                                 .PropertyGruppeUID = p.GroupUID,
+                                                                                .Icon = p.Icon,
                                                                                 .Bezeichnung = p.Name,
                                                                                 .Kürzel = p.ShortName,
                                                                                 .SortId = p.SortId})
