@@ -80,7 +80,7 @@ Partial Public Class PlansRepository
         '# Nicht als neu oder verändert vorhanden?
         '# => Muss in DB abgefragt werden
         '#################################################
-        If plan Is Nothing Then
+        If plan Is Nothing AndAlso _deleted.Contains(id) = False Then
             plan = GetPlans(Function(x) x.PlanUID = id).FirstOrDefault
         End If
 
