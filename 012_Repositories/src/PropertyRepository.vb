@@ -143,7 +143,7 @@ Public Class PropertyRepository
     Private Sub SaveNewProperties(context As Entities)
         Dim items = Me._added.
             Select(Function(a) New FST_Properties() With {
-                       .PropertyUID = Guid.NewGuid(),
+                       .PropertyUID = a.PropertyUID,
                        .Typ = CInt(a.Type),
                        .Gültigkeitsbereich = CInt(a.Scope),
                        .Bezeichnung = a.Name,
