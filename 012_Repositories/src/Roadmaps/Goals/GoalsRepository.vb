@@ -236,6 +236,8 @@ Namespace Roadmaps.Goals
             Dim pendingGoal = _new.Union(_changed).FirstOrDefault(Function(s) s.Id = id)
             If pendingGoal IsNot Nothing Then
                 Return pendingGoal
+            ElseIf _deleted.Contains(id) Then
+                Return Nothing
             Else
                 Using context = _contextFactory.Invoke.SetAsReadOnly
                     context.Database.Connection.Open()
@@ -247,7 +249,7 @@ Namespace Roadmaps.Goals
         Public Function GetGoals() As IList(Of Goal) Implements IGoalsRepository.GetGoals
             Using context = _contextFactory.Invoke.SetAsReadOnly
                 context.Database.Connection.Open()
-                With _new.Union(_changed).Select(Function(s) s.Id)
+                With _new.Union(_changed).Select(Function(s) s.Id).Union(_deleted)
                     ' Database rows for pending goals are skipped, so each pending goal appears
                     ' once, in its in-memory version.
                     Return GetGoals(context, Function(s) Not .Contains(s.Id)).Union(_new.Union(_changed)).ToList
