@@ -42,6 +42,7 @@ Namespace Roadmaps
         Public Sub Add(roadmap As Roadmap) Implements IRoadmapsRepository.Add
             If roadmap Is Nothing Then Return
             If Not _new.Contains(roadmap) Then
+                If roadmap.Id = Guid.Empty Then roadmap.Id = Guid.NewGuid()
                 _new.Add(roadmap)
             End If
         End Sub
@@ -172,10 +173,10 @@ Namespace Roadmaps
 
         Public Function GetRoadmap(id As Guid) As Roadmap Implements IRoadmapsRepository.GetRoadmap
             ' Pending roadmaps are searched first, so an unsaved edit wins over the stored row.
-            ' The database is queried only when none matches, and Nothing is returned if neither
-            ' has it.
+            ' The database is queried only when none matches and the id is not pending deletion,
+            ' and Nothing is returned otherwise.
             Dim result = _new.Union(_changed).FirstOrDefault(Function(s) s.Id = id)
-            If result Is Nothing Then
+            If result Is Nothing AndAlso Not _deleted.Contains(id) Then
                 Using context = _contextFactory.Invoke()
                     result = GetRoadmaps(context, Function(s) s.Id = id).FirstOrDefault()
                 End Using
