@@ -75,6 +75,9 @@ Namespace Rooms
             'new plans will be included in the save action, so they shouldn't be marked as changed
             If _newPlans.Contains(plan) Then Return
 
+            'deleted plans must not be marked as changed
+            If _deletedPlans.Contains(plan.Id) Then Return
+
             ' A plan that is marked several times is stored only once.
             _changedPlans.Add(plan)
         End Sub
