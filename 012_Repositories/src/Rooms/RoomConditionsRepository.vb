@@ -76,6 +76,9 @@ Namespace Rooms
             ' changed as well would list them twice in GetRoomConditions.
             If condition Is Nothing OrElse _newConditions.Contains(condition) Then Return
 
+            ' A deleted condition must not be updated again.
+            If _deletedConditions.Contains(condition.Id) Then Return
+
             _changedConditions.Add(condition)
         End Sub
 
