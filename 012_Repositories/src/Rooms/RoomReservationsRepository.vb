@@ -88,7 +88,15 @@ Public Class RoomReservationsRepository
 
 
 	Public Function GetCustomerContactReservations(contactId As Guid) As IList(Of RoomReservation) Implements Models.Rooms.IRoomReservationsRepository.GetCustomerContactReservations
-		Return GetReservations(Function(x) (x.AnsprechpartnerUID.Value = contactId))
+		Dim reservationIds = _changedReservations.Select(Function(x) x.Id).Union(_deletedReservations)
+
+		Dim contactReservations = GetReservations(Function(x) (x.AnsprechpartnerUID.Value = contactId) AndAlso _
+			Not reservationIds.Contains(x.ReservierungUID))
+		Dim isContactReservation = Function(x As RoomReservation) x.ContactId.HasValue AndAlso (x.ContactId.Value = contactId)
+		contactReservations.AddRange(_changedReservations.Where(isContactReservation))
+		contactReservations.AddRange(_newReservations.Where(isContactReservation))
+
+		Return contactReservations
 	End Function
 
 
@@ -135,7 +143,8 @@ Public Class RoomReservationsRepository
 		Dim roomReservations = Me.GetReservations(Function(x) roomIds.Contains(x.RaumUID) AndAlso _
 			Not reservationIds.Contains(x.ReservierungUID) AndAlso _
 			(x.Ende >= from) AndAlso (x.Beginn <= until))
-		Dim isRoomReservation = Function(x As RoomReservation) roomIds.Contains(x.RoomId)
+		Dim isRoomReservation = Function(x As RoomReservation) roomIds.Contains(x.RoomId) AndAlso _
+			(x.Until >= from) AndAlso (x.From <= until)
 		roomReservations.AddRange(_changedReservations.Where(isRoomReservation))
 		roomReservations.AddRange(_newReservations.Where(isRoomReservation))
 
