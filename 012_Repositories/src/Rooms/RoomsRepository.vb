@@ -44,7 +44,7 @@ Public Class RoomsRepository
     Public Sub MarkAsChanged(room As Room) Implements IRoomsRepository.MarkAsChanged
         ' Pending inserts already carry the room's current values, so they are not also queued as
         ' updates.
-        If room Is Nothing OrElse _newRooms.Contains(room) Then Return
+        If room Is Nothing OrElse _newRooms.Contains(room) OrElse _deletedRooms.Contains(room.Id) Then Return
         _changedRooms.Add(room)
     End Sub
 
