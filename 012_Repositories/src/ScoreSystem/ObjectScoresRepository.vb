@@ -156,7 +156,7 @@ Namespace ScoreSystem
             Dim localScores = _new.Union(_changed).Where(Function(s) s.ObjectType = linkType AndAlso s.ObjectId = linkId)
             Dim dbScoreIds = localScores.Select(Function(s) s.Id)
             Dim dbScores = (From score In context.ObjektScoresSet
-                Where Not dbScoreIds.Contains(score.ScoreUID) AndAlso
+                Where Not dbScoreIds.Contains(score.ScoreUID) AndAlso Not _deleted.Contains(score.ScoreUID) AndAlso
                     score.LinkUID = linkId AndAlso score.LinkTyp = linkType
                 Select New ObjectScore With {
                     .Comment = score.Kommentar,
