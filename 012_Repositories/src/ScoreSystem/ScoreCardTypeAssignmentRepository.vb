@@ -59,9 +59,9 @@ Namespace ScoreSystem
 
         Public Sub DeleteAllCardAssignments(cardId As Guid) Implements IScoreCardTypeAssignmentRepository.DeleteAllCardAssignments
             Dim deletedCards As New List(Of ScoreCardTypeAssignment)()
-            ' The matches are copied first because Delete removes from _new and _changed, which
-            ' would break the lazy Union enumeration.
-            For Each card In _new.Union(_changed).Where(Function(s) s.CardId = cardId) : deletedCards.Add(card) : Next
+            ' The pending and stored matches are copied first because Delete removes from _new and
+            ' _changed.
+            For Each card In GetScoreCardAssignments(cardId) : deletedCards.Add(card) : Next
             For Each s In deletedCards : Delete(s) : Next
         End Sub
 
@@ -147,6 +147,7 @@ Namespace ScoreSystem
             Dim newUnchangedCardIds = newUnchangedCards.Select(Function(s) s.AssignmentId)
             Dim assignments = (From ass In context.ScoreCardTypenSet
                                Where Not newUnchangedCardIds.Contains(ass.ZuweisungUID) AndAlso
+                                     Not _deleted.Contains(ass.ZuweisungUID) AndAlso
                                      ass.CardUID = cardId
                                Select New ScoreCardTypeAssignment With {
                                    .AssignmentId = ass.ZuweisungUID,
