@@ -132,16 +132,16 @@ Namespace Settlements
 
         Private Function GetExportParameters(context As Entities) As List(Of ExportParameter)
 
-            '# Get modified and deleted FirmUIDs #
-            Dim _FilterUIDs = _changedExportParameters.Select(Function(x) x.FirmUID).Union(_deletedExportParameters)
+            '# Get modified and deleted SettingUIDs #
+            Dim _FilterUIDs = _changedExportParameters.Select(Function(x) x.SettingUID).Union(_deletedExportParameters)
 
             '# Get settings from database #
             Dim _settings As List(Of ExportParameter) = context.EinstellungenSet.Where(Function(x) x.LinkTyp = 40).ToList _
-                                                        .Select(Function(x) New With {.Settings = x, .ExportParameter = _toExportParameter.Invoke(x)}).Where(Function(x) Not _FilterUIDs.Contains(x.ExportParameter.FirmUID)) _
+                                                        .Select(Function(x) New With {.Settings = x, .ExportParameter = _toExportParameter.Invoke(x)}).Where(Function(x) Not _FilterUIDs.Contains(x.ExportParameter.SettingUID)) _
                                                         .Select(Function(x) x.ExportParameter).ToList
 
             '# Add modified and new entrys #
-            Dim _exportParameters = _changedExportParameters.Union(_newExportParameters).Where(Function(x) Not _deletedExportParameters.Contains(x.FirmUID))
+            Dim _exportParameters = _changedExportParameters.Union(_newExportParameters).Where(Function(x) Not _deletedExportParameters.Contains(x.SettingUID))
             _settings.AddRange(_exportParameters)
 
             Return _settings
