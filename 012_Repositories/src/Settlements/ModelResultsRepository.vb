@@ -347,7 +347,7 @@ Namespace Settlements
             For Each result In _changedResults
 
                 'Ergebnisdaten holen
-                If Not resultsDb.TryGetValue(result.ResultId, resultDb) Then Exit Sub
+                If Not resultsDb.TryGetValue(result.ResultId, resultDb) Then Continue For
 
                 ' ModellUID is not written, so a changed result keeps the model it was stored
                 ' with.
@@ -488,6 +488,8 @@ Namespace Settlements
                     .ErstelltAm = result.CalculatedAt,
                     .Faktor = result.Factor,
                     .FaktorisierterWert = result.FactoredValue,
+                    .Kostenstellennummer = result.CostcenterId,
+                    .Kostenträgernummer = result.CostUnitId,
                     .LaufUID = result.BatchId,
                     .ModellUID = result.ModelId,
                     .Wert = result.Value
@@ -501,6 +503,7 @@ Namespace Settlements
                 AddNewSources(resultSources, result, result.UsedCompensations, AbrechnungsmodellDatenquellen.ADRAusgleich, Function(x) x.CompensationId, Function(x) x.Value)
                 AddNewSources(resultSources, result, result.UsedPerformances, AbrechnungsmodellDatenquellen.Leistungslohn, Function(x) x.PerformanceId, Function(x) x.Value)
                 AddNewSources(resultSources, result, result.UsedSettlementSources, AbrechnungsmodellDatenquellen.Nachtrag, Function(x) x.SettlementId, Function(x) x.Value)
+                AddNewSources(resultSources, result, result.UsedWageElements, AbrechnungsmodellDatenquellen.Lohnartenzuweisungen, Function(x) x.AssignmentId, Function(x) x.Value)
 
             Next
 
