@@ -277,18 +277,19 @@ Namespace SimpleList
                 db.Database.Connection.Open()
                 SaveChanges(db)
                 db.SaveChanges()
+                ' Runs only after the database save succeeds, so the pending edits are kept if it
+                ' throws.
+                ClearChanges()
             End Using
         End Sub
 
         ''' <summary>
-        ''' Only the list and item repositories are saved and cleared here. Pending edits are
-        ''' cleared as soon as they are staged, and they are written only when the caller saves the
-        ''' context.
+        ''' Only the list and item repositories are staged here. Nothing is cleared: the pending
+        ''' edits are written when the caller saves the context, and the caller clears them then.
         ''' </summary>
         Public Sub SaveChanges(context As Lorvator.DataModels.HumanResources.Entities)
             _simpleList.SaveChanges(context)
             _simpleListItem.SaveChanges(context)
-            ClearChanges()
         End Sub
     End Class
 
