@@ -253,7 +253,7 @@ Partial Public Class SimpleListItemRepository
             ' to linkId with the matching list link type.
             Dim query As Expression(Of Func(Of SimpleListItem, Boolean)) =
                 Function(item) (item.LinkTyp = linkTyp AndAlso item.LinkUID IsNot Nothing AndAlso item.LinkUID.Value = linkId) OrElse
-                    (listLinkTyp IsNot Nothing AndAlso item.SimpleListUID IsNot Nothing AndAlso item.SimpleListLinkTyp.Value = listLinkTyp.Value AndAlso item.SimpleListLinkUID.Value = linkId)
+                    (listLinkTyp IsNot Nothing AndAlso item.SimpleListUID IsNot Nothing AndAlso item.SimpleListLinkTyp IsNot Nothing AndAlso item.SimpleListLinkUID IsNot Nothing AndAlso item.SimpleListLinkTyp.Value = listLinkTyp.Value AndAlso item.SimpleListLinkUID.Value = linkId)
 
             Return GetItemsWithCache(context, query).ToList()
         End Using
