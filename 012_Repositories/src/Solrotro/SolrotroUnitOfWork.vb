@@ -1290,7 +1290,7 @@ Namespace Solrotro
             _tops.SaveChanges(context)
             _customerAddresses.SaveChanges(context)
             _serviceTrips.SaveChanges(context)
-            _rooms.SaveChanges()
+            _rooms.SaveChanges(context)
             _taskMeetings.SaveChanges(context)
             _taskActions.SaveChanges(context)
             _reminders.SaveChanges(context)
