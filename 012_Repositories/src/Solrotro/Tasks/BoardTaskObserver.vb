@@ -53,7 +53,10 @@ Public Class BoardTaskObserver
     ''' Used to setup the Table Dependency Framework
     ''' </summary>
     Private Sub InitializeDependency()
-        Dim de As String = _contextFactory().Database.Connection.ConnectionString
+        Dim de As String
+        Using ctx As Entities = _contextFactory()
+            de = ctx.Database.Connection.ConnectionString
+        End Using
         ' This watches table Tasks in schema task, using the same database as the contexts from
         ' the factory.
         _dependency = New SqlTableDependency(Of BoardTask)(de, "Tasks", "task", GetMapper())
@@ -131,7 +134,7 @@ Public Class BoardTaskObserver
                         ' The filter is applied to the row loaded from TasksSet, not to the
                         ' notified BoardTask, because it is written against the Tasks entity.
                         Dim newEntity = context.TasksSet.FirstOrDefault(Function(s) s.TaskUID = e.Entity.TaskUID)
-                        If _taskFilter.Invoke(newEntity) Then
+                        If newEntity IsNot Nothing AndAlso _taskFilter.Invoke(newEntity) Then
                             Dim i = _getBoardTask.Invoke(context, e.Entity.TaskUID)
                             args = New ItemChangedEventArgs(Of BoardTask)(Models.TELDARA.ChangeType.Add, i, True)
                         End If
