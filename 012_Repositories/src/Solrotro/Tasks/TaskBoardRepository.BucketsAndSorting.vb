@@ -59,7 +59,7 @@ Namespace Solrotro.Tasks
             ' A task whose parent is not in the list counts as a root.
             For Each item In GetSortedTasks(tasks).Where(Function(x) Not allTaskIds.Contains(x.ParentUID))
                 item.InternalSort = RunningPrio
-                SetSubTaskSort(tasks, item.TaskUID, RunningPrio)
+                SetSubTaskSort(tasks, item.TaskUID, (RunningPrio))
                 ' Each root task gets a block of 1000 and each subtask steps 10 within it (root 1,
                 ' children 11, 21; next root 1001). Grouping holds only while a root has under 100
                 ' descendants.
@@ -67,7 +67,7 @@ Namespace Solrotro.Tasks
             Next
         End Sub
 
-        Private Sub SetSubTaskSort(tasks As IEnumerable(Of BoardTask), parentId As Guid, runningSort As Integer)
+        Private Sub SetSubTaskSort(tasks As IEnumerable(Of BoardTask), parentId As Guid, ByRef runningSort As Integer)
             For Each subtask In GetSortedTasks(tasks).Where(Function(x) x.ParentUID = parentId)
                 runningSort += 10
                 subtask.InternalSort = runningSort
