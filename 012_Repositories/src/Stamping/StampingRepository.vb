@@ -410,6 +410,8 @@ Partial Public Class StampingRepository
 
         End If
 
+        If firstWorkplace Is Nothing Then Return Nothing
+
         ' Assignment rows whose business or department is Guid.Empty match any workplace for that
         ' field.
         Dim activity As Activity = (From x In context.FST_TätigkeitenZuordnungenSet
