@@ -107,26 +107,32 @@ Namespace TaskManagement
 
         Private Sub SaveNewEmploymentMemberships(context As Entities)
             context.ProjektMitgliederSet.AddRange(_newEmploymentMemberships.Select(
-                Function(membership) New ProjektMitglieder With {
-                    .BeschäftigungUID = membership.EmploymentId,
-                    .Ende = membership.ValidUntil,
-                    .Funktion = membership.Function,
-                    .ProjektMitgliedUID = If(membership.MembershipId = Guid.Empty, Guid.NewGuid(), membership.MembershipId),
-                    .ProjektUID = membership.ProjectId,
-                    .Start = membership.ValidFrom
-                }))
+                Function(membership)
+                    If membership.MembershipId = Guid.Empty Then membership.MembershipId = Guid.NewGuid()
+                    Return New ProjektMitglieder With {
+                        .BeschäftigungUID = membership.EmploymentId,
+                        .Ende = membership.ValidUntil,
+                        .Funktion = membership.Function,
+                        .ProjektMitgliedUID = membership.MembershipId,
+                        .ProjektUID = membership.ProjectId,
+                        .Start = membership.ValidFrom
+                    }
+                End Function))
         End Sub
 
         Private Sub SaveNewTeamMemberships(context As Entities)
             context.ProjektTeamsSet.AddRange(_newTeamMemberships.Select(
-                Function(membership) New ProjektTeams With {
-                    .Ende = membership.ValidUntil,
-                    .Funktion = membership.Function,
-                    .ProjektTeamUID = If(membership.MembershipId = Guid.Empty, Guid.NewGuid(), membership.MembershipId),
-                    .ProjektUID = membership.ProjectId,
-                    .Start = membership.ValidFrom,
-                    .TeamUID = membership.TeamId
-                }))
+                Function(membership)
+                    If membership.MembershipId = Guid.Empty Then membership.MembershipId = Guid.NewGuid()
+                    Return New ProjektTeams With {
+                        .Ende = membership.ValidUntil,
+                        .Funktion = membership.Function,
+                        .ProjektTeamUID = membership.MembershipId,
+                        .ProjektUID = membership.ProjectId,
+                        .Start = membership.ValidFrom,
+                        .TeamUID = membership.TeamId
+                    }
+                End Function))
         End Sub
 
         Private Sub SaveChangedEmploymentMemberships(context As Entities)
