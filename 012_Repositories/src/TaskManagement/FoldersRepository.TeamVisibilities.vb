@@ -12,8 +12,8 @@ Partial Public Class FoldersRepository
             Dim currentDate = Today
             Dim visibleProjects = (
                 From assignment In context.ProjektTeamsSet
-                Where assignment.Start Is Nothing OrElse assignment.Start >= currentDate AndAlso
-                assignment.Ende Is Nothing OrElse assignment.Ende <= currentDate
+                Where (assignment.Start Is Nothing OrElse assignment.Start <= currentDate) AndAlso
+                (assignment.Ende Is Nothing OrElse assignment.Ende >= currentDate)
                 Select New With {
                     .ProjektUID = assignment.ProjektUID,
                     .TeamUID = assignment.TeamUID
