@@ -17,9 +17,9 @@ Partial Public Class FoldersRepository
             Dim VisibleForMembershipEndDateQuery =
                 context.ProjektMitgliederSet.Where(Function(assignment) _
                                                              (assignment.Start Is Nothing OrElse
-                                                              (assignment.Start >= Today AndAlso
-                                                               assignment.Ende Is Nothing)) OrElse
-                                                             assignment.Ende <= Today
+                                                              assignment.Start <= Today) AndAlso
+                                                             (assignment.Ende Is Nothing OrElse
+                                                              assignment.Ende >= Today)
                                               ).Select(Function(assignment) New With {assignment.ProjektUID, assignment.BeschäftigungUID})
 
             ' Ignores dates, so expired memberships still mark a project as restricted.
