@@ -64,7 +64,7 @@ Namespace TaskManagement
             ' In-memory copies are looked up first, so a pending edit wins over the stored row.
             Dim folder = _changedProjects.FirstOrDefault(Function(x) x.ProjectUID = id)
             If folder Is Nothing Then folder = _newProjects.FirstOrDefault(Function(x) x.ProjectUID = id)
-            If folder Is Nothing Then
+            If folder Is Nothing AndAlso Not _deletedProjects.Contains(id) Then
                 ' Each read opens its own context and disposes it before returning.
                 Using context = _contextFactory.Invoke()
                     folder = GetProjects(context).FirstOrDefault(Function(x) x.ProjectUID = id)
