@@ -77,7 +77,7 @@ Partial Class HistoryEntriesRepository ' ITaskHistoryEntriesRepository
         ' over the stored row.
         Dim entry = _newEntries.FirstOrDefault(Function(x) x.HistoryEntryUID = id)
         If entry Is Nothing Then entry = _changedEntries.FirstOrDefault(Function(x) x.HistoryEntryUID = id)
-        If entry Is Nothing Then
+        If entry Is Nothing AndAlso Not _deletedEntries.Contains(id) Then
             Using context = _contextFactory.Invoke()
                 entry = GetEntries(context).FirstOrDefault(Function(x) x.HistoryEntryUID = id)
             End Using
