@@ -142,7 +142,7 @@ Namespace TaskManagement
                 ' Union drops items that are equal to one already taken, so an action that is both
                 ' new and changed appears once. All sources are in memory, so the ordering can be
                 ' enumerated after the context is gone.
-                Return From x In _newActions.Union(_changedActions).Union(loadedActions) Order By x.ActionStart Ascending
+                Return From x In _newActions.Union(_changedActions).Where(Function(a) a.JobUID = jobId).Union(loadedActions) Order By x.ActionStart Ascending
             End Using
         End Function
 
@@ -219,7 +219,7 @@ Namespace TaskManagement
                 .NotificationLevel = item.RemindLevel,
                 .TaskUID = Guid.NewGuid(),
                 .Text = item.Text,
-                .RTFText = "{\rtf1\deff0{\fonttbl{\f0 Calibri;}}{\colortbl ;\red0\green0\blue255 ;}{\*\defchp \fs22}{\stylesheet {\ql\fs22 Normal;}{\*\cs1\fs22 Default Paragraph Font;}{\*\cs2\sbasedon1\fs22 Line Number;}{\*\cs3\ul\fs22\cf1 Hyperlink;}{\*\ts4\tsrowd\fs22\ql\tscellpaddfl3\tscellpaddl108\tscellpaddfb3\tscellpaddfr3\tscellpaddr108\tscellpaddft3\tsvertalt\cltxlrtb Normal Table;}{\*\ts5\tsrowd\sbasedon4\fs22\ql\trbrdrt\brdrs\brdrw10\trbrdrl\brdrs\brdrw10\trbrdrb\brdrs\brdrw10\trbrdrr\brdrs\brdrw10\trbrdrh\brdrs\brdrw10\trbrdrv\brdrs\brdrw10\tscellpaddfl3\tscellpaddl108\tscellpaddfr3\tscellpaddr108\tsvertalt\cltxlrtb Table Simple 1;}}{\*\listoverridetable}{\info{\author Import}{\creatim\yr2016\mo12\dy15\hr13\min14}{\version1}}\nouicompat\splytwnine\htmautsp\sectd\pard\plain\ql{\lang1031\langfe1031\fs22\cf0 " & item.Text & "}{\lang1031\langfe1031\fs22\cf0 .}\fs22\par}",
+                .RTFText = "{\rtf1\deff0{\fonttbl{\f0 Calibri;}}{\colortbl ;\red0\green0\blue255 ;}{\*\defchp \fs22}{\stylesheet {\ql\fs22 Normal;}{\*\cs1\fs22 Default Paragraph Font;}{\*\cs2\sbasedon1\fs22 Line Number;}{\*\cs3\ul\fs22\cf1 Hyperlink;}{\*\ts4\tsrowd\fs22\ql\tscellpaddfl3\tscellpaddl108\tscellpaddfb3\tscellpaddfr3\tscellpaddr108\tscellpaddft3\tsvertalt\cltxlrtb Normal Table;}{\*\ts5\tsrowd\sbasedon4\fs22\ql\trbrdrt\brdrs\brdrw10\trbrdrl\brdrs\brdrw10\trbrdrb\brdrs\brdrw10\trbrdrr\brdrs\brdrw10\trbrdrh\brdrs\brdrw10\trbrdrv\brdrs\brdrw10\tscellpaddfl3\tscellpaddl108\tscellpaddfr3\tscellpaddr108\tsvertalt\cltxlrtb Table Simple 1;}}{\*\listoverridetable}{\info{\author Import}{\creatim\yr2016\mo12\dy15\hr13\min14}{\version1}}\nouicompat\splytwnine\htmautsp\sectd\pard\plain\ql{\lang1031\langfe1031\fs22\cf0 " & EscapeRtf(item.Text) & "}{\lang1031\langfe1031\fs22\cf0 .}\fs22\par}",
                 .Titel = item.Title, .Von = item.ActionStart
                 }
                 context.TasksSet.Add(job)
@@ -272,6 +272,11 @@ Namespace TaskManagement
                        .CustomerContactPersonUID = job.AnsprechpartnerUID, .CustomerContactPersonName = contact.Rufname,
                        .EditorUID = x.BearbeiterUID, .EditorName = editor.ADR.Rufname, .EditorShortname = editor.ADR.Kürzel,
                        .TypeUID = x.TypeUID, .TypeName = type.Bezeichnung, .TypeShortname = type.Kürzel, .TypeIcon = type.Symbole.SymbolKlein}
+        End Function
+
+        Private Function EscapeRtf(text As String) As String
+            If text Is Nothing Then Return String.Empty
+            Return text.Replace("\", "\\").Replace("{", "\{").Replace("}", "\}").Replace(vbCrLf, "\par ").Replace(vbCr, "\par ").Replace(vbLf, "\par ")
         End Function
 
         Private Function GetDuration(startTime As Nullable(Of DateTime), endTime As Nullable(Of DateTime)) As Decimal
