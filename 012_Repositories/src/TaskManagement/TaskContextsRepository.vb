@@ -91,6 +91,7 @@ Public Class TaskContextsRepository
                     .Icon = x.Symbole.SymbolKlein,
                     .IsDeleted = x.Storno,
                     .Name = x.Bezeichnung,
+                    .Note = x.Notiz,
                     .ParentUID = If(x.ParentKontextUID, Guid.Empty),
                     .Shortname = x.Kürzel,
                     .SortId = x.SortId,
