@@ -48,7 +48,7 @@ Namespace TaskManagement
             ' before new ones.
             Dim item = _changedActions.FirstOrDefault(Function(x) x.ActionUID = id)
             item = If(item, _newActions.FirstOrDefault(Function(x) x.ActionUID = id))
-            If item Is Nothing Then
+            If item Is Nothing AndAlso Not _deletedActions.Contains(id) Then
                 Using dbContext = _contextFactory.Invoke()
                     item = GetActions(dbContext).FirstOrDefault(Function(x) x.ActionUID = id)
                 End Using
