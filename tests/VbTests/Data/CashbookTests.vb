@@ -37,6 +37,16 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub BookingKeepsItsExpenseSideWhenTheAmountChangesTwice()
+            Dim booking As New Booking With {.Amount = 1, .Expenses = 12}
+            booking.Amount = 3
+            booking.Amount = 4
+            Assert.Equal(-4.0F, booking.Factor)
+            Assert.Equal(16.0F, booking.Expenses)
+            Assert.Equal(0.0F, booking.Income)
+        End Sub
+
+        <Fact>
         Public Sub BookingsOfADayAndAccountAreSavedChangedAndCancelled()
             Dim moneyAccount = Guid.NewGuid()
             Dim bookings As New BookingsRepository(Contexts.ContextFactory)
