@@ -20,6 +20,7 @@ Namespace ModelsTests
             Dim night As New TimeRange(#2024-03-04 22:00#, #2024-03-04 06:00#)
             Assert.Equal(#2024-03-05 06:00#, night.End)
             Assert.Equal(8.0, night.Hours)
+            Assert.Equal(#2024-03-05 02:00#, night.GetCuttedRanges(New TimeRange(#2024-03-04 20:00#, #2024-03-05 02:00#)).Single().Start)
             Dim pieces = New TimeRange(#2024-03-04 08:00#, #2024-03-04 16:00#).GetCuttedRanges(New TimeRange(#2024-03-04 10:00#, #2024-03-04 12:00#))
             Assert.Equal({#2024-03-04 08:00#, #2024-03-04 12:00#}, pieces.Select(Function(p) p.Start))
             Assert.Equal({#2024-03-04 10:00#, #2024-03-04 16:00#}, pieces.Select(Function(p) p.End))
