@@ -80,6 +80,24 @@ Namespace ModelsTests
         End Sub
 
         <Fact>
+        Public Sub LohnUndGehaltExportWritesEachEmployeeOnItsOwnRow()
+            Dim parameter = DirectCast(ExportParameter.GetDefaultExportParameter(Guid.NewGuid()), ExportParameterLohnUndGehalt)
+            parameter.OutputFolder = Path.Combine(Path.GetTempPath(), "loge-" & Guid.NewGuid().ToString("N"))
+            parameter.ClientNumber = "7" : parameter.Year = 2024 : parameter.Month = 3
+            Dim batch = Guid.NewGuid()
+            Dim settlements = {New Settlement With {.BatchId = batch, .EmploymentId = Guid.NewGuid(), .EmployeeId = 11},
+                               New Settlement With {.BatchId = batch, .EmploymentId = Guid.NewGuid(), .EmployeeId = 12}}
+            Dim results = settlements.Select(Function(s) New ModelResult With {.BatchId = batch, .EmploymentId = s.EmploymentId, .ModelWageTypeKey = 100, .Value = 8.5D}).ToList()
+            Try
+                parameter.Export(settlements, results, Nothing)
+                Dim rows = File.ReadAllLines(Path.Combine(parameter.OutputFolder, "LoGe_7_2024_03.txt")).Skip(1)
+                Assert.Equal({"11", "12"}, rows.Select(Function(r) r.Split(";"c)(0)))
+            Finally
+                Directory.Delete(parameter.OutputFolder, True)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub SettlementModelCountsOnlyItsWindowOnValidDays()
             Dim night As New SettlementModel() With {.Mo = True, .Tu = True, .IntervalStart = New TimeSpan(22, 0, 0), .IntervalEnd = New TimeSpan(6, 0, 0),
                                                    .SummaryThresholdMinimum = 1D}
