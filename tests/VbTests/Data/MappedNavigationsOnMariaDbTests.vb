@@ -43,11 +43,12 @@ Namespace DataTests
             Store(New FST_Betriebe With {.BetriebUID = businessId}, New FST_Abteilungen With {.AbteilungUID = departmentId},
                   New ADR_Sollzeiten With {.BeschäftigungUID = employment.BeschäftigungUID, .Datum = #2031-02-03#, .SollStunden = 8, .SollTage = 1},
                   New ADR_Sollzeiten With {.BeschäftigungUID = employment.BeschäftigungUID, .Datum = #2031-02-04#, .SollStunden = 4, .SollTage = 0.5},
-                  New ADR_Sollzeiten With {.BeschäftigungUID = employment.BeschäftigungUID, .Datum = #2031-02-10#, .SollStunden = 8, .SollTage = 1})
+                  New ADR_Sollzeiten With {.BeschäftigungUID = employment.BeschäftigungUID, .Datum = #2031-02-10#, .SollStunden = 8, .SollTage = 1},
+                  New ADR_Beschäftigungsjahresdaten With {.BeschäftigungUID = employment.BeschäftigungUID, .Jahr = 2031, .AnzahlUrlaubstage = 365})
 
             Dim summary = New MissingsSummaryRepository(Contexts.ContextFactory).GetMissingsSummary(#2031-02-01#, #2031-02-10#, False, {businessId}, {departmentId},
                 {CType(0, HumanResourcesEnums.MitarbeiterKategorie)}, {CType(0, HumanResourcesEnums.Beschäftigungsstatus)}).Single()
-            Assert.Equal((12.0, 1.5), (summary.BudgetHours, summary.BudgetDays))
+            Assert.Equal((20.0, 2.5, 10.0), (summary.BudgetHours, summary.BudgetDays, summary.DueVacationDays))
         End Sub
 
         <Fact>
