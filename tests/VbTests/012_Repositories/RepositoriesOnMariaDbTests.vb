@@ -373,8 +373,9 @@ Namespace RepositoriesTests
             Dim employmentId = Guid.NewGuid()
             Dim category As New Kategorien With {.KategorieUID = Guid.NewGuid(), .Bezeichnung = "Jour fixe", .Kürzel = "JF", .Farbe = 4}
             Dim inside As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Planung", .Von = #2031-05-05 9:00#, .Bis = #2031-05-05 10:00#, .KategorieUID = category.KategorieUID}
-            Dim later As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Später", .Von = #2031-07-05 9:00#, .Bis = #2031-07-05 10:00#}
-            Dim rows As Object() = {category, inside, later,
+            Dim archived As New Statuswerte With {.StatusUID = Guid.NewGuid(), .Typ = StatuswerteTypen.Termin, .InternerWert = TerminStatusInternals.Archiv}
+            Dim later As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Später", .Von = #2031-07-05 9:00#, .Bis = #2031-07-05 10:00#, .StatusUID = archived.StatusUID}
+            Dim rows As Object() = {category, archived, inside, later,
                 New TerminTeilnehmer With {.TerminTeilnehmerUID = Guid.NewGuid(), .TerminUID = inside.TerminUID, .BeschäftigungUID = employmentId},
                 New TerminTeilnehmer With {.TerminTeilnehmerUID = Guid.NewGuid(), .TerminUID = later.TerminUID, .BeschäftigungUID = employmentId}}
             Store(rows)
@@ -386,6 +387,7 @@ Namespace RepositoriesTests
                 Assert.Equal(1, found.NumberOfParticipants)
                 Assert.Equal(#2031-05-05#, found.Day)
                 Assert.Equal(2, list.GetMeetings(New Models.MeetingManagement.MeetingListFilter With {.EmploymentID = employmentId}).Count())
+                Assert.Equal({"Planung"}, list.GetMeetings(New Models.MeetingManagement.MeetingListFilter With {.EmploymentID = employmentId, .GetArchived = False}).Select(Function(m) m.Title))
             Finally
                 Write(Data.Entity.EntityState.Deleted, rows)
             End Try
