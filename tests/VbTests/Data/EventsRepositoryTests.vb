@@ -57,11 +57,12 @@ Namespace DataTests
             Store(employee, employment,
                   New FST_Betriebe With {.BetriebUID = businessId, .Bezeichnung = "Festhalle", .Kürzel = "FH"},
                   New FST_Abteilungen With {.AbteilungUID = departmentId, .Bezeichnung = "Service", .Kürzel = "SV"},
-                  New EventTeilnehmer With {.EventTeilnehmerUID = Guid.NewGuid(), .EventUID = eventId, .TeilnehmerUID = employment.BeschäftigungUID, .TeilnehmerTyp = HumanResourcesEnums.EventTeilnehmerTyp.Mitarbeiter, .ErstelltAm = #2031-01-01#})
+                  New EventTeilnehmer With {.EventTeilnehmerUID = Guid.NewGuid(), .EventUID = eventId, .TeilnehmerUID = employment.BeschäftigungUID, .TeilnehmerTyp = HumanResourcesEnums.EventTeilnehmerTyp.Mitarbeiter, .ErstelltAm = #2031-01-01#, .ErstellerUID = employment.BeschäftigungUID})
 
             Dim member = New MembersRepository(Contexts.ContextFactory).GetEventMembers(eventId).Single()
             Assert.Equal({"Lena", "Berg", "Festhalle", "Service"}, {member.FirstName, member.LastName, member.BusinessName, member.DepartmentName})
             Assert.Equal(HumanResourcesEnums.Geschlecht.Weiblich, member.Gender)
+            Assert.Equal(employment.BeschäftigungUID, member.CreatorUID)
         End Sub
     End Class
 End Namespace
