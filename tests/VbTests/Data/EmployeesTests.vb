@@ -34,6 +34,19 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub EmploymentIsSavedUnderItsOwnId()
+            Dim employment As New Models.Employments.Employment With {.EmploymentUID = Guid.NewGuid(), .EmployeeUID = Guid.NewGuid(), .Name = "Küche"}
+            Dim employments As New Repositories.Employments.EmploymentsRepository(Contexts.ContextFactory)
+            employments.Add(employment)
+            employments.SaveChanges()
+            Try
+                Assert.Equal("Küche", New Repositories.Employments.EmploymentsRepository(Contexts.ContextFactory).GetItem(employment.EmploymentUID).Name)
+            Finally
+                RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.MitarbeiterUID = employment.EmployeeUID)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AbsenceOfAnEmploymentCarriesItsReason()
             Dim reason As New FST_Fehlgründe With {.FehlgrundUID = Guid.NewGuid(), .Bezeichnung = "Urlaub", .Kürzel = "U", .Farbe = 255, .Typ = 1}
             Store(reason)
