@@ -47,6 +47,17 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub APostponedPostIsNoLongerNotifiedAsNew()
+            Dim employmentId = Guid.NewGuid()
+            Dim post As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Dienstplan", .Art = TaskArten.Feed, .ErstellerUID = Guid.NewGuid(), .ErstelltAm = Date.Now}
+            Store(post, New Empfänger With {.ZuweisungUID = Guid.NewGuid(), .LinkUID = post.TaskUID, .EmpfängerUID = employmentId, .ErstelltAm = Date.Now, .GeändertAm = Date.Now})
+
+            Dim notifications = New SolrotroUnitOfWork(Contexts.ContextFactory, Nothing).Notifications
+            notifications.SetNotificationReminder(notifications.GetNotifications(employmentId).Single(), NotificationType.Normal, Date.Today.AddDays(1))
+            Assert.Empty(notifications.GetNotifications(employmentId))
+        End Sub
+
+        <Fact>
         Public Sub CalendarShowsTheActiveSpecialDaysOfTheEmploymentsBusinessAndDepartment()
             Dim services As New SignedIn()
             Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = services.Employment, .MitarbeiterUID = Guid.NewGuid(), .StammbetriebUID = Guid.NewGuid(), .StammabteilungUID = Guid.NewGuid()}
