@@ -171,10 +171,10 @@ Public Class PropertyRepository
     ''' </summary>
     Public Function GetProperty(propertyUID As Guid) As [Property] Implements IPropertyRepository.GetProperty
         ' Pending changed and added properties come first, so unsaved edits win over stored
-        ' values. Returns Nothing if the id is found in neither place.
+        ' values. Returns Nothing if the id is found in neither place or is pending deletion.
         Dim property1 = (From x In Me._changed.Union(Me._added)
                Where x.PropertyUID = propertyUID).FirstOrDefault()
-        If property1 Is Nothing Then
+        If property1 Is Nothing AndAlso Not Me._deleted.Contains(propertyUID) Then
             Using context = Me._contextFactory.Invoke().SetAsReadOnly()
                 ' FirstOrDefault runs the query before the read-only context is disposed.
                 property1 = (From x In GetProperties(context)
