@@ -66,7 +66,7 @@ Public Class MeetingAlternativesRepository
 		' Unsaved new or changed versions take precedence over the stored row.
 		Dim result = (From x In _newAlternatives.Union(_changedAlternatives) Where x.AlternativeUID = id).FirstOrDefault
 
-		If result Is Nothing Then
+		If result Is Nothing AndAlso Not _deletedAlternatives.Contains(id) Then
 
 			Using context = _contextFactory.Invoke
 
