@@ -62,7 +62,7 @@ Public Class RoomReservationsRepository
 	Public Sub MarkAsChanged(reservation As RoomReservation) Implements Models.Rooms.IRoomReservationsRepository.MarkAsChanged
 		' New bookings are inserted with their current values anyway, so marking them changed
 		' would write them twice.
-		If (reservation Is Nothing) OrElse _newReservations.Contains(reservation) Then
+		If (reservation Is Nothing) OrElse _newReservations.Contains(reservation) OrElse _deletedReservations.Contains(reservation.Id) Then
 			Return
 		End If
 
@@ -79,7 +79,7 @@ Public Class RoomReservationsRepository
 			reservation = _changedReservations.FirstOrDefault(Function(x) (x.Id = id))
 		End If
 
-		If (reservation Is Nothing) Then
+		If (reservation Is Nothing) AndAlso Not _deletedReservations.Contains(id) Then
 			reservation = Me.GetReservations(Function(x As Raumreservierungen) (x.ReservierungUID = id)).FirstOrDefault()
 		End If
 
