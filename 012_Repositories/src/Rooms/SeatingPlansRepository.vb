@@ -67,6 +67,8 @@ Namespace Rooms
       If plan Is Nothing Then Return
       ' New plans are ignored here because SaveNewPlans writes their current values anyway.
       If _newPlans.Contains(plan) Then Return
+      ' A deleted plan stays deleted and is not listed again as changed.
+      If _deletedPlans.Contains(plan.Id) Then Return
 
       _changedPlans.Add(plan)
 
