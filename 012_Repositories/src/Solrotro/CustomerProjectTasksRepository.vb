@@ -76,15 +76,15 @@ Namespace Solrotro
             Dim runningSort As Integer = 1
             For Each Task In (From s In tasks Where s.ParentTaskUID Is Nothing)
                 Task.InternalSort = runningSort
-                SetSubTaskSort(tasks, Task.TaskUID, runningSort)
+                SetSubTaskSort(tasks, Task.TaskUID, (runningSort))
                 runningSort += 1000
             Next
         End Sub
 
-        Private Sub SetSubTaskSort(tasks As List(Of Models.Solrotro.ProjectTaskData), parentId As Guid, runningSort As Integer)
+        Private Sub SetSubTaskSort(tasks As List(Of Models.Solrotro.ProjectTaskData), parentId As Guid, ByRef runningSort As Integer)
 
-            ' runningSort is passed by value, so a recursive call does not advance this loop's
-            ' counter.
+            ' runningSort is passed by reference, so a subtask's own subtasks are numbered before
+            ' its next sibling.
             For Each Task In (From s In tasks Where s.ParentTaskUID IsNot Nothing AndAlso s.ParentTaskUID.Value = parentId)
                 runningSort += 10
                 Task.InternalSort = runningSort
