@@ -14,7 +14,7 @@ Namespace DataTests
                 .ErfasstVon = #2031-06-01 10:00:00#, .GerundetVon = #2031-06-01 10:00:00#, .GerundetBis = #2031-06-01 16:00:00#, .GerundetStd = 6, .Pausendauer = 0.5, .Status = 3}
             Store(model, time, New FST_Arbeitsplätze With {.ArbeitsplatzUID = workplaceId, .BetriebUID = businessId, .Bezeichnung = "Bar", .Kürzel = "BA"})
             Dim settlements As New SettlementsUnitOfWork(Contexts.ContextFactory)
-            Dim result As New ModelResult With {.ResultId = Guid.NewGuid(), .BatchId = batchId, .EmploymentId = time.BeschäftigungUID, .ModelId = model.AbrechnungsmodellUID, .Value = 6D, .Factor = 1}
+            Dim result As New ModelResult With {.ResultId = Guid.NewGuid(), .BatchId = batchId, .EmploymentId = time.BeschäftigungUID, .ModelId = model.AbrechnungsmodellUID, .Value = 6D, .Factor = 1, .CostcenterId = 4100, .CostUnitId = "KT7"}
             result.UsedWorktimes.Add(New WorktimeResult With {.TimeId = time.ZeitUID, .Value = 6D})
             settlements.ModelResults.Add(result)
             settlements.SaveChanges()
@@ -22,6 +22,7 @@ Namespace DataTests
             Dim again As New SettlementsUnitOfWork(Contexts.ContextFactory)
             Dim loaded = again.ModelResults.GetResults(batchId).Single()
             Assert.Equal("Sonntagszuschlag", loaded.ModelName)
+            Assert.Equal((4100, "KT7"), (loaded.CostcenterId, loaded.CostUnitId))
             Dim usedTime = loaded.UsedWorktimes.Single()
             Assert.Equal({#2031-06-01 10:00:00#, #2031-06-01 16:00:00#}, {usedTime.TimeStart, usedTime.TimeEnd})
             Assert.Equal(6D, usedTime.Value)
