@@ -104,6 +104,16 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub TaskBoardOrdersASubtasksOwnSubtasksBeforeItsNextSibling()
+            Dim root As New Models.Solrotro.Tasks.BoardTask With {.TaskUID = Guid.NewGuid(), .Name = "Kasse"}
+            Dim first As New Models.Solrotro.Tasks.BoardTask With {.TaskUID = Guid.NewGuid(), .ParentUID = root.TaskUID, .Name = "Drucker", .Priority = TaskPrioritäten.Hoch}
+            Dim second As New Models.Solrotro.Tasks.BoardTask With {.TaskUID = Guid.NewGuid(), .ParentUID = root.TaskUID, .Name = "Schublade"}
+            Dim firstsOwn As New Models.Solrotro.Tasks.BoardTask With {.TaskUID = Guid.NewGuid(), .ParentUID = first.TaskUID, .Name = "Papier"}
+            Dim ordered = New Solrotro.Tasks.TaskBoardRepository(Contexts.ContextFactory).OrderTasks({second, firstsOwn, first, root})
+            Assert.Equal({"Kasse", "Drucker", "Papier", "Schublade"}, ordered.Select(Function(t) t.Name))
+        End Sub
+
+        <Fact>
         Public Sub TaskUnitOfWorkSavesItsRepositoriesTogether()
             Dim taskId = Guid.NewGuid()
             Dim work As New TaskManagement.TaskUnitOfWork(Contexts.ContextFactory)

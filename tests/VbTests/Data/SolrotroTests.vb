@@ -35,6 +35,15 @@ Namespace DataTests
             Assert.Equal("Kasse tauschen", New CustomerProjectTasksRepository(Contexts.ContextFactory).GetTask(root.TaskUID).Name)
         End Sub
         <Fact>
+        Public Sub ProjectTasksNumberASubtasksOwnSubtasksBeforeItsNextSibling()
+            Dim root As New Models.Solrotro.ProjectTaskData With {.TaskUID = Guid.NewGuid()}
+            Dim first As New Models.Solrotro.ProjectTaskData With {.TaskUID = Guid.NewGuid(), .ParentTaskUID = root.TaskUID}
+            Dim second As New Models.Solrotro.ProjectTaskData With {.TaskUID = Guid.NewGuid(), .ParentTaskUID = root.TaskUID}
+            Dim firstsOwn As New Models.Solrotro.ProjectTaskData With {.TaskUID = Guid.NewGuid(), .ParentTaskUID = first.TaskUID}
+            Call New CustomerProjectTasksRepository(Contexts.ContextFactory).SetTaskInternalSort(New List(Of Models.Solrotro.ProjectTaskData) From {root, first, second, firstsOwn})
+            Assert.Equal({1, 11, 21, 31}, {root.InternalSort, first.InternalSort, firstsOwn.InternalSort, second.InternalSort})
+        End Sub
+        <Fact>
         Public Sub UnitOfWorkSavesAProjectTaskChangedThroughIt()
             Dim task As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Angebot", .Art = TaskArten.Task, .KundenprojektUID = Guid.NewGuid(), .ErstelltAm = Date.Now}
             Store(task)
