@@ -141,6 +141,25 @@ Namespace RepositoriesTests
         End Sub
 
         <Fact>
+        Public Sub ARestrictedTaskFolderShowsToAnEmploymentByItsCurrentTeamOrMembership()
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .StammbetriebUID = Guid.NewGuid(), .StammabteilungUID = Guid.NewGuid()}
+            Dim byTeam As New FST_Projekte With {.ProjektUID = Guid.NewGuid(), .Bezeichnung = "Kasse"}
+            Dim byMembership As New FST_Projekte With {.ProjektUID = Guid.NewGuid(), .Bezeichnung = "Lager"}
+            Dim team = Guid.NewGuid(), other = Guid.NewGuid(), since = Date.Today.AddMonths(-1), until = Date.Today.AddMonths(1)
+            Store(employment, byTeam, byMembership, New ADR_TeamZuordnungen With {.BeschäftigungUID = employment.BeschäftigungUID, .TeamUID = team},
+                  New ProjektTeams With {.ProjektTeamUID = Guid.NewGuid(), .ProjektUID = byTeam.ProjektUID, .TeamUID = team, .Start = since, .Ende = until},
+                  New ProjektMitglieder With {.ProjektMitgliedUID = Guid.NewGuid(), .ProjektUID = byTeam.ProjektUID, .BeschäftigungUID = other},
+                  New ProjektTeams With {.ProjektTeamUID = Guid.NewGuid(), .ProjektUID = byMembership.ProjektUID, .TeamUID = other},
+                  New ProjektMitglieder With {.ProjektMitgliedUID = Guid.NewGuid(), .ProjektUID = byMembership.ProjektUID, .BeschäftigungUID = employment.BeschäftigungUID, .Start = since, .Ende = until},
+                  New Sichtbarkeiten With {.SichtbarkeitUID = Guid.NewGuid(), .LinkTyp = SichtbarkeitLinkTypen.AufgabenOrdner, .LinkUID = byTeam.ProjektUID, .BetriebUID = other, .AbteilungUID = other},
+                  New Sichtbarkeiten With {.SichtbarkeitUID = Guid.NewGuid(), .LinkTyp = SichtbarkeitLinkTypen.AufgabenOrdner, .LinkUID = byMembership.ProjektUID, .BetriebUID = other, .AbteilungUID = other})
+
+            Dim visible = New TaskManagement.FoldersRepository(ContextFactory).GetEmploymentFolders(employment.BeschäftigungUID).Select(Function(f) f.ProjectUID).ToList()
+            Assert.Contains(byTeam.ProjektUID, visible)
+            Assert.Contains(byMembership.ProjektUID, visible)
+        End Sub
+
+        <Fact>
         Public Sub AnAbsenceRequestedForAWeekGivesItsWorkingDaysWithTheReason()
             Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Vorname = "Tim", .Name = "Nord", .Rufname = "Tim"}
             Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = Guid.NewGuid(), .Status = 2}
@@ -451,6 +470,8 @@ Namespace RepositoriesTests
                 Assert.Equal(5, found.ProjectColor)
 
                 again.Delete(found)
+                Assert.Null(again.GetGoal(goal.Id))
+                Assert.DoesNotContain(again.GetGoals(), Function(g) g.Id = goal.Id)
                 again.SaveChanges()
                 Assert.Null(New Global.Repositories.Roadmaps.Goals.GoalsRepository(ContextFactory).GetGoal(goal.Id))
             Finally
