@@ -372,9 +372,9 @@ Namespace MeetingManagement
 				' while staging.
 				context.Database.Connection.Open()
 				SaveChanges(context)
-				' Rooms takes no context here, so its writes do not go through the shared context
-				' that is saved on the next line.
-				_rooms.SaveChanges
+				' Rooms stages into the same context, so its writes are saved with the rest on the
+				' next line.
+				_rooms.SaveChanges(context)
 				' Entity Framework writes everything staged in this context in one transaction:
 				' either all of it is stored or none of it.
 				context.SaveChanges()
