@@ -68,6 +68,19 @@ Namespace DatabaseCommands
         End Sub
 
         <Fact>
+        Public Sub APlanOverlapsAnOpenEndedPlanThatStartsInsideIt()
+            Dim employment = Guid.NewGuid()
+            Dim day = New Date(2026, 4, 6)
+            Dim closed As New SourcePlan With {.PlanId = Guid.NewGuid(), .EmploymentId = employment, .From = day.AddHours(8), .Until = day.AddHours(14)}
+            Dim openEnded As New SourcePlan With {.PlanId = Guid.NewGuid(), .EmploymentId = employment, .From = day.AddHours(10)}
+
+            Dim result = New GetPlanOverlappingsCommand(AddressOf NewContext).GetOverlappings({closed, openEnded}, Nothing)
+
+            Assert.True(result.Single(Function(r) r.PlanId = closed.PlanId).IsEndOverlapping)
+            Assert.True(result.Single(Function(r) r.PlanId = openEnded.PlanId).IsStartOverlapping)
+        End Sub
+
+        <Fact>
         Public Sub PlanWithASwapIsNotDeletable()
             Dim swapped = Guid.NewGuid()
             Using context = NewContext()
