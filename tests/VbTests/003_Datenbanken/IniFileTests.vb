@@ -23,6 +23,23 @@ Namespace Datenbanken
         End Sub
 
         <Fact>
+        Public Sub KeysWithoutASectionAreReadBackAsTheirOwn()
+            Dim fileName = Path.Combine(Path.GetTempPath(), $"ini-{Guid.NewGuid()}.ini")
+            Try
+                Dim ini As New IniFile(fileName)
+                ini.SetValue("Application", "Title", "Zeiterfassung", False)
+                ini.SetValue(Nothing, "Version", "2", False)
+                ini.SaveFile()
+
+                Dim reread As New IniFile(fileName)
+                Assert.Equal("2", reread.GetValue(Nothing, "Version"))
+                Assert.Null(reread.FindKey("Application", "Version", False))
+            Finally
+                File.Delete(fileName)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub DeletedKeysAndRenamedSectionsAreGone()
             Dim ini As New IniFile()
             ini.SetValue("Alt", "A", "1", False)
