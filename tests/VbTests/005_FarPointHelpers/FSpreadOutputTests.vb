@@ -25,6 +25,18 @@ Public Class FSpreadOutputTests
     End Sub
 
     <Fact>
+    Public Sub InitPutsTheNoteIntoTheHeader()
+        Dim spread As FpSpread = Nothing
+        Dim sheet = NewSheet(1, 1, spread)
+        sheet.PrintInfo.Header = "%Name%"
+
+        Using dialog As New FSpreadOutput(Path.GetTempPath())
+            dialog.Init(spread, -1, sheet, "Lohnliste", New Date(2024, 3, 5), "März 2024", "Filiale Nord")
+            Assert.Equal("Filiale Nord", sheet.PrintInfo.Header)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ExportWritesTheSheetToTheFileNamedInTheDialog()
         Dim folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
