@@ -52,6 +52,25 @@ Namespace DataModelsHumanResources
         End Sub
 
         <Fact>
+        Public Sub ARowDeletedTwiceStaysDeleted()
+            Dim id = Guid.NewGuid()
+            Using context = New Entities(ConnectionString())
+                context.ADR_BeschäftigungenSTDatenSet.Add(New ADR_BeschäftigungenSTDaten With {
+                    .STUID = id, .BeschäftigungUID = Guid.NewGuid(), .GültigAb = New Date(2024, 1, 1), .Steuerklasse = 1, .SteuerID = "12345678901"})
+                context.SaveChanges()
+            End Using
+            Using first = New Entities(ConnectionString()), second = New Entities(ConnectionString())
+                first.ADR_BeschäftigungenSTDatenSet.Remove(first.ADR_BeschäftigungenSTDatenSet.Single(Function(x) x.STUID = id))
+                second.ADR_BeschäftigungenSTDatenSet.Remove(second.ADR_BeschäftigungenSTDatenSet.Single(Function(x) x.STUID = id))
+                first.SaveChanges()
+                second.SaveChanges()
+            End Using
+            Using context = New Entities(ConnectionString())
+                Assert.False(context.ADR_BeschäftigungenSTDatenSet.Any(Function(x) x.STUID = id))
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub SaveChangesReportsValidationErrors()
             Using context = New Entities(ConnectionString())
                 ' Steuerklasse is Required.
