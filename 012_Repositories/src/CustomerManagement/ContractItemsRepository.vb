@@ -77,7 +77,7 @@ Namespace CustomerManagement
 				From i In _changedItems.Union(_newItems)
 				Where i.ItemUID = id
 			).FirstOrDefault()
-			If item Is Nothing Then
+			If item Is Nothing AndAlso Not _deletedItems.Contains(id) Then
 				Using context = _contextFactory()
 					item = GetItems(context) _
 						.FirstOrDefault(Function(x) x.ItemUID = id)
