@@ -60,7 +60,7 @@ Namespace CustomerManagement
                 result = _changedPartners.Where(Function(x) x.CustomerPartnerUID = id).FirstOrDefault
             End If
 
-            If result Is Nothing Then
+            If result Is Nothing AndAlso Not _deletedPartners.Contains(id) Then
                 Using context = _contextFactory.Invoke
                     result = GetPartners(context).Where(Function(x) x.CustomerPartnerUID = id).FirstOrDefault
                 End Using
