@@ -63,7 +63,7 @@ Namespace CustomerManagement
             Dim access = _changedAccesses.FirstOrDefault(Function(x) x.AccessUID = id)
             If access Is Nothing Then access = _newAccesses.FirstOrDefault(Function(x) x.AccessUID = id)
 
-            If access Is Nothing Then
+            If access Is Nothing AndAlso Not _deletedAccesses.Contains(id) Then
                 Using context = _contextFactory.Invoke()
                     access = GetAccesses(context).FirstOrDefault(Function(x) x.AccessUID = id)
                 End Using
