@@ -250,7 +250,7 @@ Namespace EmployeesAdministration.Employment
 			Dim defaultWorkingTimeException = (From t In _changed.Union(_added)
 											   Where t.DefaultWorkingTimeExceptionUID = defaultWorkingTimeExceptionUID).FirstOrDefault
 
-			If defaultWorkingTimeException Is Nothing Then
+			If defaultWorkingTimeException Is Nothing AndAlso Not _deleted.Contains(defaultWorkingTimeExceptionUID) Then
 
 				Using context = _contextFactory().SetAsReadOnly
 					defaultWorkingTimeException = (From x In GetDefaultWorkingTimeExceptions(context)
@@ -270,10 +270,10 @@ Namespace EmployeesAdministration.Employment
 
 				Dim pendingItems = From t In _changed.Union(_added)
 								   Where t.EmploymentUID = employmentUID
-				' Stored rows whose UID has a pending version are left out, so the pending version
-				' replaces them rather than appearing twice.
+				' Stored rows whose UID has a pending version or deletion are left out, so the pending
+				' version replaces them rather than appearing twice.
 				Dim invalidUIDs = (From t In pendingItems
-								   Select t.DefaultWorkingTimeExceptionUID).Distinct.ToList
+								   Select t.DefaultWorkingTimeExceptionUID).Union(_deleted).ToList
 				' The stored rows are materialised before the Union, so the merge with pending
 				' items runs in memory.
 				Return (From t In GetDefaultWorkingTimeExceptions(context)
