@@ -116,7 +116,8 @@ Namespace Worktimes
                             AndAlso x.VeranstaltungUID IsNot Nothing _
                             AndAlso x.VeranstaltungUID.Value = eventId
             Dim times = GetWorktimes(query.AndAlso(WorktimesFilterQuery.GetWorktimesExceptCorrectionRequestsQuery))
-
+            ' Stored rows that have a pending edit are dropped, so each edited time appears once.
+            times.RemoveAll(Function(x) _changedTimes.Any(Function(w) w.Id = x.Id))
 
             times.AddRange(_changedTimes.Where(Function(x) x.EventId.HasValue _
                                                            AndAlso x.EventId.Value = eventId _
