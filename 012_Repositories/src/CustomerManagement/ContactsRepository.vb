@@ -50,7 +50,7 @@ Namespace CustomerManagement
             Dim result = _newContacts.FirstOrDefault(Function(x) x.ContactUID = id)
 
             If result Is Nothing Then result = _changedContacts.FirstOrDefault(Function(x) x.ContactUID = id)
-            If result Is Nothing Then
+            If result Is Nothing AndAlso Not _deletedContacts.Contains(id) Then
                 Using context = _contextFactory.Invoke()
                     result = GetContacts(context).FirstOrDefault(Function(x) x.ContactUID = id)
                 End Using
