@@ -70,7 +70,7 @@ Namespace CustomerManagement
             ' stored rows, so callers see their unsaved state.
             Dim server = _changedServers.FirstOrDefault(Function(x) x.SqlServerUID = id)
             If server Is Nothing Then server = _newServers.FirstOrDefault(Function(x) x.SqlServerUID = id)
-            If server Is Nothing Then
+            If server Is Nothing AndAlso Not _deletedServers.Contains(id) Then
                 Using context = _contextFactory()
                     server = GetSqlServers(context).FirstOrDefault(Function(x) x.SqlServerUID = id)
                 End Using
