@@ -67,7 +67,7 @@ Namespace CustomerManagement
       If result Is Nothing Then
         result = _newClients.FirstOrDefault(Function(x) x.SyncUID = id)
       End If
-      If result Is Nothing Then
+      If result Is Nothing AndAlso Not _deletedClients.Contains(id) Then
         Using context = _contextFactory.Invoke
           result = GetClients(context).FirstOrDefault(Function(x) x.SyncUID = id)
         End Using
