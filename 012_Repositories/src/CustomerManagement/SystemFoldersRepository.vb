@@ -75,7 +75,7 @@ Namespace CustomerManagement
             Dim result = _changedFolders.FirstOrDefault(Function(x) x.FolderUID = id)
             If result Is Nothing Then result = _newFolders.FirstOrDefault(Function(x) x.FolderUID = id)
 
-            If result Is Nothing Then
+            If result Is Nothing AndAlso Not _deletedFolders.Contains(id) Then
                 Using context = _contextFactory.Invoke
                     result = GetFolders(context).FirstOrDefault(Function(x) x.FolderUID = id)
                 End Using
