@@ -50,7 +50,7 @@ Namespace CustomerManagement
       Dim participant = _changedParticipants.FirstOrDefault(Function(x) x.AssignmentUID = id)
       If participant IsNot Nothing Then Return participant
       participant = _newParticipants.FirstOrDefault(Function(x) x.AssignmentUID = id)
-      If participant IsNot Nothing Then Return participant
+      If participant IsNot Nothing OrElse _deletedParticipants.Contains(id) Then Return participant
       Using context = _contextFactory.Invoke()
         Return GetParticipants(context).FirstOrDefault(Function(x) x.AssignmentUID = id)
       End Using
