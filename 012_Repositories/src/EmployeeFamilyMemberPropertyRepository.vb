@@ -126,14 +126,15 @@ Public Class EmployeeFamilyMemberPropertyRepository
     Dim dbList As IEnumerable(Of FamilyMemberProperty)
     Using context As Entities = _contextFactory.Invoke.SetAsReadOnly()
 
-      ' Local changed and added items take precedence. Stored rows with the same ZuweisungUID are
-      ' excluded below.
+      ' Local changed and added items take precedence. Stored rows with the same ZuweisungUID, or
+      ' pending deletion, are excluded below.
       Dim localFamilyMemberPropertyList = _changed _
                                                   .Union(_added) _
                                                   .Where(Function(x) familyMemberUIDs.Contains(x.FamilyMemberUID))
 
       Dim localProperties = localFamilyMemberPropertyList _
                                                         .Select(Function(x) x.FamilyMemberPropertyUID) _
+                                                        .Union(_deleted) _
                                                         .ToList()
 
       ' ToList runs the query before the context is disposed. The returned sequence is enumerated
