@@ -151,7 +151,7 @@ Namespace EmployeesAdministration.Employment
 			Dim result = _changed.Union(_added).
 				Where(Function(x) x.SocialSecurityDataUID = socialSecurityDataUID).FirstOrDefault
 
-			If result Is Nothing Then
+			If result Is Nothing AndAlso Not _deleted.Contains(socialSecurityDataUID) Then
 
 				Using context = _contextFactory().SetAsReadOnly
 
@@ -171,10 +171,10 @@ Namespace EmployeesAdministration.Employment
 
 				Dim result = _changed.Union(_added).Where(Function(x) x.EmploymentUID = employmentUID)
 
-				Dim ids = result.Select(Function(x) x.SocialSecurityDataUID).Distinct.ToList
+				Dim ids = result.Select(Function(x) x.SocialSecurityDataUID).Union(_deleted).ToList
 
-				' Stored rows whose ids have pending local versions are left out, so the local
-				' versions take their place. ToList runs the query first, so the union with local
+				' Stored rows whose ids have pending local versions or deletions are left out, so the
+				' local versions take their place. ToList runs the query first, so the union with local
 				' objects happens in memory.
 				Return ((From t In GetSocialSecurityDatas(context) Where t.EmploymentUID = employmentUID AndAlso Not ids.Contains(t.SocialSecurityDataUID)).ToList.Union(result)).ToList
 
