@@ -196,7 +196,7 @@ Namespace EmployeesAdministration.Employment
             ' Unsaved edits and additions win over the database copy; the database is queried only
             ' when neither set holds the ID.
             Dim result = _changed.Union(_added).Where(Function(x) x.TaxDataUID = taxDataUID).FirstOrDefault
-            If result Is Nothing Then
+            If result Is Nothing AndAlso Not _deleted.Contains(taxDataUID) Then
                 Using context = _contextFactory.Invoke.SetAsReadOnly
                     result = GetTaxDatas(context) _
                                 .FirstOrDefault(Function(x) x.TaxDataUID = taxDataUID)
@@ -215,9 +215,9 @@ Namespace EmployeesAdministration.Employment
             Using context = _contextFactory.Invoke.SetAsReadOnly
                 ' A record both changed and added appears only once after the union.
                 Dim changedAndAdded = _changed.Union(_added).Where(Function(x) x.EmploymentUID = employmentUID)
-                Dim changedAndAddedIDs = changedAndAdded.Select(Function(x) x.TaxDataUID).Distinct.ToList
-                ' Database rows already held as unsaved edits are left out and the edited copies
-                ' appended, so each ID appears once. Example: the database holds A and B, B is
+                Dim changedAndAddedIDs = changedAndAdded.Select(Function(x) x.TaxDataUID).Union(_deleted).ToList
+                ' Database rows already held as unsaved edits or deletions are left out and the
+                ' edited copies appended, so each ID appears once. Example: the database holds A and B, B is
                 ' changed and C added, giving A, the edited B, and C.
                 result = GetTaxDatas(context).
                         Where(Function(t) t.EmploymentUID = employmentUID AndAlso Not changedAndAddedIDs.Contains(t.TaxDataUID)).
