@@ -117,6 +117,10 @@ Namespace DataTests
                 Dim saved = New ContractItemsRepository(Contexts.ContextFactory).GetItemsInContracts({contractId}).Single()
                 Assert.Equal(valid.Bezeichnung, saved.ArticleName)
                 Assert.Equal(37.5F, saved.PriceTotal)
+                ' The net price holds 19 % tax less: 12.50 / 1.19.
+                Using context = Contexts.ContextFactory.Invoke()
+                    Assert.Equal(10.5F, context.VertragsobjekteSet.Single(Function(x) x.VertragUID = contractId).BetragNetto)
+                End Using
             Finally
                 RemoveRows(Function(c) c.VertragsobjekteSet, Function(x) x.VertragUID = contractId)
                 RemoveRows(Function(c) c.FST_VertragsartikelSet, Function(x) x.ArtikelUID = valid.ArtikelUID OrElse x.ArtikelUID = expired.ArtikelUID)
