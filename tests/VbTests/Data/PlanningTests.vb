@@ -105,7 +105,13 @@ Namespace DataTests
             Dim openBreak As New ADR_Zeiten With {.ZeitUID = Guid.NewGuid(), .ParentUID = time.ZeitUID, .BeschäftigungUID = employment.BeschäftigungUID, .Buchungsdatum = #2031-06-02#,
                                                   .ErfasstVon = #2031-06-02 12:00#, .Pause = True, .Offen = True}
             Dim plan As New Pläne With {.PlanUID = Guid.NewGuid(), .BeschäftigungUID = employment.BeschäftigungUID, .Buchungsdatum = #2031-06-02#, .ArbeitsplatzUID = workplace.ArbeitsplatzUID, .Von = #2031-06-02 18:00#}
-            Store(business, department, workplace, stampModel, employment, employee, time, openBreak, plan)
+            ' Two messages to be shown twice each; only the first has been read once.
+            Dim read As New Nachrichten With {.NachrichtUID = Guid.NewGuid(), .Typ = 1, .Aktiv = True, .Start = #2031-06-01#}
+            Dim unread As New Nachrichten With {.NachrichtUID = Guid.NewGuid(), .Typ = 1, .Aktiv = True, .Start = #2031-06-01#}
+            Store(business, department, workplace, stampModel, employment, employee, time, openBreak, plan, read, unread,
+                  New Nachrichtenempfänger With {.NachrichtenempfängerUID = Guid.NewGuid(), .NachrichtUID = read.NachrichtUID, .EmpfängerBeschäftigungUID = employment.BeschäftigungUID, .AnzeigeAnzahl = 2},
+                  New Nachrichtenempfänger With {.NachrichtenempfängerUID = Guid.NewGuid(), .NachrichtUID = unread.NachrichtUID, .EmpfängerBeschäftigungUID = employment.BeschäftigungUID, .AnzeigeAnzahl = 2},
+                  New NachrichtenLesevermerke With {.LesevermerkUID = Guid.NewGuid(), .NachrichtUID = read.NachrichtUID, .BeschäftigungUID = employment.BeschäftigungUID, .GelesenAm = #2031-06-01 09:00#})
             Try
                 Dim entries = New Repositories.Employees.PresenceListRepository(Contexts.ContextFactory).GetPresenceList(#2031-06-02#, {business.BetriebUID}, {department.AbteilungUID}, False).ToList()
                 Dim stamped = entries.Single(Function(e) e.TimeUID.HasValue)
@@ -113,10 +119,14 @@ Namespace DataTests
                 Assert.Equal(#2031-06-02 12:00#, stamped.FirstBreakAt.Value)
                 Assert.Equal("Seeterrasse", stamped.BusinessName)
                 Assert.Equal("Jana R.", stamped.Nickname)
+                Assert.Equal({2, 1}, {stamped.Messages, stamped.MessagesRead})
                 Assert.Equal(Models.Employees.PresenceStates.Expected, entries.Single(Function(e) Not e.TimeUID.HasValue).PresenceState)
             Finally
                 RemoveRows(Function(c) c.ADR_ZeitenSet, Function(x) x.BeschäftigungUID = employment.BeschäftigungUID)
                 RemoveRows(Function(c) c.PläneSet, Function(x) x.BeschäftigungUID = employment.BeschäftigungUID)
+                RemoveRows(Function(c) c.NachrichtenLesevermerkeSet, Function(x) x.BeschäftigungUID = employment.BeschäftigungUID)
+                RemoveRows(Function(c) c.NachrichtenempfängerSet, Function(x) x.EmpfängerBeschäftigungUID = employment.BeschäftigungUID)
+                RemoveRows(Function(c) c.NachrichtenSet, Function(x) x.NachrichtUID = read.NachrichtUID OrElse x.NachrichtUID = unread.NachrichtUID)
                 RemoveRows(Function(c) c.ADRSet, Function(x) x.MitarbeiterUID = employee.MitarbeiterUID)
                 RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID = employment.BeschäftigungUID)
                 RemoveRows(Function(c) c.FST_StempelmodelleSet, Function(x) x.StempelmodellUID = stampModel.StempelmodellUID)
