@@ -22,7 +22,11 @@ Namespace DataTests
 
             Dim entering As New EnterWorktimesUnitOfWork(Contexts.ContextFactory)
             Assert.Equal("Konzert", entering.Events.GetListEvent(concert.EventUID).Name)
-            Assert.Equal(time.ZeitUID, entering.Worktimes.GetEventWorktimes(concert.EventUID).Single().TimeUID)
+            Dim entered = entering.Worktimes.GetEventWorktimes(concert.EventUID).Single()
+            Assert.Equal(time.ZeitUID, entered.TimeUID)
+            ' An edited time is listed once, as its edited copy.
+            entering.Worktimes.MarkAsChanged(entered)
+            Assert.Same(entered, entering.Worktimes.GetEventWorktimes(concert.EventUID).Single())
 
             Dim resultId = Guid.NewGuid()
             Store(New Abrechnungen With {.AbrechnungUID = resultId, .LaufUID = batchId, .BeschäftigungUID = time.BeschäftigungUID, .ModellUID = model.AbrechnungsmodellUID, .Wert = 5D},
