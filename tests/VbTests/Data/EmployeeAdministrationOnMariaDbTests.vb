@@ -160,6 +160,25 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub ADeletedContactStaysGoneWhenAnotherBecomesTheDefault()
+            WithStored(
+                Sub()
+                    Dim mails = {"ole@kranz.example", "kranz@hafen.example"}.Select(Function(m, i) New Kontaktwege With {.KontaktwegUID = Guid.NewGuid(), .LinkTyp = KontaktLinkTypen.Mitarbeiter,
+                        .LinkUID = _employee.MitarbeiterUID, .Typ = KontaktTypen.Mail, .Wert = m, .IstStandard = i = 0}).ToArray()
+                    Store(mails)
+                    Dim host As New Host
+                    Dim viewModel = host.Open(_employment.BeschäftigungUID)
+                    viewModel.EmployeeContact = viewModel.EmployeeContacts.Single(Function(c) c.IsStandard)
+                    viewModel.DeleteContact()
+                    viewModel.EmployeeContact = viewModel.EmployeeContacts.Single()
+                    viewModel.SetAsNewDefaultContact()
+                    host.Contacts.SaveChanges()
+                    Dim stored = New Host().Open(_employment.BeschäftigungUID).EmployeeContacts.Single()
+                    Assert.Equal((mails(1).KontaktwegUID, True), (stored.ContactUID, stored.IsStandard))
+                End Sub)
+        End Sub
+
+        <Fact>
         Public Sub ANewYearlyEntryOpensTheHolidayDialogForAnEmployeeWithoutContacts()
             WithStored(
                 Sub()
