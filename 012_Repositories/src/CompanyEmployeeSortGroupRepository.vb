@@ -126,7 +126,7 @@ Public Class CompanyEmployeeSortGroupRepository
                                      Where Not excludedIDs.Contains(g.MitarbeiterSortiergruppeUID)
                                      Select New EmployeeSortGroup With {.EmployeeSortGroupUID = g.MitarbeiterSortiergruppeUID, .Title = g.Bezeichnung, .ShortName = g.Kürzel, .SortId = g.SortId,
                                         .Color = g.Farbe, .Storno = g.Storno}).ToList
-            Return _changed.Union(_added).Union(storedEntities)
+            Return _changed.Union(_added).Union(storedEntities).ToList
         End Using
     End Function
 
