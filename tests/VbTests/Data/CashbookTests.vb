@@ -47,6 +47,25 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub ABookingKeepsItsCustomerWhenItIsEdited()
+            Dim customerId = Guid.NewGuid()
+            Dim bookings As New BookingsRepository(Contexts.ContextFactory)
+            Dim booking As New Booking With {.BookingUID = Guid.NewGuid(), .MoneyAccountUID = Guid.NewGuid(), .Day = #2030-02-04#, .BookingText = "Miete", .CustomerUID = customerId, .AccountUID = Guid.NewGuid()}
+            bookings.Add(booking)
+            bookings.SaveChanges()
+            Try
+                Dim again As New BookingsRepository(Contexts.ContextFactory)
+                Dim loaded = again.GetBooking(booking.BookingUID)
+                loaded.BookingText = "Pacht"
+                again.MarkAsChanged(loaded)
+                again.SaveChanges()
+                Assert.Equal(customerId, New BookingsRepository(Contexts.ContextFactory).GetBooking(booking.BookingUID).CustomerUID)
+            Finally
+                RemoveRows(Function(c) c.BuchungenSet, Function(x) x.BuchungUID = booking.BookingUID)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub BookingsOfADayAndAccountAreSavedChangedAndCancelled()
             Dim moneyAccount = Guid.NewGuid()
             Dim bookings As New BookingsRepository(Contexts.ContextFactory)
