@@ -74,6 +74,29 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub ATypesNoteStaysWhenItsNameIsEdited()
+            Dim viewModel As New EditTypesViewModel(New TypesRepository(Contexts.ContextFactory), TypTypen.Berufe, New Rethrowing())
+            viewModel.LoadDataAsync(Nothing).Wait()
+            viewModel.CreateNewType()
+            Dim type = viewModel.SelectedType
+            viewModel.TypeName = "Koch"
+            viewModel.TypeNote = "Mit Gesundheitszeugnis"
+            viewModel.SaveDataAsync().Wait()
+            Try
+                Dim again As New EditTypesViewModel(New TypesRepository(Contexts.ContextFactory), TypTypen.Berufe, New Rethrowing())
+                again.LoadDataAsync(type.TypeUID).Wait()
+                again.TypeName = "Koechin"
+                again.SaveDataAsync().Wait()
+
+                Dim afterwards As New EditTypesViewModel(New TypesRepository(Contexts.ContextFactory), TypTypen.Berufe, New Rethrowing())
+                afterwards.LoadDataAsync(type.TypeUID).Wait()
+                Assert.Equal("Mit Gesundheitszeugnis", afterwards.TypeNote)
+            Finally
+                RemoveRows(Function(c) c.TypenSet, Function(x) x.TypUID = type.TypeUID)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub TypesEditedInTheirViewModelGiveTheDefaultOfTheirKind()
             Dim viewModel As New EditTypesViewModel(New TypesRepository(Contexts.ContextFactory), TypTypen.Versandinfo, New Rethrowing())
             viewModel.LoadDataAsync(Nothing).Wait()
