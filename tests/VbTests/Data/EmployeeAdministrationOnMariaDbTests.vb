@@ -149,6 +149,29 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub ACompanysGroupSortGroupAndAttributeAreDeleted()
+            Dim group As New FST_Mitarbeitergruppen With {.MitarbeitergruppeUID = Guid.NewGuid(), .Bezeichnung = "Lager"}
+            Dim sortGroup As New FST_MitarbeiterSortiergruppen With {.MitarbeiterSortiergruppeUID = Guid.NewGuid(), .Bezeichnung = "L-Z"}
+            Dim attribute As New FST_Properties With {.PropertyUID = Guid.NewGuid(), .Typ = PropertyTyp.Eigenschaft, .Bezeichnung = "Staplerschein"}
+            Store(group, sortGroup, attribute)
+            Dim groups As New CompanyEmployeeGroupRepository(Contexts.ContextFactory)
+            groups.Delete(New Models.EmployeesAdministration.Company.EmployeeGroup With {.EmployeeGroupUID = group.MitarbeitergruppeUID})
+            groups.SaveChanges()
+            Dim sortGroups As New CompanyEmployeeSortGroupRepository(Contexts.ContextFactory)
+            sortGroups.Delete(New Models.EmployeesAdministration.Company.EmployeeSortGroup With {.EmployeeSortGroupUID = sortGroup.MitarbeiterSortiergruppeUID})
+            sortGroups.SaveChanges()
+            Dim attributes As New CompanyAttributeSkillRepository(Contexts.ContextFactory)
+            attributes.Delete(New Models.EmployeesAdministration.Company.AttributeSkill With {.AttributeSkillUID = attribute.PropertyUID})
+            attributes.SaveChanges()
+
+            Using context = Contexts.ContextFactory.Invoke()
+                Assert.Null(context.FST_MitarbeitergruppenSet.Find(group.MitarbeitergruppeUID))
+                Assert.Null(context.FST_MitarbeiterSortiergruppenSet.Find(sortGroup.MitarbeiterSortiergruppeUID))
+                Assert.Null(context.FST_PropertiesSet.Find(attribute.PropertyUID))
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub AContactAddedForAnEmployeeWithoutContactsIsStored()
             WithStored(
                 Sub()
