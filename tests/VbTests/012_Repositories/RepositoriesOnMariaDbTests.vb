@@ -46,6 +46,23 @@ Namespace RepositoriesTests
         End Sub
 
         <Fact>
+        Public Sub AStatesPendingEditOrDeletionTakesThePlaceOfItsStoredRow()
+            Dim states As New Common.StatesRepository(ContextFactory)
+            Dim state As New Models.Common.State With {.StateUID = Guid.NewGuid(), .Name = "Offen", .ShortName = "OF", .Type = StatuswerteTypen.Task}
+            states.Add(state)
+            states.SaveChanges()
+
+            Dim again As New Common.StatesRepository(ContextFactory)
+            Dim loaded = again.GetState(state.StateUID)
+            loaded.Name = "In Arbeit"
+            again.MarkAsChanged(loaded)
+            Assert.Equal({"In Arbeit"}, again.GetStates(StatuswerteTypen.Task, False).Where(Function(s) s.StateUID = state.StateUID).Select(Function(s) s.Name))
+            again.Delete(loaded)
+            Assert.DoesNotContain(again.GetStates(StatuswerteTypen.Task, False), Function(s) s.StateUID = state.StateUID)
+            again.SaveChanges()
+        End Sub
+
+        <Fact>
         Public Sub CustomerAddressesAreSavedAndFoundByCustomer()
             Dim customerId = Guid.NewGuid()
             Dim addresses As New CustomerManagement.CustomerAddressesRepository(ContextFactory)
