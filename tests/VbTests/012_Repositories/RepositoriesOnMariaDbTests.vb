@@ -194,6 +194,21 @@ Namespace RepositoriesTests
         End Sub
 
         <Fact>
+        Public Sub NationwideHolidaysCountForEveryBusinessAndEmployment()
+            Dim holiday As New FST_Feiertage With {.FeiertagUID = Guid.NewGuid(), .Datum = #2032-10-26#, .Bezeichnung = "Nationalfeiertag"}
+            Dim nationwide As New FST_FeiertageZuordnungen With {.FeiertagUID = holiday.FeiertagUID, .BetriebUID = Guid.Empty, .Aktiv = True}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = Guid.NewGuid(), .StammbetriebUID = Guid.NewGuid()}
+            Store(holiday, nationwide, employment)
+            Try
+                Dim holidays As New Common.HolidaysRepository(ContextFactory)
+                Assert.Equal({#2032-10-26#}, holidays.GetHolidaysByBusiness({employment.StammbetriebUID}, #2032-10-01#, #2032-10-31#).Holidays1(employment.StammbetriebUID))
+                Assert.Equal({"Nationalfeiertag"}, holidays.GetEmploymentHolidays(employment.BeschäftigungUID, #2032-10-01#, #2032-10-31#).Select(Function(h) h.Name))
+            Finally
+                Write(Data.Entity.EntityState.Deleted, {holiday, nationwide, employment})
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AnAttachmentIsSavedFoundByItsLinkAndDeleted()
             Dim linkId = Guid.NewGuid()
             Dim attachments As New Documents.AttachmentsRepository(ContextFactory)
