@@ -53,9 +53,9 @@ Namespace Common
 
         Public Function GetNote(id As Guid) As Note Implements INotesRepository.GetNote
             ' Pending local notes take precedence over the stored copy; the database is queried
-            ' only when no local note has this id.
+            ' only when no local note has this id and it is not pending deletion.
             Dim result As Note = (From x In _newNotes.Union(_changedNotes) Where x.NoteUID = id).FirstOrDefault
-            If result Is Nothing Then
+            If result Is Nothing AndAlso Not _deletedNotes.Contains(id) Then
                 Using context As Entities = _contextFactory.Invoke
                     result = GetNotes(context).FirstOrDefault(Function(x) x.NoteUID = id)
                 End Using
