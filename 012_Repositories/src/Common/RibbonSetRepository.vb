@@ -75,7 +75,7 @@ Public Class [RibbonSetRepository]
             Using context = _contextFactory()
                 ' Guid.Empty for role and user turns both filters off, so the search covers every
                 ' stored set. Pending changed and new sets are checked first and take precedence.
-                result = GetRibbonSets(context, Guid.Empty, Guid.Empty).FirstOrDefault(Function(x) x.RibbonSetUID = id)
+                result = GetRibbonSets(context, Guid.Empty, Guid.Empty).FirstOrDefault(Function(x) x.RibbonSetUID = id AndAlso _deletedRibbonSets.Contains(x.SettingUID) = False)
             End Using
         End If
 
