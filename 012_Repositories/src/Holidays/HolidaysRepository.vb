@@ -62,20 +62,21 @@ Public Class HolidaysRepository
             'Feiertage aller Unternehmen einem Unternehmensfeiertag zuordnen
             If regularHolidays.ContainsKey(Guid.Empty) Then
                 Dim holidaysAll = regularHolidays(Guid.Empty)
-                ' The keys are copied with ToList because assigning regularHolidays(key) changes the
-                ' dictionary while it is being looped over.
-                For Each key In regularHolidays.Keys.ToList
+                ' The requested businesses are looped over, not the live keys: a business without
+                ' holidays of its own has no key yet, and assigning regularHolidays(key) changes the
+                ' dictionary.
+                For Each key In factoriesLocal.Distinct()
                     If key = Guid.Empty Then Continue For
-                    regularHolidays(key) = New HashSet(Of Date)(regularHolidays(key).Union(holidaysAll))
+                    regularHolidays(key) = New HashSet(Of Date)(If(regularHolidays.ContainsKey(key), regularHolidays(key).Union(holidaysAll), holidaysAll))
                 Next
                 ' Guid.Empty is removed, so the result only has real business keys.
                 regularHolidays.Remove(Guid.Empty)
             End If
             If specialHolidays.ContainsKey(Guid.Empty) Then
                 Dim holidaysAll = specialHolidays(Guid.Empty)
-                For Each key In specialHolidays.Keys.ToList
+                For Each key In factoriesLocal.Distinct()
                     If key = Guid.Empty Then Continue For
-                    specialHolidays(key) = New HashSet(Of Date)(specialHolidays(key).Union(holidaysAll))
+                    specialHolidays(key) = New HashSet(Of Date)(If(specialHolidays.ContainsKey(key), specialHolidays(key).Union(holidaysAll), holidaysAll))
                 Next
                 specialHolidays.Remove(Guid.Empty)
             End If
