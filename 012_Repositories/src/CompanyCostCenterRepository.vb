@@ -141,10 +141,9 @@ Public Class CompanyCostCenterRepository
                             .Storno = c.Storno
                             }).ToList
 
-            ' Changed and added items come before stored ones. The Union is evaluated when the
-            ' caller enumerates the result, so the unsaved part reflects the change sets at
-            ' that time.
-            Return allChanged.Union(persitedCostCenter)
+            ' Changed and added items come before stored ones. The Union is copied to a list,
+            ' so the unsaved part reflects the change sets when this call returns.
+            Return allChanged.Union(persitedCostCenter).ToList
         End Using
     End Function
 
