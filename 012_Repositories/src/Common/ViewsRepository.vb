@@ -49,7 +49,7 @@ Namespace Common
         Public Function GetView(ByVal id As Guid) As View Implements IViewsRepository.GetView
             Dim v = _newViews.FirstOrDefault(Function(x) x.ViewUID = id)
             If v Is Nothing Then v = _changedViews.FirstOrDefault(Function(x) x.ViewUID = id)
-            If v Is Nothing Then
+            If v Is Nothing AndAlso Not _deletedViews.Contains(id) Then
                 Using dbContext = _contextFactory.Invoke()
                     ' The query runs here, before the context is disposed, because the result of
                     ' GetViews is not yet evaluated.
