@@ -59,7 +59,7 @@ Partial Public Class AttachmentsRepository
         ' Pending edited or new copies take precedence over the stored row. The database is only
         ' read when no pending copy has this id.
         Dim attachment = _changedAttachments.Union(_newAttachments).Where(Function(x) x.Id = id).FirstOrDefault()
-        If attachment Is Nothing Then
+        If attachment Is Nothing AndAlso Not _deletedAttachments.Contains(id) Then
             Using entities = _contextFactory()
                 attachment = GetAttachments(entities).FirstOrDefault(Function(x) x.Id = id)
             End Using
