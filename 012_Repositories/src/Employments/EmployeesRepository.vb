@@ -50,7 +50,7 @@ Namespace Employments
       ' Pending in-memory versions take precedence over the stored row.
       Dim employee = _changedEmployees.FirstOrDefault(Function(x) x.EmployeeUID = id)
       If employee Is Nothing Then employee = _newEmployees.FirstOrDefault(Function(x) x.EmployeeUID = id)
-      If employee Is Nothing Then
+      If employee Is Nothing AndAlso Not _deletedEmployees.Contains(id) Then
         Using context = _contextFactory.Invoke()
           Dim query = GetEmployees(context)
           employee = query.FirstOrDefault(Function(x) x.EmployeeUID = id)
