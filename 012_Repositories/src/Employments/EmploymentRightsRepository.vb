@@ -81,7 +81,7 @@ Public Class EmploymentRightsRepository
 		Dim result = _changed.FirstOrDefault(Function(x) x.Id = id)
 
 		If result Is Nothing Then result = _new.FirstOrDefault(Function(x) x.Id = id)
-		If result Is Nothing Then result = GetRights(Function(x) x.RechtUID = id).FirstOrDefault
+		If result Is Nothing AndAlso Not _deleted.Contains(id) Then result = GetRights(Function(x) x.RechtUID = id).FirstOrDefault
 
 		Return result
 	End Function
