@@ -57,7 +57,7 @@ Namespace Organization
 				item = _newTeams.FirstOrDefault(Function(x) x.TeamUID = id)
 			End If
 
-			If (item Is Nothing) Then
+			If (item Is Nothing AndAlso Not _deletedTeams.Contains(id)) Then
 				Using context = _contextFactory.Invoke()
 					item = GetTeams(context).FirstOrDefault(Function(x) x.TeamUID = id)
 				End Using
