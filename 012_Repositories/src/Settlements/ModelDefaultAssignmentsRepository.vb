@@ -80,7 +80,7 @@ Namespace Settlements
                 assignment = Me._changedAssignments.FirstOrDefault(Function(x) x.AssignmentUID = assignmentId)
             End If
 
-            If assignment Is Nothing Then
+            If assignment Is Nothing AndAlso Not Me._deletedAssignments.Contains(assignmentId) Then
 
                 ' Each lookup opens and disposes its own context from the factory.
                 Using context As Entities = Me._contextFactory.Invoke
