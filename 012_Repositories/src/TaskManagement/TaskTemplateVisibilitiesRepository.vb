@@ -50,7 +50,7 @@ Namespace TaskManagement
             ' Pending changed or new copies take precedence over the database row.
             Dim result = _changedVisibilities.FirstOrDefault(Function(x) x.VisibilityUID = id)
             If result Is Nothing Then result = _newVisibilities.FirstOrDefault(Function(x) x.VisibilityUID = id)
-            If result Is Nothing Then
+            If result Is Nothing AndAlso Not _deletedVisibilities.Contains(id) Then
                 Using context = _contextFactory()
                     result = GetVisibilities(context).FirstOrDefault(Function(x) x.VisibilityUID = id)
                 End Using
