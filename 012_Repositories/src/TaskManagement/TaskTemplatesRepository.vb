@@ -53,7 +53,7 @@ Partial Public Class TaskTemplatesRepository
         ' returned.
         Dim template As TaskTemplate = _changedTemplates.FirstOrDefault(Function(x) x.TemplateUID = id)
         If template Is Nothing Then template = _newTemplates.FirstOrDefault(Function(x) x.TemplateUID = id)
-        If template Is Nothing Then
+        If template Is Nothing AndAlso Not _deletedTemplates.Contains(id) Then
             Using context As Entities = _contextFactory.Invoke
                 template = (From x In GetTemplates(context) Where x.TemplateUID = id).FirstOrDefault
             End Using
