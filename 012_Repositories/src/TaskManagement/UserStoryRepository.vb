@@ -193,7 +193,7 @@ Namespace TaskManagement
         Public Function GetUserStory(id As Guid) As UserStory Implements IUserStoryRepository.GetUserStory
             ' Pending new or changed stories win over the database copy.
             Dim story As UserStory = _new.Union(_changed).FirstOrDefault(Function(s) s.Id = id)
-            If (story IsNot Nothing) Then
+            If (story IsNot Nothing OrElse _deleted.Contains(id)) Then
                 Return story
             End If
 
