@@ -82,7 +82,7 @@ Namespace TaskManagement
             ' Returns Nothing if the id is found in neither place.
             Dim item = (From x In _changedInfo.Union(_newInfo)
                         Where x.VersionInfoUID = id).FirstOrDefault()
-            If item IsNot Nothing Then
+            If item IsNot Nothing OrElse _deletedInfo.Contains(id) Then
                 Return item
             End If
 
