@@ -103,7 +103,7 @@ Public Class CompanyEmployeeSortGroupRepository
     End Sub
 
     Private Sub SaveDeletedCompanyEmployeeSortGroups(context As Entities)
-        Dim EmployeeSortGroups = _deleted.Select(Function(d) New EmployeeSortGroup() With {.EmployeeSortGroupUID = d}).ToList
+        Dim EmployeeSortGroups = _deleted.Select(Function(d) New FST_MitarbeiterSortiergruppen() With {.MitarbeiterSortiergruppeUID = d}).ToList
         For Each EmployeeSortGroup In EmployeeSortGroups
             context.Entry(EmployeeSortGroup).State = EntityState.Deleted
         Next
@@ -126,7 +126,7 @@ Public Class CompanyEmployeeSortGroupRepository
                                      Where Not excludedIDs.Contains(g.MitarbeiterSortiergruppeUID)
                                      Select New EmployeeSortGroup With {.EmployeeSortGroupUID = g.MitarbeiterSortiergruppeUID, .Title = g.Bezeichnung, .ShortName = g.Kürzel, .SortId = g.SortId,
                                         .Color = g.Farbe, .Storno = g.Storno}).ToList
-            Return _changed.Union(_added).Union(storedEntities)
+            Return _changed.Union(_added).Union(storedEntities).ToList
         End Using
     End Function
 

@@ -60,7 +60,7 @@ Namespace CustomerManagement
                 result = _changedPartners.Where(Function(x) x.CustomerPartnerUID = id).FirstOrDefault
             End If
 
-            If result Is Nothing Then
+            If result Is Nothing AndAlso Not _deletedPartners.Contains(id) Then
                 Using context = _contextFactory.Invoke
                     result = GetPartners(context).Where(Function(x) x.CustomerPartnerUID = id).FirstOrDefault
                 End Using
@@ -113,6 +113,7 @@ Namespace CustomerManagement
                                                .KundeUID = x.CustomerUID,
                                                .Notiz = x.Note,
                                                .PartnerUID = x.PartnerUID,
+                                               .SortId = x.SortId,
                                                .StatusUID = x.StateUID,
                                                .ZuweisungUID = x.CustomerPartnerUID})
 

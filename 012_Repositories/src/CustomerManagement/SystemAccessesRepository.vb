@@ -63,7 +63,7 @@ Namespace CustomerManagement
             Dim access = _changedAccesses.FirstOrDefault(Function(x) x.AccessUID = id)
             If access Is Nothing Then access = _newAccesses.FirstOrDefault(Function(x) x.AccessUID = id)
 
-            If access Is Nothing Then
+            If access Is Nothing AndAlso Not _deletedAccesses.Contains(id) Then
                 Using context = _contextFactory.Invoke()
                     access = GetAccesses(context).FirstOrDefault(Function(x) x.AccessUID = id)
                 End Using
@@ -87,7 +87,7 @@ Namespace CustomerManagement
                     AndAlso Not forbiddenUIDs.Contains(x.AccessUID)).ToList()
 
                 fromDb.AddRange(_changedAccesses.Union(_newAccesses).Where(Function(x) systemIds.Contains(x.SystemUID) _
-                    AndAlso Not _deletedAccesses.Contains(x.SystemUID)))
+                    AndAlso Not _deletedAccesses.Contains(x.AccessUID)))
 
                 Return fromDb
             End Using

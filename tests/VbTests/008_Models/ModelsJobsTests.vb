@@ -20,6 +20,7 @@ Namespace ModelsTests
             Dim night As New TimeRange(#2024-03-04 22:00#, #2024-03-04 06:00#)
             Assert.Equal(#2024-03-05 06:00#, night.End)
             Assert.Equal(8.0, night.Hours)
+            Assert.Equal(#2024-03-05 02:00#, night.GetCuttedRanges(New TimeRange(#2024-03-04 20:00#, #2024-03-05 02:00#)).Single().Start)
             Dim pieces = New TimeRange(#2024-03-04 08:00#, #2024-03-04 16:00#).GetCuttedRanges(New TimeRange(#2024-03-04 10:00#, #2024-03-04 12:00#))
             Assert.Equal({#2024-03-04 08:00#, #2024-03-04 12:00#}, pieces.Select(Function(p) p.Start))
             Assert.Equal({#2024-03-04 10:00#, #2024-03-04 16:00#}, pieces.Select(Function(p) p.End))
@@ -76,6 +77,24 @@ Namespace ModelsTests
             Assert.Equal(Text.Encoding.UTF8.WebName, parameter.DataFileEncoding.WebName)
             parameter.DataFileEncodingWebName = "no-such-encoding"
             Assert.Equal(Text.Encoding.Unicode, parameter.DataFileEncoding)
+        End Sub
+
+        <Fact>
+        Public Sub LohnUndGehaltExportWritesEachEmployeeOnItsOwnRow()
+            Dim parameter = DirectCast(ExportParameter.GetDefaultExportParameter(Guid.NewGuid()), ExportParameterLohnUndGehalt)
+            parameter.OutputFolder = Path.Combine(Path.GetTempPath(), "loge-" & Guid.NewGuid().ToString("N"))
+            parameter.ClientNumber = "7" : parameter.Year = 2024 : parameter.Month = 3
+            Dim batch = Guid.NewGuid()
+            Dim settlements = {New Settlement With {.BatchId = batch, .EmploymentId = Guid.NewGuid(), .EmployeeId = 11},
+                               New Settlement With {.BatchId = batch, .EmploymentId = Guid.NewGuid(), .EmployeeId = 12}}
+            Dim results = settlements.Select(Function(s) New ModelResult With {.BatchId = batch, .EmploymentId = s.EmploymentId, .ModelWageTypeKey = 100, .Value = 8.5D}).ToList()
+            Try
+                parameter.Export(settlements, results, Nothing)
+                Dim rows = File.ReadAllLines(Path.Combine(parameter.OutputFolder, "LoGe_7_2024_03.txt")).Skip(1)
+                Assert.Equal({"11", "12"}, rows.Select(Function(r) r.Split(";"c)(0)))
+            Finally
+                Directory.Delete(parameter.OutputFolder, True)
+            End Try
         End Sub
 
         <Fact>

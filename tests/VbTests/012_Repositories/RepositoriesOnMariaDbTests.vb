@@ -46,6 +46,23 @@ Namespace RepositoriesTests
         End Sub
 
         <Fact>
+        Public Sub AStatesPendingEditOrDeletionTakesThePlaceOfItsStoredRow()
+            Dim states As New Common.StatesRepository(ContextFactory)
+            Dim state As New Models.Common.State With {.StateUID = Guid.NewGuid(), .Name = "Offen", .ShortName = "OF", .Type = StatuswerteTypen.Task}
+            states.Add(state)
+            states.SaveChanges()
+
+            Dim again As New Common.StatesRepository(ContextFactory)
+            Dim loaded = again.GetState(state.StateUID)
+            loaded.Name = "In Arbeit"
+            again.MarkAsChanged(loaded)
+            Assert.Equal({"In Arbeit"}, again.GetStates(StatuswerteTypen.Task, False).Where(Function(s) s.StateUID = state.StateUID).Select(Function(s) s.Name))
+            again.Delete(loaded)
+            Assert.DoesNotContain(again.GetStates(StatuswerteTypen.Task, False), Function(s) s.StateUID = state.StateUID)
+            again.SaveChanges()
+        End Sub
+
+        <Fact>
         Public Sub CustomerAddressesAreSavedAndFoundByCustomer()
             Dim customerId = Guid.NewGuid()
             Dim addresses As New CustomerManagement.CustomerAddressesRepository(ContextFactory)
@@ -141,6 +158,25 @@ Namespace RepositoriesTests
         End Sub
 
         <Fact>
+        Public Sub ARestrictedTaskFolderShowsToAnEmploymentByItsCurrentTeamOrMembership()
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .StammbetriebUID = Guid.NewGuid(), .StammabteilungUID = Guid.NewGuid()}
+            Dim byTeam As New FST_Projekte With {.ProjektUID = Guid.NewGuid(), .Bezeichnung = "Kasse"}
+            Dim byMembership As New FST_Projekte With {.ProjektUID = Guid.NewGuid(), .Bezeichnung = "Lager"}
+            Dim team = Guid.NewGuid(), other = Guid.NewGuid(), since = Date.Today.AddMonths(-1), until = Date.Today.AddMonths(1)
+            Store(employment, byTeam, byMembership, New ADR_TeamZuordnungen With {.BeschäftigungUID = employment.BeschäftigungUID, .TeamUID = team},
+                  New ProjektTeams With {.ProjektTeamUID = Guid.NewGuid(), .ProjektUID = byTeam.ProjektUID, .TeamUID = team, .Start = since, .Ende = until},
+                  New ProjektMitglieder With {.ProjektMitgliedUID = Guid.NewGuid(), .ProjektUID = byTeam.ProjektUID, .BeschäftigungUID = other},
+                  New ProjektTeams With {.ProjektTeamUID = Guid.NewGuid(), .ProjektUID = byMembership.ProjektUID, .TeamUID = other},
+                  New ProjektMitglieder With {.ProjektMitgliedUID = Guid.NewGuid(), .ProjektUID = byMembership.ProjektUID, .BeschäftigungUID = employment.BeschäftigungUID, .Start = since, .Ende = until},
+                  New Sichtbarkeiten With {.SichtbarkeitUID = Guid.NewGuid(), .LinkTyp = SichtbarkeitLinkTypen.AufgabenOrdner, .LinkUID = byTeam.ProjektUID, .BetriebUID = other, .AbteilungUID = other},
+                  New Sichtbarkeiten With {.SichtbarkeitUID = Guid.NewGuid(), .LinkTyp = SichtbarkeitLinkTypen.AufgabenOrdner, .LinkUID = byMembership.ProjektUID, .BetriebUID = other, .AbteilungUID = other})
+
+            Dim visible = New TaskManagement.FoldersRepository(ContextFactory).GetEmploymentFolders(employment.BeschäftigungUID).Select(Function(f) f.ProjectUID).ToList()
+            Assert.Contains(byTeam.ProjektUID, visible)
+            Assert.Contains(byMembership.ProjektUID, visible)
+        End Sub
+
+        <Fact>
         Public Sub AnAbsenceRequestedForAWeekGivesItsWorkingDaysWithTheReason()
             Dim employee As New ADR With {.MitarbeiterUID = Guid.NewGuid(), .Vorname = "Tim", .Name = "Nord", .Rufname = "Tim"}
             Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = employee.MitarbeiterUID, .StammbetriebUID = Guid.NewGuid(), .Status = 2}
@@ -155,6 +191,21 @@ Namespace RepositoriesTests
             Assert.All(days, Sub(a) Assert.Equal("Urlaub", a.ReasonName))
             Assert.Equal("Tim", days(0).EmploymentName)
             Assert.Single(days.Select(Function(a) a.GroupUID).Distinct())
+        End Sub
+
+        <Fact>
+        Public Sub NationwideHolidaysCountForEveryBusinessAndEmployment()
+            Dim holiday As New FST_Feiertage With {.FeiertagUID = Guid.NewGuid(), .Datum = #2032-10-26#, .Bezeichnung = "Nationalfeiertag"}
+            Dim nationwide As New FST_FeiertageZuordnungen With {.FeiertagUID = holiday.FeiertagUID, .BetriebUID = Guid.Empty, .Aktiv = True}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = Guid.NewGuid(), .StammbetriebUID = Guid.NewGuid()}
+            Store(holiday, nationwide, employment)
+            Try
+                Dim holidays As New Common.HolidaysRepository(ContextFactory)
+                Assert.Equal({#2032-10-26#}, holidays.GetHolidaysByBusiness({employment.StammbetriebUID}, #2032-10-01#, #2032-10-31#).Holidays1(employment.StammbetriebUID))
+                Assert.Equal({"Nationalfeiertag"}, holidays.GetEmploymentHolidays(employment.BeschäftigungUID, #2032-10-01#, #2032-10-31#).Select(Function(h) h.Name))
+            Finally
+                Write(Data.Entity.EntityState.Deleted, {holiday, nationwide, employment})
+            End Try
         End Sub
 
         <Fact>
@@ -373,8 +424,9 @@ Namespace RepositoriesTests
             Dim employmentId = Guid.NewGuid()
             Dim category As New Kategorien With {.KategorieUID = Guid.NewGuid(), .Bezeichnung = "Jour fixe", .Kürzel = "JF", .Farbe = 4}
             Dim inside As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Planung", .Von = #2031-05-05 9:00#, .Bis = #2031-05-05 10:00#, .KategorieUID = category.KategorieUID}
-            Dim later As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Später", .Von = #2031-07-05 9:00#, .Bis = #2031-07-05 10:00#}
-            Dim rows As Object() = {category, inside, later,
+            Dim archived As New Statuswerte With {.StatusUID = Guid.NewGuid(), .Typ = StatuswerteTypen.Termin, .InternerWert = TerminStatusInternals.Archiv}
+            Dim later As New Termine With {.TerminUID = Guid.NewGuid(), .Titel = "Später", .Von = #2031-07-05 9:00#, .Bis = #2031-07-05 10:00#, .StatusUID = archived.StatusUID}
+            Dim rows As Object() = {category, archived, inside, later,
                 New TerminTeilnehmer With {.TerminTeilnehmerUID = Guid.NewGuid(), .TerminUID = inside.TerminUID, .BeschäftigungUID = employmentId},
                 New TerminTeilnehmer With {.TerminTeilnehmerUID = Guid.NewGuid(), .TerminUID = later.TerminUID, .BeschäftigungUID = employmentId}}
             Store(rows)
@@ -386,6 +438,7 @@ Namespace RepositoriesTests
                 Assert.Equal(1, found.NumberOfParticipants)
                 Assert.Equal(#2031-05-05#, found.Day)
                 Assert.Equal(2, list.GetMeetings(New Models.MeetingManagement.MeetingListFilter With {.EmploymentID = employmentId}).Count())
+                Assert.Equal({"Planung"}, list.GetMeetings(New Models.MeetingManagement.MeetingListFilter With {.EmploymentID = employmentId, .GetArchived = False}).Select(Function(m) m.Title))
             Finally
                 Write(Data.Entity.EntityState.Deleted, rows)
             End Try
@@ -449,6 +502,8 @@ Namespace RepositoriesTests
                 Assert.Equal(5, found.ProjectColor)
 
                 again.Delete(found)
+                Assert.Null(again.GetGoal(goal.Id))
+                Assert.DoesNotContain(again.GetGoals(), Function(g) g.Id = goal.Id)
                 again.SaveChanges()
                 Assert.Null(New Global.Repositories.Roadmaps.Goals.GoalsRepository(ContextFactory).GetGoal(goal.Id))
             Finally

@@ -37,6 +37,35 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub BookingKeepsItsExpenseSideWhenTheAmountChangesTwice()
+            Dim booking As New Booking With {.Amount = 1, .Expenses = 12}
+            booking.Amount = 3
+            booking.Amount = 4
+            Assert.Equal(-4.0F, booking.Factor)
+            Assert.Equal(16.0F, booking.Expenses)
+            Assert.Equal(0.0F, booking.Income)
+        End Sub
+
+        <Fact>
+        Public Sub ABookingKeepsItsCustomerWhenItIsEdited()
+            Dim customerId = Guid.NewGuid()
+            Dim bookings As New BookingsRepository(Contexts.ContextFactory)
+            Dim booking As New Booking With {.BookingUID = Guid.NewGuid(), .MoneyAccountUID = Guid.NewGuid(), .Day = #2030-02-04#, .BookingText = "Miete", .CustomerUID = customerId, .AccountUID = Guid.NewGuid()}
+            bookings.Add(booking)
+            bookings.SaveChanges()
+            Try
+                Dim again As New BookingsRepository(Contexts.ContextFactory)
+                Dim loaded = again.GetBooking(booking.BookingUID)
+                loaded.BookingText = "Pacht"
+                again.MarkAsChanged(loaded)
+                again.SaveChanges()
+                Assert.Equal(customerId, New BookingsRepository(Contexts.ContextFactory).GetBooking(booking.BookingUID).CustomerUID)
+            Finally
+                RemoveRows(Function(c) c.BuchungenSet, Function(x) x.BuchungUID = booking.BookingUID)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub BookingsOfADayAndAccountAreSavedChangedAndCancelled()
             Dim moneyAccount = Guid.NewGuid()
             Dim bookings As New BookingsRepository(Contexts.ContextFactory)

@@ -149,6 +149,29 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub ACompanysGroupSortGroupAndAttributeAreDeleted()
+            Dim group As New FST_Mitarbeitergruppen With {.MitarbeitergruppeUID = Guid.NewGuid(), .Bezeichnung = "Lager"}
+            Dim sortGroup As New FST_MitarbeiterSortiergruppen With {.MitarbeiterSortiergruppeUID = Guid.NewGuid(), .Bezeichnung = "L-Z"}
+            Dim attribute As New FST_Properties With {.PropertyUID = Guid.NewGuid(), .Typ = PropertyTyp.Eigenschaft, .Bezeichnung = "Staplerschein"}
+            Store(group, sortGroup, attribute)
+            Dim groups As New CompanyEmployeeGroupRepository(Contexts.ContextFactory)
+            groups.Delete(New Models.EmployeesAdministration.Company.EmployeeGroup With {.EmployeeGroupUID = group.MitarbeitergruppeUID})
+            groups.SaveChanges()
+            Dim sortGroups As New CompanyEmployeeSortGroupRepository(Contexts.ContextFactory)
+            sortGroups.Delete(New Models.EmployeesAdministration.Company.EmployeeSortGroup With {.EmployeeSortGroupUID = sortGroup.MitarbeiterSortiergruppeUID})
+            sortGroups.SaveChanges()
+            Dim attributes As New CompanyAttributeSkillRepository(Contexts.ContextFactory)
+            attributes.Delete(New Models.EmployeesAdministration.Company.AttributeSkill With {.AttributeSkillUID = attribute.PropertyUID})
+            attributes.SaveChanges()
+
+            Using context = Contexts.ContextFactory.Invoke()
+                Assert.Null(context.FST_MitarbeitergruppenSet.Find(group.MitarbeitergruppeUID))
+                Assert.Null(context.FST_MitarbeiterSortiergruppenSet.Find(sortGroup.MitarbeiterSortiergruppeUID))
+                Assert.Null(context.FST_PropertiesSet.Find(attribute.PropertyUID))
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub AContactAddedForAnEmployeeWithoutContactsIsStored()
             WithStored(
                 Sub()
@@ -156,6 +179,25 @@ Namespace DataTests
                     host.Open(_employment.BeschäftigungUID).AddContact()
                     host.Contacts.SaveChanges()
                     Assert.Single(New Host().Open(_employment.BeschäftigungUID).EmployeeContacts)
+                End Sub)
+        End Sub
+
+        <Fact>
+        Public Sub ADeletedContactStaysGoneWhenAnotherBecomesTheDefault()
+            WithStored(
+                Sub()
+                    Dim mails = {"ole@kranz.example", "kranz@hafen.example"}.Select(Function(m, i) New Kontaktwege With {.KontaktwegUID = Guid.NewGuid(), .LinkTyp = KontaktLinkTypen.Mitarbeiter,
+                        .LinkUID = _employee.MitarbeiterUID, .Typ = KontaktTypen.Mail, .Wert = m, .IstStandard = i = 0}).ToArray()
+                    Store(mails)
+                    Dim host As New Host
+                    Dim viewModel = host.Open(_employment.BeschäftigungUID)
+                    viewModel.EmployeeContact = viewModel.EmployeeContacts.Single(Function(c) c.IsStandard)
+                    viewModel.DeleteContact()
+                    viewModel.EmployeeContact = viewModel.EmployeeContacts.Single()
+                    viewModel.SetAsNewDefaultContact()
+                    host.Contacts.SaveChanges()
+                    Dim stored = New Host().Open(_employment.BeschäftigungUID).EmployeeContacts.Single()
+                    Assert.Equal((mails(1).KontaktwegUID, True), (stored.ContactUID, stored.IsStandard))
                 End Sub)
         End Sub
 

@@ -35,6 +35,15 @@ Namespace DataTests
             Assert.Equal("Kasse tauschen", New CustomerProjectTasksRepository(Contexts.ContextFactory).GetTask(root.TaskUID).Name)
         End Sub
         <Fact>
+        Public Sub ProjectTasksNumberASubtasksOwnSubtasksBeforeItsNextSibling()
+            Dim root As New Models.Solrotro.ProjectTaskData With {.TaskUID = Guid.NewGuid()}
+            Dim first As New Models.Solrotro.ProjectTaskData With {.TaskUID = Guid.NewGuid(), .ParentTaskUID = root.TaskUID}
+            Dim second As New Models.Solrotro.ProjectTaskData With {.TaskUID = Guid.NewGuid(), .ParentTaskUID = root.TaskUID}
+            Dim firstsOwn As New Models.Solrotro.ProjectTaskData With {.TaskUID = Guid.NewGuid(), .ParentTaskUID = first.TaskUID}
+            Call New CustomerProjectTasksRepository(Contexts.ContextFactory).SetTaskInternalSort(New List(Of Models.Solrotro.ProjectTaskData) From {root, first, second, firstsOwn})
+            Assert.Equal({1, 11, 21, 31}, {root.InternalSort, first.InternalSort, firstsOwn.InternalSort, second.InternalSort})
+        End Sub
+        <Fact>
         Public Sub UnitOfWorkSavesAProjectTaskChangedThroughIt()
             Dim task As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Angebot", .Art = TaskArten.Task, .KundenprojektUID = Guid.NewGuid(), .ErstelltAm = Date.Now}
             Store(task)
@@ -44,6 +53,17 @@ Namespace DataTests
             work.CustomerProjectTasks.MarkAsChanged(data)
             work.SaveChanges()
             Assert.Equal(TaskPrioritäten.Hoch, New SolrotroUnitOfWork(Contexts.ContextFactory, Nothing).CustomerProjectTasks.GetTask(task.TaskUID).Priority)
+        End Sub
+
+        <Fact>
+        Public Sub APostponedPostIsNoLongerNotifiedAsNew()
+            Dim employmentId = Guid.NewGuid()
+            Dim post As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Dienstplan", .Art = TaskArten.Feed, .ErstellerUID = Guid.NewGuid(), .ErstelltAm = Date.Now}
+            Store(post, New Empfänger With {.ZuweisungUID = Guid.NewGuid(), .LinkUID = post.TaskUID, .EmpfängerUID = employmentId, .ErstelltAm = Date.Now, .GeändertAm = Date.Now})
+
+            Dim notifications = New SolrotroUnitOfWork(Contexts.ContextFactory, Nothing).Notifications
+            notifications.SetNotificationReminder(notifications.GetNotifications(employmentId).Single(), NotificationType.Normal, Date.Today.AddDays(1))
+            Assert.Empty(notifications.GetNotifications(employmentId))
         End Sub
 
         <Fact>
