@@ -93,7 +93,7 @@ Namespace MeetingManagement
                 Dim empParticipants = GetEmploymentParticipants(context) _
                       .Where(Function(x) x.MeetingUID = meetingId AndAlso Not updatedParticipants.Contains(x.ParticipantUID)).ToList()
 
-                Dim foreignParticipants = GetForeignParticipants(context) _
+                Dim foreignParticipants = GetForeignParticipants(context.TerminFremdteilnehmerSet.AsNoTracking()) _
                     .Where(Function(x) x.MeetingUID = meetingId AndAlso Not updatedParticipants.Contains(x.ParticipantUID)).ToList()
 
                 Dim contactPersonParticipants = WithEmailAddresses(context, GetContactPersonParticipants(context) _
@@ -101,7 +101,7 @@ Namespace MeetingManagement
 
                 'Add new Entities in current context
                 Dim newParticipants = _newParticipants.Union(_changedParticipants) _
-                    .Union(_newForeignParticipants.Select(AddressOf ToForeignParticipantDto)) _
+                    .Union(GetForeignParticipants(_newForeignParticipants.Select(AddressOf CreateNewForeignParticipant).AsQueryable())) _
                     .Where(Function(x) x.MeetingUID = meetingId AndAlso Not _deletedParticipants.Contains(x.ParticipantUID))
 
                 ' The database lists were read with ToList while the context was open, so
@@ -135,7 +135,7 @@ Namespace MeetingManagement
                         dtoParticipants = GetEmploymentParticipants(context) _
                             .Where(Function(x) Not updatedParticipants.Contains(x.ParticipantUID) AndAlso x.TypeItemUID = participantId).ToList()
                     Case TerminTeilnehmerarten.Fremdtermin
-                        dtoParticipants = GetForeignParticipants(context) _
+                        dtoParticipants = GetForeignParticipants(context.TerminFremdteilnehmerSet.AsNoTracking()) _
                             .Where(Function(x) Not updatedParticipants.Contains(x.ParticipantUID) AndAlso x.TypeItemUID = participantId).ToList()
                     Case Else
                         dtoParticipants = New List(Of Participant)
@@ -175,12 +175,13 @@ Namespace MeetingManagement
                 .Type = ParticipantType.Employee})
         End Function
 
-        Private Function GetForeignParticipants(context As Entities) As IEnumerable(Of Participant)
+        Private Function GetForeignParticipants(rows As IQueryable(Of TerminFremdteilnehmer)) As IEnumerable(Of Participant)
             ' Foreign rows carry no department or factory, so fixed values are used: "Extern",
             ' colors -1, SortId 99, no tasks. ParticipantUID and TypeItemUID are both
-            ' FremdteilnehmerUID, so a foreign participant's item id is its own row id.
+            ' FremdteilnehmerUID, so a foreign participant's item id is its own row id. The rows
+            ' are stored ones or, for a foreign participant not yet saved, the row it will be.
             Return _
-                context.TerminFremdteilnehmerSet.AsNoTracking().Select _
+                rows.Select _
                     (Function(p) New Participant With _
                           {
                               .DepartmentColor = -1,
@@ -200,29 +201,6 @@ Namespace MeetingManagement
                               .Type = ParticipantType.ForeignParticipant,
                               .MeetingUID = p.TerminUID
                           })
-        End Function
-
-        Private Shared Function ToForeignParticipantDto(foreign As ForeignParticipant) As Participant
-            ' Same fixed values as GetForeignParticipants, for a foreign participant not yet saved.
-            Return New Participant With
-            {
-                .DepartmentColor = -1,
-                .DepartmentName = "Extern",
-                .EmailAddress = foreign.Email,
-                .TypeItemFoto = Nothing,
-                .SortId = 99,
-                .TypeItemName = foreign.LastName + ", " + foreign.FirstName,
-                .TypeItemUID = foreign.ParticipantUID,
-                .FactoryColor = -1,
-                .FactoryName = "Extern",
-                .[Function] = foreign.Function,
-                .NumberOfTasks = 0,
-                .ParticipantUID = foreign.ParticipantUID,
-                .ParticipationType = foreign.Type,
-                .State = foreign.State,
-                .Type = ParticipantType.ForeignParticipant,
-                .MeetingUID = foreign.MeetingUID
-            }
         End Function
 
         Private Function GetContactPersonParticipants(context As Entities) As IQueryable(Of Participant)
