@@ -50,8 +50,8 @@ Namespace TaskManagement
             If (story IsNot Nothing AndAlso Not _new.Remove(story)) Then
                 _deleted.Add(story.Id)
                 _changed.Remove(story)
-                _globalCache.Remove(story)
             End If
+            If (story IsNot Nothing) Then _globalCache.Remove(story)
         End Sub
 
         Public Sub ClearChanges() Implements IUserStoryRepository.ClearChanges
