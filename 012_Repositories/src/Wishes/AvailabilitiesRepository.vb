@@ -71,7 +71,7 @@ Namespace Wishes
       If availability Is Nothing Then availability = (From x In GetAvailabilities(Function(x As ADR_Verfügbarkeiten) _
                                                                                         (x.BeschäftigungUID = employmentId) AndAlso
                                                                                         (x.Datum = day)
-                                                     )).FirstOrDefault
+                                                     ) Where Not _deletedWishes.Contains(x.Id)).FirstOrDefault
 
       Return availability
     End Function
