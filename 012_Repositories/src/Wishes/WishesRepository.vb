@@ -155,7 +155,7 @@ Partial Public Class WishesRepository
     End Sub
 
     Public Sub MarkAsChanged(wish As Wish) Implements IWishesRepository.MarkAsChanged
-        If wish Is Nothing Then Exit Sub
+        If wish Is Nothing OrElse _deleted.Contains(wish) Then Exit Sub
         _changed.Add(wish)
     End Sub
 
