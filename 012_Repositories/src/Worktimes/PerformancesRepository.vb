@@ -59,7 +59,7 @@ Public Class PerformancesRepository
     ''' </summary>
     Public Sub MarkAsChanged(effort As WorktimePerformance) Implements IWorktimePerformancesRepository.MarkAsChanged
         ' Only handle existing and unchanged items
-        If effort IsNot Nothing AndAlso Not _newEfforts.Contains(effort) AndAlso Not _changedEfforts.Contains(effort) Then _changedEfforts.Add(effort)
+        If effort IsNot Nothing AndAlso Not _newEfforts.Contains(effort) AndAlso Not _deletedEfforts.Contains(effort.Id) AndAlso Not _changedEfforts.Contains(effort) Then _changedEfforts.Add(effort)
     End Sub
 
     ''' <summary>
