@@ -690,8 +690,8 @@ Namespace Worktimes
                 If Not hasCategoryFilter AndAlso Not hasStateFilter Then Return EmptyQuery
                 Dim employments = context.ADR_BeschäftigungenSet.
                     Select(Function(employment) New With {employment.BeschäftigungUID, employment.Mitarbeiterkategorie, employment.Status})
-                Dim categories = filter.EmployeeCategories.Cast(Of Integer).ToList
-                Dim states = filter.EmployeeStates.Cast(Of Integer).ToList
+                Dim categories = If(hasCategoryFilter, filter.EmployeeCategories.Cast(Of Integer).ToList, New List(Of Integer))
+                Dim states = If(hasStateFilter, filter.EmployeeStates.Cast(Of Integer).ToList, New List(Of Integer))
                 Return Function(s) ((Not hasCategoryFilter _
                        OrElse categories.Contains(employments.FirstOrDefault(Function(b) b.BeschäftigungUID = s.BeschäftigungUID).
                                                               Mitarbeiterkategorie)) _
