@@ -17,6 +17,7 @@ Namespace Absences
     Private _employmentAbsences As List(Of Absence) = New List(Of Absence)
     Private _employments As List(Of Employment) = New List(Of Employment)
     Private _selectedEmployment As Employment
+    Private _absencesLoadVersion As Integer
 
     Public Sub New(repository As ICopyAbsencesUnitOfWork, userEmploymentUID As Guid, Optional exceptionHandler As IExceptionHandler = Nothing, Optional localizationService As IViewModelStringsService = Nothing)
       If repository Is Nothing Then
@@ -123,13 +124,19 @@ Namespace Absences
     ''' every exception is caught inside, because none can reach a caller.
     ''' </summary>
     Private Async Sub TryLoadEmploymentAbsences()
+      ' Each request supersedes any load still running; only the latest one may show its result.
+      _absencesLoadVersion += 1
+      Dim loadVersion = _absencesLoadVersion
       ' With no selection nothing loads and the previous absences stay shown.
       If _selectedEmployment IsNot Nothing Then
         Try
           BusyOperations += 1
           ' Covers the whole calendar year, e.g. 2024 gives 1 Jan 2024 to 31 Dec 2024.
           Dim absencesLoadingTask = Task.Factory.StartNew(Function() _repository.Absences.GetAbsences({_selectedEmployment.EmploymentUID}, New Date(_year, 1, 1), New Date(_year, 12, 31)).ToList)
-          Me.EmploymentAbsences = Await absencesLoadingTask
+          Dim absences = Await absencesLoadingTask
+          If loadVersion = _absencesLoadVersion Then
+            Me.EmploymentAbsences = absences
+          End If
         Catch ex As Exception
           If _exceptionHandler IsNot Nothing Then
             _exceptionHandler.HandleException(_localizationService?.ErrorLoadingAbsences, ex, "TryLoadEmploymentAbsences")
