@@ -235,17 +235,6 @@ Namespace Analysis.Dashboard
         Private Sub SetThresholdColors(businessId As Guid, intervals As IEnumerable(Of WeeklySummary), mode As Modes)
             Dim salesPerHThresholds = GetBusinessSalesPerHourThresholds(businessId)
             Dim salesThresholds = GetBusinessSalesThresholds(businessId)
-            ' This counts intervals, not days, that have any planned or actual sales. Every
-            ' interval's sales are divided by the same count.
-            Dim dayCount = 0
-            For Each item In intervals
-                If item.PlannedSales <> 0 OrElse item.Sales <> 0 Then
-                    dayCount += 1
-                End If
-            Next
-            ' At least 1, so a business with no planned or actual sales in any interval does not
-            ' divide by zero below.
-            dayCount = Math.Max(dayCount, 1)
             For Each item In intervals
                 ' LastOrDefault returns the latest threshold in force at the interval start only
                 ' because _thresholds is sorted by ValidFrom in GetData. If there is none, the
@@ -256,6 +245,8 @@ Namespace Analysis.Dashboard
                     item.SalesPerHoursThresholdColor = thresholdSPH.GetThresholdColor(item.SalesPerHour, -1)
                 End If
                 If thresholdSales IsNot Nothing Then
+                    ' Sales per day: the interval's sales over its calendar days, e.g. a week's over 7.
+                    Dim dayCount = (item.IntervalEnd.Date - item.IntervalStart.Date).Days + 1
                     item.SalesThresholdColor = thresholdSales.GetThresholdColor(item.Sales / dayCount, -1)
                 End If
             Next
@@ -648,6 +639,7 @@ Namespace Analysis.Dashboard
         private Async Sub TryLoadWorktimesAsync()
             If _selectedDayDetails Is Nothing Then
                 Worktimes = New Worktime(-1) {}
+                HourlyDistribution = New Demands.DemandHourlySummary(-1) {}
                 Return
             End If
             Try
