@@ -144,6 +144,7 @@ Namespace Assignments
                 If Not Object.Equals(_selectedDepartment, value) Then
                     _selectedDepartment = value
                     OnPropertyChanged(NameOf(SelectedDepartment))
+                    OnPropertyChanged(NameOf(SelectedDepartmentId))
                     OnPropertyChanged(NameOf(HasDepartments))
                     OnPropertyChanged(NameOf(CanSaveAssignment))
                     SetWorkplaces()
@@ -154,7 +155,7 @@ Namespace Assignments
 
         Public Property SelectedDepartmentId As Guid
             Get
-                Return _selectedDepartment?.DepartmentUID
+                Return If(_selectedDepartment?.DepartmentUID, Guid.Empty)
             End Get
             Set
                 If SelectedDepartmentId <> value Then SelectedDepartment = _departments?.FirstOrDefault(Function(x) x.DepartmentUID = value)
