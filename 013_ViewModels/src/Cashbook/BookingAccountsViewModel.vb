@@ -240,6 +240,7 @@ Namespace Cashbook
           OnPropertyChanged(NameOf(AccountTaxAccount))
           OnPropertyChanged(NameOf(AccountVisibilityLevel))
           OnPropertyChanged(NameOf(AccountSymbolUID))
+          OnPropertyChanged(NameOf(AccountSymbol))
           OnPropertyChanged(NameOf(IsAccountSelected))
         End If
 
@@ -702,8 +703,10 @@ Namespace Cashbook
       ' The account is registered with the repository and the bound list before being selected, so
       ' the selection change finds it in Accounts.
       _repository.BookingAccounts.Add(newAccount)
+      If _accounts Is Nothing Then Accounts = New ObservableCollection(Of BookingAccount)
       _accounts.Add(newAccount)
       SelectedAccount = newAccount
+      HasUnsavedChanges = True
     End Sub
 
     Private _editGroupsCommand As IEditGroupsCommand
