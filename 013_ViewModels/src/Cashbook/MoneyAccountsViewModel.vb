@@ -300,6 +300,7 @@ Public Class MoneyAccountsViewModel
       OnPropertyChanged(NameOf(AccountHasValidityEnd))
       OnPropertyChanged(NameOf(AccountMinimumStock))
       OnPropertyChanged(NameOf(AccountName))
+      OnPropertyChanged(NameOf(AccountNumber))
       OnPropertyChanged(NameOf(AccountShortName))
       OnPropertyChanged(NameOf(AccountTerminalCloseType))
       OnPropertyChanged(NameOf(AccountType))
@@ -840,6 +841,7 @@ Public Class MoneyAccountsViewModel
     ' The new terminal is added to _allSideTerminals as well as the visible list. It therefore
     ' reappears when its account is selected again.
     _allSideTerminals.Add(element)
+    _newSideTerminals.Add(element)
     _sideTerminals.Add(element)
     HasUnsavedChanges = True
     SelectedSideTerminal = element
@@ -856,6 +858,7 @@ Public Class MoneyAccountsViewModel
       _selectedSideTerminal.IsDeleted = True
       _repository.SideTerminals.MarkAsChanged(_selectedSideTerminal)
     End If
+    _allSideTerminals?.Remove(_selectedSideTerminal)
     _sideTerminals?.Remove(_selectedSideTerminal)
     HasUnsavedChanges = True
     ' After the terminal is removed, the selection moves to the first remaining terminal, or to
@@ -910,6 +913,7 @@ Public Class MoneyAccountsViewModel
         If Not Value Then
           _repository.MoneyAccounts.ClearChanges()
           _repository.SideTerminals.ClearChanges()
+          _newSideTerminals.Clear()
         End If
         OnPropertyChanged(NameOf(HasUnsavedChanges))
       End If
