@@ -60,7 +60,12 @@ Public Class TemplatesViewModel
 				' Selecting the first account starts the chain money account, then sets, then
 				' selected set, then templates. With no accounts, the selection falls back to
 				' Guid.Empty.
-				SelectedMoneyAccount = If(value?.FirstOrDefault()?.AccountUID, Guid.Empty)
+				Dim firstAccount = If(value?.FirstOrDefault()?.AccountUID, Guid.Empty)
+				If _selectedMoneyAccount = firstAccount Then
+					SetSets()
+				Else
+					SelectedMoneyAccount = firstAccount
+				End If
 			End If
 		End Set
 	End Property
