@@ -108,6 +108,8 @@ Namespace Common
                 _selectedGroup.Categories.Remove(sender.SelectableObject.CategoryUID)
             End If
             _repository.MarkAsChanged(_selectedGroup)
+            HasChanges = True
+            OnSaveChanges()
         End Sub
 
         Public Property SelectedGroup As Group
@@ -415,6 +417,8 @@ Namespace Common
                     _repository.GetGroups(_type, False) _
                         .OrderBy(Function(x) x.SortId) _
                         .ThenBy(Function(x) x.Name))
+                SelectedGroup = Nothing
+                SetCategories()
             Catch ex As Exception
                 ' The exception itself is not passed on, only the localized message. Without a
                 ' handler nothing is reported.
