@@ -129,7 +129,7 @@ Namespace Common
 
         Public Property NotifyLevel As NotificationLevel
             Get
-                Return _selectedReminder?.NotifyLevel
+                Return If(_selectedReminder IsNot Nothing, _selectedReminder.NotifyLevel, Nothing)
             End Get
             Set
                 ' With no reminder loaded, edits are dropped and nothing is marked as changed.
@@ -146,7 +146,7 @@ Namespace Common
 
         Public Property RemindAt As Date
             Get
-                Return _selectedReminder?.RemindAt
+                Return If(_selectedReminder?.RemindAt, Date.MinValue)
             End Get
             Set
                 If _selectedReminder Is Nothing OrElse
