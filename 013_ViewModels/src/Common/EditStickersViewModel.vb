@@ -226,6 +226,7 @@ Public Class EditStickersViewModel
             .StickerUID = Guid.NewGuid(),
             .Type = Stickertypen.Eintrag
         }
+        If _stickers Is Nothing Then Return
         _repository.Add(newSticker)
         ' Stickers must be loaded first. The sticker is registered with the repository and shown
         ' in the list before it is selected.
