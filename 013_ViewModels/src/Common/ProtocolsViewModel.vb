@@ -151,7 +151,7 @@ Public Class ProtocolsViewModel
 
   Public Property Visibility As Sichtbarkeitslevel
     Get
-      Return _selectedProtocol?.Visibility
+      Return (_selectedProtocol?.Visibility).GetValueOrDefault()
     End Get
     Set
       If IsProtocolSelected AndAlso _selectedProtocol.Visibility <> value Then
@@ -163,7 +163,7 @@ Public Class ProtocolsViewModel
 
   Public Property InternExtern As ProtokollInternExtern
     Get
-      Return _selectedProtocol?.InterExtern
+      Return (_selectedProtocol?.InterExtern).GetValueOrDefault()
     End Get
     Set
       If IsProtocolSelected AndAlso _selectedProtocol.InterExtern <> value Then
@@ -175,7 +175,7 @@ Public Class ProtocolsViewModel
 
   Public Property Output As ProtokollAusgabe
     Get
-      Return _selectedProtocol?.Output
+      Return (_selectedProtocol?.Output).GetValueOrDefault()
     End Get
     Set
       If IsProtocolSelected AndAlso _selectedProtocol.Output <> value Then
@@ -356,6 +356,8 @@ Public Class ProtocolsViewModel
     If Me.IsProtocolSelected Then
       Call _repository.Protocols.Delete(_selectedProtocol)
       Call _protocols.Remove(_selectedProtocol)
+      Me.HasChanges = True
+      Call Me.OnSaveChanges()
 
       Me.SelectedProtocol = Me._protocols.FirstOrDefault
 
@@ -378,7 +380,10 @@ Public Class ProtocolsViewModel
       Me._linkTyps = {linkTyp}
       Me._linkUIDs = {linkUID}
       ' GetProtocols runs on a pool thread. Protocols is assigned after the Await.
+      _loadVersion += 1
+      Dim version As Integer = _loadVersion
       Dim results As IEnumerable(Of Protocol) = Await Task.Factory.StartNew(AddressOf GetProtocols)
+      If version <> _loadVersion Then Return
       Me.Protocols = New ObservableCollection(Of Protocol)(results)
     Catch ex As Exception
       Call _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingProtocols, ex, NameOf(LoadProtocolsAsync))
@@ -394,7 +399,10 @@ Public Class ProtocolsViewModel
       ' TryLoadProtocols can repeat the last query.
       Me._linkTyps = {linkTyps}
       Me._linkUIDs = linkUIDs
+      _loadVersion += 1
+      Dim version As Integer = _loadVersion
       Dim results As IEnumerable(Of Protocol) = Await Task.Factory.StartNew(AddressOf GetProtocols)
+      If version <> _loadVersion Then Return
       Me.Protocols = New ObservableCollection(Of Protocol)(results)
     Catch ex As Exception
       Call _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingProtocols, ex, NameOf(LoadProtocolsAsync))
@@ -407,12 +415,17 @@ Public Class ProtocolsViewModel
   Private _linkTyps As IEnumerable(Of ProtokollLinkTypen)
   Private _linkUIDs As IEnumerable(Of Guid)
 
+  Private _loadVersion As Integer
+
   Public Async Function LoadProtocolsAsync(linkTypes As IEnumerable(Of ProtokollLinkTypen), linkIds As IEnumerable(Of Guid)) As Task
     Try
       Me.BusyOperations += 1
       _linkTyps = linkTypes
       _linkUIDs = linkIds
+      _loadVersion += 1
+      Dim version As Integer = _loadVersion
       Dim results As IEnumerable(Of Protocol) = Await Task.Factory.StartNew(AddressOf GetProtocols)
+      If version <> _loadVersion Then Return
       Me.Protocols = New ObservableCollection(Of Protocol)(results)
     Catch ex As Exception
       Call _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingProtocols, ex, NameOf(LoadProtocolsAsync))
@@ -452,6 +465,7 @@ Public Class ProtocolsViewModel
       End If
       Dim participationTyp As TerminTeilnehmerarten = GetParticipationTyp(typ)
       Dim participant As Participant = Await Task.Factory.StartNew(Function() _repository.Participants.GetParticipations(id, participationTyp).FirstOrDefault)
+      If participant Is Nothing Then Return Nothing
       Dim result = New ProtocolWriter With {.Icon = participant.TypeItemFoto, .Name = participant.TypeItemName,
         .ShortName = participant.TypeItemShortName, .WriterTyp = typ, .WriterUID = participant.TypeItemUID}
       Call _writers(typ).Add(id, result)
