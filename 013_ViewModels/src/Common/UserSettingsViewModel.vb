@@ -341,7 +341,7 @@ Namespace Common
 
                 ' Save failures are handled here and not rethrown. The callers' Catch blocks never
                 ' see them, and the caller still completes normally.
-                Me._exceptionHandler?.HandleException(Me._localizationService.ErrorSavingUserSettings, ex, NameOf(SaveAsync))
+                Me._exceptionHandler?.HandleException(Me._localizationService?.ErrorSavingUserSettings, ex, NameOf(SaveAsync))
 
 
             Finally
