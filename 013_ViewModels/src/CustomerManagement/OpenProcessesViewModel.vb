@@ -194,16 +194,21 @@ Public Class OpenProcessesViewModel
         Await LoadProcessesAsync()
     End Sub
 
+    Private _loadVersion As Integer
+
     Public Async Function LoadProcessesAsync() As Task
+        _loadVersion += 1
+        Dim version = _loadVersion
         Try
             IsBusy = True
             ' The repository query runs on a worker thread; the assignment follows the await, so
             ' PropertyChanged is raised on the calling context.
-            Processes = Await Task.Factory.StartNew(AddressOf GetProcesses)
+            Dim loaded = Await Task.Factory.StartNew(AddressOf GetProcesses)
+            If version = _loadVersion Then Processes = loaded
         Catch ex As Exception
             _exceptionHandler?.HandleException("Fehler beim Laden der Vorgänge", ex, NameOf(LoadProcessesAsync))
         Finally
-            IsBusy = False
+            If version = _loadVersion Then IsBusy = False
         End Try
     End Function
 
