@@ -32,6 +32,8 @@ Namespace CustomerManagement
                     ' Detach the handler from the old items before replacing the list, so ticks on
                     ' discarded items no longer change _selectedEntries.
                     Selectable(Of Contact).RemoveChangedListeners(Me._contactPersons, AddressOf Me.Contact_IsSelectedChanged)
+                    Me._selectedEntries.Clear()
+                    OnPropertyChanged(NameOf(CanSaveSelection))
                     Me._contactPersons = Value
                     OnPropertyChanged(NameOf(ContactPersons))
                     Selectable(Of Contact).AddChangedListeners(Me._contactPersons, AddressOf Me.Contact_IsSelectedChanged)
@@ -183,14 +185,21 @@ Namespace CustomerManagement
         End Function
 
         Private Async Sub TryLoadCustomerName()
-            Me._customerName = Await Task.Factory.StartNew(Function()
-                                                               ' The id is read when the task runs, not when it is
-                                                               ' started.
-                                                               If Not Me._customerId.HasValue Then Return Nothing
-                                                               Dim customer = Me._repository.ListCustomers.GetCustomer(Me._customerId.Value)
-                                                               Return customer?.Name
-                                                           End Function)
-            OnPropertyChanged(NameOf(CustomerName))
+            Dim id = Me._customerId
+            Try
+                Dim name = Await Task.Factory.StartNew(Function()
+                                                           ' The id is read when the load is started, not when
+                                                           ' the task runs.
+                                                           If Not id.HasValue Then Return Nothing
+                                                           Dim customer = Me._repository.ListCustomers.GetCustomer(id.Value)
+                                                           Return customer?.Name
+                                                       End Function)
+                If Not Object.Equals(id, Me._customerId) Then Return
+                Me._customerName = name
+                OnPropertyChanged(NameOf(CustomerName))
+            Catch ex As Exception
+                Me._services.GetExceptionHandler?.HandleException(Me._services.GetLocalizationService?.ErrorLoadingContacts, ex, NameOf(TryLoadCustomerName))
+            End Try
         End Sub
 
         Public Async Function CreateContactAsync() As Task
@@ -218,7 +227,7 @@ Namespace CustomerManagement
         Public Async Function EditContactAsync() As Task
             If Me._selectedContactPerson Is Nothing Then Return
             Dim contact = Me._selectedContactPerson
-            If Not Me._commands.GetQuickEditContactCommand?.EditContact(contact.ContactUID) Then
+            If Not If(Me._commands.GetQuickEditContactCommand?.EditContact(contact.ContactUID), False) Then
                 Return
             End If
             Try
