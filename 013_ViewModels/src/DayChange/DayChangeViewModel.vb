@@ -108,8 +108,8 @@ Partial Public Class DayChangeViewModel
             BusyOperations += 1
             Return Await Task.Factory.StartNew(Function() New ObservableCollection(Of Business)(_repository.Business.GetBusinesses(_filteredBusinesses)))
         Catch ex As Exception
-            _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingBusinesses)
-            Return Nothing
+            _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingBusinesses, ex, "LoadBusinessesAsync")
+            Return New ObservableCollection(Of Business)
         Finally
             BusyOperations -= 1
         End Try
