@@ -217,6 +217,9 @@ Namespace Documents
                     OnPropertyChanged(NameOf(DocumentExtension))
                     OnPropertyChanged(NameOf(DocumentSubfolder))
                     OnPropertyChanged(NameOf(CanCopyProperties))
+                    OnPropertyChanged(NameOf(CanRemoveDocument))
+                    OnPropertyChanged(NameOf(CanSetPassword))
+                    OnPropertyChanged(NameOf(CanSelectCategoryGroup))
                     OnSelectedDocumentChanged()
                 End If
             End Set
@@ -329,7 +332,7 @@ Namespace Documents
         Public Property DocumentVisibility As Sichtbarkeitslevel
             Get
                 ' With no selection, Nothing converts to the enum's zero value.
-                Return _selectedDocument?.Visibility
+                Return If(_selectedDocument?.Visibility, CType(0, Sichtbarkeitslevel))
             End Get
             Set(value As Sichtbarkeitslevel)
                 If IsDocumentSelected AndAlso Not Equals(_selectedDocument.Visibility, value) Then
@@ -617,7 +620,7 @@ Namespace Documents
                 ' folder.
                 Dim basefolder = _commands?.GetSelectBasefolderCommand()?.SelectBasefolder()
 
-                If basefolder IsNot Nothing Then
+                If basefolder IsNot Nothing AndAlso IsDocumentSelected Then
                     With _selectedDocument
                         .BasefolderName = basefolder.Name
                         .BasefolderPath = basefolder.LocalPath
