@@ -53,10 +53,8 @@ Namespace Documents.Basefolders
                     _selectedBasefolderFunction = value
 
                     OnPropertyChanged()
+                    ' LoadBasefoldersAsync raises SelectedBaseFolderFunctionChanged once the folders are loaded.
                     TryLoadBasefolders()
-                    ' Picks the pair for the first folder's first assigned function. With no
-                    ' folders or no assigned function, it falls back to the first listed function.
-                    OnSelectedBaseFolderFunctionChanged(BasefolderFunctions.FirstOrDefault(Function(s) s.Value = If(_basefolders.FirstOrDefault?.AssignedFunctions?.FirstOrDefault, BasefolderFunctions.FirstOrDefault.Value)))
                 End If
             End Set
         End Property
@@ -102,6 +100,7 @@ Namespace Documents.Basefolders
             End Get
         End Property
 
+        Private _loadVersion As Integer
         ''' <summary>
         ''' Callers cannot await this. LoadBasefoldersAsync catches its own errors.
         ''' </summary>
@@ -113,11 +112,15 @@ Namespace Documents.Basefolders
                 ' Incremented inside Try so the Finally decrement always balances it, even on
                 ' failure.
                 BusyOperations += 1
+                _loadVersion += 1
+                Dim version = _loadVersion
                 ' The query runs on a pool thread. If the commands chain yields Nothing, the
                 ' collection constructor below throws and the catch block handles it.
                 Dim folders = Await Task.Factory.StartNew(Function() _
                          _commands?.GetBasefolderCommand()?.GetBaseFolders(_selectedBasefolderFunction).OrderBy(Function(s) s.Number)
                                                           )
+                ' A newer load has started since; its result takes precedence.
+                If (version <> _loadVersion) Then Return
                 ' This is always a new instance, so the setter fires and selects the first folder,
                 ' or Nothing when the list is empty.
                 Basefolders = New ObservableCollection(Of BaseFolder)(folders)
