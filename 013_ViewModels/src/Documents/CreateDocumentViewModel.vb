@@ -186,10 +186,14 @@ Public Class CreateDocumentViewModel
         Await LoadTemplatesAsync
     End Sub
 
+    Private _templateLoadVersion As Integer = 0
+
     Private Async Function LoadTemplatesAsync() As Task
         Try
             ' Decremented in Finally so the busy count stays balanced when loading fails.
             BusyOperations += 1
+            _templateLoadVersion += 1
+            Dim loadVersion = _templateLoadVersion
 
             If CanLoadTemplates Then
                 Dim result = Await Task.Factory.StartNew(
@@ -206,7 +210,9 @@ Public Class CreateDocumentViewModel
                     Return New List(Of LocalBasefolderFile)
 
                 End Function)
-                Me.Templates = New ObservableCollection(Of LocalBasefolderFile)(result)
+                If loadVersion = _templateLoadVersion Then
+                    Me.Templates = New ObservableCollection(Of LocalBasefolderFile)(result)
+                End If
             End If
         Catch ex As Exception
             _services?.GetExceptionHandler?.HandleException(_services?.GetLocalizationService?.ErrorLoadingDocuments, ex, NameOf(LoadTemplatesAsync))
