@@ -275,6 +275,7 @@ Namespace Documents
       If CanDeleteFolder Then
         _repository.Delete(_selectedBaseFolder)
         _baseFolders.Remove(_selectedBaseFolder)
+        SetDuplicatedIds()
 
         ' Selection falls back to the first remaining folder, or to Nothing.
         SelectedBaseFolder = _baseFolders.FirstOrDefault()
