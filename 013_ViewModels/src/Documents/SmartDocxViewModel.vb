@@ -159,7 +159,7 @@ Partial Public Class SmartDocxViewModel
 		Select Case _linkTyp
 			Case SmartDocxDataSourceTyp.Mitarbeiter
 				' Only Mitarbeiter has a data source. Other link types merge against Nothing.
-				Return _getEmploymentSmartDocxDataSourceCommand.GetEmployeeSmartDocxDataSource(_linkId)
+				Return _getEmploymentSmartDocxDataSourceCommand?.GetEmployeeSmartDocxDataSource(_linkId)
 			Case Else
 				Return Nothing
 		End Select
@@ -210,6 +210,7 @@ Partial Public Class SmartDocxViewModel
 	End Property
 
 	Public Sub SaveFile()
+		If _rtfContent Is Nothing Then Return
 		' The RTF text is stored as UTF-8 bytes.
 		Using memoryStream As New System.IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(_rtfContent))
 			Dim streamFile As New StreamFile() With {
