@@ -884,7 +884,7 @@ Partial Public Class EmployeeAdministrationViewModel
             Return If(Employment?.Color, Drawing.Color.White.ToArgb())
         End Get
         Set(value As Integer)
-            If Employment IsNot Nothing AndAlso Not Object.Equals(EmploymentHeaderColor, value) Then
+            If Employment IsNot Nothing AndAlso Not Object.Equals(EmploymentColor, value) Then
                 ' The Or sets the top byte, which holds alpha in an ARGB Integer, so the stored
                 ' colour is always fully opaque. For example, &H00336699 is stored as &HFF336699.
                 ' The other bits are kept as given.
