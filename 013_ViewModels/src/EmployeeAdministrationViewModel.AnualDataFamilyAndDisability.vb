@@ -251,6 +251,7 @@ Partial Public Class EmployeeAdministrationViewModel : Inherits ViewModelBase
                 OnPropertyChanged(NameOf(FamilyMemberPropertyPropertyUID))
                 OnPropertyChanged(NameOf(FamilyMemberPropertyValue))
                 OnPropertyChanged(NameOf(IsFamilyMemberPropertySelected))
+                OnPropertyChanged(NameOf(CanDeleteFamilyMemberProperty))
 
             End If
         End Set
@@ -636,7 +637,7 @@ Partial Public Class EmployeeAdministrationViewModel : Inherits ViewModelBase
 
     Public Property FamilyMemberNotificationLevel As FamilienBenachrichtigungslevel
         Get
-            Return _familyMember?.NotificationLevel
+            Return If(_familyMember?.NotificationLevel, CType(Nothing, FamilienBenachrichtigungslevel))
         End Get
         Set(value As FamilienBenachrichtigungslevel)
             If Not _familyMember Is Nothing AndAlso _familyMember.NotificationLevel <> value Then
