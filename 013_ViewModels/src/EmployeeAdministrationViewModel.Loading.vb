@@ -25,7 +25,9 @@ Partial Public Class EmployeeAdministrationViewModel
         ' and the selection ends up cleared.
         Dim familyMemberUID As Guid? = Me.FamilyMember?.FamilyMemberUID
 
-        Await LoadData()
+        If Not Await LoadData() Then
+            Return
+        End If
 
         FamilyMembers = New ObservableCollection(Of FamilyMember)(Me._payload.FamilyMembers)
 
@@ -51,9 +53,13 @@ Partial Public Class EmployeeAdministrationViewModel
 
         ' Set this before loading, since LoadDataAsync reads Me.EmploymentUID to pick what to
         ' load.
+        Dim previousEmploymentUID As Guid = Me.EmploymentUID
         Me.EmploymentUID = employmentUID
 
-        Await LoadData()
+        If Not Await LoadData() Then
+            Me.EmploymentUID = previousEmploymentUID
+            Return False
+        End If
 
         ' Operation succedded
         Return True
@@ -70,9 +76,11 @@ Partial Public Class EmployeeAdministrationViewModel
 
         lPayload = Await LoadDataAsync()
 
-        ShowPayloadResults(lPayload)
+        If lPayload IsNot Nothing Then
+            ShowPayloadResults(lPayload)
+        End If
 
-        ' True whenever a payload exists, even one filled only partly before an exception.
+        ' True only when a payload was fully loaded; an exception leaves no payload.
         Return (lPayload IsNot Nothing)
 
     End Function
@@ -150,9 +158,11 @@ Partial Public Class EmployeeAdministrationViewModel
 
         Catch ex As Exception
 
+            Me._payload = Nothing
+
         End Try
 
-        ' After an exception this is whatever payload was built so far, or the previous one.
+        ' After an exception this is Nothing, so the next load starts over.
         Return Me._payload
 
     End Function
