@@ -138,6 +138,9 @@ Namespace Employees.MonthsSummary
             Set(value As Double)
                 If (_workedHours <> value) Then
                     _workedHours = value
+                    _workedHoursNetto = _workedHours - _workBreak
+                    _costs = _hourlyCosts * _workedHoursNetto
+                    _wage = _hourlyWage * _workedHoursNetto
                     OnWorktimeDataChanged()
                 End If
             End Set
