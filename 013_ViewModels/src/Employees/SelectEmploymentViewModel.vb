@@ -70,7 +70,7 @@ Namespace Employees
 
         Public ReadOnly Property IsEmploymentSelected As Boolean
             Get
-                Return _selectedEmployment Is Nothing
+                Return _selectedEmployment IsNot Nothing
             End Get
         End Property
 
@@ -142,7 +142,7 @@ Namespace Employees
                     source = New NameValuePair(Of Guid)() {}
                     Exit Select
             End Select
-            Return New ItemObservableCollection(Of NameValuePair(Of Guid))(source, Me, "sources")
+            Return New ItemObservableCollection(Of NameValuePair(Of Guid))(source, Me, NameOf(Sources))
         End Function
 
         Private _sources As New ItemObservableCollection(Of NameValuePair(Of Guid))(Me, NameOf(Sources))
@@ -171,6 +171,7 @@ Namespace Employees
                 If Not Object.Equals(_selectedSource, value) Then
                     _selectedSource = value
                     OnPropertyChanged(NameOf(SelectedSource))
+                    OnPropertyChanged(NameOf(IsSourceSelected))
                     _sources?.FocusItem(value)
                     TryLoadEmployments()
                 End If
@@ -375,8 +376,9 @@ Namespace Employees
             ' cannot mix the old type with the new id. That change queues a reload instead.
             Dim sourceTyp = _selectedSourceTyp
             Dim sourceId = _selectedSource
+            Dim excludeIds = _ExcludeEmploymentIds
             ' Results are ordered by business sort id, then by department sort id.
-            Dim result = Await Task.Factory.StartNew(Function() _repository.Employments.GetEmployments(sourceTyp, sourceId.Value, Nothing).OrderBy(Function(s) s.BusinessSortId).ThenBy(Function(s) s.DepartmentSortId))
+            Dim result = Await Task.Factory.StartNew(Function() _repository.Employments.GetEmployments(sourceTyp, sourceId.Value, excludeIds).OrderBy(Function(s) s.BusinessSortId).ThenBy(Function(s) s.DepartmentSortId))
             ' A new collection is assigned rather than filled, so the property change notifies
             ' bindings.
             Employments = New SelectableCollection(Of Employment)(result, CType(Nothing, Func(Of Employment, Boolean)))
