@@ -104,6 +104,7 @@ Partial Public Class EmployeeRolesAssignmentsViewModel
                 ' The repository tracks the new item for saving, and the collection shows it.
                 _repository.RoleAssignments.Add(assignment)
                 _assignments.Add(assignment)
+                AddHandler assignment.ValidTimeSpanChanged, AddressOf Assignment_ValidTimeSpandChanged
                 HasUnsavedChanges = True
                 SelectedAssignment = assignment
             End If
