@@ -9,25 +9,24 @@ Namespace Employments.Roles
         Private _repository As Models.Employments.IEmploymentsUnitOfWork
         Private _rightsObject As EmploymentRight
         ''' <summary>
-        ''' Starts on the shared placeholder, so every getter has an object to read before any
+        ''' Starts on an empty object of its own, so every getter has an object to read before any
         ''' RightsObject is assigned.
         ''' </summary>
-        Private _rights As TeamOnlineRights = EmptyRights
+        Private _rights As TeamOnlineRights = CreateEmptyRights()
         Private _selectedRootRight As String
         Private Const EmployeeRightPrefix As String = "Employee"
         Private Const LeaderRightPrefix As String = "Leader"
 
         Private _subrights As New ObservableCollection(Of SelectableSubright)
         ''' <summary>
-        ''' Shared fields are initialized before any instance exists, so the field above can read
-        ''' this even though it is declared later. The same object is shared by all instances and
-        ''' stands for "no rights loaded". OnRightsChanged compares against it to skip change
-        ''' tracking.
+        ''' A new object on each call stands for "no rights loaded", so no two instances share one.
         ''' </summary>
-        Private Shared EmptyRights As New TeamOnlineRights With {
-            .EmployeeRights = New TeamOnlineEmployeeRights,
-            .LeaderRights = New TeamOnlineLeaderRights
-        }
+        Private Shared Function CreateEmptyRights() As TeamOnlineRights
+            Return New TeamOnlineRights With {
+                .EmployeeRights = New TeamOnlineEmployeeRights,
+                .LeaderRights = New TeamOnlineLeaderRights
+            }
+        End Function
 
         Public Sub New(repository As Models.Employments.IEmploymentsUnitOfWork)
             _repository = repository
@@ -45,7 +44,7 @@ Namespace Employments.Roles
                     _rightsObject = Value
                     OnPropertyChanged()
                     OnPropertyChanged(NameOf(HasData))
-                    ' There are three cases. Nothing falls back to the shared placeholder. A blank
+                    ' There are three cases. Nothing falls back to a fresh empty object. A blank
                     ' Value gets a fresh, separate object, so edits to it are tracked. Otherwise
                     ' the JSON is parsed, and malformed JSON throws from Newtonsoft.
                     If Value Is Nothing Then
@@ -57,7 +56,7 @@ Namespace Employments.Roles
                     }
                     Else
                         ' A JSON literal "null" deserializes to Nothing, which the
-                        ' TeamOnlineRights setter replaces with the placeholder.
+                        ' TeamOnlineRights setter replaces with a fresh empty object.
                         TeamOnlineRights = Newtonsoft.Json.JsonConvert.DeserializeObject(Of TeamOnlineRights)(Value.Value)
                     End If
                 End If
@@ -84,7 +83,7 @@ Namespace Employments.Roles
             End Get
             Set
                 If Not Equals(_rights, Value) Then
-                    _rights = If(Value, EmptyRights)
+                    _rights = If(Value, CreateEmptyRights())
                     ' Every bound flag reads through _rights, so all of them must be re-raised
                     ' when the object is replaced. A new flag property needs a line here, or the
                     ' view keeps showing the old value.
@@ -637,6 +636,7 @@ Namespace Employments.Roles
                 ' here.
                 RightsObject.Value = Newtonsoft.Json.JsonConvert.SerializeObject(newRights)
                 _repository.EmploymentRights.MarkAsChanged(_rightsObject)
+                OnPropertyChanged(NameOf(HasData))
                 Me.TeamOnlineRights = newRights
             End If
         End Sub
@@ -685,10 +685,10 @@ Namespace Employments.Roles
         ''' </summary>
         Private Sub OnRightsChanged(<CallerMemberName> Optional propertyName As String = Nothing)
             OnPropertyChanged(propertyName)
-            ' Edits to the placeholder are not tracked. Only a real rights object marks the
+            ' Edits without a rights object are not tracked. Only a real rights object marks the
             ' repository, and this also keeps MarkAsChanged from being called with Nothing when no
             ' RightsObject is set.
-            If Not Equals(_rights, EmptyRights) Then
+            If _rightsObject IsNot Nothing Then
                 _repository.EmploymentRights.MarkAsChanged(_rightsObject)
                 Me.HasChanges = True
             End If
