@@ -10,11 +10,11 @@ Namespace Employments.Roles
         Private _rightsObject As Models.EmploymentRights.EmploymentRight
         Private _teamdeskRights As Models.EmploymentRights.TeamdeskRights
         ''' <summary>
-        ''' One instance is shared by every TeamdeskRightsViewModel. It stands in when no rights
+        ''' Each TeamdeskRightsViewModel has its own instance. It stands in when no rights
         ''' record is loaded, so the wrapper getters always have an object to read. OnRightsChanged
         ''' compares against it to decide whether a change should be marked.
         ''' </summary>
-        Private Shared EmptyRights As New Models.EmploymentRights.TeamdeskRights
+        Private EmptyRights As New Models.EmploymentRights.TeamdeskRights
 
         Public Sub New(repository As Models.Employments.IEmploymentsUnitOfWork)
             ' Starts on the placeholder so the wrapper getters can be bound before any record is
@@ -48,7 +48,7 @@ Namespace Employments.Roles
                         TeamdeskRights = New Models.EmploymentRights.TeamdeskRights
                     Else
                         ' Each record gets its own deserialized instance, so edits never touch
-                        ' another record's rights or the shared placeholder.
+                        ' another record's rights or the placeholder.
                         TeamdeskRights = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Models.EmploymentRights.TeamdeskRights)(
                             Value.Value)
                     End If
@@ -73,7 +73,7 @@ Namespace Employments.Roles
             End Get
             Set
                 If Object.Equals(_teamdeskRights, Value) Then Return
-                ' A null value falls back to the shared placeholder; this covers no record, or
+                ' A null value falls back to the placeholder; this covers no record, or
                 ' JSON that deserializes to null. The equality check runs first, so it compares
                 ' the raw value, not the substitute.
                 _teamdeskRights = If(Value, EmptyRights)
@@ -111,6 +111,22 @@ Namespace Employments.Roles
                 OnPropertyChanged(NameOf(MeetingsAllowDocuments))
                 OnPropertyChanged(NameOf(MeetingsAllowServiceTrips))
                 OnPropertyChanged(NameOf(MeetingsAllowLists))
+                OnPropertyChanged(NameOf(AllowEnterTimes))
+                OnPropertyChanged(NameOf(AllowAdministrationsTab))
+                OnPropertyChanged(NameOf(AllowPlanningTab))
+                OnPropertyChanged(NameOf(AllowMailTab))
+                OnPropertyChanged(NameOf(TeamAllowEdit))
+                OnPropertyChanged(NameOf(ProjectsAllowMails))
+                OnPropertyChanged(NameOf(MeetingsAllowMails))
+                OnPropertyChanged(NameOf(MeAllowMyData))
+                OnPropertyChanged(NameOf(MeAllowTimes))
+                OnPropertyChanged(NameOf(MeAllowLists))
+                OnPropertyChanged(NameOf(MeAllowNotes))
+                OnPropertyChanged(NameOf(MeAllowTasks))
+                OnPropertyChanged(NameOf(MeAllowVacations))
+                OnPropertyChanged(NameOf(MeAllowMails))
+                OnPropertyChanged(NameOf(AdministrationAllowEditBaseData))
+                OnPropertyChanged(NameOf(AdministratiomAllowEditRooms))
             End Set
         End Property
 
@@ -814,6 +830,7 @@ Namespace Employments.Roles
             ' record or call the repository, so persisting depends on the MarkAsChanged already
             ' done by OnRightsChanged or CreateNewRights.
             _rightsObject.Value = Newtonsoft.Json.JsonConvert.SerializeObject(_teamdeskRights)
+            OnPropertyChanged(NameOf(HasData))
         End Sub
 
         ''' <summary>
@@ -824,7 +841,7 @@ Namespace Employments.Roles
         ''' </summary>
         Private Sub OnRightsChanged(<CallerMemberName> Optional ByVal propertyName As String = Nothing)
             OnPropertyChanged(propertyName)
-            ' While the shared placeholder is current, this check skips marking, so toggles made
+            ' While the placeholder is current, this check skips marking, so toggles made
             ' with no record loaded never reach the repository. Passing the check also means
             ' _rightsObject is set: only a null record leaves the placeholder in place, so
             ' MarkAsChanged never receives Nothing from here.
