@@ -64,8 +64,13 @@ Namespace EventManagement
         End Function
 
         Public Async Sub HandleSelectedEventChanged(ev As [Event])
-            ' A null event loads with Guid.Empty, which still gives _eventId a value.
-            Await LoadBookingsAsync(If(ev Is Nothing, Guid.Empty, ev.EventUID))
+            ' A null event clears the selection and the list, so no booking can be created.
+            If ev Is Nothing Then
+                _eventId = Nothing
+                SetAllLinkedBookings(New Booking() {})
+                Return
+            End If
+            Await LoadBookingsAsync(ev.EventUID)
         End Sub
     End Class
 End Namespace
