@@ -282,15 +282,20 @@ Public Class EventCheckInViewModel : Inherits AutoSaveViewModelBase
         End If
     End Function
 
+    Private _worktimesLoadVersion As Integer
+
     Private Async Function LoadWorktimes() As Task
         Try
             BusyOperations += 1
+            _worktimesLoadVersion += 1
+            Dim version = _worktimesLoadVersion
             Dim coll = Await Task.Factory.StartNew(Function()
                                                        Return GetWorktimes()
                                                    End Function)
             ' After the Await, execution resumes on the captured context, so the collection is
             ' replaced on the thread that started the load.
-            Worktimes = coll
+            ' Only the most recently started load may replace the collection.
+            If version = _worktimesLoadVersion Then Worktimes = coll
         Catch ex As Exception
             HandleException(ex, Function(s) s.ErrorLoadingWorktimes)
         Finally
@@ -395,13 +400,18 @@ Public Class EventCheckInViewModel : Inherits AutoSaveViewModelBase
         Await LoadPlans()
     End Sub
 
+    Private _eventsLoadVersion As Integer
+
     Private Async Function LoadEvents() As Task
         Try
             BusyOperations += 1
+            _eventsLoadVersion += 1
+            Dim version = _eventsLoadVersion
             Dim coll = Await Task.Factory.StartNew(Function()
                                                        Return GetEvents()
                                                    End Function)
-            Me.Events = coll
+            ' Only the most recently started load may replace the collection.
+            If version = _eventsLoadVersion Then Me.Events = coll
         Catch ex As Exception
             HandleException(ex, Function(s) s.ErrorLoadingEvents)
         Finally
@@ -409,13 +419,18 @@ Public Class EventCheckInViewModel : Inherits AutoSaveViewModelBase
         End Try
     End Function
 
+    Private _plansLoadVersion As Integer
+
     Private Async Function LoadPlans() As Task
         Try
             BusyOperations += 1
+            _plansLoadVersion += 1
+            Dim version = _plansLoadVersion
             Dim coll = Await Task.Factory.StartNew(Function()
                                                        Return GetPlans()
                                                    End Function)
-            Plans = coll
+            ' Only the most recently started load may replace the collection.
+            If version = _plansLoadVersion Then Plans = coll
         Catch ex As Exception
             HandleException(ex, Function(s) s.ErrorLoadingPlans)
         Finally
