@@ -48,7 +48,7 @@ Namespace EventManagement
 		Private _queuedEvents As List(Of ListEvent) = New List(Of ListEvent)()
 		Private _isLoadingPlans As Boolean
 
-		Private _targetDay As Date = DateTime.Now
+		Private _targetDay As Date = DateTime.Today
 		Private _targetDays As ReadOnlyCollection(Of Selectable(Of Date)) = New ReadOnlyCollection(Of Selectable(Of Date))(New Selectable(Of Date)(){})
 		Private _isSingleTargetDay As Boolean = True
 
@@ -632,6 +632,7 @@ Namespace EventManagement
 
 			Do While _queuedEvents.Count > 0
 				_queuedEvents.Clear()
+				If _selectedEvent Is Nothing Then Exit Do
 				Await LoadEventPlans(_selectedEvent)
 			Loop
 		End Sub
@@ -648,6 +649,7 @@ Namespace EventManagement
 				If Equals([event], _selectedEvent) Then
 					_allPlans = planData.Item1
 					Days = planData.Item2
+					SetDayPlans()
 				End If
 			Catch ex As Exception
 				_services.GetExceptionHandler()?.HandleException(_services.GetLocalizationService()?.ErrorLoadingPlans, ex,
