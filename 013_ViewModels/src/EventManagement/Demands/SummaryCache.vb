@@ -115,7 +115,7 @@ Friend Class SummaryCache
         day.PlannedCosts += (plan.Costs * hours)
         day.PlannedHours += hours
         day.Plans += 1
-        day.PlannedEmploymentIds.Add(plan.EmploymentId)
+        If (plan.EmploymentId <> Nothing) Then day.PlannedEmploymentIds.Add(plan.EmploymentId)
     End Sub
 
     Public Sub AddToDaySummary(time As Worktime)
