@@ -26,6 +26,7 @@ Partial Public Class EditorsViewModel
     Private _enumNamesLocalizer As IEnumNamesService
     Private _eventUID As Guid?
     Private _selectEmploymentCommand As ISelectEmploymentCommand
+    Private _loadVersion As Integer
 
 #End Region
 
@@ -100,7 +101,9 @@ Partial Public Class EditorsViewModel
                 ' abhängige Properties
                 OnPropertyChanged(NameOf(CanRemoveEditor))
                 OnPropertyChanged(NameOf(EditorFoto))
+                OnPropertyChanged(NameOf(EditorFunction))
                 OnPropertyChanged(NameOf(EditorFunctionName))
+                OnPropertyChanged(NameOf(CanSetEmployment))
                 OnPropertyChanged(NameOf(EditorName))
                 OnPropertyChanged(NameOf(EditorNote))
                 OnPropertyChanged(NameOf(IsEditorSelected))
@@ -338,6 +341,7 @@ Partial Public Class EditorsViewModel
                     .Nickname = employment.EmployeeName
                 }
             _repository.Editors.Add(Editor)
+            HasChanges = True
             ' The repository always receives the new editor. The visible list only gets it when
             ' that list belongs to the same event, since the user may have switched events during
             ' the Await.
@@ -354,23 +358,31 @@ Partial Public Class EditorsViewModel
 #Region "EventManagement Events"
 
     Public Async Function LoadEditorsAsync(eventUID As Guid) As Task
+        _loadVersion += 1
+        Dim loadVersion As Integer = _loadVersion
         Try
             ' Every increment is paired with the decrement in the Finally block, so the busy
             ' counter returns to its old value even when loading throws.
             BusyOperations += 1
             Dim result As Tuple(Of ObservableCollection(Of EventEditor), IList(Of TaskData)) = Await Task.Run(Function() GetData(eventUID))
-            Editors = result.Item1
+            If loadVersion = _loadVersion Then
+                Editors = result.Item1
+            End If
         Catch ex As Exception
             ' On failure an empty list replaces the previous one, so the editors of the earlier
             ' event are not left on screen.
-            Editors = New ObservableCollection(Of EventEditor)()
+            If loadVersion = _loadVersion Then
+                Editors = New ObservableCollection(Of EventEditor)()
+            End If
             _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingData, ex, NameOf(LoadEditorsAsync))
         Finally
             ' Runs even when loading fails, so afterwards the event counts as loaded and
             ' CanAddEditors can become true. In that case the empty list from the Catch block is
             ' the one in use. CanAddEditors is raised here because it depends on _eventUID.
-            _eventUID = eventUID
-            OnPropertyChanged(NameOf(CanAddEditors))
+            If loadVersion = _loadVersion Then
+                _eventUID = eventUID
+                OnPropertyChanged(NameOf(CanAddEditors))
+            End If
             BusyOperations -= 1
         End Try
     End Function
@@ -385,6 +397,7 @@ Partial Public Class EditorsViewModel
         ' arrives.
         SelectedEditor = Nothing
         If ev Is Nothing Then
+            _loadVersion += 1
             Editors = New ObservableCollection(Of EventEditor)
         Else
             Await LoadEditorsAsync(ev.EventUID)
