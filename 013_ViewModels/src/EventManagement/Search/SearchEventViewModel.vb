@@ -363,8 +363,12 @@ Partial Public Class SearchEventViewModel
         Await LoadEventsAsync()
     End Sub
 
+    Private _loadVersion As Integer
+
     Public Async Function LoadEventsAsync() As System.Threading.Tasks.Task
         Try
+            _loadVersion += 1
+            Dim version As Integer = _loadVersion
             ' This is a counter rather than a flag because several loads can run at once. The
             ' Finally block decrements it on both success and failure.
             BusyOperations += 1
@@ -373,7 +377,7 @@ Partial Public Class SearchEventViewModel
             Dim events As IList(Of SearchEventResult) = Await System.Threading.Tasks.Task.Factory.StartNew(Function() _repository.SearchEvents(GetSearchParameters))
             ' After the await, execution continues on the captured context, so Events is replaced
             ' there. Sorting is done in memory on the returned list.
-            Me.Events = New ObservableCollection(Of SearchEventResult)(GetOrderedEvents(events))
+            If version = _loadVersion Then Me.Events = New ObservableCollection(Of SearchEventResult)(GetOrderedEvents(events))
         Catch ex As Exception
             ' On failure the error is reported and the current Events list is left unchanged.
             _services?.GetExceptionHandler()?.HandleException(_services?.GetLocalizationService()?.ErrorLoadingEvents, ex, NameOf(LoadEventsAsync))
