@@ -196,7 +196,7 @@ Namespace Exports
 			Set
 
 				If _selectedExport IsNot Nothing AndAlso
-				   Not Equals(_selectedExport, Value) Then
+				   Not String.Equals(_selectedExport.Name, Value) Then
 					_selectedExport.Name = Value
 					OnPropertyChanged(NameOf(ExportName))
 				End If
