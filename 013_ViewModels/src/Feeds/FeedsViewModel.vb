@@ -63,6 +63,10 @@ Public Class FeedsViewModel
     Private _loadingMethod As LoadingMethod
     Private _conversationEmploymentId As Guid
     Private _conversationPartnerEmploymentId As Guid
+    ''' <summary>
+    ''' Counts filter reloads; only the latest one may replace the feed list.
+    ''' </summary>
+    Private _filterReloadVersion As Integer
 
 #End Region
 
@@ -274,23 +278,34 @@ Public Class FeedsViewModel
     ''' </summary>
     Private Async Sub LoadFilteredFeedsAsync()
 
+        Dim reloadVersion As Integer = 0
+
         Try
             ' A counter rather than IsBusy. Overlapping reloads from quick filter changes stay
             ' busy until the last one ends. Finally always undoes the increment.
             BusyOperations += 1
+            _filterReloadVersion += 1
+            reloadVersion = _filterReloadVersion
+            Dim reloadLoadingMethod = _loadingMethod
+            Dim reloadEmploymentUID = _employmentUID
+            Dim reloadLinkType = _linkType
+            Dim reloadLinkUID = _linkUID
+            Dim reloadConversationEmploymentId = _conversationEmploymentId
+            Dim reloadConversationPartnerEmploymentId = _conversationPartnerEmploymentId
+            Dim reloadShowReadFeedsOfLastDays = _showReadFeedsOfLastDays
 
             Dim filteredFeeds As IEnumerable(Of Feed) = Await Task.Factory.StartNew(Function()
                                                                                         Dim getFeedsData = Function() As IEnumerable(Of Feed)
                                                                                                                Dim returnValue As IEnumerable(Of Feed)
 
-                                                                                                               ' The fields are read when the background task runs,
-                                                                                                               ' so it uses the filter values current at that
-                                                                                                               ' moment.
-                                                                                                               Select Case _loadingMethod
+                                                                                                               ' The values were copied before the background task
+                                                                                                               ' started, so it uses the filter values current at
+                                                                                                               ' that moment.
+                                                                                                               Select Case reloadLoadingMethod
                                                                                                                    Case LoadingMethod.FromLink
-                                                                                                                       returnValue = GetFeeds(_employmentUID, _linkType, _linkUID).Item1
+                                                                                                                       returnValue = GetFeeds(reloadEmploymentUID, reloadLinkType, reloadLinkUID).Item1
                                                                                                                    Case LoadingMethod.Conversation
-                                                                                                                       returnValue = GetFeedConversation(_conversationEmploymentId, _conversationPartnerEmploymentId, _showReadFeedsOfLastDays)
+                                                                                                                       returnValue = GetFeedConversation(reloadConversationEmploymentId, reloadConversationPartnerEmploymentId, reloadShowReadFeedsOfLastDays)
                                                                                                                    Case Else
                                                                                                                        returnValue = {}
                                                                                                                End Select
@@ -300,11 +315,15 @@ Public Class FeedsViewModel
 
                                                                                         Return getFeedsData.Invoke()
                                                                                     End Function)
-            Feeds = New ObservableCollection(Of Feed)(filteredFeeds)
+            If reloadVersion = _filterReloadVersion Then
+                Feeds = New ObservableCollection(Of Feed)(filteredFeeds)
+            End If
 
         Catch ex As Exception
             _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingData, ex, NameOf(LoadFilteredFeedsAsync))
-            Feeds = New ObservableCollection(Of Feed)()
+            If reloadVersion = _filterReloadVersion Then
+                Feeds = New ObservableCollection(Of Feed)()
+            End If
         Finally
             BusyOperations -= 1
         End Try
