@@ -1,5 +1,6 @@
 Option Strict Off
 Imports System.Data.Entity
+Imports System.Text.RegularExpressions
 Imports Lorvator.DataModels.HumanResources
 Imports HumanResourcesEnums
 Imports Models.RechnungsManager
@@ -18,6 +19,7 @@ Namespace Importe.RechnungsManager
                 Dim counter = 0
                 Dim importCounter = 0
                 Dim context = _contextFactory()
+                Try
                 ' The status rows are queued in the first context, so they are saved with the
                 ' first batch of customers that reference them through StatusUID.
                 CreateMissingStates(context, meta.States)
@@ -74,6 +76,9 @@ Namespace Importe.RechnungsManager
                 ' This saves the last partial batch. When import is disabled, only the existing
                 ' customer map is returned.
                 context.SaveChanges()
+                Finally
+                    context.Dispose()
+                End Try
             End If
 
             ' The map holds both existing customers and those created in this run, keyed by
@@ -218,7 +223,7 @@ Namespace Importe.RechnungsManager
             Dim lowerName = companyName.ToLower()
             If lowerName.Contains("gmbh") Then
                 Return Unternehmensformen.GmbH
-            ElseIf lowerName.Contains("ag") Then
+            ElseIf Regex.IsMatch(lowerName, "\bag\b") Then
                 Return Unternehmensformen.AGAktG
             ElseIf lowerName.Contains("gbr") Then
                 Return Unternehmensformen.GbR
