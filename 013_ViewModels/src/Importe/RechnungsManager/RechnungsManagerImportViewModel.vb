@@ -376,7 +376,7 @@ Partial Public Class RechnungsManagerImportViewModel
 
     Public ReadOnly Property HasAccounts As Boolean
         Get
-            Return _accounts IsNot Nothing
+            Return _accounts IsNot Nothing AndAlso _accounts.Count > 0
         End Get
     End Property
 
@@ -452,6 +452,7 @@ Partial Public Class RechnungsManagerImportViewModel
                                                                    Select x.SortId, x.StatusUID
                                                                    Group By SortId Into Group).ToDictionary(Function(x) x.SortId, Function(x) x.Group.First.StatusUID)
 
+            If _importContractStates Then
             ' Statuswert-Liste abrufen
             Dim importCount As Integer = 0
             Dim contractStates As IEnumerable(Of ContractState) = repository.GetContractStates
@@ -474,6 +475,7 @@ Partial Public Class RechnungsManagerImportViewModel
 
             ' Änderungen speichern
             context.SaveChanges()
+            End If
 
             Return stateDictionary
         End Using
