@@ -213,6 +213,9 @@ Public Class InfoboardViewModel
             item.IsSelected = True
             AddHandler item.IsSelectedChanged, AddressOf Department_IsSelectedChanged
         Next
+        SetFilteredEmployees()
+        SetFilteredPlans()
+        SetFilteredReservations()
     End Sub
 
     ''' <summary>
@@ -967,7 +970,8 @@ Public Class InfoboardViewModel
             _allEventTops = taskLoad.Events.Item2
             Events = taskLoad.Events.Item1
             InfoItems = taskLoad.InfoItems
-            Reservations = taskLoad.Reservations
+            _allReservations = taskLoad.Reservations
+            SetFilteredReservations()
             Tasks = taskLoad.Tasks
             ' taskLoad.Plans is Nothing when the week is unchanged, so it may be read only under
             ' this condition.
