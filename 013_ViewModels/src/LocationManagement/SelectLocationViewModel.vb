@@ -385,11 +385,13 @@ Namespace LocationManagement
         Return _hasChanges
       End Get
       Set(ByVal value As Boolean)
-        ' MarkAsChanged runs only when the flag goes from False to True. Later edits while it is
-        ' already True return here without calling the repository.
-        If _fillMode OrElse Equals(_hasChanges, value) Then Return
-        _hasChanges = value
-        OnPropertyChanged("HasChanges")
+        ' MarkAsChanged runs for every True write outside fill mode, so edits to each selected
+        ' location reach the repository even while the flag is already True.
+        If _fillMode Then Return
+        If Not Equals(_hasChanges, value) Then
+          _hasChanges = value
+          OnPropertyChanged("HasChanges")
+        End If
         If value AndAlso SelectedLocation IsNot Nothing Then
           _repository.MarkAsChanged(SelectedLocation)
         End If
@@ -456,8 +458,8 @@ Namespace LocationManagement
     End Sub
 
     ''' <summary>
-    ''' The new location goes into both the repository and the displayed list. That list exists only
-    ''' after a search has assigned Locations.
+    ''' The new location goes into both the repository and the displayed list. If no search has
+    ''' assigned Locations yet, an empty list is created first.
     ''' </summary>
     Public Sub addLocation()
       Dim l As Location = New Location With {
@@ -465,13 +467,17 @@ Namespace LocationManagement
           .Color = -1,
           .Description = "Neue Location"
       }
+      If _locations Is Nothing Then Locations = New ObservableCollection(Of Location)()
       _repository.Add(l)
       _locations.Add(l)
       HasChanges = True
     End Sub
 
     Public Sub deleteLocation()
-      _repository.Delete(SelectedLocation)
+      Dim l As Location = SelectedLocation
+      _repository.Delete(l)
+      _locations.Remove(l)
+      SelectedLocation = Nothing
       HasChanges = True
     End Sub
 
