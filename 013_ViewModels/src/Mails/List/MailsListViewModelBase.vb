@@ -48,7 +48,7 @@ Public MustInherit Class MailsListViewModelBase
 		End Get
 		Set
 			If Object.Equals(_mails, Value) = False Then
-				RemoveMailChangesListener(Value)
+				RemoveMailChangesListener(_mails)
 
 				_mails = Value
 
@@ -149,12 +149,15 @@ Public MustInherit Class MailsListViewModelBase
 	''' since the list is not deduplicated.
 	''' </summary>
 	Private _changedMails As Dictionary(Of MailBase, IList(Of ChangableMailProperty)) = New Dictionary(Of MailBase, IList(Of ChangableMailProperty))
+	Private ReadOnly _changedMailsLock As New Object()
 	Private Sub HandleMailChanged(sender As Object, e As NotifyMailChangedEventArgs)
-		If _changedMails.ContainsKey(e.Mail) Then
-			_changedMails.Item(e.Mail).Add(e.ChangedProperty)
-		Else
-			_changedMails.Add(e.Mail, New List(Of ChangableMailProperty) From {e.ChangedProperty})
-		End If
+		SyncLock _changedMailsLock
+			If _changedMails.ContainsKey(e.Mail) Then
+				_changedMails.Item(e.Mail).Add(e.ChangedProperty)
+			Else
+				_changedMails.Add(e.Mail, New List(Of ChangableMailProperty) From {e.ChangedProperty})
+			End If
+		End SyncLock
 		' The first change starts the save thread; later calls return at once because the thread
 		' field stays set.
 		StartSaveChangedMailsLoopIfNecessary()
@@ -180,21 +183,35 @@ Public MustInherit Class MailsListViewModelBase
 	End Sub
 
 	Public Sub SaveChangedMailsLoop()
-		Dim changeClient As IChangeClient = _commands.GetChangeClient()
+		Dim changeClient As IChangeClient = _commands?.GetChangeClient()
 
 		If changeClient Is Nothing Then
 			Return
 		End If
 
 		Do Until _chancelSaveChangedMailsThread
+			Dim pending As List(Of KeyValuePair(Of MailBase, IEnumerable(Of ChangableMailProperty)))
+			SyncLock _changedMailsLock
+				pending = _changedMails.Select(Function(c) New KeyValuePair(Of MailBase, IEnumerable(Of ChangableMailProperty))(c.Key, c.Value.ToList())).ToList()
+			End SyncLock
 
-			If _changedMails.Count > 0 Then
+			If pending.Count > 0 Then
 				Try
-					' ToList takes a snapshot of the pending changes; the dictionary is cleared
+					' ToList takes a snapshot of the pending changes; the saved changes are removed
 					' only after TakeOnMailChanges returns, so a failing call leaves the changes
 					' for the next pass.
-					changeClient.TakeOnMailChanges(_changedMails.ToList().Select(Function(c) New KeyValuePair(Of MailBase, IEnumerable(Of ChangableMailProperty))(c.Key, c.Value.AsEnumerable())))
-					_changedMails.Clear()
+					changeClient.TakeOnMailChanges(pending)
+					SyncLock _changedMailsLock
+						For Each saved As KeyValuePair(Of MailBase, IEnumerable(Of ChangableMailProperty)) In pending
+							Dim properties As IList(Of ChangableMailProperty) = _changedMails.Item(saved.Key)
+							For i As Integer = 1 To saved.Value.Count()
+								properties.RemoveAt(0)
+							Next
+							If properties.Count = 0 Then
+								_changedMails.Remove(saved.Key)
+							End If
+						Next
+					End SyncLock
 				Catch ex As Exception
 
 				End Try
