@@ -101,7 +101,7 @@ Namespace MeetingManagement
 						If MeetingStart.Date <> MeetingEnd.Date Then
 							MeetingEnd = New Date(MeetingStart.Year, MeetingStart.Month, MeetingStart.Day, MeetingEnd.Hour, MeetingEnd.Minute, MeetingEnd.Second)
 						Else
-							MeetingEnd = New Date(MeetingStart.Year, MeetingStart.Month, MeetingStart.Day, MeetingEnd.Hour, MeetingEnd.Minute, MeetingEnd.Second).AddDays(1)
+							MeetingEnd = New Date(MeetingStart.Year, MeetingStart.Month, MeetingStart.Day, MeetingEnd.Hour, MeetingEnd.Minute, MeetingEnd.Second)
 						End If
 					Else
 						MeetingEnd = New Date(MeetingStart.Year, MeetingStart.Month, MeetingStart.Day, MeetingEnd.Hour, MeetingEnd.Minute, MeetingEnd.Second).AddDays(1)
@@ -137,7 +137,7 @@ Namespace MeetingManagement
 					' Written to the backing field, not the property, because the MoreDayMeeting
 					' setter can move End when the flag changes. A loaded meeting counts as
 					' multi-day when Begin and End fall on different calendar days.
-					_moreDayMeeting = value.Begin.Date <> value.End.Date
+					_moreDayMeeting = value IsNot Nothing AndAlso value.Begin.Date <> value.End.Date
 					OnPropertyChanged(NameOf(MoreDayMeeting))
 				End If
 			End Set
@@ -278,7 +278,7 @@ Namespace MeetingManagement
 			Get
 				' An empty or whitespace customer name shows the localized placeholder text
 				' instead.
-				If Not String.IsNullOrWhiteSpace(_meeting.CustomerName) Then
+				If Not String.IsNullOrWhiteSpace(_meeting?.CustomerName) Then
 					Return _meeting?.CustomerName
 				End If
 				Return _localizationService?.NoCustomerAssigned
@@ -798,7 +798,7 @@ Namespace MeetingManagement
 				_participants.Add(part)
 				SelectedParticipant = part
 			Catch ex As Exception
-				_exceptionHandler?.HandleException(_localizationService?.ErrorAddingParticipant)
+				_exceptionHandler?.HandleException(_localizationService?.ErrorAddingParticipant, ex, NameOf(AddCreatorAsParticipant))
 			Finally
 				IsBusy = False
 			End Try
@@ -1002,7 +1002,7 @@ Namespace MeetingManagement
 				OnPropertyChanged(NameOf(Participants))
 				HasChanges = True
 			Catch ex As Exception
-				_exceptionHandler?.HandleException(_localizationService.ErrorAddingParticipant, ex, NameOf(AddParticipants))
+				_exceptionHandler?.HandleException(_localizationService?.ErrorAddingParticipant, ex, NameOf(AddParticipants))
 			Finally
 				IsBusy = False
 			End Try
