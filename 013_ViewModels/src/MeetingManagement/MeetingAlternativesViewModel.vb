@@ -143,8 +143,8 @@ Partial Public Class MeetingAlternativesViewModel
             Return If(_selectedAlternative?.Day, Date.Now)
         End Get
         Set(value As Date)
-            If Not _selectedAlternative Is Nothing AndAlso _selectedAlternative.Day <> value.Date Then
-                _selectedAlternative.Day = value
+            If Not _selectedAlternative Is Nothing AndAlso _selectedAlternative.Day.Date <> value.Date Then
+                _selectedAlternative.Day = AddTimeToDate(value, _selectedAlternative.Day)
                 OnAlternativeChanged(NameOf(StartDate))
 
                 ' For a single-day alternative, the end moves onto the new start day and keeps the
@@ -285,6 +285,7 @@ Partial Public Class MeetingAlternativesViewModel
     End Function
 
     Private _meetingId As Guid?
+    Private _loadRequest As Integer
 
     Public ReadOnly Property CanCreateAlternative As Boolean
         Get
@@ -297,17 +298,25 @@ Partial Public Class MeetingAlternativesViewModel
 #Region "Select meeting"
 
     Public Async Sub HandleSelectedMeetingChanged(meeting As Meeting)
+        _loadRequest += 1
+        Dim request = _loadRequest
         If Not meeting Is Nothing Then
             ' _meetingId is set only after the load finishes, so CanCreateAlternative stays False
             ' until then. LoadAlternatives catches its own errors, so this line also runs after a
             ' failed load.
             Await LoadAlternatives(meeting.MeetingUID)
+            If request <> _loadRequest Then Return
             _meetingId = meeting.MeetingUID
+            OnPropertyChanged(NameOf(CanCreateAlternative))
+        Else
+            _meetingId = Nothing
+            Alternatives = New ObservableCollection(Of MeetingAlternative)()
             OnPropertyChanged(NameOf(CanCreateAlternative))
         End If
     End Sub
 
     Private Async Function LoadAlternatives(meetingId As Guid) As Task
+        Dim request = _loadRequest
         Try
             BusyOperations += 1
 
@@ -315,7 +324,10 @@ Partial Public Class MeetingAlternativesViewModel
 
             ' GetAlternatives runs on a pool thread. The assignment resumes on the captured
             ' context, so the setter and its change events run there, not on the pool thread.
-            Alternatives = New ObservableCollection(Of MeetingAlternative)(Await Task.Factory.StartNew(Function() GetAlternatives(meetingId)))
+            Dim loaded = Await Task.Factory.StartNew(Function() GetAlternatives(meetingId))
+            If request = _loadRequest Then
+                Alternatives = New ObservableCollection(Of MeetingAlternative)(loaded)
+            End If
         Catch ex As Exception
             ' Errors are reported, not rethrown. Alternatives then keeps its previous collection.
             _services?.GetExceptionHandler()?.HandleException(_services?.GetLocalizationService()?.ErrorLoadingData, ex, NameOf(LoadAlternatives))
