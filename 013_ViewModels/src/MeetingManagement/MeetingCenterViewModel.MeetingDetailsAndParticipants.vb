@@ -424,7 +424,7 @@ Namespace MeetingManagement
                     SetEmploymentParticipants()
                     ' Only Employee participants' TypeItemUIDs are passed. The query is deferred,
                     ' so it is evaluated against the collection whenever it is enumerated.
-                    ServiceTripViewModel.PredefinedParticipantSelectionFilter = value.Where(Function(s) s.Type = Models.MeetingManagement.ParticipantType.Employee).Select(Function(s) s.TypeItemUID)
+                    ServiceTripViewModel.PredefinedParticipantSelectionFilter = If(value, Enumerable.Empty(Of Models.MeetingManagement.Participant)()).Where(Function(s) s.Type = Models.MeetingManagement.ParticipantType.Employee).Select(Function(s) s.TypeItemUID)
                     SetProtocolWritersFromParticipants()
                 End If
             End Set
@@ -435,9 +435,11 @@ Namespace MeetingManagement
         ''' </summary>
         Private Sub SetProtocolWritersFromParticipants()
             Dim writers As New List(Of ProtocolWriter)
-            For Each participant In _participants
-                writers.Add(New ProtocolWriter(participant))
-            Next
+            If _participants IsNot Nothing Then
+                For Each participant In _participants
+                    writers.Add(New ProtocolWriter(participant))
+                Next
+            End If
             ProtocolsViewModel.Writers = writers
         End Sub
         Public Property EmploymentParticipants As IEnumerable(Of Models.MeetingManagement.Participant)
