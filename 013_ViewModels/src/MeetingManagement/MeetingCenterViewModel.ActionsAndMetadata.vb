@@ -149,7 +149,7 @@ Namespace MeetingManagement
         End Sub
 
         Public Sub WriteParticipantFeed()
-            If IsParticipantSelected AndAlso _selectedParticipant.Type = ParticipantType.Employee And _createTaskCommand IsNot Nothing Then
+            If IsParticipantSelected AndAlso _selectedParticipant.Type = ParticipantType.Employee AndAlso _commands?.GetCreateFeedCommand() IsNot Nothing Then
                 Dim command As IFeedEntryCommand = _commands?.GetCreateFeedCommand()
 
                 If command IsNot Nothing Then
@@ -212,7 +212,7 @@ Namespace MeetingManagement
                 ' The current sprint is passed in, or Nothing when no meeting is loaded.
                 Dim sprint As Sprint = _selectSprintCommand.SelectSprint(_meeting?.SprintUID)
 
-                If sprint IsNot Nothing Then
+                If sprint IsNot Nothing AndAlso _meeting IsNot Nothing Then
                     _meeting.SprintUID = sprint.SprintUID
                     _meeting.SprintName = sprint.Name
                     OnMeetingChanged("MeetingSprint")
