@@ -85,9 +85,9 @@ Namespace MeetingManagement
                 }
             End If
             Dim tops = GetAgenda(meetingId)
-            Dim protocols = GetProtocols(tops.Select(Function(x) x.TopUID))
-            GetAttachments(meetingId)
             Dim participants = GetParticipants(meetingId)
+            Dim protocols = GetProtocols(tops.Select(Function(x) x.TopUID), participants)
+            GetAttachments(meetingId)
             Dim reservations = GetReservations(meetingId)
             Dim alternatives = GetAlternatives(meetingId)
             Dim votings = GetVotings(alternatives.Select(Function(x) x.AlternativeUID))
@@ -106,17 +106,17 @@ Namespace MeetingManagement
                 .OrderBy(Function(x) x.SortId)
             Return New ObservableCollection(Of MeetingTop)(list)
         End Function
-        Private Function GetProtocols(topIds As IEnumerable(Of Guid)) As List(Of Protocol)
+        Private Function GetProtocols(topIds As IEnumerable(Of Guid), participants As IEnumerable(Of Participant)) As List(Of Protocol)
             ' With no tops the repository is not queried at all. Count enumerates the id sequence
             ' once here and the query enumerates it again.
             If topIds.Count = 0 Then Return New List(Of Protocol)
             Dim protocols = _repository.Protocols.GetProtocols(ProtokollLinkTypen.Top, topIds, Nothing).OrderBy(Function(x) x.SortId).ToList()
             For Each protocol In protocols
                 If protocol.WriterUID IsNot Nothing Then
-                    ' Writer details are matched by TypeItemUID against _participants. If no
+                    ' Writer details are matched by TypeItemUID against participants. If no
                     ' participant matches, the three writer fields are set to Nothing rather than
                     ' left unchanged.
-                    Dim writer = _participants.FirstOrDefault(Function(p) p.TypeItemUID = protocol.WriterUID)
+                    Dim writer = participants.FirstOrDefault(Function(p) p.TypeItemUID = protocol.WriterUID)
                     protocol.WriterImage = writer?.TypeItemFoto
                     protocol.WriterName = writer?.TypeItemName
                     protocol.WriterShortname = writer?.TypeItemShortName
