@@ -81,7 +81,7 @@ Namespace MeetingManagement
                 Dim parentUID = _selectedTop?.ParentUID
                 ' On an empty sequence FirstOrDefault yields the default (0 for a numeric SortId),
                 ' so the first item gets SortId 1. Siblings with 1, 2, 5 give 6.
-                Dim maxSortId = _tops.Where(Function(t) t.ParentUID = parentUID).
+                Dim maxSortId = _tops.Where(Function(t) t.ParentUID = If(parentUID, Guid.Empty)).
                                 Select(Function(t) t.SortId).
                                 OrderByDescending(Function(s) s).
                                 FirstOrDefault
