@@ -173,6 +173,10 @@ Namespace MeetingManagement
                     OnPropertyChanged(NameOf(RtfText))
                     OnPropertyChanged(NameOf(Customer))
                     OnPropertyChanged(NameOf(CustomerAddress))
+                    OnPropertyChanged(NameOf(CustomerProject))
+                    OnPropertyChanged(NameOf(WholeDay))
+                    OnPropertyChanged(NameOf(Privacy))
+                    OnPropertyChanged(NameOf(Visibility))
                     OnPropertyChanged(NameOf(Street))
                     OnPropertyChanged(NameOf(Postcode))
                     OnPropertyChanged(NameOf(City))
@@ -232,6 +236,7 @@ Namespace MeetingManagement
 
                     OnPropertyChanged()
                     OnPropertyChanged(NameOf(IsOpen))
+                    OnPropertyChanged(NameOf(CanEditEndDate))
                 End If
             End Set
         End Property
@@ -1084,7 +1089,7 @@ Namespace MeetingManagement
                     Await _copyMeetingDataExecutor.CopyParticipantsAsync(meetingBase.MeetingUID, newMeeting.MeetingUID)
                     Await _copyMeetingDataExecutor.CopyTopsAsync(meetingBase.MeetingUID, newMeeting.MeetingUID)
                 End If
-                Me.Participants = New ObservableCollection(Of Participant)(_copyMeetingDataExecutor?.Participants)
+                Me.Participants = New ObservableCollection(Of Participant)(If(_copyMeetingDataExecutor?.Participants, Enumerable.Empty(Of Participant)()))
                 Return newMeeting
             Catch ex As Exception
                 _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingMetadata, ex, NameOf(CreateMeetingAsync))
