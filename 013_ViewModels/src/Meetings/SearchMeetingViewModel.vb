@@ -169,13 +169,13 @@ Namespace Meetings
       Dim nameFilter = Not String.IsNullOrWhiteSpace(_name)
 
       ' An empty site or department UID counts as unrestricted. A meeting must lie wholly inside
-      ' the range. Both bounds are at midnight, so a meeting ending later on EndDate does not
-      ' match.
+      ' the range. The end bound is midnight after EndDate, so meetings on EndDate match.
+      Dim endBound = _endDate.AddDays(1)
       Dim query = From x In context.TermineSet
                   Where (x.BetriebUID = Guid.Empty OrElse _filterFactories.Contains(x.BetriebUID)) AndAlso
                         (x.AbteilungUID = Guid.Empty OrElse _filterDepartments.Contains(x.AbteilungUID)) AndAlso
                         x.Von >= _startDate AndAlso
-                        x.Bis <= _endDate AndAlso
+                        x.Bis < endBound AndAlso
                         (Not nameFilter OrElse x.Titel.Contains(_name))
 
       ' The results are loaded here while the context is still open. Sorting then runs in memory.
