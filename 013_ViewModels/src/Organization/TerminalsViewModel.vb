@@ -139,7 +139,7 @@ Public Class TerminalsViewModel
         Get
             Return _terminalHasStartDate
         End Get
-        Private Set(ByVal value As Boolean)
+        Set(ByVal value As Boolean)
             If _terminalHasStartDate = value Then Return
             ' The field is set before TerminalStart is assigned, so the TerminalStart setter finds
             ' the flag already equal and does not loop.
@@ -284,7 +284,7 @@ Public Class TerminalsViewModel
     End Class
 
     Private Function LoadData() As LoadResult
-        Dim states = NameValuePair(Of TerminalStatuswerte).CreateList(Function(x) _enumNames.GetName(x))
+        Dim states = NameValuePair(Of TerminalStatuswerte).CreateList(Function(x) If(_enumNames?.GetName(x), x.ToString()))
 
         ' Rows with an empty TerminalUID or marked Storno are never listed.
         Dim terminals = New ObservableCollection(Of FST_Terminals)(_context.FST_TerminalsSet.Where(Function(x) x.TerminalUID <> Guid.Empty AndAlso Not x.Storno).ToList)
