@@ -212,11 +212,15 @@ Partial Public Class PostConversationViewModel
         End Try
     End Function
 
+    Private _loadVersion As Integer
+
     Private Async Function LoadPostsAsync() As Task
+        _loadVersion += 1
+        Dim version = _loadVersion
         Dim links = GetSelectedLinkTypes()
         ' The repository query runs off the calling thread. Assigning Posts afterwards refreshes
         ' the member list.
-        Posts = Await Task.Factory.StartNew(
+        Dim loadedPosts = Await Task.Factory.StartNew(
             Function()
                 Dim userEmploymentId = ena?.GetEnvironmentProvider()?.GetUserEmploymentId
                 ' Without a current user the thread shows empty instead of failing.
@@ -224,10 +228,15 @@ Partial Public Class PostConversationViewModel
                 Dim conversations As IEnumerable(Of ConversationPost) = _repository.GetPosts(links).Select(Function(post) ConversationPost.Create(post, userEmploymentId.Value)).OrderBy(Function(s) s.CreatedAt)
                 Return New Models.Common.Collections.ObservableCollection(Of ConversationPost)(conversations)
             End Function)
+        If version = _loadVersion Then Posts = loadedPosts
     End Function
 
     Public Async Sub ReloadPostsAsync()
-        Await LoadPostsAsync()
+        Try
+            Await LoadPostsAsync()
+        Catch ex As Exception
+            ena?.GetExceptionHandler()?.HandleException(ena?.GetLocalizationService()?.ErrorLoadingPosts, ex, NameOf(ReloadPostsAsync))
+        End Try
     End Sub
 
     Public Sub AddPostsReceiver(userEmploymentId As Guid)
