@@ -25,13 +25,17 @@ Namespace Reports
 		<Runtime.Serialization.DataMember>
 		Public Property Items As IList(Of ReportPortfolioPage)
 			Get
-				Return _items
+				Return MyBase.Items
 			End Get
 			Set(value As IList(Of ReportPortfolioPage))
-				If Not Object.Equals(_items, value) Then
+				If Not Object.Equals(MyBase.Items, value) Then
 					' A copy is stored, so later changes to the caller's list do not reach this
 					' portfolio. The same list instance skips the copy and both notifications.
 					_items = value.ToList()
+					MyBase.Items.Clear()
+					For Each page In _items
+						MyBase.Items.Add(page)
+					Next
 					OnCollectionChanged(New Specialized.NotifyCollectionChangedEventArgs(Specialized.NotifyCollectionChangedAction.Reset))
 					OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs("Items"))
 				End If
@@ -41,7 +45,7 @@ Namespace Reports
 		Public ReadOnly Property ContainedReports() As IEnumerable(Of HumanResourcesEnums.Reports)
 			Get
 				' Builds a new snapshot on every read.
-				Return _items.Select(Function(s) s.ReportId).Distinct().ToList()
+				Return MyBase.Items.Select(Function(s) s.ReportId).Distinct().ToList()
 			End Get
 		End Property
 
