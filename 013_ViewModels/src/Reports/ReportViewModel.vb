@@ -395,8 +395,8 @@ Namespace Reports
 
         Public Sub SetReport(preset As ReportFilterPreset)
             Parameters.SetPreset(preset)
-            LoadReports(preset.VisibleReports)
             _preset = preset
+            LoadReports(preset.VisibleReports)
         End Sub
 
         ''' <summary>
@@ -506,6 +506,8 @@ Namespace Reports
 
         Private _displayAction As Action(Of Object)
 
+        Private _renderTask As Task = Task.FromResult(0)
+
         Public Async Function InitialzeAsync() As Task
             Try
                 BusyOperations += 1
@@ -539,17 +541,25 @@ Namespace Reports
                     If _editMode = ReportEditMode.PortfolioPage Then
                         UpdatePortfolioPageParameters()
                     End If
-                    ' The edit mode is read when the task runs, not when it is queued.
-                    ' Parameters.GetParameters() runs on the task's thread.
-                    Await Task.Factory.StartNew(
-                        Sub()
-                            Select Case _editMode
+                    ' The edit mode, report id and parameters are read when the task is queued.
+                    ' Renders run one after another in the order they were queued.
+                    Dim mode = _editMode
+                    Dim reportId = _selectedReportId
+                    Dim reportParameters = If(mode = ReportEditMode.Report, Parameters.GetParameters(), Nothing)
+                    Dim portfolio = _portfolio
+                    Dim displayAction = _displayAction
+                    Dim command = _commands.GetReportsCommand(Nothing)
+                    Dim render As Task = _renderTask.ContinueWith(
+                        Sub(previous)
+                            Select Case mode
                                 Case ReportEditMode.Report
-                                    _commands.GetReportsCommand(Nothing).DisplayReport(_selectedReportId, Parameters.GetParameters(), _displayAction)
+                                    command.DisplayReport(reportId, reportParameters, displayAction)
                                 Case ReportEditMode.PortfolioPage
-                                    _commands.GetReportsCommand(Nothing).DisplayPortfolio(_portfolio, _displayAction)
+                                    command.DisplayPortfolio(portfolio, displayAction)
                             End Select
-                        End Sub)
+                        End Sub, TaskScheduler.Default)
+                    _renderTask = render
+                    Await render
                 End If
             Catch ex As Exception
                 _services?.GetExceptionHandler()?.HandleException(_services?.GetLocalizationService()?.PrintError, ex, NameOf(DisplayReport))
