@@ -201,7 +201,7 @@ Namespace Roadmaps.Lists
                     AddHandler _contentItems.CollectionChanged, AddressOf OnContentItemsChanged
                 End If
                 OnContentItemsChanged()
-                SelectedItem = _selectedItem
+                SelectedItem = If(_selectedItem Is Nothing OrElse _contentItems Is Nothing, Nothing, _contentItems.FirstOrDefault(Function(s) s.Id = _selectedItem.Id AndAlso s.Type = _selectedItem.Type))
             End Set
         End Property
         Private _contentItems As New ObservableCollection(Of ContentItem)
@@ -364,7 +364,12 @@ Namespace Roadmaps.Lists
                 .ParentId = If(hasParent, _selectedItem.Id, Nothing),
                 .ParentName = If(hasParent, _selectedItem.Name, Nothing)
             })
-            If result IsNot Nothing Then _contentItems.Add(GoalContentItem.Create(result))
+            If result IsNot Nothing Then
+                _goalItems?.Add(result)
+                AddHandler result.PropertyChanged, AddressOf HandleItemPropertyChanged
+                _contentItems.Add(GoalContentItem.Create(result))
+                RefreshParents()
+            End If
         End Sub
 
         Public ReadOnly Property CanCreateUserStory As Boolean
@@ -410,7 +415,7 @@ Namespace Roadmaps.Lists
 
         Public ReadOnly Property CanCreateChapter As Boolean
             Get
-                Return IsItemSelected AndAlso _commands.GetCreateChapterCommand IsNot Nothing AndAlso (_selectedItem.Type = ContentTyp.Goal OrElse _selectedItem.Type = ContentTyp.Chapter)
+                Return IsItemSelected AndAlso _commands?.GetCreateChapterCommand IsNot Nothing AndAlso (_selectedItem.Type = ContentTyp.Goal OrElse _selectedItem.Type = ContentTyp.Chapter)
             End Get
         End Property
 
@@ -431,7 +436,12 @@ Namespace Roadmaps.Lists
             End If
 
             Dim result = _commands.GetCreateChapterCommand.CreateChapter(preset)
-            If result IsNot Nothing Then _contentItems.Add(ChapterContentItem.Create(result))
+            If result IsNot Nothing Then
+                _chapterItems.Add(result)
+                AddHandler result.PropertyChanged, AddressOf HandleItemPropertyChanged
+                _contentItems.Add(ChapterContentItem.Create(result))
+                RefreshParents()
+            End If
         End Sub
 
         Public ReadOnly Property CanCreateTask As Boolean
@@ -474,6 +484,7 @@ Namespace Roadmaps.Lists
                 Dim newTask = _dataComponents.Tasks.GetTask(preset.TaskOrFeedUID)
                 _taskItems.Add(newTask)
                 _contentItems.Add(New TaskContentItem(newTask))
+                RefreshParents()
             End If
         End Sub
 
@@ -568,7 +579,7 @@ Namespace Roadmaps.Lists
                 .NotLoadedTasKIds = CType(Nothing, IEnumerable(Of Guid))
             }
             ' Tasks that were loaded for this story but are no longer returned for it.
-            roomStoryTasks.NotLoadedTasKIds = _taskItems.Where(Function(s) roomStoryTasks.LoadedTaskIds.Contains(s.TaskUID) AndAlso Not roomStoryTasks.NewTasks.Select(Function(t) t.TaskUID).Contains(s.TaskUID)).Select(Function(s) s.TaskUID)
+            roomStoryTasks.NotLoadedTasKIds = _taskItems.Where(Function(s) roomStoryTasks.LoadedTaskIds.Contains(s.TaskUID) AndAlso Not roomStoryTasks.NewTasks.Select(Function(t) t.TaskUID).Contains(s.TaskUID)).Select(Function(s) s.TaskUID).ToList
             _taskItems.RemoveAll(Function(s) roomStoryTasks.NotLoadedTasKIds.Contains(s.TaskUID))
             _contentItems.RemoveAll(Function(s) s.Type = ContentTyp.Task AndAlso roomStoryTasks.NotLoadedTasKIds.Contains(s.Id))
             ' Only tasks that were not already loaded are added, so an existing TaskData instance
@@ -685,7 +696,11 @@ Namespace Roadmaps.Lists
             Await LoadContentItemsAsync(_selectedRoadmap.Id)
         End Sub
 
+        Private _loadVersion As Integer
+
         Public Async Function LoadContentItemsAsync(roadmapId As Guid) As Task
+            _loadVersion += 1
+            Dim version = _loadVersion
             Try
                 ' Raised inside the Try and lowered in Finally, so the busy count stays balanced
                 ' even when loading fails.
@@ -693,6 +708,7 @@ Namespace Roadmaps.Lists
                 ' The queries run on a thread-pool thread. The assignments below run after the
                 ' Await, on the context the call was started from.
                 Dim data = Await Task.Factory.StartNew(Function() GetContentItems(roadmapId))
+                If version <> _loadVersion Then Return
                 ' The typed lists are set before ContentItems, so when ContentItemsChanged fires,
                 ' Goals, Chapters, Stories and Tasks already belong to the same roadmap.
                 Goals = data.Goals
@@ -715,6 +731,7 @@ Namespace Roadmaps.Lists
             If newTask IsNot Nothing Then
                 _taskItems.Add(newTask)
                 _contentItems.Add(New TaskContentItem(newTask))
+                RefreshParents()
             End If
         End Sub
 
