@@ -301,8 +301,11 @@ Namespace Roadmaps.Lists
                     ' Copies into the existing instance, so the list and the selection keep the
                     ' same object. Regrouping follows because its category, group or state may
                     ' have changed.
+                    Dim opened = _selectedRoadmap
                     _selectedRoadmap.CopyFrom(r)
                     GroupRoadmaps()
+                    ' Set after regrouping, because GroupRoadmaps replaces the selection.
+                    SelectedRoadmap = opened
                 End If
             End If
         End Sub
