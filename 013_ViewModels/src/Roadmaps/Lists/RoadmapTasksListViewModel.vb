@@ -103,7 +103,7 @@ Partial Public Class RoadmapTasksListViewModel
             ' Keeps only task-type descendants. Their ids are matched against TaskUID, so the
             ' result follows the order of the Tasks collection.
             Dim taskItemIds = items.Where(Function(s) s.Type = ContentTyp.Task).Select(Function(s) s.Id)
-            TaskItems = New ObservableCollection(Of Models.TaskManagement.TaskData)( _roadmapContents?.Tasks?.Where(Function(s) taskItemIds.Contains(s.TaskUID)) )
+            TaskItems = New ObservableCollection(Of Models.TaskManagement.TaskData)( If(_roadmapContents?.Tasks?.Where(Function(s) taskItemIds.Contains(s.TaskUID)), Enumerable.Empty(Of Models.TaskManagement.TaskData)()) )
 
         End If
 
