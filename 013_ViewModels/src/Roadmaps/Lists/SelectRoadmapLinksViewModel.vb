@@ -105,7 +105,7 @@ Partial Public Class SelectRoadmapLinksViewModel
 
             ' The query uses the selections held by all three lists when the lambda runs, not the
             ' chapter argument. Goal and chapter ids are passed as one-element arrays.
-            Await Stories.LoadStoriesAsync(Function(d) d.UserStories.GetRoadmapUserStories(If( Roadmaps?.SelectedRoadmap?.Id, System.Guid.Empty ), { If( Goals?.SelectedGoal.Id, System.Guid.Empty ) }, { If( Chapters?.SelectedChapter?.Id, System.Guid.Empty ) } ))
+            Await Stories.LoadStoriesAsync(Function(d) d.UserStories.GetRoadmapUserStories(If( Roadmaps?.SelectedRoadmap?.Id, System.Guid.Empty ), { If( Goals?.SelectedGoal?.Id, System.Guid.Empty ) }, { If( Chapters?.SelectedChapter?.Id, System.Guid.Empty ) } ))
 
         Else
 
