@@ -91,6 +91,7 @@ Namespace Rooms
             If _hasLink Then
                 Dim newReservation As RoomReservation = _commands.GetReservationCommand()?.GetNewReservation(presets)
                 _reservations.Add(newReservation)
+                SelectedReservation = newReservation
 
                 OnSaveChanges()
                 OnPropertyChanged(NameOf(SelectedReservation))
