@@ -17,6 +17,7 @@ Namespace Rooms
     Private _selectedPlan As ReservationSeatingPlan
     Private ReadOnly _getSelectedReservation As Func(Of RoomReservation)
     Private ReadOnly _withChangedDiagrams As New HashSet(Of ReservationSeatingPlan)
+    Private _loadVersion As Integer
 
     Public Sub New(repository As IRoomsUnitOfWork, services As IServicesFactory, commands As IRoomsModuleCommandFactory, getSelectedReservation As Func(Of RoomReservation))
 
@@ -241,6 +242,7 @@ Namespace Rooms
         Return
       End If
       Dim removedPlan = _selectedPlan
+      _withChangedDiagrams.Remove(removedPlan)
       _repository.ReservationSeatingPlans.Delete(removedPlan)
       HasChanges = True
       OnSaveChanges()
@@ -343,7 +345,12 @@ Namespace Rooms
 
         ' The query runs on the thread pool. Plans is assigned after the await, so on failure the
         ' previous list stays.
-        Plans = Await Task.Run(Function() GetPlans(reservationId))
+        _loadVersion += 1
+        Dim loadVersion = _loadVersion
+        Dim loadedPlans = Await Task.Run(Function() GetPlans(reservationId))
+        If loadVersion = _loadVersion Then
+          Plans = loadedPlans
+        End If
 
       Catch ex As Exception
         _services.GetExceptionHandler()?.HandleException(_services.GetLocalizationService()?.ErrorLoadingSeatingPlans, ex, NameOf(LoadPlansAsync))
@@ -371,10 +378,11 @@ Namespace Rooms
         BusyOperations += 1
         ' Guid.Empty is used when no environment provider is available.
         Dim creatorId = If(_services.GetEnvironmentProvider?.GetUserEmploymentId, Guid.Empty)
-        ' UpdatePlans enumerates this set on a worker thread. It is cleared only after that
-        ' succeeds, so on failure the changed plans stay queued for the next save.
-        Await Task.Run(Sub() UpdatePlans(_repository, _withChangedDiagrams, creatorId))
-        _withChangedDiagrams.Clear()
+        ' UpdatePlans enumerates a snapshot of this set on a worker thread. The snapshot's plans are
+        ' removed only after that succeeds, so on failure the changed plans stay queued for the next save.
+        Dim plansToUpdate = _withChangedDiagrams.ToList()
+        Await Task.Run(Sub() UpdatePlans(_repository, plansToUpdate, creatorId))
+        _withChangedDiagrams.ExceptWith(plansToUpdate)
         Return True
       Catch ex As Exception
         _services.GetExceptionHandler?.HandleException(_services.GetLocalizationService?.ErrorSavingData, ex, NameOf(SaveLocalChangesToRepositoryAsync))
