@@ -143,7 +143,7 @@ Partial Public Class SelectableCollection(Of TType)
     ''' </summary>
     Public Function GetItemsString(nameMember As String, Optional noneName As String = "Keine", Optional allName As String = "Alle") As String
         Dim returnString As String
-        ' This is a deferred query, so Count and Last re-run it against the current selection.
+        ' This is a deferred query, so Count and the loop re-run it against the current selection.
         Dim items As IEnumerable(Of TType) = Me.GetSelectedItems
         If String.IsNullOrWhiteSpace(nameMember) Then
             returnString = String.Empty
@@ -153,9 +153,12 @@ Partial Public Class SelectableCollection(Of TType)
             returnString = allName
         Else
             Dim stringBuilder As New StringBuilder
+            Dim itemIndex As Integer = 0
+            Dim itemCount As Integer = items.Count
             For Each item As TType In items
                 stringBuilder.Append(GetObjectName(item, nameMember))
-                If Not Object.Equals(item, items.Last) Then stringBuilder.Append(",")
+                itemIndex += 1
+                If itemIndex < itemCount Then stringBuilder.Append(",")
             Next
             returnString = stringBuilder.ToString
         End If
@@ -163,7 +166,7 @@ Partial Public Class SelectableCollection(Of TType)
     End Function
     Private Function GetObjectName(item As Object, nameMember As String) As String
         ' An unknown property name yields Nothing, which appends no text for that item.
-        Return item.GetType().GetProperty(nameMember)?.GetValue(item).ToString
+        Return item.GetType().GetProperty(nameMember)?.GetValue(item)?.ToString
     End Function
     Public Function AsObjectList() As SelectableCollection(Of Object)
         Return New SelectableCollection(Of Object)(Me, CType(Nothing, Func(Of Object, Boolean)))
