@@ -702,7 +702,7 @@ Public Class GermanEnumNamesService
 			Case Mitarbeiterrechte.Wünsche_einsehen
 				Return "Wünsche einsehen"
 			Case Mitarbeiterrechte.Zeitkonto_einsehen
-				Return "Zeitkonto eintragen"
+				Return "Zeitkonto einsehen"
 			Case Else
 				Return privilege.ToString
 		End Select
