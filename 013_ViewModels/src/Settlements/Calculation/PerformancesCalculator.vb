@@ -86,10 +86,10 @@ Friend Class PerformancesCalculator
 		' Find a result with a higher value than the current performance value and remove
 		' the lowest found
 		Dim results = GetResultsForTimeId(groupResults, performance.TimeId)
-		' No replacement happens unless more results use this time than the group's usable model
-		' count.
-		If (results.Count = 0) OrElse (results.Count <= group.UsableModels) Then
-			Return Nothing
+		' While fewer results use this time than the group's usable model count, the performance is
+		' paid directly; otherwise a lower entry has to be replaced.
+		If (results.Count = 0) OrElse (results.Count < group.UsableModels) Then
+			Return New PerformanceResult(performance, value, CDec(Math.Round(value * GetFactor(employment, model), 2)))
 		Else
 			Dim initiallyFactoredValue = CDec(Math.Round(value * GetFactor(employment, model), 2))
 			Dim maxValue = initiallyFactoredValue
@@ -145,8 +145,8 @@ Friend Class PerformancesCalculator
 
 	''' <summary>
 	''' Pays only what exceeds the group's factored amounts. Example: value 8 at factor 1.5 gives
-	''' 12.00; with a group sum of 9.00 the difference is 3.00, and value becomes 2.00 while the
-	''' factored value stays 12.00.
+	''' 12.00; with a group sum of 9.00 the difference is 3.00, so value becomes 2.00 and the
+	''' factored value 3.00.
 	''' </summary>
 	Private Shared Function HandleDifference(model As SettlementModel, performance As WorktimePerformance, employment As Employment, group As SurchargeGroup, groupResults As List(Of ModelResult), value As Decimal) As PerformanceResult
 		Dim sumValue = GetGroupTimeValuesSum(groupResults, performance.Id, performance.TimeId)
@@ -158,10 +158,10 @@ Friend Class PerformancesCalculator
 		End If
 
 		Dim diffValue = factoredValue - sumValue
-		If value > 0 Then
+		If diffValue > 0 Then
 			' A zero factor gives value 0 instead of dividing by zero.
 			value = If(factor = 0, 0, Math.Round(diffValue / factor, 2))
-			Return New PerformanceResult(performance, value, factoredValue)
+			Return New PerformanceResult(performance, value, diffValue)
 		Else
 			Return Nothing
 		End If
