@@ -83,7 +83,7 @@ Friend Class WorktimeCalculator
 		' When fewer results than the usable model count use this time, the value is kept and
 		' nothing is removed.
 		If (results.Count = 0) OrElse (results.Count < group.UsableModels) Then
-			Return New WorktimeResult(time, value, value * GetFactor(employment, model))
+			Return New WorktimeResult(time, value, CDec(Math.Round(value * GetFactor(employment, model), 2)))
 		End If
 		Dim initiallyFactoredValue As Decimal = CDec(Math.Round(value * GetFactor(employment, model), 2))
 		Dim maxValue As Decimal = initiallyFactoredValue
@@ -149,7 +149,7 @@ Friend Class WorktimeCalculator
 		Dim diffValue = factoredValue - sumValue
 		If value > 0 AndAlso diffValue > 0 Then
 			value = If(factor = 0, 0, Math.Round(diffValue / factor, 2))
-			Return New WorktimeResult(time, value, factoredValue)
+			Return New WorktimeResult(time, value, diffValue)
 		Else
 			Return Nothing
 		End If
