@@ -416,6 +416,7 @@ Partial Public Class SettlementModelsViewModel
         OnPropertyChanged(NameOf(CostUnitSelection))
         OnPropertyChanged(NameOf(SourceFrom))
         OnPropertyChanged(NameOf(SourceUntil))
+        OnPropertyChanged(NameOf(NegateValues))
 
         IsModelSelected = (value IsNot Nothing)
         ' A fixed factor value is assumed either when the factor source is Festwert or when the
@@ -812,9 +813,9 @@ Partial Public Class SettlementModelsViewModel
             Return If(_selectedModel?.SourceFrom, 0)
         End Get
         Set(value As Integer)
-            ' A change here goes to OnModelChanged like the other fields, and it needs only a
-            ' selected model.
-            If _selectedModel IsNot Nothing AndAlso _selectedModel.SourceFrom <> value Then
+            ' A change here goes to OnModelChanged like the other fields, and it needs a
+            ' selected model and _changesOk.
+            If _selectedModel IsNot Nothing AndAlso _changesOk AndAlso _selectedModel.SourceFrom <> value Then
                 _selectedModel.SourceFrom = value
                 OnModelChanged(NameOf(SourceFrom))
             End If
@@ -828,7 +829,7 @@ Partial Public Class SettlementModelsViewModel
         End Get
         Set(value As Integer)
             ' This is the same condition as SourceFrom, applied to the upper source bound.
-            If _selectedModel IsNot Nothing AndAlso _selectedModel.SourceUntil <> value Then
+            If _selectedModel IsNot Nothing AndAlso _changesOk AndAlso _selectedModel.SourceUntil <> value Then
                 _selectedModel.SourceUntil = value
                 OnModelChanged(NameOf(SourceUntil))
             End If
