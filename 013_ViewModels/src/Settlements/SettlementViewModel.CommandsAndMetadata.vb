@@ -40,9 +40,9 @@ Namespace Settlements
                 Return New ExportData() {}
             End If
 
-            ' ToDictionary throws on a duplicate key, so each settlement needs a distinct
-            ' EmploymentId.
-            Dim settlementLookup = settlements.ToDictionary(Function(x) x.EmploymentId, Function(x) x)
+            ' Settlements are grouped by EmploymentId, and the first settlement of each
+            ' employment supplies the employee data.
+            Dim settlementLookup = settlements.GroupBy(Function(x) x.EmploymentId).ToDictionary(Function(g) g.Key, Function(g) g.First())
             Dim exportList As New List(Of ExportData)
 
             Dim settlement As Settlement = Nothing
