@@ -49,6 +49,8 @@ Namespace SimpleLists
 
         Private _changedItems As New Dictionary(Of SimpleListItem, (oldState As SimpleListItemStatus, newState As SimpleListItemStatus))
 
+        Private _reloadVersion As Integer
+
 
 #End Region ' Fields
 
@@ -191,7 +193,7 @@ Namespace SimpleLists
                     _listItems = value
 
                     If _listItems.Count > 0 Then
-                        _selectedItem = _listItems.FirstOrDefault
+                        SelectedItem = _listItems.FirstOrDefault
                         OnPropertyChanged(NameOf(SelectedItem))
                     End If
 
@@ -373,7 +375,7 @@ Namespace SimpleLists
                 ' State tracking starts fresh for the newly loaded entries.
                 _changedItems.Clear()
             Catch ex As Exception
-                _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingSimpleLists)
+                _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingSimpleLists, ex, NameOf(LoadSimpleLists))
             Finally
                 IsBusy = False
             End Try
@@ -447,8 +449,13 @@ Namespace SimpleLists
             Dim neu As SimpleList = GetNewList(_simpleLists.ToList)
             _dataComponents.SimpleLists.Add(neu)
             _simpleLists.Add(New NameValuePair(Of Guid)(neu.Name, neu.ListUID))
-            ' Only the field is set, so the shown entries are not reloaded here.
+            ' Only the field is set; the new list starts with no entries.
             _selectedSimpleList = neu.ListUID
+            SelectedItem = Nothing
+            ListItems = New ObservableCollection(Of SimpleListItem)
+            OnPropertyChanged(NameOf(SimpleLists))
+            OnPropertyChanged(NameOf(IsSimpleListAvailable))
+            OnPropertyChanged(NameOf(SelectedSimpleList))
 
             HasChanges = True
 
@@ -518,9 +525,11 @@ Namespace SimpleLists
                 ' part of the next save.
                 _dataComponents.SimpleListItems.Delete(_selectedItem)
                 _listItems.Remove(_selectedItem)
-                ' With entries left, the selection reference is not changed here.
+                ' With entries left, the first remaining entry becomes selected.
                 If _listItems.Count = 0 Then
-                    _selectedItem = Nothing
+                    SelectedItem = Nothing
+                Else
+                    SelectedItem = _listItems.First
                 End If
                 HasChanges = True
 
@@ -578,7 +587,7 @@ Namespace SimpleLists
 
                 _changedItems.Clear()
             Catch ex As Exception
-                _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingSimpleLists)
+                _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingSimpleLists, ex, NameOf(LoadSimpleListsAsync))
             Finally
                 IsBusy = False
             End Try
@@ -592,8 +601,13 @@ Namespace SimpleLists
             Try
                 IsBusy = True
 
+                _reloadVersion += 1
+                Dim version As Integer = _reloadVersion
+
                 Dim list As ObservableCollection(Of SimpleListItem) = Await Task.Factory.StartNew(AddressOf LoadListItems)
-                ListItems = list
+                If version = _reloadVersion Then
+                    ListItems = list
+                End If
 
             Catch ex As Exception
                 _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingSimpleListItems, ex, NameOf(TryReloadListItems))
