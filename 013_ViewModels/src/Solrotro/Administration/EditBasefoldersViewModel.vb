@@ -116,6 +116,7 @@ Namespace Solrotro.Administration
         End Sub
 
         Public Sub SetBasefolderFunctionsFromSelection()
+            If Not IsBasefolderSelected Then Return
             ' Replaces the folder's whole function list with the checked items, then pushes every
             ' folder to the environment.
             _selectedBasefolder.AssignedFunctions = _functions.GetSelectedItems().Select(Function(s) s.Value).ToList()
