@@ -151,11 +151,14 @@ Namespace Solrotro.Companyboard
 			End Set
 		End Property
 		Private _isLoadingEmploymentDetail As Boolean
+		Private _loadVersion As Integer
 
 		''' <summary>
 		''' Ruft die Detailinformation der ausgewählten Anstellung ab.
 		''' </summary>
 		Private Async Function LoadEmploymentDetailAsync(listEmployment As ListEmployment) As Task
+			_loadVersion += 1
+			Dim version As Integer = _loadVersion
 			Try
 				IsLoadingEmploymentDetail = True
 
@@ -167,7 +170,10 @@ Namespace Solrotro.Companyboard
 					Dim visibilityLevel As Sichtbarkeitslevel = (_services?.GetEnvironmentProvider()?.GetVisibilityLevel()).GetValueOrDefault()
 					' The repository call runs as a separate task. The assignment after Await
 					' resumes in the caller's context, so the notifications are raised there.
-					Employment = Await Task.Factory.StartNew(Function() _repository.GetEmploymentDetail(listEmployment, visibilityLevel))
+					Dim detail As DetailEmployment = Await Task.Factory.StartNew(Function() _repository.GetEmploymentDetail(listEmployment, visibilityLevel))
+					If version = _loadVersion Then
+						Employment = detail
+					End If
 				Else
 					' Clearing the selection clears the details.
 					Employment = Nothing
@@ -178,9 +184,9 @@ Namespace Solrotro.Companyboard
 				' services, a handler and a localization service exist.
 				_services?.GetExceptionHandler()?.HandleException(_services?.GetLocalizationService()?.ErrorLoadingEmployment, ex, NameOf(LoadEmploymentDetailAsync))
 			Finally
-				' Runs on success and failure, so the busy flag is reset and BusyOperations stays
-				' balanced with the increment above.
-				IsLoadingEmploymentDetail = False
+				' Runs on success and failure, so the busy flag is reset once the latest load ends and
+				' BusyOperations stays balanced with the increment above.
+				If version = _loadVersion Then IsLoadingEmploymentDetail = False
 
 				BusyOperations -= 1
 			End Try
