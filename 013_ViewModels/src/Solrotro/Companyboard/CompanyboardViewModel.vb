@@ -248,6 +248,8 @@ Namespace Solrotro.Companyboard
 		End Function
 
 		Private _loadingEmployments As Boolean
+		Private _employmentsLoadVersion As Integer
+		Private _pendingEmploymentLoads As Integer
 		Public Property LoadingEmployments As Boolean
 			Get
 				Return _loadingEmployments
@@ -386,14 +388,19 @@ Namespace Solrotro.Companyboard
 
 		Private Async Function LoadEmployments() As Task
 			Try
-				' Both flags are reset in Finally, so a failed query does not leave the view
-				' marked as loading.
+				' Both flags are reset in Finally once no query is running, so a failed query does
+				' not leave the view marked as loading.
+				_pendingEmploymentLoads += 1
+				_employmentsLoadVersion += 1
+				Dim version = _employmentsLoadVersion
 				LoadingEmployments = True
 				BusyOperations += 1
 
 				Dim result = Await Task.Factory.StartNew(Function()
 															 Return _repository.Companyboard.GetEmploymentsList(GetCompanyboardFilter())
 														 End Function)
+
+				If version <> _employmentsLoadVersion Then Return
 
 				Employments = New ObservableCollection(Of ListEmployment)(GetOrderedEmploymentList(result))
 				' The Employments setter raises SelectedEmploymentChanged only when the first item
@@ -405,7 +412,8 @@ Namespace Solrotro.Companyboard
 			Catch ex As Exception
 				_services?.GetExceptionHandler()?.HandleException(_services?.GetLocalizationService()?.ErrorLoadingEmployment, ex, NameOf(LoadEmployments))
 			Finally
-				LoadingEmployments = False
+				_pendingEmploymentLoads -= 1
+				LoadingEmployments = _pendingEmploymentLoads > 0
 				BusyOperations -= 1
 			End Try
 		End Function
