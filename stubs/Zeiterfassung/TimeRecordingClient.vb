@@ -34,6 +34,7 @@ End Namespace
 Namespace HR.Intranet.Server.Interfaces
     Public Interface IHRSprintsNodaTime
         ReadOnly Property Name As String
+        ReadOnly Property CustomerProjectUID As Guid
     End Interface
 
     Public Interface IHRCustomerProjectsNodaTime
@@ -46,8 +47,6 @@ Namespace HR.Intranet.Server
     ''' Reads a company's records through a connection.
     ''' </summary>
     Public Class CompanyConnectorNodaTime
-        Public Property CustomerProjectUID As Guid
-
         Public Function GetCustomerProjects(client As Zeiterfassung.DBConnect, Optional customerProjectId As Guid? = Nothing) As ICollection
             Return New BaseClasses.PrimaryKey() {}
         End Function

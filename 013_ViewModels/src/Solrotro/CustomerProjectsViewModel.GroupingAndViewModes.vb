@@ -57,18 +57,19 @@ Partial Public Class CustomerProjectsViewModel
 
                             If theSprint IsNot Nothing Then
                                 With New CompanyConnectorNodaTime()
-                                    theCustomerProjects = .GetCustomerProjects(theClient, customerProjectId:=.CustomerProjectUID)
+                                    theCustomerProjects = .GetCustomerProjects(theClient, customerProjectId:=theSprint.CustomerProjectUID)
                                     theCustomerProject = theCustomerProjects.Cast(Of HR.Intranet.Server.BaseClasses.PrimaryKey).FirstOrDefault
                                 End With
                             End If
 
                         Catch
+                            Throw
                         End Try
                     End Using
 
                     ' This runs after the inner connection is disposed, so it may only use names
                     ' already read into the loaded objects.
-                    Return If(theSprint Is Nothing, "", theCustomerProject.Name & " - " & theSprint.Name)
+                    Return If(theSprint Is Nothing OrElse theCustomerProject Is Nothing, "", theCustomerProject.Name & " - " & theSprint.Name)
                 End Using
             End Function)
 
