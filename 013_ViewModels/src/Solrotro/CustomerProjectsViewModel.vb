@@ -387,12 +387,14 @@ Partial Public Class CustomerProjectsViewModel
         Dim childTasksByParent = GetTasksGroupedByParent(tasks)
         Dim result = New ObservableCollection(Of ProjectTaskData)()
         Dim usedTasks = New HashSet(Of Guid)()
+        Dim loadedTaskIds = New HashSet(Of Guid)(tasks.[Select](Function(x) x.TaskUID))
 
         For Each task As ProjectTaskData In tasks
             ' Nothing on a Guid compares with Guid.Empty. Entries without an ID go to the top, in
             ' sorted order.
             If task.TaskUID = Nothing Then
                 result.Add(task)
+                usedTasks.Add(task.TaskUID)
             End If
         Next
 
@@ -402,8 +404,9 @@ Partial Public Class CustomerProjectsViewModel
             End If
 
             ' Every task with a non-empty parent has an entry here because it is itself listed
-            ' under that parent. So a subtask is placed only when AddTask reaches its parent.
-            If task.ParentTaskUID.HasValue AndAlso childTasksByParent.ContainsKey(task.ParentTaskUID.Value) Then
+            ' under that parent. So a subtask whose parent is loaded is placed only when AddTask
+            ' reaches its parent.
+            If task.ParentTaskUID.HasValue AndAlso childTasksByParent.ContainsKey(task.ParentTaskUID.Value) AndAlso loadedTaskIds.Contains(task.ParentTaskUID.Value) Then
                 Continue For
             End If
 
