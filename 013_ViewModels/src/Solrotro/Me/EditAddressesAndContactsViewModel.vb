@@ -106,6 +106,7 @@ Namespace Solrotro.Me
                     OnPropertyChanged(NameOf(Nickname))
                     OnPropertyChanged(NameOf(DateOfBirth))
                     OnPropertyChanged(NameOf(Gender))
+                    OnPropertyChanged(NameOf(Salutation))
 
                     UpdateActions()
                 End If
