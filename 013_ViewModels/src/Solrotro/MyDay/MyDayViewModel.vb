@@ -655,7 +655,11 @@ Partial Public Class MyDayViewModel
                         If appointment IsNot Nothing Then
                             appointment.Task = task
                         Else
-                            Call Me._appointments.Add(Appointment.Create(task))
+                            Dim newAppointment = Appointment.Create(task)
+                            AddHandler newAppointment.MeetingChanged, AddressOf Me.HandleAppointmentMeetingChanged
+                            AddHandler newAppointment.TaskChanged, AddressOf Me.HandleAppointmentTaskChanged
+                            AddHandler newAppointment.ServiceTripChanged, AddressOf Me.HandleServiceTripChanged
+                            Call Me._appointments.Add(newAppointment)
                         End If
                     End If
                 End If
