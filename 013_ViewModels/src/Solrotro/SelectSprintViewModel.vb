@@ -25,6 +25,7 @@ Namespace Solrotro
         Private _currentAssignedSprint As Sprint
         Private _sprints As List(Of Sprint)
         Private _selectedSprint As Sprint
+        Private _loadSprintsVersion As Integer
 
         Public Sub New(repository As ISolrotroUnitOfWork, userEmploymentId As Guid, currentAssignedSprintId As Guid?, Optional exceptionHandler As IExceptionHandler = Nothing, Optional localizationService As IViewModelStringsService = Nothing, Optional enumNamesService As IEnumNamesService = Nothing)
 
@@ -40,7 +41,7 @@ Namespace Solrotro
 
             Dim validStates = {SprintStatuswerte.Geplant, SprintStatuswerte.Gestartet, SprintStatuswerte.Geschlossen}
 
-            _sprintStates = FilterData(Of SprintStatuswerte).CreateList(Function(s) enumNamesService.GetName(s), Function(s)
+            _sprintStates = FilterData(Of SprintStatuswerte).CreateList(Function(s) If(enumNamesService?.GetName(s), s.ToString()), Function(s)
                                                                                                                     Return validStates.Contains(s)
                                                                                                                 End Function)
 
@@ -187,6 +188,8 @@ Namespace Solrotro
         End Sub
 
         Public Async Function LoadSprints() As Task
+            _loadSprintsVersion += 1
+            Dim version = _loadSprintsVersion
             Try
                 ' The Finally block resets IsBusy on both success and failure.
                 IsBusy = True
@@ -222,12 +225,12 @@ Namespace Solrotro
                                                                  ThenBy(Function(s) s.Priority)
                                                       End Function))
 
-                Sprints = loadedSprints
+                If version = _loadSprintsVersion Then Sprints = loadedSprints
 
             Catch ex As Exception
                 _exceptionHandler?.HandleException(_localizationService?.ErrorLoadingSprints, ex, NameOf(LoadSprints))
             Finally
-                IsBusy = False
+                If version = _loadSprintsVersion Then IsBusy = False
             End Try
 
         End Function
