@@ -33,7 +33,7 @@ Namespace Solrotro
 				' they see the new employment.
 				OnPropertyChanged(NameOf(Employment))
 				OnFilterChanged()
-				OnLinkChanged(value.EmploymentUID)
+				OnLinkChanged(If(value?.EmploymentUID, Guid.Empty))
 				SetEmploymentNameHeader()
 			End Set
 		End Property
