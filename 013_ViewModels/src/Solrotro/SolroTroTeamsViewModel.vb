@@ -45,7 +45,7 @@ Namespace Solrotro
             _services = services
             _Detail = viewmodelsFactory?.GetEditTeamViewModel
 
-            Call Detail.AddListener(Me)
+            Detail?.AddListener(Me)
         End Sub
 
         Private _teams As New ObservableCollection(Of Team)
