@@ -107,7 +107,7 @@ Partial Public Class SolrotroSearchViewModel
         End Set
     End Property
 
-    Private _canSearch As Boolean = True
+    Private _canSearch As Boolean = False
 
     Public Property CanSearch As Boolean
         Get
@@ -248,7 +248,7 @@ Partial Public Class SolrotroSearchViewModel
             Dim localEmploymentId = If(_services.GetEnvironmentProvider()?.GetUserEmploymentId(), Nothing)
             ' The search runs on the thread pool. The code after Await resumes on the captured
             ' context before results are assigned.
-            Dim results = Await Task.Run(Function() command.Search(_searchText, localTypes, localEmploymentId))
+            Dim results = Await Task.Run(Function() command.Search(localSearchText, localTypes, localEmploymentId))
             SearchResults = results
 
             ' History grows by one entry per successful search, repeats included.
