@@ -70,6 +70,7 @@ Namespace Solrotro.Tasks
                     _smartViews = value
                     OnPropertyChanged(NameOf(SmartViews))
                     If _smartView IsNot Nothing AndAlso _smartViews.Select(Function(s) s.ViewUID).Contains(_smartView.ViewUID) Then
+                        SmartView = _smartViews.First(Function(s) s.ViewUID = _smartView.ViewUID)
                         Return
                     End If
                     SmartView = _smartViews.FirstOrDefault()
@@ -141,8 +142,8 @@ Namespace Solrotro.Tasks
             Dim deserializedViews = From view In allViews
                                     Where view.SerializationType = HumanResourcesEnums.ViewSerializations.Json
                                     Select view, smartView = _jsonCommand.Deserialize(Of SmartView)(view.ViewData)
-                                    Let employmentOK = If(smartView.Employments IsNot Nothing AndAlso smartView.Employments.Count > 0, smartView.Employments.Intersect(employmentIDs).Any(), True)
-                                    Let teamOK = If(smartView.Teams IsNot Nothing AndAlso smartView.Teams.Count > 0, smartView.Teams.Intersect(employmentIDs).Any(), True)
+                                    Let employmentOK = If(smartView.Employments IsNot Nothing AndAlso smartView.Employments.Count > 0, smartView.Employments.Intersect(employmentIDs).Any(), Not (smartView.Teams IsNot Nothing AndAlso smartView.Teams.Count > 0))
+                                    Let teamOK = If(smartView.Teams IsNot Nothing AndAlso smartView.Teams.Count > 0, smartView.Teams.Intersect(employmentIDs).Any(), Not (smartView.Employments IsNot Nothing AndAlso smartView.Employments.Count > 0))
                                     Where employmentOK OrElse teamOK
             Return deserializedViews.ToDictionary(Function(s) s.smartView, Function(s) s.view.ViewUID)
         End Function
