@@ -434,7 +434,7 @@ Partial Public Class TaskBoardViewModel
                 filteredTasks = _globalCache.Where(liveFilterQuery)
             End If
 
-            Return If(filteredTasks, {})
+            Return If(filteredTasks, _globalCache)
         End Function
 
         Public ReadOnly Property CurrentlyUsingBuckets As Boolean
