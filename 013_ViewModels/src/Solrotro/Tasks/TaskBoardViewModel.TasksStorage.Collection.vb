@@ -138,9 +138,9 @@ Partial Public Class TaskBoardViewModel
         Public Overloads Sub AddRange(items As IEnumerable(Of BoardTask))
             MyBase.AddRange(items)
             SortTasks()
-            ' Here the observer is given only the passed items, and no bucket assignment or cache
-            ' update is done.
-            _observer?.SetItemsToObserve(items)
+            ' Here the observer is re-pointed at the whole collection, and no bucket assignment or
+            ' cache update is done.
+            _observer?.SetItemsToObserve(Me.Items)
         End Sub
         Public Shadows Sub Remove(item As BoardTask)
             'don't try to remove dummies
