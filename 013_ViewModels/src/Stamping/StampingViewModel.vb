@@ -244,12 +244,12 @@ Namespace Stamping
             ' The action is written first, then the state is read back, so the returned data
             ' reflects the new stamp and its allowed next actions.
             Me._repository.PerformStampingAction(information)
-            ' This reload takes the default workplace and activity from the employment, not from
-            ' the constructor defaults.
+            ' This reload uses the constructor defaults when given, otherwise the employment's
+            ' default workplace and activity.
             Return Me._repository.GetStampingInformation(Me._employment.EmploymentUID, DateTime.Now, 4,
                                                          Me._filterBusinesses, Me._filterDepartments,
-                                                         Me._employment.DefaultWorkplace,
-                                                         Me._employment.DefaultActivity)
+                                                         If(Me._defaultWorkplace, Me._employment.DefaultWorkplace),
+                                                         If(Me._defaultActivity, Me._employment.DefaultActivity))
         End Function
 
         ''' <summary>
