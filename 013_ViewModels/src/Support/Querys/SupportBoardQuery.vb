@@ -33,12 +33,12 @@ Namespace Support.Querys
 
         Public Function AsExpression() As Expression(Of Func(Of SupportEntry, Boolean)) Implements IQuery(Of SupportEntry).AsExpression
             ' Entries without a start date never pass. Entries without an end date pass only if
-            ' they start at or after the stretched end date.
+            ' they start at or before the stretched end date.
             Return Function(x) _businesses.Contains(x.BusinessUID) _
                     AndAlso _departments.Contains(x.DepartmentUID) _
                     AndAlso _taskTyps.Contains(x.TaskTyp) _
                     AndAlso If(x.StartDate.HasValue, x.StartDate.Value >= _startDate, False) _
-                    AndAlso If(x.EndDate.HasValue, x.EndDate.Value <= _endDate, If(x.StartDate.HasValue, x.StartDate.Value >= _endDate, False)) _
+                    AndAlso If(x.EndDate.HasValue, x.EndDate.Value <= _endDate, If(x.StartDate.HasValue, x.StartDate.Value <= _endDate, False)) _
                     AndAlso _states.Contains(If(x.StateUID.HasValue, x.StateUID.Value, Guid.Empty)) _
                     AndAlso _editors.Contains(If(x.EditorUID, Guid.Empty)) _
                     AndAlso _markers.Contains(x.Mark)

@@ -79,7 +79,7 @@ Public Class TaskRulesTests
         entry.EndDate = New Date(2026, 12, 15)
         Assert.False(query(entry))
         entry.EndDate = Nothing
-        Assert.False(query(entry))
+        Assert.True(query(entry))
         entry.EndDate = New Date(2026, 12, 3)
         entry.EditorUID = Nothing
         Assert.False(query(entry))
