@@ -24,7 +24,7 @@ Namespace Support
             Get
                 ' With no selection, the Nothing from ?. converts to the zero value of
                 ' TaskMarkierungen.
-                Return _selectedSupportEntry?.Mark
+                Return (_selectedSupportEntry?.Mark).GetValueOrDefault()
             End Get
             Set(value As TaskMarkierungen)
                 ' Setting the same mark again does nothing, so the entry is not flagged as
@@ -73,7 +73,10 @@ Namespace Support
                     OnPropertyChanged()
                     ' Clearing the flag removes the stored date at once. Setting it again does not
                     ' bring the old date back.
-                    If Not value Then _selectedSupportEntry.SettlementDate = Nothing
+                    If Not value Then
+                        _selectedSupportEntry.SettlementDate = Nothing
+                        SetSupportEntryChanged()
+                    End If
                 End If
             End Set
         End Property
@@ -107,7 +110,10 @@ Namespace Support
                     OnPropertyChanged()
                     ' Clearing the flag removes the stored remind date at once. Setting it again
                     ' does not bring the old date back.
-                    If Not value Then _selectedSupportEntry.RemindDate = Nothing
+                    If Not value Then
+                        _selectedSupportEntry.RemindDate = Nothing
+                        SetSupportEntryChanged()
+                    End If
                 End If
             End Set
         End Property
@@ -630,7 +636,7 @@ Namespace Support
                     _selectedSupportEntry.StateLong = state.Name
                     _selectedSupportEntry.StateImage = state.Icon
                 End If
-            Else
+            ElseIf IsSupportEntrySelected Then
                 _selectedSupportEntry.StateShort = String.Empty
                 _selectedSupportEntry.StateLong = STR_NOSTATE
                 _selectedSupportEntry.StateImage = Nothing
@@ -682,6 +688,7 @@ Namespace Support
                     If Not IsNothing(project) Then
                         _selectedSupportEntry.ProjectUID = project.ProjectUID
                         _selectedSupportEntry.ProjectLong = project.Name
+                        SetSupportEntryChanged()
                     End If
                 End If
                 OnPropertyChanged("SelectedSupportEntryProject")
@@ -705,6 +712,7 @@ Namespace Support
                         .CustomerName = selectedCustomerData.Name
                         .CustomerContactPartnerUID = Guid.Empty
                         .CustomerContactPartnerName = STR_NOCUSTOMERPARTNER
+                        .CustomerContactPartnerPhone = Nothing
 
 
                         _supportEntryUnitOfWork.SupportEntrys.MarkAsChanged(_selectedSupportEntry)
