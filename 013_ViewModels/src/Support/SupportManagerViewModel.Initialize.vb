@@ -28,13 +28,16 @@ Namespace Support
         Public Async Function InitializeAsync() As Task
             Me._isInitializing = True
             Me.OnPropertyChanged(NameOf(Me.IsInitializing))
-            Await Me.InitializeFilterAsync()
-            Await Me.InitializeSettingsAsync()
-            Await InitializeSupportEntrysAsync()
-            Await Me.InitializeMetaData()
-            InitializeRecallWindowData()
-            Me._isInitializing = False
-            Me.OnPropertyChanged(NameOf(Me.IsInitializing))
+            Try
+                Await Me.InitializeFilterAsync()
+                Await Me.InitializeSettingsAsync()
+                Await InitializeSupportEntrysAsync()
+                Await Me.InitializeMetaData()
+                InitializeRecallWindowData()
+            Finally
+                Me._isInitializing = False
+                Me.OnPropertyChanged(NameOf(Me.IsInitializing))
+            End Try
         End Function
 
         Private Async Function InitializeMetaData() As Task
