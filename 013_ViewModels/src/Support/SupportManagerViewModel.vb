@@ -61,8 +61,7 @@ Partial Public Class SupportManagerViewModel
     Private _isInitializing As Boolean
     Public ReadOnly Property IsInitializing As Boolean
         Get
-            ' Returns the inverse of _isInitializing.
-            Return Not _isInitializing
+            Return _isInitializing
         End Get
     End Property
 
