@@ -612,6 +612,7 @@ Namespace TaskManagement
                     ' leaves Departments unfilled. The filter reads _departments, which
                     ' LoadDataAsync sets.
                     Departments = _departments.Where(Function(x) x.Businesses.Contains(Guid.Empty) OrElse x.Businesses.Contains(value)).ToList
+                    OnPropertyChanged("FactoryUID")
                 End If
             End Set
         End Property
