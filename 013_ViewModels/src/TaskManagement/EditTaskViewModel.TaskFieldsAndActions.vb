@@ -675,6 +675,8 @@ Namespace TaskManagement
                 OnPropertyChanged("ActionState")
                 OnPropertyChanged("ActionText")
                 OnPropertyChanged("ActionType")
+                OnPropertyChanged("ActionEmploymentUID")
+                Me.ActionEmploymentName = value?.EmployeeName
                 ' Kept in step with the selection so views can enable the action editor.
                 Me.IsActionSelected = Not value Is Nothing
             End Set
