@@ -25,7 +25,7 @@ Namespace TaskManagement
 
 		''' <summary>
 		''' All the Repeat* getters read through _repeat, so swapping the record raises a change for
-		''' each of them. RepeatStart and RepeatEnd are not in this list.
+		''' each of them, RepeatStart and RepeatEnd included.
 		''' </summary>
 		Public Property Repeat As Repeats
 			Get
@@ -45,6 +45,8 @@ Namespace TaskManagement
 					OnPropertyChanged(NameOf(RepeatSaturdays))
 					OnPropertyChanged(NameOf(RepeatSundays))
 					OnPropertyChanged(NameOf(RepeatXOfMonth))
+					OnPropertyChanged(NameOf(RepeatStart))
+					OnPropertyChanged(NameOf(RepeatEnd))
 				End If
 			End Set
 		End Property
@@ -345,6 +347,8 @@ Namespace TaskManagement
 																																.TagUID = x.TagUID
 																																}).ToList
 
+			If _tags Is Nothing Then Tags = New ObservableCollection(Of TaskTagAssignment)()
+
 			For Each item In taskTags
 
 				_context.TaskTagsSet.Add(New Lorvator.DataModels.HumanResources.TaskTags() With {
@@ -354,7 +358,7 @@ Namespace TaskManagement
 											}
 				)
 
-				' _tags must be set before tags are added, since new items are appended to it
+				' _tags is created above when missing, since new items are appended to it
 				' directly.
 				_tags.Add(item)
 
