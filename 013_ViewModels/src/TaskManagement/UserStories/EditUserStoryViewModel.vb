@@ -379,7 +379,7 @@ Partial Public Class EditUserStoryViewModel : Inherits AutoSaveViewModelBase : I
     Private Sub UserStoryOnPropertyChanged()
         ' Every property whose getter reads _story must be listed here, or its binding goes stale
         ' when the story is swapped.
-        OnPropertyChanged(NameOf(UserStoryOnPropertyChanged))
+        OnPropertyChanged(NameOf(Story))
         OnPropertyChanged(NameOf(HasStory))
         OnPropertyChanged(NameOf(Name))
         OnPropertyChanged(NameOf(Color))
@@ -872,6 +872,7 @@ Partial Public Class EditUserStoryViewModel : Inherits AutoSaveViewModelBase : I
 
             Story = newStory.Item1
             SetMetaData(newStory.Item2)
+            Tasks = New ObservableCollection(Of TaskData)
 
             If _story IsNot Nothing Then Await Participants.LoadParticipantsAsync(ParticipantObjectTyp.UserStory, _story.Id)
         Catch ex As Exception
