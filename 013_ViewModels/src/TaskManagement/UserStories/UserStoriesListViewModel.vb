@@ -36,6 +36,9 @@ Namespace TaskManagement.UserStories
                 If Equals(_stories, Value) Then
                     Return
                 End If
+                If _stories IsNot Nothing Then
+                    RemoveHandler _stories.CollectionChanged, AddressOf OnStoriesChanged
+                End If
                 _stories = Value
                 OnPropertyChanged(NameOf(Stories))
 
