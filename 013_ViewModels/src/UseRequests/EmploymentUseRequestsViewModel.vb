@@ -35,7 +35,7 @@ Namespace UseRequests
             ' The conversation view model gets this method as its vote callback, so votes cast
             ' there pass the same checks.
             Me._Posts = viewmodelsFactory?.GetUseRequestPostsConversationViewModel(AddressOf Me.SetVoteForSelectedUseRequest)
-            Me.Posts.AddListener(Me)   'verhindert, dass TaskViewModel selbst in den ChildViewModels steht
+            Me.Posts?.AddListener(Me)   'verhindert, dass TaskViewModel selbst in den ChildViewModels steht
         End Sub
 
         Private _useRequests As New ObservableCollection(Of EmploymentUseRequest)
