@@ -22,6 +22,7 @@ Namespace Users
         Private _loginUserCommand As ILoginUserCommand
 
         Private _successfullyLoggedInUser As Guid
+        Private _loginCheckVersion As Integer
         Public Sub New(repository As IListUsersRepository, loginUserCommand As ILoginUserCommand, Optional exceptionHandler As IExceptionHandler = Nothing, Optional localizationService As IViewModelStringsService = Nothing)
             If repository Is Nothing Then Throw New ArgumentNullException(NameOf(repository))
             If loginUserCommand Is Nothing Then Throw New ArgumentNullException(NameOf(loginUserCommand))
@@ -108,17 +109,19 @@ Namespace Users
         Private Async Sub TryUserLogin()
             ' With no selection there is nothing to check, and CanUseUser is not raised again.
             If _selectedUser Is Nothing Then Return
+            _loginCheckVersion += 1
+            Dim version As Integer = _loginCheckVersion
             ' The busy state is a counter, so overlapping loads and login checks keep it on until
             ' all of them finish. Finally always takes the count back down.
             BusyOperations += 1
             Try
                 ' GetLoggedInUser reads the selected user and password on a worker thread when it
                 ' runs. A null result or any exception counts as a failed login and clears the
-                ' logged-in id.
+                ' logged-in id. Only the most recently started check updates the logged-in id.
                 Dim loggedInUser As User = Await Task.Factory.StartNew(AddressOf GetLoggedInUser)
-                _successfullyLoggedInUser = If(loggedInUser Is Nothing, Guid.Empty, loggedInUser.UserUID)
+                If version = _loginCheckVersion Then _successfullyLoggedInUser = If(loggedInUser Is Nothing, Guid.Empty, loggedInUser.UserUID)
             Catch ex As Exception
-                _successfullyLoggedInUser = Guid.Empty
+                If version = _loginCheckVersion Then _successfullyLoggedInUser = Guid.Empty
             Finally
                 BusyOperations -= 1
                 OnPropertyChanged("CanUseUser")
