@@ -319,7 +319,7 @@ Partial Public Class UserOptionsViewModel : Inherits ViewModelBase
             ' intact, so a later save retries them.
             HasUnsavedChanges = False
         Catch ex As Exception
-            _exceptionHandler.HandleException("Fehler beim Speichern der Optionen", ex, NameOf(SaveChangesAsync))
+            _exceptionHandler?.HandleException("Fehler beim Speichern der Optionen", ex, NameOf(SaveChangesAsync))
         Finally
             IsBusy = False
         End Try
