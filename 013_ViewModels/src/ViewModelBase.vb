@@ -154,7 +154,7 @@ Public MustInherit Class ViewModelBase
   ''' <param name="value"></param>
   ''' <param name="name">name of parameter	</param>
   Protected Function ArgumentNull(value As Object, Optional name As String = Nothing) As Boolean
-    If value Is Nothing Then Throw New ArgumentNullException($"Parameter can not be null: {name}")
+    If value Is Nothing Then Throw New ArgumentNullException(name, $"Parameter can not be null: {name}")
     Return False
   End Function
   ''' <summary>
@@ -261,7 +261,7 @@ Public MustInherit Class ViewModelBase
     Dim remainder As Integer
     ' Minutes are truncated to a multiple of 5 and seconds dropped: 1:47:30 becomes 1:45:00.
     Dim minutes As Integer = Math.DivRem(timeSpan.Minutes, 5, remainder) * 5
-    Return New TimeSpan(timeSpan.Hours, minutes, 0)
+    Return New TimeSpan(timeSpan.Days, timeSpan.Hours, minutes, 0)
   End Function
 
   Protected Function GetDateAverage(firstDate As Date, secondDate As Date) As Date
@@ -318,7 +318,7 @@ Public MustInherit Class ViewModelBase
 
   Private Sub CheckAttributes(propertyName As String)
     ' A name matching no public property gives no attributes, so no list event is raised.
-    Dim atts = Me.GetType().GetProperty(propertyName)?.GetCustomAttributes(False)
+    Dim atts = If(propertyName Is Nothing, Nothing, Me.GetType().GetProperties().FirstOrDefault(Function(p) p.Name = propertyName)?.GetCustomAttributes(False))
     If atts Is Nothing Then atts = {}
 
     Dim lca As ListContentAttribute = Nothing
@@ -386,8 +386,8 @@ Public MustInherit Class ViewModelBase
           HasChanges = If(Not HasChanges, _mySubViewModels?.Select(Function(s) s.HasChanges)?.Contains(True), True)
         Case NameOf(BusyOperations)
           ' With subs at 1 and 0 operations, the sum is 1 and the parent is busy. With no cached
-          ' list, the comparison yields Nothing, which sets IsBusy to False.
-          IsBusy = _mySubViewModels?.Select(Function(s) s.BusyOperations)?.Sum() > 0
+          ' list and no own operations, the comparison yields Nothing, which sets IsBusy to False.
+          IsBusy = _busyOperations > 0 OrElse _mySubViewModels?.Select(Function(s) s.BusyOperations)?.Sum() > 0
       End Select
       ' Subclasses are told only after the parent's own aggregate state is updated.
       OnSubViewmodelProprtyChanged(sender, e.PropertyName)
