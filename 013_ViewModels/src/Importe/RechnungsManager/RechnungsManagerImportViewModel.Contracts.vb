@@ -40,6 +40,7 @@ Partial Public Class RechnungsManagerImportViewModel
             Dim step1Counter = 0
 
             Dim context As HumanResources.Entities = _contextFactory.Invoke
+            Try
             Dim dbContracts As List(Of HumanResources.Verträge) = context.VerträgeSet.Select(Function(x) x).ToList
 
             For Each contract In contracts
@@ -57,6 +58,7 @@ Partial Public Class RechnungsManagerImportViewModel
                             GetNewContract(contract, customers(contract.CustomerId), stateUid)
 
                         context.VerträgeSet.Add(newContract)
+                        dbContracts.Add(newContract)
 
                         ' The new contract is recorded here so that a repeated number later in the
                         ' same run goes to the update branch. It also makes the returned
@@ -79,8 +81,8 @@ Partial Public Class RechnungsManagerImportViewModel
                 Else ' Update contract
 
                     ' Each contract number in existing must also be found in dbContracts.
-                    ' dbContracts is a snapshot taken at the last batch save, so contracts added
-                    ' since then are not in it yet.
+                    ' dbContracts is the snapshot taken at the last batch save plus the contracts
+                    ' added since then.
                     Dim dbContract = dbContracts.First(Function(x) x.VertragNr = contract.ContractNumber)
                     ' The stored customer is passed back in, so an update never moves a contract
                     ' to another customer.
@@ -113,6 +115,9 @@ Partial Public Class RechnungsManagerImportViewModel
             Next
 
             context.SaveChanges()
+            Finally
+                context.Dispose()
+            End Try
 
         End If
 
@@ -269,6 +274,7 @@ Partial Public Class RechnungsManagerImportViewModel
             Dim bookingStateUnpaid As Guid? = If(_bookingStateUnpaid <> Guid.Empty, _bookingStateUnpaid, CType(Nothing, Guid?))
 
             Dim context As HumanResources.Entities = _contextFactory.Invoke()
+            Try
 
             For Each payment In payments
 
@@ -320,6 +326,9 @@ Partial Public Class RechnungsManagerImportViewModel
 
             ' Saves the remainder of the last batch, which is below 250.
             context.SaveChanges()
+            Finally
+                context.Dispose()
+            End Try
         End If
 
     End Sub
