@@ -28,6 +28,9 @@ Namespace DataTests
             again.MarkAsChanged(loaded)
             Assert.Equal("Inventur Halle 2", again.GetWorktimes({employment.BeschäftigungUID}, #2031-05-01#, #2031-05-31#).Single().Note)
             Assert.Empty(again.GetWorktimes({employment.BeschäftigungUID}, #2031-06-01#, #2031-06-30#))
+            ' A filter on the employment's state alone, with no employee categories.
+            Dim byState As New WorktimesFilter With {.StartDate = #2031-05-01#, .EndDate = #2031-05-31#, .EmployeeStates = {CType(employment.Status, HumanResourcesEnums.Beschäftigungsstatus)}}
+            Assert.Equal("Inventur", again.GetWorktimes(byState).Single(Function(x) x.EmploymentId = employment.BeschäftigungUID).Note)
         End Sub
     End Class
 End Namespace
