@@ -24,6 +24,7 @@ Namespace ViewModelsImporte
                     Assert.Equal(Vorgangstypen.Rechnung, CType(invoice.Typ, Vorgangstypen))
                     Assert.Equal(2, context.VorgangspositionenSet.Count(Function(x) x.VorgangUID = invoice.VorgangUID))
                     Assert.Equal(7.5D, context.MahnungenSet.Single(Function(x) x.VorgangUID = invoice.VorgangUID).Mahngebühr)
+                    Assert.Equal({"Pflege B"}, context.VerträgeSet.Where(Function(x) x.VertragNr = source.CustomerId).Select(Function(x) x.Bezeichnung).ToList())
                 End Using
             Finally
                 Using context = Contexts.ContextFactory.Invoke()
@@ -33,6 +34,7 @@ Namespace ViewModelsImporte
                     context.MahnartenSet.RemoveRange(context.MahnartenSet.Where(Function(x) x.Id = source.CustomerId))
                     context.VorgangspositionenSet.RemoveRange(context.VorgangspositionenSet.Where(Function(x) invoices.Contains(x.VorgangUID)))
                     context.VorgängeSet.RemoveRange(context.VorgängeSet.Where(Function(x) invoices.Contains(x.VorgangUID)))
+                    context.VerträgeSet.RemoveRange(context.VerträgeSet.Where(Function(x) customers.Contains(x.KundeUID)))
                     context.LizenzschlüsselSet.RemoveRange(context.LizenzschlüsselSet.Where(Function(x) customers.Contains(x.KundeUID)))
                     context.KundensichtbarkeitenSet.RemoveRange(context.KundensichtbarkeitenSet.Where(Function(x) customers.Contains(x.KundeUID)))
                     context.KundenSet.RemoveRange(context.KundenSet.Where(Function(x) customers.Contains(x.KundeUID)))
@@ -71,7 +73,9 @@ Namespace ViewModelsImporte
                 Return {}
             End Function
             Public Function GetContracts() As IEnumerable(Of Contract) Implements IRechnungsManagerRepository.GetContracts
-                Return {}
+                ' The file repeats a contract number.
+                Return {New Contract With {.ContractNumber = CustomerId, .CustomerId = CustomerId, .Name = "Pflege A", .StartDate = #2024-01-01#},
+                        New Contract With {.ContractNumber = CustomerId, .CustomerId = CustomerId, .Name = "Pflege B", .StartDate = #2024-01-01#}}
             End Function
             Public Function GetContractStates() As IEnumerable(Of ContractState) Implements IRechnungsManagerRepository.GetContractStates
                 Return {}
