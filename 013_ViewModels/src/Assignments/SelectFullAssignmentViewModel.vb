@@ -98,9 +98,9 @@ Namespace Assignments
 
         Public Property SelectedBusinessId As Guid
             Get
-                ' With no selection the null Guid? converts to Guid.Empty, the same value as the
+                ' With no selection this falls back to Guid.Empty, the same value as the
                 ' placeholder entry, so the two cannot be told apart through this property.
-                Return _selectedBusiness?.BusinessUID
+                Return If(_selectedBusiness?.BusinessUID, Guid.Empty)
             End Get
             Set
                 ' An id that is not in the list clears the selection.
