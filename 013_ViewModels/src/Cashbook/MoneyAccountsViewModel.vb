@@ -824,6 +824,7 @@ Public Class MoneyAccountsViewModel
     ' selected. The selection then rebuilds the dependent lists for an account already present in
     ' both.
     _repository.MoneyAccounts.Add(element)
+    If _accounts Is Nothing Then Accounts = New ObservableCollection(Of MoneyAccount)
     _accounts.Add(element)
     HasUnsavedChanges = True
     SelectedAccount = element
