@@ -100,6 +100,7 @@ Namespace Common
                 OnPropertyChanged(NameOf(IsReminderSet))
                 OnPropertyChanged(NameOf(RemindAt))
                 OnPropertyChanged(NameOf(NotifyLevel))
+                OnPropertyChanged(NameOf(CanDeleteReminder))
             End Set
         End Property
 
