@@ -48,5 +48,24 @@ Namespace DataTests
                 RemoveRows(Function(c) c.StatuswerteSet, Function(x) x.StatusUID = created)
             End Try
         End Sub
+
+        <Fact>
+        Public Sub ACategoryTickedForAGroupIsSavedAtOnce()
+            Dim editor = OpenPage(New SolrotroUnitOfWork(Contexts.ContextFactory, Nothing)).EditCategoryGroupsViewModel
+            editor.EditCategories.CreateNewCategoryAsync()
+            Dim category = editor.EditCategories.SelectedCategory.CategoryUID
+            editor.EditGroups.CreateNewGroup()
+            Dim group = editor.EditGroups.SelectedGroup
+            Try
+                editor.EditGroups.GroupIsOnlyForDefinedCategories = True
+                editor.EditGroups.Categories.Single(Function(c) c.SelectableObject.CategoryUID = category).IsSelected = True
+                Dim stored = New Repositories.Common.GroupsRepository(Contexts.ContextFactory).GetGroups(group.Type, False).Single(Function(g) g.GroupUID = group.GroupUID)
+                Assert.Equal({category}, stored.Categories)
+            Finally
+                RemoveRows(Function(c) c.GruppenKategorienSet, Function(x) x.GruppeUID = group.GroupUID)
+                RemoveRows(Function(c) c.GruppenSet, Function(x) x.GruppeUID = group.GroupUID)
+                RemoveRows(Function(c) c.KategorienSet, Function(x) x.KategorieUID = category)
+            End Try
+        End Sub
     End Class
 End Namespace
