@@ -43,6 +43,21 @@ Namespace ViewModelsImporte
             End Try
         End Sub
 
+        <Fact>
+        Public Sub ContractStatesAreNotImportedWhenTheirImportIsUnchecked()
+            Dim stateId = New Random().Next(100000, 900000)
+            Dim source = New InterfaceFake(Of IRechnungsManagerRepository)().Answer("GetContractStates", Function(a) {New ContractState With {.Id = stateId, .Name = "Gekündigt"}})
+            Dim viewModel As New RechnungsManagerImportViewModel(Contexts.ContextFactory, {}, Guid.NewGuid(), New Rethrowing(), Function(file) source.Instance, Nothing, Nothing) With {.ImportFile = "rechnungen.mdb", .ImportContractStates = False}
+            Try
+                viewModel.ImportData()
+                Using context = Contexts.ContextFactory.Invoke()
+                    Assert.False(context.StatuswerteSet.Any(Function(x) x.Typ = 25 AndAlso x.SortId = stateId))
+                End Using
+            Finally
+                RemoveRows(Function(c) c.StatuswerteSet, Function(x) x.Typ = 25 AndAlso x.SortId = stateId)
+            End Try
+        End Sub
+
         ''' <summary>One customer with a dongle and an invoice of two positions that was warned once.</summary>
         Private Class InvoiceFile
             Implements IRechnungsManagerRepository
