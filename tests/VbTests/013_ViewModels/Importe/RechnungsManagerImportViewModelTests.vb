@@ -44,6 +44,25 @@ Namespace ViewModelsImporte
         End Sub
 
         <Fact>
+        Public Sub ACompanyNameHoldingTheLettersAgKeepsItsOwnLegalForm()
+            Dim customerId = New Random().Next(100000, 900000)
+            Dim source = New InterfaceFake(Of IRechnungsManagerRepository)().Answer("GetCustomers", Function(a) {New Customer With {.Id = customerId, .SearchName = "Verlag Hansen", .CompanyName = "Verlag Hansen OHG", .IsCurrent = True}})
+            Dim viewModel As New RechnungsManagerImportViewModel(Contexts.ContextFactory, {}, Guid.NewGuid(), New Rethrowing(), Function(file) source.Instance, Nothing, Nothing) With {.ImportFile = "rechnungen.mdb"}
+            Dim customers As New List(Of Guid)
+            Try
+                viewModel.ImportData()
+                Using context = Contexts.ContextFactory.Invoke()
+                    customers = context.KundenSet.Where(Function(x) x.Kundennummer = customerId).Select(Function(x) x.KundeUID).ToList()
+                    Assert.Equal(Unternehmensformen.OhG, CType(context.KundenfirmenSet.Single(Function(x) customers.Contains(x.KundeUID)).Unternehmensform, Unternehmensformen))
+                End Using
+            Finally
+                RemoveRows(Function(c) c.KundenfirmenSet, Function(x) customers.Contains(x.KundeUID))
+                RemoveRows(Function(c) c.KundensichtbarkeitenSet, Function(x) customers.Contains(x.KundeUID))
+                RemoveRows(Function(c) c.KundenSet, Function(x) customers.Contains(x.KundeUID))
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub ContractStatesAreNotImportedWhenTheirImportIsUnchecked()
             Dim stateId = New Random().Next(100000, 900000)
             Dim source = New InterfaceFake(Of IRechnungsManagerRepository)().Answer("GetContractStates", Function(a) {New ContractState With {.Id = stateId, .Name = "Gekündigt"}})
