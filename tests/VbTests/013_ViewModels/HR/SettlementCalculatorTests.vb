@@ -116,6 +116,26 @@ Namespace ViewModelsHR
         End Sub
 
         <Fact>
+        Public Sub HighestValueGroup_PaysAPerformanceToEachModelWhileTheGroupHasUsableModelsLeft()
+            Dim group As New SurchargeGroup With {.Id = Guid.NewGuid, .Selection = ZuschlagsgruppenAuswahl.Höchstbetrag, .UsableModels = 2}
+            Dim piecework = Guid.NewGuid
+            Dim time = NewWorktime(#2024-03-04 08:00#, #2024-03-04 12:00#)
+            time.Id = Guid.NewGuid
+            time.Performances.Add(New WorktimePerformance With {.Id = Guid.NewGuid, .TimeId = time.Id, .TypeId = piecework, .Value = 3, .Factor = 1})
+            Dim first = NewModel(AbrechnungsmodellDatenquellen.Leistungsdaten, AbrechnungsmodellWerteTypen.Stunden, 1)
+            Dim second = NewModel(AbrechnungsmodellDatenquellen.Leistungsdaten, AbrechnungsmodellWerteTypen.Stunden, 2)
+            For Each m In {first, second}
+                m.PerformanceTypes.Add(piecework)
+                m.SurchargeGroupId = group.Id
+                m.DependencyPrio = If(m Is first, 1, 2)
+            Next
+
+            Dim results = Calculate(group, New Employment With {.Worktimes = New List(Of Worktime) From {time}}, first, second)
+
+            Assert.Equal({3D, 6D}, results.Select(Function(r) r.FactoredValue))
+        End Sub
+
+        <Fact>
         Public Sub Bookings_OfTheModelsMoneyAccountAreNetted_AndNegativeValuesTurnedWhenAsked()
             Dim cash = Guid.NewGuid
             Dim employment As New Employment With {.Bookings = New List(Of Booking) From {
