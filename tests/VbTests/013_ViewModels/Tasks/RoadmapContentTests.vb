@@ -34,6 +34,22 @@ Public Class RoadmapContentTests
     End Function
 
     <Fact>
+    Public Async Function RoadmapContent_DropsTheSelectionOfTheEarlierRoadmapWhenAnotherIsLoaded() As Task
+        Dim first = Guid.NewGuid()
+        Dim goal As New Goal With {.Id = Guid.NewGuid(), .Name = "Ziel"}
+        Dim goals = New InterfaceFake(Of IGoalsRepository)().Answer("GetRoadmapGoals", Function(args) If(DirectCast(args(0), Guid) = first, {goal}, New Goal() {})).Instance
+        Dim dataComponents = New InterfaceFake(Of IRoadmapsDataComponentSystem)().Answer("get_Goals", Function(args) goals).Instance
+        Dim viewModel As New RoadmapContentListViewModel(dataComponents, New InterfaceFake(Of INotifySelectedRoadmapChanged)().Instance)
+        Await viewModel.LoadContentItemsAsync(first)
+        viewModel.SelectedItem = viewModel.ContentItems.Single()
+
+        Await viewModel.LoadContentItemsAsync(Guid.NewGuid())
+
+        Assert.Empty(viewModel.ContentItems)
+        Assert.Null(viewModel.SelectedItem)
+    End Function
+
+    <Fact>
     Public Async Function RoadmapsPage_OpensTheGoalSelectedInItsContentInTheGoalEditor() As Task
         Dim roadmap = Guid.NewGuid()
         Dim goal As New Goal With {.Id = Guid.NewGuid(), .Name = "Ziel"}
