@@ -27,6 +27,18 @@ Namespace ViewModelsReports
         End Sub
 
         <Fact>
+        Public Sub AReportAddedToThePortfolio_IsAmongItsPages_AndIsNotAddedAgain()
+            Dim viewModel As New ReportViewModel(New NoReportsData())
+            viewModel.SetPreset(ReportFilterPreset.CreateMonthSummaryPreset(Guid.NewGuid(), #2024-03-01#, #2024-03-31#, {PlanStatus.InPlanung}, {ZeitenStatusEinsatz.Ausgewählt}))
+
+            viewModel.AddReportToPortfolio()
+            viewModel.AddReportToPortfolio()
+
+            Assert.False(viewModel.CanAddReportToPortfolio)
+            Assert.Equal({HumanResourcesEnums.Reports.MonthWorktimeSummary}, viewModel.Portfolio.Items.Select(Function(p) p.ReportId).ToArray())
+        End Sub
+
+        <Fact>
         Public Sub EachGroupSlot_TakesTheFirstGroupTheReportOffersForIt()
             Dim none = ReportGroup.GetEmptyGroup(GroupAvailability.DetailGroup)
             Dim business As New ReportGroup("Betrieb", "BetriebUID", "Betrieb", "Betrieb", GroupAvailability.IntermediateGroup1, GroupAvailability.DetailGroup)
