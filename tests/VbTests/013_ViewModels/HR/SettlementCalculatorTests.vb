@@ -68,6 +68,22 @@ Namespace ViewModelsHR
         End Sub
 
         <Fact>
+        Public Sub SurchargeGroup_PaysAThirdModelTheDifferenceToWhatTheEarlierOnesPaid()
+            Dim group As New SurchargeGroup With {.Id = Guid.NewGuid, .Selection = ZuschlagsgruppenAuswahl.Differenzbetrachtung}
+            Dim models = {1.0F, 1.5F, 2.0F}.Select(Function(f) NewModel(AbrechnungsmodellDatenquellen.Arbeitszeiten, AbrechnungsmodellWerteTypen.Stunden, f)).ToArray()
+            For i = 0 To 2
+                models(i).SurchargeGroupId = group.Id
+                models(i).DependencyPrio = i + 1
+            Next
+            Dim time = NewWorktime(#2024-03-10 08:00#, #2024-03-10 16:00#)
+            time.Id = Guid.NewGuid
+
+            Dim results = Calculate(group, New Employment With {.Worktimes = New List(Of Worktime) From {time}}, models)
+
+            Assert.Equal({8D, 4.01D, 4D}, results.Select(Function(r) r.FactoredValue).ToArray())
+        End Sub
+
+        <Fact>
         Public Sub Absences_SumRoundedHoursOfTheModelsTypesOnly()
             Dim sick = Guid.NewGuid
             Dim employment As New Employment With {.Absences = {
