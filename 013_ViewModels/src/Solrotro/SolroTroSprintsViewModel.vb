@@ -51,9 +51,9 @@ Public Class SolroTroSprintsViewModel
 
         ' The display lists are built once, here, using enumNamesService for the names and the
         ' enum values.
-        _sprintStates = NameValuePair(Of SprintStatuswerte).CreateList(Of Integer)(Function(s) enumNamesService.GetName(s), Function(s) s.Value)
-        _sprintPriorities = NameValuePair(Of SprintPrioritäten).CreateList(Of Integer)(Function(s) enumNamesService.GetName(s), Function(s) s.Value)
-        _participantTyps = NameValuePair(Of SprintTeilnehmerTypen).CreateList(Of Integer)(Function(s) enumNamesService.GetName(s), Function(s) s.Value)
+        _sprintStates = NameValuePair(Of SprintStatuswerte).CreateList(Of Integer)(Function(s) enumNamesService?.GetName(s), Function(s) s.Value)
+        _sprintPriorities = NameValuePair(Of SprintPrioritäten).CreateList(Of Integer)(Function(s) enumNamesService?.GetName(s), Function(s) s.Value)
+        _participantTyps = NameValuePair(Of SprintTeilnehmerTypen).CreateList(Of Integer)(Function(s) enumNamesService?.GetName(s), Function(s) s.Value)
     End Sub
 
 #Region "Properties"
