@@ -41,4 +41,23 @@ Public Class CustomerProjectsTests
         Assert.Equal({other, parent, child}, viewModel.Tasks)
     End Function
 
+    <Fact>
+    Public Async Function CustomerProjects_ListAnEntryWithoutIdOnceAndASubTaskWhoseParentIsNotLoaded() As Task
+        Dim user = Guid.NewGuid()
+        Dim project As New CustomerProject With {.ProjectUID = Guid.NewGuid(), .Name = "A", .SortId = 1}
+        Dim withoutId As New ProjectTaskData With {.Priority = CType(2, TaskPrioritäten)}
+        Dim orphan As New ProjectTaskData With {.TaskUID = Guid.NewGuid(), .Priority = CType(1, TaskPrioritäten), .ParentTaskUID = Guid.NewGuid()}
+        Dim projects = New InterfaceFake(Of ICustomerProjectRepository)().Answer("GetProjectsForEmployment", Function(args) {project}).Instance
+        Dim tasks = New InterfaceFake(Of ICustomerProjectTasksRepository)().Answer("GetTasks", Function(args) {withoutId, orphan}).Instance
+        Dim employments = New InterfaceFake(Of Models.Feeds.IEmploymentsRepository)().Answer("GetItem", Function(args) New Models.Feeds.Employment With {.EmploymentUID = user}).Instance
+        Dim unitOfWork = New InterfaceFake(Of ISolrotroUnitOfWork)().
+            Answer("get_CustomerProjects", Function(args) projects).Answer("get_CustomerProjectTasks", Function(args) tasks).
+            Answer("get_Employments", Function(args) employments).Instance
+        Dim viewModel As New CustomerProjectsViewModel(unitOfWork, user, New InterfaceFake(Of IExceptionHandler)().Instance, New InterfaceFake(Of IViewModelStringsService)().Instance)
+
+        Await viewModel.LoadProjectsAsync()
+
+        Assert.Equal({withoutId, orphan}, viewModel.Tasks)
+    End Function
+
 End Class
