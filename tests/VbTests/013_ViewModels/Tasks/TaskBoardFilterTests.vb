@@ -35,4 +35,21 @@ Public Class TaskBoardFilterTests
         Assert.False(board.Tasks.TaskFitsInCurrentFilter(New BoardTask With {.TaskUID = Guid.NewGuid()}))
     End Function
 
+    <Fact>
+    Public Async Function SelectSmartView_OffersNoViewThatIsLimitedToOtherEmploymentsOnly() As Task
+        Dim user = Guid.NewGuid()
+        Dim own As New Models.TaskManagement.SmartView With {.ViewUID = Guid.NewGuid(), .Name = "Mine", .TaskSelection = Models.TaskManagement.TaskSelectionListContents.Both,
+            .Employments = New HashSet(Of Guid) From {user}, .Teams = New HashSet(Of Guid)}
+        Dim others As New Models.TaskManagement.SmartView With {.ViewUID = Guid.NewGuid(), .Name = "Theirs", .TaskSelection = Models.TaskManagement.TaskSelectionListContents.Both,
+            .Employments = New HashSet(Of Guid) From {Guid.NewGuid()}, .Teams = New HashSet(Of Guid)}
+        Dim stored = {own, others}.Select(Function(v) New Models.Common.View With {.ViewUID = v.ViewUID, .SerializationType = HumanResourcesEnums.ViewSerializations.Json, .ViewData = v.Name}).ToList()
+        Dim views = New InterfaceFake(Of Models.Common.IViewsRepository)().Answer("GetViews", Function(args) stored).Instance
+        Dim json = New InterfaceFake(Of ViewModels.Common.IJSONConvertCommand)().Answer("Deserialize", Function(args) If(CStr(args(0)) = own.Name, own, others)).Instance
+        Dim picker As New SelectSmartViewViewModel(views, user, {}, {}, jsonCommand:=json)
+
+        Await picker.LoadSmartViewsAsync(Models.TaskManagement.TaskSelectionListContents.Both, True)
+
+        Assert.Equal({own}, picker.SmartViews)
+    End Function
+
 End Class
