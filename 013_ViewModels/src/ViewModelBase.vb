@@ -170,7 +170,7 @@ Public MustInherit Class ViewModelBase
     If value Is Nothing Then
       Dim n = If(name, GetType(T).Name)
       ' callMember is filled in with the calling member's name unless passed explicitly.
-      Throw New ArgumentNullException($"{callMember}: Parameter can not be null: {n}")
+      Throw New ArgumentNullException(n, $"{callMember}: Parameter can not be null: {n}")
     End If
     Return value
   End Function
