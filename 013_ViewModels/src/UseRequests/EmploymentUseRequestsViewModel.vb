@@ -187,7 +187,7 @@ Namespace UseRequests
                 BusyOperations += 1
 
                 ' Clearing the selection loads nothing.
-                If (IsUseRequestSelected) Then
+                If (IsUseRequestSelected) AndAlso Posts IsNot Nothing Then
                     Await Posts?.LoadRequestConversationAsync(_selectedUseRequest.RequestPostId)
                 End If
             Catch ex As Exception
