@@ -713,6 +713,7 @@ Namespace Support
                         .CustomerContactPartnerUID = Guid.Empty
                         .CustomerContactPartnerName = STR_NOCUSTOMERPARTNER
                         .CustomerContactPartnerPhone = Nothing
+                        .CustomerContactPartnerEmail = Nothing
 
 
                         _supportEntryUnitOfWork.SupportEntrys.MarkAsChanged(_selectedSupportEntry)
