@@ -724,6 +724,7 @@ Partial Public Class EditUserStoryViewModel : Inherits AutoSaveViewModelBase : I
         End Get
         Set(value As ObservableCollection(Of TaskData))
             If Object.Equals(_tasks, value) Then Exit Property
+            If _tasks IsNot Nothing Then RemoveHandler _tasks.CollectionChanged, AddressOf OnTasksChanged
             _tasks = value
             OnPropertyChanged(NameOf(Tasks))
             ' Swapping the collection raises PropertyChanged for Tasks but not TasksChanged.
