@@ -32,6 +32,20 @@ Namespace DataTests
             Assert.Equal("{\rtf1 Drucker}\par Neu gestartet", stored.RTFText)
         End Function
 
+        <Fact>
+        Public Async Function AClearedSettlementDateIsSavedThroughTheUnitOfWork() As Task
+            Dim manager = Await InitializedManager(Guid.NewGuid(), Nothing)
+            manager.SelectedSupportEntry = manager.SupportEntrys.Single()
+            manager.IsSupportEntrySettlementDateSet = True
+            manager.SelectedSupportEntrySettlementDate = Date.Today.AddDays(3)
+            _work.SaveChanges()
+
+            manager.IsSupportEntrySettlementDateSet = False
+            _work.SaveChanges()
+            Dim stored = New SupportEntryUnitOfWork(Contexts.ContextFactory, New GermanEnumNamesService()).SupportEntrys.GetSupportEntry(manager.SelectedSupportEntry.TaskUID)
+            Assert.Null(stored.SettlementDate)
+        End Function
+
         ''' <summary>The manager of a user whose business and department hold one support entry.</summary>
         Private Async Function InitializedManager(businessId As Guid, editRtfCommand As IEditRtfTextCommand) As Task(Of SupportManagerViewModel)
             ' The manager also opens a context by the program's connection name.
