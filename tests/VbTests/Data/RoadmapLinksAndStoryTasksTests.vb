@@ -46,5 +46,16 @@ Namespace DataTests
 
             Assert.Equal("Bon drucken", editor.SelectedTask.Name)
         End Sub
+
+        <Fact>
+        Public Sub ANewUserStoryStartsWithoutThePreviousStorysTasks()
+            Dim editor As New ViewModels.TaskManagement.UserStories.EditUserStoryViewModel(New Kernel(Contexts).Get(Of IUserStoryDataComponentSystem)()) With {
+                .Story = New UserStory With {.Id = Guid.NewGuid(), .Name = "Kasse"}}
+            editor.Tasks.Add(New TaskData With {.TaskUID = Guid.NewGuid(), .Name = "Bon drucken"})
+
+            editor.CreateUserStory().Wait()
+
+            Assert.Empty(editor.Tasks)
+        End Sub
     End Class
 End Namespace
