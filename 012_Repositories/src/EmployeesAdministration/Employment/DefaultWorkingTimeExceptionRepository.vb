@@ -288,15 +288,15 @@ Namespace EmployeesAdministration.Employment
 		Private Function GetDefaultWorkingTimeExceptions(context As Entities) As IQueryable(Of DefaultWorkingTimeException)
 
 			' Nullable UID and number columns come back as their defaults (Guid.Empty, 0) through
-			' GetValueOrDefault, so a null column cannot be told apart from a stored default.
+			' If(column, Guid.Empty), so a null column cannot be told apart from a stored default.
 			' Integer columns are cast to their enums.
 			Return From t In context.ADR_SollzeitenAusnahmenSet
 				   Select New DefaultWorkingTimeException With {
 				.DefaultWorkingTimeExceptionUID = t.SollzeitenAusnahmeUID,
 				      .EmploymentUID = t.BeschäftigungUID,
-				      .WorkplaceUID = t.ArbeitsplatzUID.GetValueOrDefault,
-				      .ActivityUID = t.TätigkeitUID.GetValueOrDefault,
-				      .TimeTypeUID = t.ZeittypUID.GetValueOrDefault,
+				      .WorkplaceUID = If(t.ArbeitsplatzUID, Guid.Empty),
+				      .ActivityUID = If(t.TätigkeitUID, Guid.Empty),
+				      .TimeTypeUID = If(t.ZeittypUID, Guid.Empty),
 				      .Start = t.Start,
 				      .End = t.Ende,
 				      .RemainingWorkingTimePause = t.Pause,
@@ -321,9 +321,9 @@ Namespace EmployeesAdministration.Employment
 				      .TimestampState = CType(t.Stempelstatus, HumanResourcesEnums.ZeitenStatusEinsatz),
 				      .CreatePlans = CType(t.EinsätzeErstellen, HumanResourcesEnums.SollzeitenAusnahmeEinsatzErzeugenEnum),
 				      .Note = t.Notiz,
-				      .TimeSpanCategoryUID = t.ZeitraumKategorieUID.GetValueOrDefault,
-				      .TimeSpanGroupyUID = t.ZeitraumGruppeUID.GetValueOrDefault,
-				      .TimeSpanUID = t.ZeitraumUID.GetValueOrDefault,
+				      .TimeSpanCategoryUID = If(t.ZeitraumKategorieUID, Guid.Empty),
+				      .TimeSpanGroupyUID = If(t.ZeitraumGruppeUID, Guid.Empty),
+				      .TimeSpanUID = If(t.ZeitraumUID, Guid.Empty),
 				      .TimeSpanCategoryOperator = CType(t.ZeitraumKategorieOperator, HumanResourcesEnums.OperatorEnum),
 				      .TimeSpanGroupOperator = CType(t.ZeitraumGruppeOperator, HumanResourcesEnums.OperatorEnum),
 				      .TimeSpanOperator = CType(t.ZeitraumOperator, HumanResourcesEnums.OperatorEnum)}
