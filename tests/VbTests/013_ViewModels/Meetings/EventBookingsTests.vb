@@ -24,4 +24,15 @@ Public Class EventBookingsTests
         Assert.Empty(viewModel.AllLinkedBookings)
     End Function
 
+    <Fact>
+    Public Async Function EventBookings_CanNoLongerBeCreatedOnceTheEventIsCleared() As Task
+        Dim viewModel As New BookingsViewModel(New InterfaceFake(Of IEventsUnitOfWork)().Instance, New InterfaceFake(Of ViewModels.Services.IServicesFactory)().Instance, Nothing)
+        viewModel.SelectedMoneyAccount = New MoneyAccount()
+        Await viewModel.LoadBookingsAsync(Guid.NewGuid())
+        Assert.True(viewModel.CanCreateBooking)
+
+        viewModel.HandleSelectedEventChanged(Nothing)
+        Assert.False(viewModel.CanCreateBooking)
+    End Function
+
 End Class
