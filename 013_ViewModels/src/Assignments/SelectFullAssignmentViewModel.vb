@@ -98,9 +98,9 @@ Namespace Assignments
 
         Public Property SelectedBusinessId As Guid
             Get
-                ' With no selection the null Guid? converts to Guid.Empty, the same value as the
+                ' With no selection this falls back to Guid.Empty, the same value as the
                 ' placeholder entry, so the two cannot be told apart through this property.
-                Return _selectedBusiness?.BusinessUID
+                Return If(_selectedBusiness?.BusinessUID, Guid.Empty)
             End Get
             Set
                 ' An id that is not in the list clears the selection.
@@ -144,6 +144,7 @@ Namespace Assignments
                 If Not Object.Equals(_selectedDepartment, value) Then
                     _selectedDepartment = value
                     OnPropertyChanged(NameOf(SelectedDepartment))
+                    OnPropertyChanged(NameOf(SelectedDepartmentId))
                     OnPropertyChanged(NameOf(HasDepartments))
                     OnPropertyChanged(NameOf(CanSaveAssignment))
                     SetWorkplaces()
@@ -154,7 +155,7 @@ Namespace Assignments
 
         Public Property SelectedDepartmentId As Guid
             Get
-                Return _selectedDepartment?.DepartmentUID
+                Return If(_selectedDepartment?.DepartmentUID, Guid.Empty)
             End Get
             Set
                 If SelectedDepartmentId <> value Then SelectedDepartment = _departments?.FirstOrDefault(Function(x) x.DepartmentUID = value)

@@ -68,6 +68,22 @@ Namespace ViewModelsHR
         End Sub
 
         <Fact>
+        Public Sub SurchargeGroup_PaysAThirdModelTheDifferenceToWhatTheEarlierOnesPaid()
+            Dim group As New SurchargeGroup With {.Id = Guid.NewGuid, .Selection = ZuschlagsgruppenAuswahl.Differenzbetrachtung}
+            Dim models = {1.0F, 1.5F, 2.0F}.Select(Function(f) NewModel(AbrechnungsmodellDatenquellen.Arbeitszeiten, AbrechnungsmodellWerteTypen.Stunden, f)).ToArray()
+            For i = 0 To 2
+                models(i).SurchargeGroupId = group.Id
+                models(i).DependencyPrio = i + 1
+            Next
+            Dim time = NewWorktime(#2024-03-10 08:00#, #2024-03-10 16:00#)
+            time.Id = Guid.NewGuid
+
+            Dim results = Calculate(group, New Employment With {.Worktimes = New List(Of Worktime) From {time}}, models)
+
+            Assert.Equal({8D, 4.01D, 4D}, results.Select(Function(r) r.FactoredValue).ToArray())
+        End Sub
+
+        <Fact>
         Public Sub Absences_SumRoundedHoursOfTheModelsTypesOnly()
             Dim sick = Guid.NewGuid
             Dim employment As New Employment With {.Absences = {
@@ -113,6 +129,26 @@ Namespace ViewModelsHR
             Assert.Equal(4.5D, result.Value)
             Assert.Equal(9D, result.FactoredValue)
             Assert.Equal(1, result.UsedPerformances.Count)
+        End Sub
+
+        <Fact>
+        Public Sub HighestValueGroup_PaysAPerformanceToEachModelWhileTheGroupHasUsableModelsLeft()
+            Dim group As New SurchargeGroup With {.Id = Guid.NewGuid, .Selection = ZuschlagsgruppenAuswahl.Höchstbetrag, .UsableModels = 2}
+            Dim piecework = Guid.NewGuid
+            Dim time = NewWorktime(#2024-03-04 08:00#, #2024-03-04 12:00#)
+            time.Id = Guid.NewGuid
+            time.Performances.Add(New WorktimePerformance With {.Id = Guid.NewGuid, .TimeId = time.Id, .TypeId = piecework, .Value = 3, .Factor = 1})
+            Dim first = NewModel(AbrechnungsmodellDatenquellen.Leistungsdaten, AbrechnungsmodellWerteTypen.Stunden, 1)
+            Dim second = NewModel(AbrechnungsmodellDatenquellen.Leistungsdaten, AbrechnungsmodellWerteTypen.Stunden, 2)
+            For Each m In {first, second}
+                m.PerformanceTypes.Add(piecework)
+                m.SurchargeGroupId = group.Id
+                m.DependencyPrio = If(m Is first, 1, 2)
+            Next
+
+            Dim results = Calculate(group, New Employment With {.Worktimes = New List(Of Worktime) From {time}}, first, second)
+
+            Assert.Equal({3D, 6D}, results.Select(Function(r) r.FactoredValue))
         End Sub
 
         <Fact>

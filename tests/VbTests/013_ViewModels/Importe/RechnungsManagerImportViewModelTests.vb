@@ -24,6 +24,7 @@ Namespace ViewModelsImporte
                     Assert.Equal(Vorgangstypen.Rechnung, CType(invoice.Typ, Vorgangstypen))
                     Assert.Equal(2, context.VorgangspositionenSet.Count(Function(x) x.VorgangUID = invoice.VorgangUID))
                     Assert.Equal(7.5D, context.MahnungenSet.Single(Function(x) x.VorgangUID = invoice.VorgangUID).Mahngebühr)
+                    Assert.Equal({"Pflege B"}, context.VerträgeSet.Where(Function(x) x.VertragNr = source.CustomerId).Select(Function(x) x.Bezeichnung).ToList())
                 End Using
             Finally
                 Using context = Contexts.ContextFactory.Invoke()
@@ -33,11 +34,46 @@ Namespace ViewModelsImporte
                     context.MahnartenSet.RemoveRange(context.MahnartenSet.Where(Function(x) x.Id = source.CustomerId))
                     context.VorgangspositionenSet.RemoveRange(context.VorgangspositionenSet.Where(Function(x) invoices.Contains(x.VorgangUID)))
                     context.VorgängeSet.RemoveRange(context.VorgängeSet.Where(Function(x) invoices.Contains(x.VorgangUID)))
+                    context.VerträgeSet.RemoveRange(context.VerträgeSet.Where(Function(x) customers.Contains(x.KundeUID)))
                     context.LizenzschlüsselSet.RemoveRange(context.LizenzschlüsselSet.Where(Function(x) customers.Contains(x.KundeUID)))
                     context.KundensichtbarkeitenSet.RemoveRange(context.KundensichtbarkeitenSet.Where(Function(x) customers.Contains(x.KundeUID)))
                     context.KundenSet.RemoveRange(context.KundenSet.Where(Function(x) customers.Contains(x.KundeUID)))
                     context.SaveChanges()
                 End Using
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub ACompanyNameHoldingTheLettersAgKeepsItsOwnLegalForm()
+            Dim customerId = New Random().Next(100000, 900000)
+            Dim source = New InterfaceFake(Of IRechnungsManagerRepository)().Answer("GetCustomers", Function(a) {New Customer With {.Id = customerId, .SearchName = "Verlag Hansen", .CompanyName = "Verlag Hansen OHG", .IsCurrent = True}})
+            Dim viewModel As New RechnungsManagerImportViewModel(Contexts.ContextFactory, {}, Guid.NewGuid(), New Rethrowing(), Function(file) source.Instance, Nothing, Nothing) With {.ImportFile = "rechnungen.mdb"}
+            Dim customers As New List(Of Guid)
+            Try
+                viewModel.ImportData()
+                Using context = Contexts.ContextFactory.Invoke()
+                    customers = context.KundenSet.Where(Function(x) x.Kundennummer = customerId).Select(Function(x) x.KundeUID).ToList()
+                    Assert.Equal(Unternehmensformen.OhG, CType(context.KundenfirmenSet.Single(Function(x) customers.Contains(x.KundeUID)).Unternehmensform, Unternehmensformen))
+                End Using
+            Finally
+                RemoveRows(Function(c) c.KundenfirmenSet, Function(x) customers.Contains(x.KundeUID))
+                RemoveRows(Function(c) c.KundensichtbarkeitenSet, Function(x) customers.Contains(x.KundeUID))
+                RemoveRows(Function(c) c.KundenSet, Function(x) customers.Contains(x.KundeUID))
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub ContractStatesAreNotImportedWhenTheirImportIsUnchecked()
+            Dim stateId = New Random().Next(100000, 900000)
+            Dim source = New InterfaceFake(Of IRechnungsManagerRepository)().Answer("GetContractStates", Function(a) {New ContractState With {.Id = stateId, .Name = "Gekündigt"}})
+            Dim viewModel As New RechnungsManagerImportViewModel(Contexts.ContextFactory, {}, Guid.NewGuid(), New Rethrowing(), Function(file) source.Instance, Nothing, Nothing) With {.ImportFile = "rechnungen.mdb", .ImportContractStates = False}
+            Try
+                viewModel.ImportData()
+                Using context = Contexts.ContextFactory.Invoke()
+                    Assert.False(context.StatuswerteSet.Any(Function(x) x.Typ = 25 AndAlso x.SortId = stateId))
+                End Using
+            Finally
+                RemoveRows(Function(c) c.StatuswerteSet, Function(x) x.Typ = 25 AndAlso x.SortId = stateId)
             End Try
         End Sub
 
@@ -71,7 +107,9 @@ Namespace ViewModelsImporte
                 Return {}
             End Function
             Public Function GetContracts() As IEnumerable(Of Contract) Implements IRechnungsManagerRepository.GetContracts
-                Return {}
+                ' The file repeats a contract number.
+                Return {New Contract With {.ContractNumber = CustomerId, .CustomerId = CustomerId, .Name = "Pflege A", .StartDate = #2024-01-01#},
+                        New Contract With {.ContractNumber = CustomerId, .CustomerId = CustomerId, .Name = "Pflege B", .StartDate = #2024-01-01#}}
             End Function
             Public Function GetContractStates() As IEnumerable(Of ContractState) Implements IRechnungsManagerRepository.GetContractStates
                 Return {}
