@@ -172,7 +172,7 @@ Namespace CustomerManagement
             Try
                 If Me._articles Is Nothing Then Return
                 Dim newId As Integer
-                If (Me._articles IsNot Nothing AndAlso Me._articles.Count <> 0) Then
+                If Me._articles.Count <> 0 Then
                     newId = Me._articles.Max(Function(x) x.SortId) + 1
                 Else
                     newId = 1

@@ -96,13 +96,8 @@ Namespace MeetingManagement
 				If Not _moreDayMeeting.Equals(value) Then
 					_moreDayMeeting = value
 					If value = False AndAlso IsMeetingSelected Then
-						' Switching multi-day off while the end lies on another day pulls the end
-						' onto the start day, keeping its time.
-						If MeetingStart.Date <> MeetingEnd.Date Then
-							MeetingEnd = New Date(MeetingStart.Year, MeetingStart.Month, MeetingStart.Day, MeetingEnd.Hour, MeetingEnd.Minute, MeetingEnd.Second)
-						Else
-							MeetingEnd = New Date(MeetingStart.Year, MeetingStart.Month, MeetingStart.Day, MeetingEnd.Hour, MeetingEnd.Minute, MeetingEnd.Second)
-						End If
+						' Switching multi-day off puts the end on the start day, keeping its time.
+						MeetingEnd = New Date(MeetingStart.Year, MeetingStart.Month, MeetingStart.Day, MeetingEnd.Hour, MeetingEnd.Minute, MeetingEnd.Second)
 					Else
 						MeetingEnd = New Date(MeetingStart.Year, MeetingStart.Month, MeetingStart.Day, MeetingEnd.Hour, MeetingEnd.Minute, MeetingEnd.Second).AddDays(1)
 					End If

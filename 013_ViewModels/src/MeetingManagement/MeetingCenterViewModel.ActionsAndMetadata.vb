@@ -149,7 +149,7 @@ Namespace MeetingManagement
         End Sub
 
         Public Sub WriteParticipantFeed()
-            If IsParticipantSelected AndAlso _selectedParticipant.Type = ParticipantType.Employee AndAlso _commands?.GetCreateFeedCommand() IsNot Nothing Then
+            If IsParticipantSelected AndAlso _selectedParticipant.Type = ParticipantType.Employee Then
                 Dim command As IFeedEntryCommand = _commands?.GetCreateFeedCommand()
 
                 If command IsNot Nothing Then

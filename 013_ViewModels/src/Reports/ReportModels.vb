@@ -13,8 +13,6 @@ Namespace Reports
 	Public Class ReportPortfolio
 		Inherits ObjectModel.ObservableCollection(Of ReportPortfolioPage)
 
-		Private _items As New List(Of ReportPortfolioPage)
-
 		Public Sub New()
 		End Sub
 
@@ -29,11 +27,11 @@ Namespace Reports
 			End Get
 			Set(value As IList(Of ReportPortfolioPage))
 				If Not Object.Equals(MyBase.Items, value) Then
-					' A copy is stored, so later changes to the caller's list do not reach this
-					' portfolio. The same list instance skips the copy and both notifications.
-					_items = value.ToList()
+					' The pages are copied in, so later changes to the caller's list do not reach
+					' this portfolio. The same list instance skips the copy and both notifications.
+					Dim pages = value.ToList()
 					MyBase.Items.Clear()
-					For Each page In _items
+					For Each page In pages
 						MyBase.Items.Add(page)
 					Next
 					OnCollectionChanged(New Specialized.NotifyCollectionChangedEventArgs(Specialized.NotifyCollectionChangedAction.Reset))
