@@ -469,38 +469,38 @@ Public MustInherit Class ViewModelBase
   ''' <summary>
   ''' May be Nothing; every accessor below then does nothing or returns Nothing.
   ''' </summary>
-  Protected ena As Services.IServicesFactory
+  Protected ServicesFactory As Services.IServicesFactory
 
   ''' <summary>
   ''' Calling without an argument removes the services.
   ''' </summary>
   Protected Sub SetServices(Optional services As Services.IServicesFactory = Nothing)
-    ena = services
+    ServicesFactory = services
   End Sub
 
   Private ReadOnly Property HasExceptionHandler As Boolean
     Get
-      Return ena?.GetExceptionHandler() IsNot Nothing
+      Return ServicesFactory?.GetExceptionHandler() IsNot Nothing
     End Get
   End Property
 
   Private ReadOnly Property HasLocalizationService As Boolean
     Get
-      Return ena?.GetLocalizationService IsNot Nothing
+      Return ServicesFactory?.GetLocalizationService IsNot Nothing
     End Get
   End Property
 
   Protected ReadOnly Property NotAssignedText As String
     Get
       ' Falls back to "-/-" when there is no factory, no localization service or no text.
-      Return If(ena?.GetLocalizationService?.NotAssigned, "-/-")
+      Return If(ServicesFactory?.GetLocalizationService?.NotAssigned, "-/-")
     End Get
   End Property
 
   Protected Sub HandleException(ex As Exception, Optional getMessage As Func(Of Services.IViewModelStringsService, String) = Nothing)
     If HasExceptionHandler Then
       ' Without a localization service or a message selector, an empty message is passed.
-      ena?.GetExceptionHandler()?.HandleException(If(HasLocalizationService AndAlso getMessage IsNot Nothing, getMessage(ena.GetLocalizationService), String.Empty))
+      ServicesFactory?.GetExceptionHandler()?.HandleException(If(HasLocalizationService AndAlso getMessage IsNot Nothing, getMessage(ServicesFactory.GetLocalizationService), String.Empty))
 
     End If
   End Sub
@@ -509,28 +509,28 @@ Public MustInherit Class ViewModelBase
 
   Private ReadOnly Property HasLoadingNotificationService As Boolean
     Get
-      Return ena?.GetLoadingNotificationService IsNot Nothing
+      Return ServicesFactory?.GetLoadingNotificationService IsNot Nothing
     End Get
   End Property
 
   Protected Sub LNS_StartLoading(Optional getMessage As Func(Of Services.IViewModelStringsService, String) = Nothing)
     If HasLoadingNotificationService Then
       ' The message is Nothing when no localization service or selector is available.
-      Dim msg = If(HasLocalizationService AndAlso getMessage IsNot Nothing, getMessage?.Invoke(ena?.GetLocalizationService), Nothing)
-      ena?.GetLoadingNotificationService()?.StartLoading(Me, msg)
+      Dim msg = If(HasLocalizationService AndAlso getMessage IsNot Nothing, getMessage?.Invoke(ServicesFactory?.GetLocalizationService), Nothing)
+      ServicesFactory?.GetLoadingNotificationService()?.StartLoading(Me, msg)
     End If
   End Sub
 
   Protected Sub LNS_ReportProgress(Optional getMessage As Func(Of Services.IViewModelStringsService, String) = Nothing)
     If HasLoadingNotificationService Then
-      Dim msg = If(HasLocalizationService AndAlso getMessage IsNot Nothing, getMessage?.Invoke(ena?.GetLocalizationService), Nothing)
-      ena?.GetLoadingNotificationService()?.ReportProgress(Me, msg)
+      Dim msg = If(HasLocalizationService AndAlso getMessage IsNot Nothing, getMessage?.Invoke(ServicesFactory?.GetLocalizationService), Nothing)
+      ServicesFactory?.GetLoadingNotificationService()?.ReportProgress(Me, msg)
     End If
   End Sub
 
   Protected Sub LNS_EndLoading()
     If HasLoadingNotificationService Then
-      ena?.GetLoadingNotificationService()?.EndLoading(Me)
+      ServicesFactory?.GetLoadingNotificationService()?.EndLoading(Me)
     End If
   End Sub
 
@@ -545,7 +545,7 @@ Public MustInherit Class ViewModelBase
 
 
   Protected Function GetUserEmploymentId() As Guid?
-    Return ena?.GetEnvironmentProvider()?.GetUserEmploymentId()
+    Return ServicesFactory?.GetEnvironmentProvider()?.GetUserEmploymentId()
   End Function
 
   Protected Function GetUserEmploymentId(ByRef employmentId As Guid) As Boolean
@@ -562,7 +562,7 @@ Public MustInherit Class ViewModelBase
   End Function
 
   Protected Function GetUserEmploymentData() As Models.Employees.Employment
-    Return ena?.GetEnvironmentProvider()?.GetUserEmploymentData()
+    Return ServicesFactory?.GetEnvironmentProvider()?.GetUserEmploymentData()
   End Function
 
 #End Region

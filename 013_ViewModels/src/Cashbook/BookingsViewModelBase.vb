@@ -79,7 +79,7 @@ Namespace Cashbook
     ''' visibility, by account number, and selects the first when none is selected.
     ''' </summary>
     Public Async Function LoadMetadataAsync() As Task
-      Dim environment = ena?.GetEnvironmentProvider()
+      Dim environment = ServicesFactory?.GetEnvironmentProvider()
       Dim employment = environment?.GetUserEmploymentData()
       If employment Is Nothing Then Return
       Try
@@ -89,7 +89,7 @@ Namespace Cashbook
         OnPropertyChanged(NameOf(MoneyAccounts))
         If _selectedMoneyAccount Is Nothing OrElse Not _moneyAccounts.Any(Function(x) x.AccountUID = _selectedMoneyAccount.AccountUID) Then SelectedMoneyAccount = _moneyAccounts.FirstOrDefault
       Catch ex As Exception
-        ena?.GetExceptionHandler()?.HandleException(ena?.GetLocalizationService()?.ErrorLoadingBookingData, ex, NameOf(LoadMetadataAsync))
+        ServicesFactory?.GetExceptionHandler()?.HandleException(ServicesFactory?.GetLocalizationService()?.ErrorLoadingBookingData, ex, NameOf(LoadMetadataAsync))
       Finally
         BusyOperations -= 1
       End Try

@@ -18,7 +18,7 @@ Namespace Documents
         End Sub
 
         Public Function LoadDocumentsAsync(linkTyp As AnhangLinkTypen, linkId As Guid?) As Task
-            Dim level = If(ena?.GetEnvironmentProvider()?.GetVisibilityLevel(), CType(Nothing, Sichtbarkeitslevel?)).GetValueOrDefault()
+            Dim level = If(ServicesFactory?.GetEnvironmentProvider()?.GetVisibilityLevel(), CType(Nothing, Sichtbarkeitslevel?)).GetValueOrDefault()
             Return LoadItemsAsync(Function() If(linkId.HasValue, _dataComponents.Attachments.GetAttachments(linkTyp, linkId.Value, level).OrderBy(Function(d) d.Name), New Document() {}),
                                   Function(s) s.ErrorLoadingDocuments)
         End Function

@@ -114,7 +114,7 @@ Namespace MeetingManagement
                 .States = States.GetSelectedItems().Select(Function(s) s.StateUID).ToList(),
                 .Categories = Categories.GetSelectedItems().Select(Function(c) c.CategoryUID).ToList(),
                 .Groups = Groups.GetSelectedItems().Select(Function(g) g.GroupUID).ToList(),
-                .EmploymentID = ena?.GetEnvironmentProvider()?.GetUserEmploymentId()}
+                .EmploymentID = ServicesFactory?.GetEnvironmentProvider()?.GetUserEmploymentId()}
         End Function
 
         ''' <summary>

@@ -111,7 +111,7 @@ Partial Public Class PostConversationViewModel
                              .IsSelected = item.Key = defaultLinkType,
                              .LinkId = item.Value,
                              .LinkType = item.Key,
-                             .Name = If(ena?.GetEnumNamesService()?.GetName(item.Key), item.Key.ToString)})
+                             .Name = If(ServicesFactory?.GetEnumNamesService()?.GetName(item.Key), item.Key.ToString)})
             Next
             ' The default link sorts first. The sort is stable, so the other links keep their
             ' input order.
@@ -180,7 +180,7 @@ Partial Public Class PostConversationViewModel
             Await LoadPostsAsync(New Generic.KeyValuePair(Of PostLinkType, Guid)() {
                                  New Generic.KeyValuePair(Of PostLinkType, Guid)(linkType, linkId)}, linkEmploymentId)
         Catch ex As Exception
-            ena?.GetExceptionHandler()?.HandleException(ena?.GetLocalizationService()?.ErrorLoadingPosts, ex, NameOf(LoadPostsAsync))
+            ServicesFactory?.GetExceptionHandler()?.HandleException(ServicesFactory?.GetLocalizationService()?.ErrorLoadingPosts, ex, NameOf(LoadPostsAsync))
         Finally
             BusyOperations -= 1
         End Try
@@ -206,7 +206,7 @@ Partial Public Class PostConversationViewModel
             ' Raised in both branches because the three link fields change together.
             OnPropertyChanged(NameOf(PostLinksSet))
         Catch ex As Exception
-            ena?.GetExceptionHandler()?.HandleException(ena?.GetLocalizationService()?.ErrorLoadingPosts, ex, NameOf(LoadPostsAsync))
+            ServicesFactory?.GetExceptionHandler()?.HandleException(ServicesFactory?.GetLocalizationService()?.ErrorLoadingPosts, ex, NameOf(LoadPostsAsync))
         Finally
             BusyOperations -= 1
         End Try
@@ -222,7 +222,7 @@ Partial Public Class PostConversationViewModel
         ' the member list.
         Dim loadedPosts = Await Task.Factory.StartNew(
             Function()
-                Dim userEmploymentId = ena?.GetEnvironmentProvider()?.GetUserEmploymentId
+                Dim userEmploymentId = ServicesFactory?.GetEnvironmentProvider()?.GetUserEmploymentId
                 ' Without a current user the thread shows empty instead of failing.
                 If userEmploymentId Is Nothing Then Return New Models.Common.Collections.ObservableCollection(Of ConversationPost)
                 Dim conversations As IEnumerable(Of ConversationPost) = _repository.GetPosts(links).Select(Function(post) ConversationPost.Create(post, userEmploymentId.Value)).OrderBy(Function(s) s.CreatedAt)
@@ -235,7 +235,7 @@ Partial Public Class PostConversationViewModel
         Try
             Await LoadPostsAsync()
         Catch ex As Exception
-            ena?.GetExceptionHandler()?.HandleException(ena?.GetLocalizationService()?.ErrorLoadingPosts, ex, NameOf(ReloadPostsAsync))
+            ServicesFactory?.GetExceptionHandler()?.HandleException(ServicesFactory?.GetLocalizationService()?.ErrorLoadingPosts, ex, NameOf(ReloadPostsAsync))
         End Try
     End Sub
 
@@ -305,7 +305,7 @@ Partial Public Class PostConversationViewModel
 
     Public Sub CreateMessage()
         If HasText AndAlso PostLinksSet Then
-            Dim userEmployment = ena?.GetEnvironmentProvider()?.GetUserEmploymentData
+            Dim userEmployment = ServicesFactory?.GetEnvironmentProvider()?.GetUserEmploymentData
             If userEmployment Is Nothing Then Exit Sub
             Dim rootId = _Posts.Select(Function(s) s.RootId).FirstOrDefault
             ' No loaded posts means no root yet, so an empty Guid triggers creation of a root post

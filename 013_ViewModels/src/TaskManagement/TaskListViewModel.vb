@@ -115,7 +115,7 @@ Namespace TaskManagement
 
         Public Async Function DuplicateTaskAsync() As Task
             If _createTaskCommand Is Nothing OrElse Not IsTaskSelected Then Return
-            Dim creatorId = If(ena?.GetEnvironmentProvider()?.GetUserEmploymentId(), Guid.Empty)
+            Dim creatorId = If(ServicesFactory?.GetEnvironmentProvider()?.GetUserEmploymentId(), Guid.Empty)
             Dim newId = Await _createTaskCommand.DuplicateTaskAsync(creatorId, _selectedTask.TaskUID)
             If Not newId.HasValue Then Return
             Await ReloadTasksAsync()

@@ -30,7 +30,7 @@ Namespace UseRequests
         ''' <param name="services">The services factory.</param>
         Public Sub New(repository As IUseRequestsRepository, viewmodelsFactory As ISolrotroViewModelsFactory, Optional services As IServicesFactory = Nothing)
             _repository = Me.ArgumentNull(repository, Nothing, ".ctor")
-            ena = services
+            ServicesFactory = services
 
             ' The conversation view model gets this method as its vote callback, so votes cast
             ' there pass the same checks.
@@ -160,7 +160,7 @@ Namespace UseRequests
 
                 ' This is Nothing when no services were passed or no employment id is available,
                 ' and then the list stays unchanged.
-                Dim empId = ena?.GetEnvironmentProvider()?.GetUserEmploymentId()
+                Dim empId = ServicesFactory?.GetEnvironmentProvider()?.GetUserEmploymentId()
 
                 If (empId Is Nothing) Then
                     Return

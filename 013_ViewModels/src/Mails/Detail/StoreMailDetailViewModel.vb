@@ -136,7 +136,7 @@ Namespace Mails.Detail
 
         Public ReadOnly Property CategoryGroupName As String
             Get
-                Dim sizes = ena.GetLocalizationService()
+                Dim sizes = ServicesFactory.GetLocalizationService()
                 Return String.Format("{0} / {1}",
                     If(_mail Is Nothing OrElse Not _mail.CategoryId.HasValue, sizes?.NoCategoryLongName, _mail.CategoryName),
                     If(_mail Is Nothing OrElse Not _mail.GroupId.HasValue, sizes?.NoGroupLongName, _mail.GroupName))
@@ -177,7 +177,7 @@ Namespace Mails.Detail
         Private _linkName As String
         Public ReadOnly Property LinkName As String
             Get
-                Return If(_linkName, ena?.GetLocalizationService()?.NotSelected)
+                Return If(_linkName, ServicesFactory?.GetLocalizationService()?.NotSelected)
             End Get
         End Property
 
@@ -204,7 +204,7 @@ Namespace Mails.Detail
             Select Case linkTyp
                 ' None needs no lookup and shows the localized "none" text.
                 Case HumanResourcesEnums.MailLinkTypen.None
-                    Return ena?.GetLocalizationService()?.None
+                    Return ServicesFactory?.GetLocalizationService()?.None
                 Case HumanResourcesEnums.MailLinkTypen.Customer
                     Return getObjectName.GetCustomerName(linkId)
                 Case HumanResourcesEnums.MailLinkTypen.Contact

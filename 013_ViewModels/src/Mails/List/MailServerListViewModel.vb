@@ -14,7 +14,7 @@ Public Class MailServerListViewModel
 
 	Public Sub New(repository As IMailsUnitOfWork, Optional services As IServicesFactory = Nothing, Optional commands As IMailsCommandsFactory = Nothing)
 		_repository = ArgumentNull(repository)
-		Me.ena = services
+		Me.ServicesFactory = services
 		_commands = commands
 	End Sub
 

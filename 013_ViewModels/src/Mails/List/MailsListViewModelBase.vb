@@ -26,7 +26,7 @@ Public MustInherit Class MailsListViewModelBase
 
 	Protected Sub New(repository As IMailsUnitOfWork, Optional services As IServicesFactory = Nothing, Optional commands As IMailsCommandsFactory = Nothing)
 		_repository = ArgumentNull(repository)
-		Me.ena = services
+		Me.ServicesFactory = services
 		_commands = commands
 	End Sub
 
@@ -112,7 +112,7 @@ Public MustInherit Class MailsListViewModelBase
 
 	Private Sub SetMailsGroupings(mails As IEnumerable(Of ListMail))
 		Dim groupService As IGroupService(Of Models.Grouping.IDateGroupable)
-		groupService = ena?.GetGroupingServiceFactory()?.GetDateGroupService()
+		groupService = ServicesFactory?.GetGroupingServiceFactory()?.GetDateGroupService()
 
 		' Without a services factory or date group service, the mails keep whatever grouping they
 		' already have.

@@ -107,7 +107,7 @@ Namespace Roadmaps.Lists
             _commands = commands
             _GroupTypes = New EnumCollection(Of GroupType)(
                 Function(s)
-                    Return ena?.GetEnumNamesService()?.GetName(s)
+                    Return ServicesFactory?.GetEnumNamesService()?.GetName(s)
                 End Function)
         End Sub
 
@@ -191,17 +191,17 @@ Namespace Roadmaps.Lists
                     IsGroupingEnabled = False
                 Case GroupType.Category
                     IsGroupingEnabled = True
-                    Dim rowGroupService = ena?.GetGroupingServiceFactory()?.GetCategoryGroupService(ena?.GetLocalizationService()?.None)
+                    Dim rowGroupService = ServicesFactory?.GetGroupingServiceFactory()?.GetCategoryGroupService(ServicesFactory?.GetLocalizationService()?.None)
                     rowGroupService?.SetGroupings(Grouping)
                     rowGroups = rowGroupService?.GetGroupings(Grouping)?.ToList()
                 Case GroupType.Group
                     IsGroupingEnabled = True
-                    Dim rowGroupService = ena?.GetGroupingServiceFactory()?.GetGroupGroupService(ena?.GetLocalizationService()?.None)
+                    Dim rowGroupService = ServicesFactory?.GetGroupingServiceFactory()?.GetGroupGroupService(ServicesFactory?.GetLocalizationService()?.None)
                     rowGroupService?.SetGroupings(Grouping)
                     rowGroups = rowGroupService?.GetGroupings(Grouping)?.ToList()
                 Case GroupType.State
                     IsGroupingEnabled = True
-                    Dim rowGroupService = ena?.GetGroupingServiceFactory()?.GetStateGroupService(ena?.GetLocalizationService()?.None)
+                    Dim rowGroupService = ServicesFactory?.GetGroupingServiceFactory()?.GetStateGroupService(ServicesFactory?.GetLocalizationService()?.None)
                     rowGroupService?.SetGroupings(Grouping)
                     rowGroups = rowGroupService?.GetGroupings(Grouping)?.ToList()
             End Select

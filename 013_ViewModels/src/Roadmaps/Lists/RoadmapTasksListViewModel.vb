@@ -16,7 +16,7 @@ Partial Public Class RoadmapTasksListViewModel
 
     Public Sub New(ByVal roadmapContents As INotifyRoadmapContentChanged, ByVal selectedRoadmapContentChanged As INotifySelectedRoadmapContentChanged, Optional ByVal services As Services.IServicesFactory = Nothing)
 
-        ena = services
+        ServicesFactory = services
         _roadmapContents = roadmapContents
         _selectedRoadmapContent = selectedRoadmapContentChanged
         ' Tasks are filled only when the selection changes, so a selection made before

@@ -44,7 +44,7 @@ Partial Public Class SelectRoadmapLinksViewModel
     Public Sub New( ByVal dataComponents As IRoadmapsDataComponentSystem, Optional ByVal services As Services.IServicesFactory = Nothing, Optional ByVal commands As CommandComponentSystem = Nothing )
 
         _dataComponents = Me.ArgumentNull( dataComponents )
-        ena = services
+        ServicesFactory = services
         _Roadmaps = New RoadmapListViewModel( dataComponents, services, commands )
         ' Each list's selection event drives the next list down: roadmap to goals, goal to
         ' chapters, chapter to stories. Stories has no handler because it ends the chain.

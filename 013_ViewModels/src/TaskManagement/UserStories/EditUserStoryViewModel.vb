@@ -98,7 +98,7 @@ Partial Public Class EditUserStoryViewModel : Inherits AutoSaveViewModelBase : I
         Dim defaultMetaData = GetDefaultUserStoryMetaData()
         ' Nothing when no services are available. The name getters then fall back to
         ' NotAssignedText anyway.
-        Dim notAssigned As String = ena?.GetLocalizationService?.NotAssigned
+        Dim notAssigned As String = ServicesFactory?.GetLocalizationService?.NotAssigned
         Dim employmentData As Models.Employees.Employment = GetUserEmploymentData()
 
         Return New UserStory With {
@@ -111,7 +111,7 @@ Partial Public Class EditUserStoryViewModel : Inherits AutoSaveViewModelBase : I
             .GoalId = preset?.GoalId,
             .GoalName = If(preset?.GoalName, notAssigned),
             .Id = Guid.NewGuid(),
-            .Name = ena?.GetLocalizationService?.NewUserStory,
+            .Name = ServicesFactory?.GetLocalizationService?.NewUserStory,
             .ProjectName = notAssigned,
             .RoadmapId = preset?.RoadmapId,
             .RoadmapName = If(preset?.RoadmapName, notAssigned),

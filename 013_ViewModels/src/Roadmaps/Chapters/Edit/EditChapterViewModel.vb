@@ -79,13 +79,13 @@ Namespace Roadmaps.Chapters.Edit
 
             ' Only dataComponents is required. The services and commands may be Nothing, and every
             ' later use goes through ?. or a Can* check.
-            ena = services
+            ServicesFactory = services
             _commands = commands
-            ' The lambda reads ena each time a name is requested, so the names follow the current
+            ' The lambda reads ServicesFactory each time a name is requested, so the names follow the current
             ' value. Without services, every name is Nothing.
-            _Priorities = New EnumCollection(Of ChapterPriority)(Function(s) ena?.GetEnumNamesService()?.
+            _Priorities = New EnumCollection(Of ChapterPriority)(Function(s) ServicesFactory?.GetEnumNamesService()?.
                                                                                    GetName(s))
-            _Markers = New EnumCollection(Of ChapterMarker)(Function(s) ena?.GetEnumNamesService()?.
+            _Markers = New EnumCollection(Of ChapterMarker)(Function(s) ServicesFactory?.GetEnumNamesService()?.
                                                                              GetName(s))
         End Sub
 
@@ -464,7 +464,7 @@ Namespace Roadmaps.Chapters.Edit
                 ' This uses the project-specific localized text rather than NotAssignedText.
                 ' Without services, the result is Nothing.
                 Return If(_chapter?.ProjectName,
-                          ena?.GetLocalizationService()?.NotAssignedTaskProject)
+                          ServicesFactory?.GetLocalizationService()?.NotAssignedTaskProject)
             End Get
         End Property
 
@@ -534,7 +534,7 @@ Namespace Roadmaps.Chapters.Edit
                                         .GoalId = preset?.GoalId,
                                         .GoalName = preset?.GoalName,
                                         .Id = Guid.NewGuid(),
-                                        .Name = ena?.GetLocalizationService()?.NewChapter,
+                                        .Name = ServicesFactory?.GetLocalizationService()?.NewChapter,
                                         .Shortname = .Name.TruncateToShortname(3),
                                         .TypeId = metaData.Item2?.TypeUID,
                                         .StateId = metaData.Item1?.StateUID,

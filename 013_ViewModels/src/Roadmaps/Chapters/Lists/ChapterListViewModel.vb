@@ -14,7 +14,7 @@ Namespace Roadmaps.Chapters.Lists
         Public Sub New(dataComponents As IChaptersDataComponentSystem, Optional services As IServicesFactory = Nothing)
             MyBase.New()
             _dataComponents = Me.ArgumentNull(dataComponents, Nothing, ".ctor")
-            ena = services
+            ServicesFactory = services
 
         End Sub
 
