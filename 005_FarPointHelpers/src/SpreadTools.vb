@@ -241,10 +241,6 @@ Public Class SpreadTools
                                                             FilterInactive, FilterInactiveDisabled)
     End Sub
 
-    ''' <summary>
-    ''' The totals code matches these by the literal values 0 and 1 in Select Case, so renumbering
-    ''' changes which aggregation runs.
-    ''' </summary>
     Public Enum ESummenArt
         Summe = 0
         Durchschnitt = 1
@@ -383,8 +379,8 @@ Public Class SpreadTools
                 '   Insert summary for each column.
                 For iCols = 0 To Cols.Length - 1
                     Select Case Art(iCols)
-                        Case 0  '   Total
-                        Case 1  '   Mean
+                        Case ESummenArt.Summe
+                        Case ESummenArt.Durchschnitt
                             ' The mean is the sum divided by the count of numeric cells. With no
                             ' numeric cell this is 0/0, which gives NaN in Double arithmetic.
                             Summe(iCols) /= AnzahlWerte(iCols)
@@ -690,8 +686,8 @@ Public Class SpreadTools
             With SheetView
                 For iCols = 0 To Cols.Length - 1
                     Select Case Art(iCols)
-                        Case 0  '   Total
-                        Case 1  '   Mean
+                        Case ESummenArt.Summe
+                        Case ESummenArt.Durchschnitt
                             Summe(iCols) /= AnzahlWerte(iCols)
                     End Select
                     .Cells(.Rows.Count - 1, Cols(iCols)).Value = Summe(iCols)
