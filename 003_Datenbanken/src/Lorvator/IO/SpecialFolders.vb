@@ -169,25 +169,25 @@ Public NotInheritable Class SpecialFolders
         ''' Ruft den Desktop-Pfad ab.
         ''' </summary>
         Public Shared Function DesktopPath() As String
-            Return Registry.Users.OpenSubKey(".DEFAULT\\Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Desktop").ToString.ToString
+            Return Registry.Users.OpenSubKey(".DEFAULT\\Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Desktop").ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad der Favoriten ab.
         ''' </summary>
         Public Shared Function FavoritesPath() As String
-            Return Registry.Users.OpenSubKey(".DEFAULT\\Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Favorites").ToString.ToString
+            Return Registry.Users.OpenSubKey(".DEFAULT\\Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Favorites").ToString
         End Function
         ''' <summary>
         ''' Ruft den Nethood-Pfad ab.
         ''' </summary>
         Public Shared Function NetHoodPath() As String
-            Return Registry.Users.OpenSubKey(".DEFAULT\\Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("NetHood").ToString.ToString
+            Return Registry.Users.OpenSubKey(".DEFAULT\\Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("NetHood").ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad der Eigenen Dateien ab.
         ''' </summary>
         Public Shared Function PersonalPath() As String
-            Return Registry.Users.OpenSubKey(".DEFAULT\\Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Personal").ToString.ToString
+            Return Registry.Users.OpenSubKey(".DEFAULT\\Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Personal").ToString
         End Function
         ''' <summary>
         ''' Ruft den Druckumgebungspfad ab.
