@@ -492,7 +492,7 @@ Namespace Datenbanken.RegistryTools
                 ' Open failures, such as missing permission, are swallowed and leave regKey
                 ' Nothing. A key that exists but cannot be opened therefore falls through to the
                 ' create branch when blnCreateNew is True.
-                regKey = CType(strKeyBase.OpenSubKey(strKeyPath, blnWriteable), Microsoft.Win32.RegistryKey)
+                regKey = strKeyBase.OpenSubKey(strKeyPath, blnWriteable)
             Catch
             End Try
 
@@ -504,7 +504,7 @@ Namespace Datenbanken.RegistryTools
                 Try
                     ' CreateSubKey opens the key if it already exists and creates any missing
                     ' intermediate keys.
-                    regKey = CType(strKeyBase.CreateSubKey(strKeyPath), Microsoft.Win32.RegistryKey)
+                    regKey = strKeyBase.CreateSubKey(strKeyPath)
                 Catch ex As Exception
                     Return Nothing
                 End Try
