@@ -456,31 +456,31 @@ Namespace Datenbanken.RegistryTools
 
             Dim rp As New Microsoft.Win32.RegistryKeyPermissionCheck
             Dim strKeyPath As String = strBasisPath & strSubKey
-            Dim strKeyBase As Microsoft.Win32.RegistryKey
+            Dim regKeyBase As Microsoft.Win32.RegistryKey
             ' No RegistryView is given, so the process's default view applies, unlike GetRegKey32
             ' and GetRegKey64.
             Select Case RegistryHive
                 Case RegistryHive.ClassesRoot
-                    strKeyBase = Microsoft.Win32.Registry.ClassesRoot
+                    regKeyBase = Microsoft.Win32.Registry.ClassesRoot
                 Case RegistryHive.CurrentConfig
-                    strKeyBase = Microsoft.Win32.Registry.CurrentConfig
+                    regKeyBase = Microsoft.Win32.Registry.CurrentConfig
                 Case RegistryHive.CurrentUser
-                    strKeyBase = Microsoft.Win32.Registry.CurrentUser
+                    regKeyBase = Microsoft.Win32.Registry.CurrentUser
                 Case RegistryHive.DynData
-                    strKeyBase = Microsoft.Win32.Registry.PerformanceData
+                    regKeyBase = Microsoft.Win32.Registry.PerformanceData
                 Case RegistryHive.LocalMachine
-                    strKeyBase = Microsoft.Win32.Registry.LocalMachine
+                    regKeyBase = Microsoft.Win32.Registry.LocalMachine
                 Case RegistryHive.PerformanceData
-                    strKeyBase = Microsoft.Win32.Registry.PerformanceData
+                    regKeyBase = Microsoft.Win32.Registry.PerformanceData
                 Case RegistryHive.Users
-                    strKeyBase = Microsoft.Win32.Registry.Users
+                    regKeyBase = Microsoft.Win32.Registry.Users
                 Case Else
                     Return Nothing
             End Select
 
             ' Zuerst einmal mit den höchsten Permissions versuchen, falls möglich
             Try
-                regKey = strKeyBase.OpenSubKey(strKeyPath, rp)
+                regKey = regKeyBase.OpenSubKey(strKeyPath, rp)
                 If regKey IsNot Nothing Then regKey.Close()
             Catch ex As Exception
             End Try
@@ -492,7 +492,7 @@ Namespace Datenbanken.RegistryTools
                 ' Open failures, such as missing permission, are swallowed and leave regKey
                 ' Nothing. A key that exists but cannot be opened therefore falls through to the
                 ' create branch when blnCreateNew is True.
-                regKey = strKeyBase.OpenSubKey(strKeyPath, blnWriteable)
+                regKey = regKeyBase.OpenSubKey(strKeyPath, blnWriteable)
             Catch
             End Try
 
@@ -504,7 +504,7 @@ Namespace Datenbanken.RegistryTools
                 Try
                     ' CreateSubKey opens the key if it already exists and creates any missing
                     ' intermediate keys.
-                    regKey = strKeyBase.CreateSubKey(strKeyPath)
+                    regKey = regKeyBase.CreateSubKey(strKeyPath)
                 Catch ex As Exception
                     Return Nothing
                 End Try
