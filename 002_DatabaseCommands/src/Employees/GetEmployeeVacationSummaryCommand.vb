@@ -77,15 +77,13 @@ Public Class GetEmployeeVacationSummaryCommand
         ' days over 1 Jan to 31 Mar 2021 gives 25 / 365 * 90 = 6.16, which rounds to 6.
         Dim VacationDays As Double = GetRoundedNumber(employmentContractVacationData.vacationDays / yearDayCount * periodeDayCount)
 
-        Dim summary As VacationSummary = New VacationSummary With {
+        Return New VacationSummary With {
             .Days = VacationDays,
             .DiseaseDays = employmentTakenAbsenceDaysByDisease,
             .Expired = employmentContractVacationData.vacationExpired,
             .RestPreviousYear = employmentContractVacationData.previousYearRest,
             .TakenDays = employmentTakenVacationDays
         }
-
-        Return summary
 
     End Function
 
