@@ -41,14 +41,13 @@ Namespace Plans
                                ) As Integer
             ' Counts active assignments, not distinct dates, so two holidays on the same day give
             ' 2.
-            Dim holidayCount = (From ass In context.FST_FeiertageZuordnungenSet
+            Return (From ass In context.FST_FeiertageZuordnungenSet
                                Join holiday In context.FST_FeiertageSet _
                                     On ass.FeiertagUID Equals holiday.FeiertagUID
                                 Where ass.BetriebUID = business AndAlso
                                       ass.Aktiv AndAlso
                                       holiday.Datum = day
                             ).Count
-            Return holidayCount
         End Function
 
         Private Shared Function GetValidTimespans(context As Entities,
@@ -110,11 +109,10 @@ Namespace Plans
                               Select type.InfotypUID).Distinct
             ' ToDictionary throws if two entries of the same info type exist for the day. A null
             ' Wert becomes 0.
-            Dim infos = (From info In context.Info_EinträgeSet
+            Return (From info In context.Info_EinträgeSet
                             Where childTypes.Contains(info.InfotypUID) AndAlso
                                   info.Datum = day
                             Select info.InfotypUID, value = If(info.Wert, 0.0)).ToDictionary(Function(x) x.InfotypUID, Function(x) x.value)
-            Return infos
         End Function
 
         Private Shared Function IsDayInfoOk(alloc As Sollbedarfe,
