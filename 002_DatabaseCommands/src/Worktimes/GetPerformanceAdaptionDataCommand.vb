@@ -106,10 +106,8 @@ Namespace Worktimes
 
             ' Businesses without any stock get no key, which AssignWorktimeSales treats as "no
             ' sales".
-            Dim result = (From stock In assignments
+            Return (From stock In assignments
                           Group By stock.BetriebUID Into Group).ToDictionary(Function(x) x.BetriebUID, Function(x) New HashSet(Of Integer)(x.Group.Select(Function(y) y.BestandId).Distinct()))
-
-            Return result
         End Function
 
         Private Function GetWaiters(ByVal context As Entities, ByVal stocks As IEnumerable(Of Integer), ByVal intervalStart As Date, ByVal intervalEnd As Date) As List(Of WaiterInfo)
