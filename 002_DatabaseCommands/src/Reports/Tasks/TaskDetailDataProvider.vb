@@ -19,10 +19,9 @@ Public Class TaskDetailDataProvider
         ' does not throw.
         If filter Is Nothing OrElse Not filter.TaskId.HasValue Then Return {}
 
-        Dim task = _repository.GetTask(filter.TaskId.Value)
         ' The result always has exactly one element, and whatever GetTask returns is wrapped as
         ' is.
-        Return {task}
+        Return {_repository.GetTask(filter.TaskId.Value)}
     End Function
 End Class
 End Namespace
