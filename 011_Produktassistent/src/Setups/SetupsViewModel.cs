@@ -522,7 +522,7 @@ namespace Produktassistent.Setups
                     (availableVersion[3]);
         }
 
-        private static Tuple<InstallationStates, string> GetInstallationState(SetupData setup, long setupVersion)
+        private static Tuple<InstallationStates, string> GetInstallationState(SetupData setup, long availableVersion)
         {
             if (setup.CheckMethod == CheckMethods.Undefined)
                 return new Tuple<InstallationStates, string>(InstallationStates.NoInformation, null);
@@ -534,7 +534,7 @@ namespace Produktassistent.Setups
                     if (string.IsNullOrWhiteSpace(setup.CheckPath) || string.IsNullOrWhiteSpace(setup.CheckFile))
                         return new Tuple<InstallationStates, string>(InstallationStates.NoInformation, null);
 
-                    return GetFileInstallationState(Path.Combine(setup.CheckPath, setup.CheckFile), setupVersion);
+                    return GetFileInstallationState(Path.Combine(setup.CheckPath, setup.CheckFile), availableVersion);
                 }
                 else return new Tuple<InstallationStates, string>(InstallationStates.NoInformation, null);
             }
