@@ -557,11 +557,11 @@ namespace Produktassistent.Setups
                 ((long)fileVersion.FileBuildPart << 16) +
                 fileVersion.FilePrivatePart;
 
-            var state = string.Format("{0}.{1}.{2}.{3}", fileVersion.FileMajorPart, fileVersion.FileMinorPart, fileVersion.FileBuildPart, fileVersion.FilePrivatePart);
+            var versionText = string.Format("{0}.{1}.{2}.{3}", fileVersion.FileMajorPart, fileVersion.FileMinorPart, fileVersion.FileBuildPart, fileVersion.FilePrivatePart);
 
             return version < availableVersion
-                ? new Tuple<InstallationStates, string>(InstallationStates.OldVersion, state)
-                : new Tuple<InstallationStates, string>(InstallationStates.CurrentVersion, state);
+                ? new Tuple<InstallationStates, string>(InstallationStates.OldVersion, versionText)
+                : new Tuple<InstallationStates, string>(InstallationStates.CurrentVersion, versionText);
         }
     }
 }
