@@ -114,7 +114,7 @@ Namespace Worktimes
 
             ' Keeps assignments that overlap the interval. For example, one valid from 1 March
             ' with no end overlaps an interval of 1 to 31 May.
-            Dim result = (From x In context.FST_BedienerZuordnungenSet
+            Return (From x In context.FST_BedienerZuordnungenSet
                           Where stocks.Contains(x.BestandId) AndAlso
                               x.GültigAb <= intervalEnd AndAlso (x.GültigBis Is Nothing OrElse x.GültigBis >= intervalStart)
                          Select New WaiterInfo() With {
@@ -124,7 +124,6 @@ Namespace Worktimes
                              .ValidTo = x.GültigBis,
                              .WaiterId = x.BedienerId
                          }).ToList()
-            Return result
         End Function
 
         Private Function GetSales(ByVal context As Entities, ByVal stocks As IEnumerable(Of Integer), ByVal intervalStart As Date, ByVal intervalEnd As Date) As List(Of SaleInfo)
