@@ -33,7 +33,7 @@ Public Class DocumentsDataProvider
 
             ' All needed base folders are fetched in one call and keyed by UID. ToDictionary
             ' throws on a duplicate BaseFolderUID, which ends in the empty result below.
-            Dim basefolder = _getBasefolderCommand?.GetBaseFolders(attachments _
+            Dim baseFolders = _getBasefolderCommand?.GetBaseFolders(attachments _
                                                                    .Where(Function(s) s.BasefolderUID.HasValue) _
                                                                    .Select(Function(s) s.BasefolderUID.Value),
                                                                    True) _
@@ -46,7 +46,7 @@ Public Class DocumentsDataProvider
             For Each a In attachments
                 ' Attachments without a base folder, or whose folder was not returned, are still
                 ' returned, but without required data or file contents.
-                If a.BasefolderUID.HasValue AndAlso basefolder.TryGetValue(a.BasefolderUID.Value, bf) Then
+                If a.BasefolderUID.HasValue AndAlso baseFolders.TryGetValue(a.BasefolderUID.Value, bf) Then
                     a.SetRequiredData(bf, selectFolder)
                     _localIODocumentAdapter.ReadData(a)
                 End If
