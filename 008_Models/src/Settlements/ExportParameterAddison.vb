@@ -185,7 +185,7 @@ Namespace Settlements
 
                 ' The period is always the first day of the export month and year, written in the
                 ' 00MMYYYY format.
-                linesWageTypes.Append(AppendField(New DateTime(CInt(Year), CInt(Month), 1), ExportParameter.DateFormatEnum.Format00MMYYYY))
+                linesWageTypes.Append(AppendField(New DateTime(Year, Month, 1), ExportParameter.DateFormatEnum.Format00MMYYYY))
                 linesWageTypes.Append(GetChar(FieldDelimiter))
 
                 linesWageTypes.Append(AppendField(CDbl(row.Factor)))
