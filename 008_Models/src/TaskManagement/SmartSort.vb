@@ -104,9 +104,9 @@ Namespace TaskManagement
             ' a field occurs twice, the later occurrence is the one that moves.
             For i = _sortFields.Count - 2 To 0 Step -1
                 If Equals(_sortFields(i), field) Then
-                    Dim prev As SortField = _sortFields(i + 1)
+                    Dim successor As SortField = _sortFields(i + 1)
                     _sortFields(i + 1) = field
-                    _sortFields(i) = prev
+                    _sortFields(i) = successor
                     Exit For
                 End If
             Next
