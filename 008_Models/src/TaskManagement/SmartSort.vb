@@ -136,8 +136,7 @@ Namespace TaskManagement
             ' For example, with [Priority descending, Name ascending], tasks (3,"b"), (1,"a"),
             ' (3,"a") come out as (3,"a"), (3,"b"), (1,"a").
             For i As Integer = firstIndex + 1 To _sortFields.Count - 1
-                sortField = _sortFields(i)
-                Dim field As SortField = sortField
+                Dim field As SortField = _sortFields(i)
                 ' Nothing entries are skipped, and the remaining fields still
                 ' apply.
                 If field Is Nothing Then Continue For
