@@ -21,7 +21,7 @@ Namespace CustomerManagement
             ' A Nothing Number or an empty or non-numeric prefix gives -1 instead of a failed
             ' conversion.
             If String.IsNullOrWhiteSpace(_ProgramId) OrElse Not IsNumeric(_ProgramId) Then
-                Return -1
+                Return HumanResourcesEnums.ProgrammIds.Unknown
             End If
 
             Return CType(_ProgramId, HumanResourcesEnums.ProgrammIds)
@@ -45,7 +45,7 @@ Namespace CustomerManagement
 
                 ' For program 21 above 100 the dot follows two digits, so 123 gives "12.3".
                 ' Otherwise 123 gives "1.23" and 45 gives "4.5".
-                If GetProgramId() = 21 AndAlso Version > 100 Then
+                If GetProgramId() = HumanResourcesEnums.ProgrammIds.LohnManager AndAlso Version > 100 Then
                     rm.Insert(2, ".")
                 Else
                     rm.Insert(1, ".")
