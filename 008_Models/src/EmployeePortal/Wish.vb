@@ -14,16 +14,16 @@ Public Class Wish
     ''' day differ, and subclass instances never equal.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        Dim [RETURN] As Boolean
+        Dim result As Boolean
         If obj Is Nothing Then
-            [RETURN] = False
+            result = False
         ElseIf obj.[GetType]() IsNot GetType(Wish) Then
-            [RETURN] = False
+            result = False
         Else
             Dim other As Wish = DirectCast(obj, Wish)
-            [RETURN] = Date.Compare(Day, other.Day) = 0 AndAlso EmploymentUID = other.EmploymentUID
+            result = Date.Compare(Day, other.Day) = 0 AndAlso EmploymentUID = other.EmploymentUID
         End If
-        Return [RETURN]
+        Return result
     End Function
 
     Public Overrides Function GetHashCode() As Integer
