@@ -416,7 +416,7 @@ Namespace TaskManagement
             Get
                 ' Formatted with the current culture's short date pattern. Returns an empty string
                 ' while no task is loaded.
-                Return CStr(If(_task?.CreationDay.ToShortDateString(), [String].Empty))
+                Return If(_task?.CreationDay.ToShortDateString(), [String].Empty)
             End Get
         End Property
 
