@@ -89,9 +89,9 @@ Friend Class PerformancesCalculator
 		' While fewer results use this time than the group's usable model count, the performance is
 		' paid directly; otherwise a lower entry has to be replaced.
 		If (results.Count = 0) OrElse (results.Count < group.UsableModels) Then
-			Return New PerformanceResult(performance, value, CDec(Math.Round(value * GetFactor(employment, model), 2)))
+			Return New PerformanceResult(performance, value, Math.Round(value * GetFactor(employment, model), 2))
 		Else
-			Dim initiallyFactoredValue = CDec(Math.Round(value * GetFactor(employment, model), 2))
+			Dim initiallyFactoredValue = Math.Round(value * GetFactor(employment, model), 2)
 			Dim maxValue = initiallyFactoredValue
 			Dim maxResult As ModelResult = Nothing
 			Dim maxWorktimeResult As WorktimeResult = Nothing
