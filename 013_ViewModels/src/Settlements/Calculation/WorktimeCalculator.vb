@@ -59,7 +59,7 @@ Friend Class WorktimeCalculator
 		' With no group, no earlier group results or an individual selection, the value is paid at
 		' its own factor.
 		If surchargeGroup Is Nothing OrElse groupResults.Count = 0 OrElse surchargeGroup.Selection = HumanResourcesEnums.ZuschlagsgruppenAuswahl.Einzeln Then
-			Dim factoredValue = CDec(Math.Round(value * GetFactor(employment, model), 2))
+			Dim factoredValue = Math.Round(value * GetFactor(employment, model), 2)
 			Return New WorktimeResult(time, value, factoredValue)
 		End If
 		Select Case surchargeGroup.Selection
@@ -83,9 +83,9 @@ Friend Class WorktimeCalculator
 		' When fewer results than the usable model count use this time, the value is kept and
 		' nothing is removed.
 		If (results.Count = 0) OrElse (results.Count < group.UsableModels) Then
-			Return New WorktimeResult(time, value, CDec(Math.Round(value * GetFactor(employment, model), 2)))
+			Return New WorktimeResult(time, value, Math.Round(value * GetFactor(employment, model), 2))
 		End If
-		Dim initiallyFactoredValue As Decimal = CDec(Math.Round(value * GetFactor(employment, model), 2))
+		Dim initiallyFactoredValue As Decimal = Math.Round(value * GetFactor(employment, model), 2)
 		Dim maxValue As Decimal = initiallyFactoredValue
 		Dim maxResult As ModelResult = Nothing
 		Dim maxWorktimeResult As WorktimeResult = Nothing
