@@ -278,9 +278,8 @@ Partial Public Class MeetingAlternativesViewModel
 
     Private Function GetAlternatives(meetingId As Guid) As IList(Of MeetingAlternative)
         ' Sorted by Day, then MeetingName, to give a stable list order and a defined first item.
-        Dim result = _repository.Alternatives.GetMeetingAlternatives({meetingId}) _
+        Return _repository.Alternatives.GetMeetingAlternatives({meetingId}) _
             .OrderBy(Function(alternative) alternative.Day).ThenBy(Function(alternative) alternative.MeetingName).ToList()
-        Return result
 
     End Function
 
