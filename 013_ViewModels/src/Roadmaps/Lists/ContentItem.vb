@@ -348,12 +348,10 @@ Namespace Roadmaps.Lists
 			Get
 				' A task's own points go on hold only when its state is in neither array. Example:
 				' own value 5 in an unlisted state with subtasks holding 3 on hold gives 8.
-				Dim points As Integer = MyBase.PointsOnHold + If(Not _completedStateTypes.Contains(Task.StateType) AndAlso
+				Return MyBase.PointsOnHold + If(Not _completedStateTypes.Contains(Task.StateType) AndAlso
 																											Not _workingStateTypes.Contains(Task.StateType),
 																																	Task.GetPointValue(),
 																																	0)
-
-				Return points
 			End Get
 		End Property
 #End Region
