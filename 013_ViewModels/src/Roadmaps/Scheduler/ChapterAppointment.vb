@@ -17,11 +17,9 @@ Namespace Roadmaps.Scheduler
         ''' Without an item the appointment shows 0 for all point values and 0 percent completed.
         ''' </summary>
         Public Overloads Shared Function Create(chapter As Chapter, Optional item As ContentItem = Nothing) As ChapterAppointment
-            Dim apt As ChapterAppointment = New ChapterAppointment(chapter) With {
+            Return New ChapterAppointment(chapter) With {
                 .ContentItem = item
                 }
-
-            Return apt
         End Function
 
 
