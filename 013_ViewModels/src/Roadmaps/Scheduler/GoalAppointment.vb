@@ -17,11 +17,9 @@ Namespace Roadmaps.Scheduler
         ''' With no item given, all point values and the completed percentage are 0.
         ''' </summary>
         Public Overloads Shared Function Create(goal As Goal, Optional item As ContentItem = Nothing) As GoalAppointment
-            Dim apt As GoalAppointment = New GoalAppointment(goal) With {
+            Return New GoalAppointment(goal) With {
                 .ContentItem = item
                 }
-
-            Return apt
         End Function
 
 
