@@ -17,11 +17,9 @@ Namespace Roadmaps.Scheduler
         ''' If no item is passed, every point value and the completed percentage are 0.
         ''' </summary>
         Public Overloads Shared Function Create(story As UserStory, Optional item As ContentItem = Nothing) As UserStoryAppointment
-            Dim apt As UserStoryAppointment = New UserStoryAppointment(story) With {
+            Return New UserStoryAppointment(story) With {
                 .ContentItem = item
             }
-
-            Return apt
         End Function
 
 
