@@ -43,7 +43,7 @@ Partial Public Class CustomerProjectsViewModel
     ''' "Alpha - Sprint 3".
     ''' </summary>
     Public Async Function GetSprintName(sprintId As Guid) As Task(Of String)
-        Dim retVal As String = Await Task.Factory.StartNew(
+        Return Await Task.Factory.StartNew(
             Function()
                 Dim theSprint As IHRSprintsNodaTime = Nothing
                 Dim theCustomerProjects As ICollection = Nothing
@@ -72,8 +72,6 @@ Partial Public Class CustomerProjectsViewModel
                     Return If(theSprint Is Nothing OrElse theCustomerProject Is Nothing, "", theCustomerProject.Name & " - " & theSprint.Name)
                 End Using
             End Function)
-
-        Return retVal
     End Function
 
 #Region "Expressions"
