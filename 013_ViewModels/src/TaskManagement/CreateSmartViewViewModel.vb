@@ -1083,7 +1083,7 @@ Namespace TaskManagement
             ' Only this employment's folders are offered, ordered by IdPrefix, Id, IdSuffix and
             ' then Name. There is no "Ohne" row for projects. A new view starts with every folder
             ' checked.
-            Dim data = _repository.TaskFolders.GetEmploymentFolders(_employmentUID).OrderBy(Function(x) x.IdPrefix).ThenBy(Function(x) x.Id).ThenBy(Function(x) x.IdSuffix).ThenBy(Function(x) x.Name).Select(Function(x) New Models.TaskManagement.FilterData With {
+            Return _repository.TaskFolders.GetEmploymentFolders(_employmentUID).OrderBy(Function(x) x.IdPrefix).ThenBy(Function(x) x.Id).ThenBy(Function(x) x.IdSuffix).ThenBy(Function(x) x.Name).Select(Function(x) New Models.TaskManagement.FilterData With {
                                              .Color = x.Color,
                                              .Icon = x.Symbol,
                                              .IsSelected = _createdSmartView Is Nothing OrElse ids.Contains(x.ProjectUID),
@@ -1091,7 +1091,6 @@ Namespace TaskManagement
                                              .Name = x.Name,
                                              .ParentUID = x.ParentUID,
                                              .UID = x.ProjectUID}).ToList
-            Return data
         End Function
 
         Private Function GetContexts() As List(Of Models.TaskManagement.FilterData)
