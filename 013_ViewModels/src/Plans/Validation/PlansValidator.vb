@@ -280,9 +280,9 @@ Public Class PlansValidator
         Dim planInfo As AdditionalPlanInfo = Nothing
         Dim employmentInfo As EmploymentInfo = Nothing
         For Each plan In sourcePlans
-            ' Every source plan gets an entry, and 0 means no contract violation. The comparison
+            ' Every source plan gets an entry, and None means no contract violation. The comparison
             ' is strict, so hours exactly at the contract limit pass.
-            Dim type As ContractViolationTypes = 0
+            Dim type As ContractViolationTypes = ContractViolationTypes.None
             If infos.TryGetValue(plan.PlanId, planInfo) AndAlso _employmentInformation.TryGetValue(plan.EmploymentId, employmentInfo) Then
                 If planInfo.WeeklyWorkedHours > employmentInfo.WeeklyHours Then
                     type = type Or ContractViolationTypes.WeeklyHoursExceeded
