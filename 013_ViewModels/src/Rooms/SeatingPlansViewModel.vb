@@ -251,7 +251,7 @@ Namespace Rooms
                 .Name = If(_services.GetLocalizationService()?.NewSeatingPlan, "New seating plan"),
                 .RoomId = Nothing,
                 .SortId = sortId,
-                .Type = 0
+                .Type = SeatingPlanTypes.Template
             }
 
             ' The plan is registered with the unit of work before it appears in the list and
