@@ -215,7 +215,7 @@ Namespace Solrotro
                 ' The placeholder is added before the sorted results, so it always stays first in
                 ' the list. Its empty SprintUID lets the user pick no sprint. "Keiner" is used
                 ' only when no localization service is present.
-                loadedSprints.Add(New Sprint() With {.Name = If(_localizationService?.None, "Keiner"), .SprintUID = Guid.Empty, .Priority = -1, .State = 10})
+                loadedSprints.Add(New Sprint() With {.Name = If(_localizationService?.None, "Keiner"), .SprintUID = Guid.Empty, .Priority = SprintPrioritäten.Keine, .State = SprintStatuswerte.Geplant})
 
                 ' Sprints are ordered by actual start, or by planned start when there is none,
                 ' with Priority breaking ties. The placeholder is not part of this sort.
