@@ -222,8 +222,8 @@ Namespace Participants
 				If employment IsNot Nothing Then
 					' _objectTyp and _objectId must already be set by LoadParticipantsAsync; if
 					' they are empty, .Value throws InvalidOperationException. New participants
-					' start with role 0.
-					participant = New Models.Participants.Participant With {.Id = System.Guid.NewGuid, .ObjectId = _objectId.Value, .ObjectTyp = _objectTyp.Value, .Role = 0, .Type = ParticipantType.Employment, .TypeColor = employment.EmployeeColor, .TypeId = employment.EmploymentUID, .TypeName = employment.EmployeeName}
+					' start with role Spectator.
+					participant = New Models.Participants.Participant With {.Id = System.Guid.NewGuid, .ObjectId = _objectId.Value, .ObjectTyp = _objectTyp.Value, .Role = ParticipantRole.Spectator, .Type = ParticipantType.Employment, .TypeColor = employment.EmployeeColor, .TypeId = employment.EmploymentUID, .TypeName = employment.EmployeeName}
 					' The participant goes to the repository before the visible list; selecting it
 					' comes last, after the save.
 					_repository.Add(participant)
@@ -252,7 +252,7 @@ Namespace Participants
 				_participants.Select(Function(s) s.TypeId)
 				Dim team = _selectTeamCommand.GetTeam
 				If team IsNot Nothing Then
-					participant = New Models.Participants.Participant With {.Id = System.Guid.NewGuid, .ObjectId = _objectId.Value, .ObjectTyp = _objectTyp.Value, .Role = 0, .Type = ParticipantType.Team, .TypeColor = team.Color, .TypeId = team.TeamUID, .TypeName = team.Name}
+					participant = New Models.Participants.Participant With {.Id = System.Guid.NewGuid, .ObjectId = _objectId.Value, .ObjectTyp = _objectTyp.Value, .Role = ParticipantRole.Spectator, .Type = ParticipantType.Team, .TypeColor = team.Color, .TypeId = team.TeamUID, .TypeName = team.Name}
 					_repository.Add(participant)
 					_participants.Add(participant)
 					HasChanges = True
