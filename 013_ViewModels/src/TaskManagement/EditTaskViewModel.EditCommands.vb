@@ -19,7 +19,7 @@ Partial Public Class EditTaskViewModel
         ' Bezeichnung.
         Dim statuses = Await (From x In context.StatuswerteSet
             Let symbol = If(x.SymbolUID Is Nothing, Nothing, x.Symbole.SymbolKlein)
-            Where x.Typ = 1
+            Where x.Typ = HumanResourcesEnums.StatuswerteTypen.Task
             Order By x.SortId, x.Bezeichnung
             Select New NameValuePair(Of Guid) With {
                 .Name = x.Bezeichnung, .Image = symbol, .Value = x.StatusUID
