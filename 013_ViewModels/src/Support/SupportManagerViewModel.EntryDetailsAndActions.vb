@@ -556,11 +556,11 @@ Namespace Support
                     IsBusy = True
                     ' The callback is assigned to the recall-from person as editor, while the
                     ' current user stays the creator. StateUID is the first task state whose
-                    ' InternalValue is 10, or Nothing if there is none.
+                    ' InternalValue is Wartend, or Nothing if there is none.
                     Dim newEntry As New SupportEntry With {.BusinessUID = _newEntryBusinessUID,
                     .DepartmentUID = _newEntryDepartmentUID,
                     .ProjectUID = _newEntryProjectUID,
-                    .StateUID = _supportEntryUnitOfWork.States.GetStates(StatuswerteTypen.Task, False).FirstOrDefault(Function(s) s.InternalValue = 10)?.StateUID,
+                    .StateUID = _supportEntryUnitOfWork.States.GetStates(StatuswerteTypen.Task, False).FirstOrDefault(Function(s) s.InternalValue = AufgabenStatusInternals.Wartend)?.StateUID,
                     .CustomerUID = _selectedSupportEntry.CustomerUID,
                     .CustomerName = _selectedSupportEntry.CustomerName,
                     .CustomerContactPartnerUID = _selectedSupportEntry.CustomerContactPartnerUID,
