@@ -14,7 +14,7 @@ Namespace Solrotro.Administration
     ''' The kinds offered: the default selections below and those Solrotro's task board and meta
     ''' data editor work with.
     ''' </summary>
-    Private Shared _solroTrotateTypes As StatuswerteTypen() = {StatuswerteTypen.Kategorie, StatuswerteTypen.Aufgaben, StatuswerteTypen.Customer, StatuswerteTypen.Sales, StatuswerteTypen.Request, StatuswerteTypen.Terminated}
+    Private Shared _teamworkStateTypes As StatuswerteTypen() = {StatuswerteTypen.Kategorie, StatuswerteTypen.Aufgaben, StatuswerteTypen.Customer, StatuswerteTypen.Sales, StatuswerteTypen.Request, StatuswerteTypen.Terminated}
     Private Shared _teamworkTypeTypes As TypTypen() = {TypTypen.Fortbildung, TypTypen.Allgemein, TypTypen.Project, TypTypen.Activity, TypTypen.Issue, TypTypen.Lead}
     Private Shared _teamworkCategoryTypes As KategorieTypen() = {KategorieTypen.Teilnehmernummer, KategorieTypen.Sprint, KategorieTypen.Project, KategorieTypen.Activity, KategorieTypen.Issue, KategorieTypen.Sales, KategorieTypen.Campaign, KategorieTypen.Presales}
 
@@ -42,7 +42,7 @@ Namespace Solrotro.Administration
 
       ' Both the lists and their display names are built once, here. With no services, or no enum
       ' names service, the name function returns Nothing.
-      _StateTypes = NameValuePair(Of StatuswerteTypen).CreateList(Function(s) _services?.GetEnumNamesService()?.GetName(s), _solroTrotateTypes.ToList)
+      _StateTypes = NameValuePair(Of StatuswerteTypen).CreateList(Function(s) _services?.GetEnumNamesService()?.GetName(s), _teamworkStateTypes.ToList)
       _TypeTypes = NameValuePair(Of TypTypen).CreateList(Function(s) _services?.GetEnumNamesService()?.GetName(s), _teamworkTypeTypes.ToList)
       _CategoryTypes = NameValuePair(Of KategorieTypen).CreateList(Function(s) _services?.GetEnumNamesService()?.GetName(s), _teamworkCategoryTypes.ToList)
     End Sub
