@@ -45,7 +45,7 @@ Namespace Solrotro
         Function GetSolrotroMessagebusViewModel() As TeamWorkMessageBusViewModel
 
         Function GetMyDayViewModel() As MyDay.MyDayViewModel
-        Function GetStartPageViewModel() As SolroTrotartPageViewModel
+        Function GetStartPageViewModel() As SolroTroStartPageViewModel
 
         Function GetUserSettingsViewModel() As Common.UserSettingsViewModel
         Function GetTaskBoardControllerViewModel() As Tasks.TaskBoardControllerViewModel

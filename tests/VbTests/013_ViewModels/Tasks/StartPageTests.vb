@@ -20,7 +20,7 @@ Public Class StartPageTests
         Try
             Dim unitOfWork As New SolrotroUnitOfWork(Contexts.ContextFactory, Nothing)
             Dim factory = New InterfaceFake(Of ISolrotroViewModelsFactory)().Answer("GetCalendarViewModel", Function(args) New CalendarViewModel(unitOfWork, services)).Instance
-            Dim page As New SolroTrotartPageViewModel(unitOfWork, factory, services)
+            Dim page As New SolroTroStartPageViewModel(unitOfWork, factory, services)
 
             Await page.InitializeAsync()
 

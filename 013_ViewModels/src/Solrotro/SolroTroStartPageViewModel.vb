@@ -7,7 +7,7 @@ Namespace Solrotro
 ''' <summary>
 ''' Die StartPage von Solrotro
 ''' </summary>
-Public Class SolroTrotartPageViewModel
+Public Class SolroTroStartPageViewModel
     Inherits AutoSaveViewModelBase
 
 #Region "Commands"
