@@ -116,10 +116,10 @@ Namespace MeetingManagement
 
                     Case ParticipantType.Employee
                         ' Tasks without an editor are hidden when filtering by an employee.
-                        ParticipantTasks.SetVisibleTasks(Function(s) CType(s, ListTask).EditorUID.HasValue AndAlso CType(s, ListTask).EditorUID.Value = participantId)
+                        ParticipantTasks.SetVisibleTasks(Function(s) s.EditorUID.HasValue AndAlso s.EditorUID.Value = participantId)
 
                     Case ParticipantType.CustomerContact
-                        ParticipantTasks.SetVisibleTasks(Function(s) CType(s, ListTask).CustomerContactPersonId.HasValue AndAlso CType(s, ListTask).CustomerContactPersonId.Value = participantId)
+                        ParticipantTasks.SetVisibleTasks(Function(s) s.CustomerContactPersonId.HasValue AndAlso s.CustomerContactPersonId.Value = participantId)
 
                     Case Else
                         ParticipantTasks.ClearTasks()
