@@ -43,7 +43,7 @@ Namespace Roadmaps.Chapters.Lists
                 If _Chapters IsNot Nothing Then
                     ' Adds and removes inside the list also raise ChaptersChanged, not only
                     ' replacing the list.
-                    AddHandler CType(_Chapters, System.Collections.ObjectModel.ObservableCollection(Of Models.Roadmaps.Chapters.Chapter)).CollectionChanged, AddressOf OnChaptersChanged
+                    AddHandler _Chapters.CollectionChanged, AddressOf OnChaptersChanged
                 End If
                 OnChaptersChanged()
                 ' A new list selects its first chapter, or Nothing when the list is empty or
@@ -83,7 +83,7 @@ Namespace Roadmaps.Chapters.Lists
         End Property
 
         Private Function GetChapters() As ObservableCollection(Of Models.Roadmaps.Chapters.Chapter)
-            Return New ObservableCollection(Of Models.Roadmaps.Chapters.Chapter)(CType(_dataComponents, IChaptersDataComponent).Chapters.GetChapters())
+            Return New ObservableCollection(Of Models.Roadmaps.Chapters.Chapter)(_dataComponents.Chapters.GetChapters())
         End Function
 
         Public Async Function LoadChaptersAsync() As Task
