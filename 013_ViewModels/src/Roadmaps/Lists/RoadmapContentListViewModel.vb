@@ -29,7 +29,7 @@ Namespace Roadmaps.Lists
         Public Overrides Sub SaveChanges()
             ' The base save runs first, then the data components are saved as a repository.
             MyBase.SaveChanges()
-            CType(_dataComponents, Models.IRepository)?.SaveChanges()
+            _dataComponents?.SaveChanges()
         End Sub
 
         Sub New(dataComponents As Models.Roadmaps.IRoadmapsDataComponentSystem, selectedRoadmapChanged As INotifySelectedRoadmapChanged, Optional services As IServicesFactory = Nothing, Optional commands As CommandComponentSystem = Nothing)
