@@ -80,7 +80,7 @@ Namespace Roadmaps
             ' The base save runs first. The data component system must also implement
             ' Models.IRepository: the ?. only covers Nothing, and any other type makes CType
             ' throw.
-            CType(_dataComponents, Models.IRepository)?.SaveChanges()
+            _dataComponents?.SaveChanges()
         End Sub
 
 #End Region
