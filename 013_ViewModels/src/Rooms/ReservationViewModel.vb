@@ -92,7 +92,7 @@ Namespace Rooms
 		Private Function CreateNotes(repository As IRoomsUnitOfWork, services As IServicesFactory, commands As IRoomsModuleCommandFactory) As NotesViewModel
 			' The repository must also implement IFlatTaskUnitOfWork; otherwise DirectCast throws
 			' InvalidCastException and construction fails.
-			Dim notesRepository As INotesRepository = DirectCast(repository, IFlatTaskUnitOfWork).NotesRepository
+			Dim notesRepository As INotesRepository = repository.NotesRepository
 			Dim environmentProvider As IEnvironmentInfoProvider = services.GetEnvironmentProvider
 			' With no environment provider or no employment id, notes are created with Guid.Empty
 			' as the current employment.
