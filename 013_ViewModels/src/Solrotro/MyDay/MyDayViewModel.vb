@@ -496,7 +496,7 @@ Partial Public Class MyDayViewModel
         Dim groups As List(Of ListEntry) = (From group In tempGroups.Distinct(New ViewModels.Grouping.GroupableComparer()) Select New ListEntry(group)).ToList()
         ' Top-level tasks (ParentUID = Guid.Empty) are placed under their group header. Every task
         ' entry's TaskData must be a ListTask, or DirectCast throws.
-        For Each existingParent In (From s In tasks Where s.Typ = ListEntry.EntryTyp.Task AndAlso DirectCast(s.TaskData, ListTask).ParentUID = Guid.Empty)
+        For Each existingParent In (From s In tasks Where s.Typ = ListEntry.EntryTyp.Task AndAlso s.TaskData.ParentUID = Guid.Empty)
             existingParent.ParentIdType = ListEntry.ParentType.Context
         Next
         ' Union also drops duplicate entries. The final order comes only from Sort.
@@ -512,7 +512,7 @@ Partial Public Class MyDayViewModel
     ''' </summary>
     Private Function GetTaskEntries(employmentId As Guid, intervalStart As Date, intervalEnd As Date, includeArchived As Boolean, includeCompleted As Boolean, includeCreated As Boolean, smartview As SmartView) As IList(Of ListEntry)
         Return (From task In Me._repository.Tasks.GetMyDayTasks(employmentId, intervalStart, intervalEnd, includeCreated, smartview)
-                Where (includeArchived OrElse DirectCast(task, ListTask).StateType <> AufgabenStatusInternals.Archiviert) AndAlso (includeCompleted OrElse Not DirectCast(task, ListTask).StateType = AufgabenStatusInternals.Erledigt)
+                Where (includeArchived OrElse task.StateType <> AufgabenStatusInternals.Archiviert) AndAlso (includeCompleted OrElse Not task.StateType = AufgabenStatusInternals.Erledigt)
                 Select ListEntry.Create(task)).ToList()
     End Function
 
@@ -650,7 +650,7 @@ Partial Public Class MyDayViewModel
                     ' after IntervalStart.
                     If task.PlannedEnd Is Nothing OrElse task.PlannedEnd <= IntervalEnd Then
 
-                        Dim appointment = Me._appointments.FirstOrDefault(Function(s) s.Typ = Models.Solrotro.MyDay.Appointment.AppointmentTyp.Task AndAlso DirectCast(s.Task, ListTask).TaskUID = DirectCast(task, ListTask).TaskUID)
+                        Dim appointment = Me._appointments.FirstOrDefault(Function(s) s.Typ = Models.Solrotro.MyDay.Appointment.AppointmentTyp.Task AndAlso s.Task.TaskUID = task.TaskUID)
 
                         If appointment IsNot Nothing Then
                             appointment.Task = task
@@ -668,7 +668,7 @@ Partial Public Class MyDayViewModel
             ' The task must already have an entry in Entries. If it has none, FirstOrDefault
             ' returns Nothing and reading TaskData throws. Both this lookup and the one above need
             ' TaskData to be a ListTask.
-            Me._entries.FirstOrDefault(Function(s) s.Typ = ListEntry.EntryTyp.Task AndAlso s.Id = DirectCast(task, ListTask).TaskUID).TaskData.CopyFrom(task)
+            Me._entries.FirstOrDefault(Function(s) s.Typ = ListEntry.EntryTyp.Task AndAlso s.Id = task.TaskUID).TaskData.CopyFrom(task)
 
             Call Me.OnEntriesChanged()
 
