@@ -108,7 +108,7 @@ Namespace Solrotro
 		Public Function GetActiveFilter() As Func(Of BoardTask, Boolean) Implements ITaskFilterViewModel.GetActiveFilter
 			' With no employment there is no filter. The lambda reads _employment on each call, so
 			' a returned filter follows later changes. Tasks without an EditorUID never match.
-			Return If(_employment Is Nothing, Nothing, New Func(Of BoardTask, Boolean)(Function(s) DirectCast(s, ListTask).EditorUID.HasValue AndAlso DirectCast(s, ListTask).EditorUID.Value = _employment.EmploymentUID))
+			Return If(_employment Is Nothing, Nothing, New Func(Of BoardTask, Boolean)(Function(s) s.EditorUID.HasValue AndAlso s.EditorUID.Value = _employment.EmploymentUID))
 		End Function
 
 		Public Function GetItemIds() As IEnumerable(Of Guid) Implements ITaskFilterViewModel.GetItemIds
