@@ -833,7 +833,7 @@ Public Class SolroTroSprintsViewModel
         ' The filter reads _selectedSprint each time it is called, so it follows later selection
         ' changes rather than fixing the sprint selected when it was created. Every task passed in
         ' must be a ListTask, otherwise DirectCast throws. Tasks without a SprintUID never match.
-        Return Function(s) (DirectCast(s, ListTask).SprintUID.HasValue AndAlso DirectCast(s, ListTask).SprintUID.Value = _selectedSprint.SprintUID)
+        Return Function(s) (s.SprintUID.HasValue AndAlso s.SprintUID.Value = _selectedSprint.SprintUID)
     End Function
 
     Public Function GetItemIds() As IEnumerable(Of Guid) Implements ITaskFilterViewModel.GetItemIds
