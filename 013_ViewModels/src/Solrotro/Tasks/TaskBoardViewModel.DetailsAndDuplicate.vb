@@ -28,7 +28,7 @@ Namespace Solrotro.Tasks
         End Sub
 
         Private Async Sub TrySetTaskDetail()
-            If IsTaskSelected AndAlso CType(_selectedTask, ListTask).TaskUID <> Guid.Empty Then
+            If IsTaskSelected AndAlso _selectedTask.TaskUID <> Guid.Empty Then
                 Await _taskViewModel.SetTask(_detailTask)
             End If
         End Sub
@@ -37,8 +37,8 @@ Namespace Solrotro.Tasks
             Dim employmentId = _services?.GetEnvironmentProvider()?.GetUserEmploymentId()
             ' Without an employment id no posts are loaded, and the current posts stay as they
             ' are.
-            If IsTaskSelected AndAlso CType(_selectedTask, ListTask).TaskUID <> Guid.Empty AndAlso employmentId.HasValue Then
-                Await Posts.LoadPostsAsync(PostLinkType.Task, CType(_selectedTask, ListTask).TaskUID, employmentId.Value)
+            If IsTaskSelected AndAlso _selectedTask.TaskUID <> Guid.Empty AndAlso employmentId.HasValue Then
+                Await Posts.LoadPostsAsync(PostLinkType.Task, _selectedTask.TaskUID, employmentId.Value)
             End If
 
         End Sub
@@ -67,8 +67,8 @@ Namespace Solrotro.Tasks
 
                 ' With no selection, or a selection whose TaskUID is empty, a new task is built
                 ' from the template. Otherwise the selected task is copied.
-                If _selectedTask Is Nothing OrElse If(CType(_selectedTask, ListTask)?.TaskUID, Guid.Empty) = Guid.Empty Then
-                    Dim state = CType(_selectedTask, ListTask)?.TaskUID = Guid.Empty
+                If _selectedTask Is Nothing OrElse If(_selectedTask?.TaskUID, Guid.Empty) = Guid.Empty Then
+                    Dim state = _selectedTask?.TaskUID = Guid.Empty
 
                     Dim stateUID = If(state OrElse _selectedTask.GroupUID Is Nothing, Nothing, _selectedTask.GroupUID)
 
@@ -90,12 +90,12 @@ Namespace Solrotro.Tasks
                         copy.TeamUID = _newTaskData.TeamUID
                     End If
                 Else
-                    Dim sourceData = Await Task.Factory.StartNew(Function() _repository?.Tasks.GetTask(CType(_selectedTask, ListTask).TaskUID))
+                    Dim sourceData = Await Task.Factory.StartNew(Function() _repository?.Tasks.GetTask(_selectedTask.TaskUID))
                     ' If no employment id is available, the creator is Guid.Empty.
                     copy = New NewTaskData(sourceData, If(user, Guid.Empty))
 
                     If currentTaskAsParent Then
-                        copy.ParentTaskOrAnsweredFeedUID = CType(_selectedTask, ListTask).TaskUID
+                        copy.ParentTaskOrAnsweredFeedUID = _selectedTask.TaskUID
                     End If
                 End If
 
@@ -129,7 +129,7 @@ Namespace Solrotro.Tasks
 
                     ' Duplication and reload run on a worker thread. Tasks.Add and selection
                     ' continue after the await.
-                    Dim threadTask = Await Task.Factory.StartNew(Function() _repository.TaskBoardRepository.GetTask(dublicateTaskCommand.DuplicateTask(employee.Value, CType(_selectedTask, ListTask).TaskUID)))
+                    Dim threadTask = Await Task.Factory.StartNew(Function() _repository.TaskBoardRepository.GetTask(dublicateTaskCommand.DuplicateTask(employee.Value, _selectedTask.TaskUID)))
 
                     Dim dublicatedTask = threadTask
 
