@@ -1060,7 +1060,7 @@ Namespace TaskManagement
 
         Private Function GetFactories() As List(Of NameValuePair(Of Guid))
             Dim ids As IEnumerable(Of Guid) = If(_filterFactories, New Guid() {})
-            Dim data = CType(_repository, IFlatTaskUnitOfWork).Businesses.GetBusinesses(ids, False, False)
+            Dim data = _repository.Businesses.GetBusinesses(ids, False, False)
             Dim x = data.Select(Function(s) New NameValuePair(Of Guid) With {.Name = s.Name, .Value = s.BusinessUID}).ToList
             ' The "Alle" entry with Guid.Empty is always first, even when no business matches the
             ' filter.
@@ -1072,7 +1072,7 @@ Namespace TaskManagement
             ' With no department filter the list is empty and has no "Alle" row, so FactoryUID has
             ' nothing to filter.
             If _filterDepartments Is Nothing OrElse _filterDepartments.Count = 0 Then Return New List(Of Department)
-            Dim data = CType(_repository, IFlatTaskUnitOfWork).Departments.GetDepartments(_filterDepartments, False, False).Select(Function(d) New Department With {.DepartmentUID = d.DepartmentUID, .Name = d.Name, .Businesses = d.Businesses}).ToList
+            Dim data = _repository.Departments.GetDepartments(_filterDepartments, False, False).Select(Function(d) New Department With {.DepartmentUID = d.DepartmentUID, .Name = d.Name, .Businesses = d.Businesses}).ToList
             Dim x = data
             x.Insert(0, New Department With {.DepartmentUID = Guid.Empty, .Businesses = {Guid.Empty}, .Name = "Alle"})
             Return x
