@@ -190,9 +190,7 @@ Namespace Mails.Detail
 
         Public ReadOnly Property Subject As String
             Get
-                ' The cast gives If a common type so the null-conditional can read Subject from
-                ' MailBase.
-                Return If(_mail, DirectCast(Nothing, MailBase))?.Subject
+                Return _mail?.Subject
             End Get
         End Property
 
