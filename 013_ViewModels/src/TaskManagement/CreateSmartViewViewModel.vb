@@ -1073,9 +1073,8 @@ Namespace TaskManagement
             ' nothing to filter.
             If _filterDepartments Is Nothing OrElse _filterDepartments.Count = 0 Then Return New List(Of Department)
             Dim data = _repository.Departments.GetDepartments(_filterDepartments, False, False).Select(Function(d) New Department With {.DepartmentUID = d.DepartmentUID, .Name = d.Name, .Businesses = d.Businesses}).ToList
-            Dim x = data
-            x.Insert(0, New Department With {.DepartmentUID = Guid.Empty, .Businesses = {Guid.Empty}, .Name = "Alle"})
-            Return x
+            data.Insert(0, New Department With {.DepartmentUID = Guid.Empty, .Businesses = {Guid.Empty}, .Name = "Alle"})
+            Return data
         End Function
 
         Private Function GetProjects() As List(Of Models.TaskManagement.FilterData)
