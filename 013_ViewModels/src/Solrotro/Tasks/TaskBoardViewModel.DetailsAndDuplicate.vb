@@ -129,9 +129,7 @@ Namespace Solrotro.Tasks
 
                     ' Duplication and reload run on a worker thread. Tasks.Add and selection
                     ' continue after the await.
-                    Dim threadTask = Await Task.Factory.StartNew(Function() _repository.TaskBoardRepository.GetTask(dublicateTaskCommand.DuplicateTask(employee.Value, _selectedTask.TaskUID)))
-
-                    Dim dublicatedTask = threadTask
+                    Dim dublicatedTask = Await Task.Factory.StartNew(Function() _repository.TaskBoardRepository.GetTask(dublicateTaskCommand.DuplicateTask(employee.Value, _selectedTask.TaskUID)))
 
                     If dublicatedTask Is Nothing Then
                         Exit Try
