@@ -99,7 +99,7 @@ Namespace Solrotro.Tasks
         End Function
 
         Private Function GetArchivedStates() As IEnumerable(Of State)
-            Return _repository.States.GetStates(StatuswerteTypen.Aufgaben, 40, False)
+            Return _repository.States.GetStates(StatuswerteTypen.Aufgaben, AufgabenStatusInternals.Archiviert, False)
         End Function
 
         Private Function GetContexts() As IEnumerable(Of TaskContext)
