@@ -162,7 +162,7 @@ Namespace CustomerManagement
             ' of 2 returns projects at 0, 1 and 2.
             If _changedProjects.Count > 0 OrElse _newProjects.Count > 0 Then
                 Dim filter As Func(Of CustomerProject, Boolean) = Function(x) x.CustomerUID = customerId AndAlso
-                                           CType(x.Visibility, HumanResourcesEnums.Sichtbarkeitslevel) <= visibilityLevel AndAlso
+                                           x.Visibility <= visibilityLevel AndAlso
                                            (getDeleted OrElse Not x.IsDeleted)
                 projects.AddRange(_changedProjects.Where(filter))
                 projects.AddRange(_newProjects.Where(filter))
