@@ -179,7 +179,7 @@ Namespace Documents
                 If folders.TryGetValue(folder.BaseFolderUID, entity) Then
                     entity.BasisordnerUID = folder.BaseFolderUID
                     entity.Bezeichnung = folder.Name
-                    entity.Nummer = CType(folder.Number, Integer)
+                    entity.Nummer = folder.Number
                     entity.Standardwert = folder.DefaultPath
                     ' Nothing leaves the stored assignments as they are, while an empty list
                     ' removes them all.
@@ -222,7 +222,7 @@ Namespace Documents
                 newFolder = New Human.Basisordner With {
                     .BasisordnerUID = folder.BaseFolderUID,
                     .Bezeichnung = folder.Name,
-                    .Nummer = CType(folder.Number, Integer),
+                    .Nummer = folder.Number,
                     .Standardwert = folder.DefaultPath}
                 context.BasisordnerSet.Add(newFolder)
 
