@@ -78,8 +78,8 @@ Namespace Employees
                 ' 8 = 12. Without a target row, absences count as 0.
                 Dim absenceHours As Double = If(dayAbsencePeriods Is Nothing OrElse dayTargetTimes Is Nothing, 0, dayAbsencePeriods.Sum(Function(x) x.Fehltag) * dayTargetTimes.FehlVorgabeStunden)
                 ' Entries in state Bearbeitet add no hours, but their IDs still go into WorktimeIds.
-                Dim worktimeHours = dayWorktimeTimes.Where(Function(x) x.state <> ZeitenStatusEinsatz.Bearbeitet).Sum(Function(x) CDbl(x.Hours))
-                Dim compensationHours = compensations.Where(Function(x) x.Datum = day).Sum(Function(z) CDbl(z.Stunden))
+                Dim worktimeHours = dayWorktimeTimes.Where(Function(x) x.state <> ZeitenStatusEinsatz.Bearbeitet).Sum(Function(x) x.Hours)
+                Dim compensationHours = compensations.Where(Function(x) x.Datum = day).Sum(Function(z) z.Stunden)
                 Dim differenceHours = worktimeHours + absenceHours - targetHours
                 ' The balance starts at 0 on from and includes compensation, while the difference
                 ' does not. For example, worked 6, target 8 and compensation 3 give a difference
