@@ -335,7 +335,7 @@ Public Class RoomReservationsRepository
 													 .BearbeiterUID = res.EditorId, .Beginn = res.From, .Ende = res.Until, .ErstellerUID = res.CreatorId, _
 													 .ErstelltAm = res.CreatedAt, .EventUID = res.EventId, .KundenbetriebUID = res.CustomerAddressId, _
 													 .KundeUID = res.CustomerId, .MeetingUID = res.MeetingId, .NachbereitungBis = res.PostProcessingUntil, _
-													 .Notiz = res.Note, .Preisintervall = res.PriceInterval, .PreisJeIntervall = CSng(res.Price), .RaumUID = res.RoomId, _
+													 .Notiz = res.Note, .Preisintervall = res.PriceInterval, .PreisJeIntervall = res.Price, .RaumUID = res.RoomId, _
 													 .ReservierungUID = res.Id, .StatusUID = res.StateId, .Titel = res.Title, .TypUID = res.TypeId, _
 													 .VorbereitungAb = res.PreparationFrom})
 
