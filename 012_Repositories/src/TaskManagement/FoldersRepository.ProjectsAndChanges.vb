@@ -177,7 +177,7 @@ Namespace TaskManagement
                         .StandardKontextUID = folder.DefaultContextUID
                         ' An empty state is stored as NULL. Unlike factory and parent, reading
                         ' passes StatusUID through unchanged.
-                        .StatusUID = If(folder.StateUID = Guid.Empty, Nothing, CType(folder.StateUID, Guid?))
+                        .StatusUID = If(folder.StateUID = Guid.Empty, Nothing, folder.StateUID)
                         .SymbolUID = folder.SymbolUID
                         .ErstellerUID = folder.CreatorUID
                         .BesitzerUID = folder.OwnerUID
