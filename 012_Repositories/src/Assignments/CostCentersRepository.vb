@@ -43,14 +43,12 @@ Namespace Assignments
                                                    query As Expression(Of Func(Of FST_Kostenstellen, Boolean))) _
             As Task(Of List(Of CostCenter))
 
-            Dim result = Await context.FST_KostenstellenSet.Where(query).
+            Return Await context.FST_KostenstellenSet.Where(query).
                 Select(Function(cc) New CostCenter() With {
                     .Id = cc.KostenstelleUID,
                     .Name = cc.Bezeichnung,
                     .BusinessIds = cc.FST_Betriebe.Select(Function(x) x.BetriebUID)
                 }).ToListAsync().ConfigureAwait(False)
-
-            Return result
         End Function
     End Class
 
