@@ -56,19 +56,17 @@ Public Class DepartmentsRepository
         Using db = _contextFactory.Invoke()
             db.SetAsReadOnly()
 
-            Dim result = (From x In db.FST_AbteilungenSet
-                          Where If(deleted = True, True, x.Storno = False)
-                          Select x, businesses = CType(x.FST_Betriebe, IEnumerable(Of FST_Betriebe)).Select(Of Guid)(Function(bus) bus.BetriebUID)
-                          Select New Models.Assignment.Department With {
-                                        .Businesses = businesses.ToList,
-                                        .Color = x.Farbe,
-                                        .DepartmentUID = x.AbteilungUID,
-                                        .Name = x.Bezeichnung,
-                                        .Shortname = x.Kürzel,
-                                        .SortId = x.SortId
-                                    }).ToList
-
-            Return result
+            Return (From x In db.FST_AbteilungenSet
+                    Where If(deleted = True, True, x.Storno = False)
+                    Select x, businesses = CType(x.FST_Betriebe, IEnumerable(Of FST_Betriebe)).Select(Of Guid)(Function(bus) bus.BetriebUID)
+                    Select New Models.Assignment.Department With {
+                                  .Businesses = businesses.ToList,
+                                  .Color = x.Farbe,
+                                  .DepartmentUID = x.AbteilungUID,
+                                  .Name = x.Bezeichnung,
+                                  .Shortname = x.Kürzel,
+                                  .SortId = x.SortId
+                              }).ToList
         End Using
     End Function
 
@@ -80,21 +78,19 @@ Public Class DepartmentsRepository
             Dim OnlyCertainItems As Boolean = departments.Count > 0
 
             ' Cancelled departments are always excluded here, with no deleted option.
-            Dim result = (From x In db.FST_AbteilungenSet
-                          Where If(OnlyCertainItems = True, departments.Contains(x.AbteilungUID), True) AndAlso
-                                x.Storno = False
-                          Select x, businesses = CType(x.FST_Betriebe, IEnumerable(Of FST_Betriebe)).Select(Of Guid)(Function(bus) bus.BetriebUID)
-                          Where businesses.Contains(businessId)
-                          Select New Models.Assignment.Department With {
-                                        .Businesses = businesses.ToList,
-                                        .Color = x.Farbe,
-                                        .DepartmentUID = x.AbteilungUID,
-                                        .Name = x.Bezeichnung,
-                                        .Shortname = x.Kürzel,
-                                        .SortId = x.SortId
-                                    }).ToList
-
-            Return result
+            Return (From x In db.FST_AbteilungenSet
+                    Where If(OnlyCertainItems = True, departments.Contains(x.AbteilungUID), True) AndAlso
+                          x.Storno = False
+                    Select x, businesses = CType(x.FST_Betriebe, IEnumerable(Of FST_Betriebe)).Select(Of Guid)(Function(bus) bus.BetriebUID)
+                    Where businesses.Contains(businessId)
+                    Select New Models.Assignment.Department With {
+                                  .Businesses = businesses.ToList,
+                                  .Color = x.Farbe,
+                                  .DepartmentUID = x.AbteilungUID,
+                                  .Name = x.Bezeichnung,
+                                  .Shortname = x.Kürzel,
+                                  .SortId = x.SortId
+                              }).ToList
         End Using
     End Function
 
