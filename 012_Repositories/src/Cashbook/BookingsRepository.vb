@@ -101,8 +101,7 @@ Namespace Cashbook
                 ' context until it is disposed, instead of Entity Framework opening and closing it
                 ' per query.
                 context.Database.Connection.Open()
-                Dim result As List(Of Booking) = BookingsRepository.GetBookings(context, query)
-                Return result
+                Return BookingsRepository.GetBookings(context, query)
             End Using
         End Function
 
