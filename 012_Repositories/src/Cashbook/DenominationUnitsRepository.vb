@@ -103,7 +103,7 @@ Public Class DenominationUnitsRepository : Implements IDenominationUnitsReposito
     ''' <param name="context">The current database context.</param>
     ''' <returns>A collection of denomination units.</returns>
     Private Function GetDenominationUnits(context As Entities) As IQueryable(Of DenominationUnit)
-        Dim result = context.
+        Return context.
             TagesstückelungEinheitenSet.
             Select(Function(x) New DenominationUnit() With
             {
@@ -112,7 +112,6 @@ Public Class DenominationUnitsRepository : Implements IDenominationUnitsReposito
                 .UnitUID = x.EinheitUID,
                 .Value = x.EinheitenWert
             })
-        Return result
     End Function
     ''' <summary>
     ''' Clears the changes.
