@@ -67,22 +67,20 @@ Namespace Common
 
             ' ToList runs the query here, so the list stays usable after a calling overload
             ' disposes the context.
-            Dim holidays As List(Of Holiday) = (From x In context.FST_FeiertageZuordnungenSet
-                                                Join y In context.FST_FeiertageSet
-                                                On x.FeiertagUID Equals y.FeiertagUID
-                                                Where (x.BetriebUID = businessUID OrElse x.BetriebUID = Guid.Empty) AndAlso
-                                                      x.Aktiv AndAlso
-                                                      y.Datum >= intervalStart AndAlso
-                                                      y.Datum <= intervalEnd
-                                                Select New Holiday With {
-                                                    .BusinessUID = x.BetriebUID,
-                                                    .Color = y.Farbe,
-                                                    .Day = y.Datum,
-                                                    .HolidayUID = y.FeiertagUID,
-                                                    .Name = y.Bezeichnung
-                                                    }).ToList()
-
-            Return holidays
+            Return (From x In context.FST_FeiertageZuordnungenSet
+                    Join y In context.FST_FeiertageSet
+                    On x.FeiertagUID Equals y.FeiertagUID
+                    Where (x.BetriebUID = businessUID OrElse x.BetriebUID = Guid.Empty) AndAlso
+                          x.Aktiv AndAlso
+                          y.Datum >= intervalStart AndAlso
+                          y.Datum <= intervalEnd
+                    Select New Holiday With {
+                        .BusinessUID = x.BetriebUID,
+                        .Color = y.Farbe,
+                        .Day = y.Datum,
+                        .HolidayUID = y.FeiertagUID,
+                        .Name = y.Bezeichnung
+                        }).ToList()
         End Function
 
         Public Function GetHolidaysByBusiness(businesses As IEnumerable(Of Guid), startDate As Date, endDate As Date) As HolidaysResult Implements IHolidaysRepository.GetHolidaysByBusiness
