@@ -89,35 +89,33 @@ Namespace CustomerManagement
     ''' new field must be added in all three places.
     ''' </summary>
     Private Function GetSyncMasters(context As Entities) As IQueryable(Of SyncMaster)
-      Dim result = From x In context.SyncMastersSet
-                   Select New SyncMaster With {.ChangedAt = x.GeändertAm,
-                                               .ChangedByUID = x.GeändertDurch,
-                                               .CreatedAt = x.ErstelltAm,
-                                               .CreatorUID = x.ErstelltDurch,
-                                               .CustomerUID = x.KundeUID,
-                                               .DatabaseName = x.DatenbankName,
-                                               .DatabasePassword = x.DatenbankPasswort,
-                                               .DatabaseServer = x.DatenbankServer,
-                                               .DatabaseServerVersion = x.DatenbankServerVersion,
-                                               .DatabaseUser = x.DatenbankUser,
-                                               .InstalledAt = x.EingerichtetAm,
-                                               .InstallerUID = x.EingerichtetDurch,
-                                               .PublicationName = x.VeröffentlichungsName,
-                                               .PublicationPassword = x.VeröffentlichungsPasswort,
-                                               .PublicationServer = x.VeröffentlichungsServer,
-                                               .PublicationUser = x.VeröffentlichungsUser,
-                                               .SnapshotFolder = x.MomentaufnahmeOrdner,
-                                               .SnapshotIsCompressed = x.MomentaufnahmeIstKomprimiert,
-                                               .SnapshotVirtualFolder = x.MomentaufnahmeVirtuellesVerzeichnis,
-                                               .SyncMasterUID = x.SyncMasterUID,
-                                               .UsedFrom = x.NutzungAb,
-                                               .UsedUntil = x.NutzungBis,
-                                               .WebLogin = x.WebLogin,
-                                               .WebPassword = x.WebPasswort,
-                                               .WebUrl = x.WebUrl
-                   }
-
-      Return result
+      Return From x In context.SyncMastersSet
+             Select New SyncMaster With {.ChangedAt = x.GeändertAm,
+                                         .ChangedByUID = x.GeändertDurch,
+                                         .CreatedAt = x.ErstelltAm,
+                                         .CreatorUID = x.ErstelltDurch,
+                                         .CustomerUID = x.KundeUID,
+                                         .DatabaseName = x.DatenbankName,
+                                         .DatabasePassword = x.DatenbankPasswort,
+                                         .DatabaseServer = x.DatenbankServer,
+                                         .DatabaseServerVersion = x.DatenbankServerVersion,
+                                         .DatabaseUser = x.DatenbankUser,
+                                         .InstalledAt = x.EingerichtetAm,
+                                         .InstallerUID = x.EingerichtetDurch,
+                                         .PublicationName = x.VeröffentlichungsName,
+                                         .PublicationPassword = x.VeröffentlichungsPasswort,
+                                         .PublicationServer = x.VeröffentlichungsServer,
+                                         .PublicationUser = x.VeröffentlichungsUser,
+                                         .SnapshotFolder = x.MomentaufnahmeOrdner,
+                                         .SnapshotIsCompressed = x.MomentaufnahmeIstKomprimiert,
+                                         .SnapshotVirtualFolder = x.MomentaufnahmeVirtuellesVerzeichnis,
+                                         .SyncMasterUID = x.SyncMasterUID,
+                                         .UsedFrom = x.NutzungAb,
+                                         .UsedUntil = x.NutzungBis,
+                                         .WebLogin = x.WebLogin,
+                                         .WebPassword = x.WebPasswort,
+                                         .WebUrl = x.WebUrl
+             }
     End Function
 
     Public Sub ClearChanges() Implements ISyncMastersRepository.ClearChanges
