@@ -74,8 +74,7 @@ Namespace EmployeePortal
         Private Function GetWishes(context As Lorvator.DataModels.HumanResources.Entities) As IQueryable(Of EmployeePortalModel.Wish)
             Dim wishes = context.ADR_WünscheSet
             Dim types = context.FST_WunschbuchtypenSet
-            Dim result =
-                wishes.Join(types,
+            Return wishes.Join(types,
                             Function(wish) wish.WunschbuchtypUID,
                             Function(type) type.WunschbuchtypUID,
                             Function(wish, type) New EmployeePortalModel.Wish With
@@ -88,7 +87,6 @@ Namespace EmployeePortal
                                                    .TypeShortname = type.Kürzel,
                                                    .TypeUID = wish.WunschbuchtypUID
                                                  })
-            Return result
         End Function
 
         Public Sub ClearChanges() Implements IGenericRepository(Of Wish).ClearChanges
