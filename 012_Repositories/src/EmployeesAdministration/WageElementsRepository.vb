@@ -175,7 +175,7 @@ Namespace EmployeesAdministration
 
             ' The projection runs inside the database query; the casts map the stored numbers onto
             ' the enum types.
-            Dim allWageElements = Await context.LohnbestandteileSet.Where(query).Select(
+            Return Await context.LohnbestandteileSet.Where(query).Select(
                 Function(element) New WageElement With {
                     .Benefits = CType(element.Sachbezug, WageElements.EmployeeBenefits),
                     .Color = element.Farbe,
@@ -189,8 +189,6 @@ Namespace EmployeesAdministration
                     .Visibility = CType(element.Sichtbarkeitslevel, Sichtbarkeitslevel)
                     }
                     ).ToListAsync().ConfigureAwait(False)
-
-            Return allWageElements
         End Function
 
 #End Region
