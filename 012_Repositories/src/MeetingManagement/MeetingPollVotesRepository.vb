@@ -100,8 +100,7 @@ Namespace MeetingManagement
     End Function
 
     Private Function GetContactVotes(context As HumanResources.Entities) As IQueryable(Of PollVote)
-      Dim result =
-        From x In context.TerminabstimmungStimmenSet
+      Return From x In context.TerminabstimmungStimmenSet
         Join y In context.AnsprechpartnerSet On x.TeilnehmerUID Equals y.AnsprechpartnerUID
         Where x.TeilnehmerTyp = HumanResourcesEnums.TerminTeilnehmerarten.Ansprechpartner
         Select New PollVote With
@@ -110,13 +109,10 @@ Namespace MeetingManagement
             .ParticipantType = HumanResourcesEnums.TerminTeilnehmerarten.Ansprechpartner,
             .ParticipantUID = x.TeilnehmerUID,
             .VoteUID = x.StimmeUID }
-
-      Return result
     End Function
 
     Private Function GetForeignVotes(context As HumanResources.Entities) As IQueryable(Of PollVote)
-      Dim result =
-        From x In context.TerminabstimmungStimmenSet
+      Return From x In context.TerminabstimmungStimmenSet
         Join y In context.TerminFremdteilnehmerSet On x.TeilnehmerUID Equals y.FremdteilnehmerUID
         Where x.TeilnehmerTyp = HumanResourcesEnums.TerminTeilnehmerarten.Fremdteilnehmer
         Select New PollVote With
@@ -125,13 +121,10 @@ Namespace MeetingManagement
             .ParticipantType = HumanResourcesEnums.TerminTeilnehmerarten.Fremdteilnehmer,
             .ParticipantUID = x.TeilnehmerUID,
             .VoteUID = x.StimmeUID }
-
-      Return result
     End Function
 
     Private Function GetEmploymentVotes(context As HumanResources.Entities) As IQueryable(Of PollVote)
-      Dim result =
-        From x In context.TerminabstimmungStimmenSet
+      Return From x In context.TerminabstimmungStimmenSet
         Join e In context.ADR_BeschäftigungenSet On x.TeilnehmerUID Equals e.BeschäftigungUID
         Join y In context.ADRSet On e.MitarbeiterUID Equals y.MitarbeiterUID
         Where x.TeilnehmerTyp = HumanResourcesEnums.TerminTeilnehmerarten.Beschäftigung
@@ -141,8 +134,6 @@ Namespace MeetingManagement
             .ParticipantType = HumanResourcesEnums.TerminTeilnehmerarten.Beschäftigung,
             .ParticipantUID = x.TeilnehmerUID,
             .VoteUID = x.StimmeUID }
-
-      Return result
     End Function
 
     Public Sub ClearChanges() Implements IMeetingPollVotesRepository.ClearChanges, IRepository.ClearChanges
