@@ -421,14 +421,13 @@ Namespace Roadmaps
         ''' KeyNotFoundException.
         ''' </summary>
         Public Shared Function GetRoadmapData(context As HumanResources.Entities, roadmapIds As IEnumerable(Of Guid)) As Dictionary(Of Guid, RoadmapData)
-            Dim result = context.RoadmapsSet _
+            Return context.RoadmapsSet _
                 .Where(Function(roadmap) roadmapIds.Contains(roadmap.RoadmapUID)) _
                 .Select(Function(roadmap) New RoadmapData With {
                     .Id = roadmap.RoadmapUID,
                     .Name = roadmap.Bezeichnung,
                     .Color = roadmap.Farbe
                     }).ToDictionary(Function(k) k.Id, Function(v) v)
-            Return result
         End Function
 
 #End Region
