@@ -169,18 +169,17 @@ Public Class BucketRepository
     ''' is bound to the context and must be materialized before it is disposed.
     ''' </summary>
     Private Function GetBuckets(context As Entities) As IQueryable(Of Bucket)
-        Dim result = From x In context.Buckets
-                     Select New Bucket With {
-                                .BucketUID = x.BucketUID,
-                                .Color = x.Farbe,
-                                .Info = x.Info,
-                                .LinkTyp = CType(x.LinkTyp, HumanResourcesEnums.ScrumBucketLinkTypen),
-                                .LinkUID = x.LinkUID,
-                                .Name = x.Bezeichnung,
-                                .ShortName = x.Kürzel,
-                                .SortID = x.SortId
-                         }
-        Return result
+        Return From x In context.Buckets
+               Select New Bucket With {
+                          .BucketUID = x.BucketUID,
+                          .Color = x.Farbe,
+                          .Info = x.Info,
+                          .LinkTyp = CType(x.LinkTyp, HumanResourcesEnums.ScrumBucketLinkTypen),
+                          .LinkUID = x.LinkUID,
+                          .Name = x.Bezeichnung,
+                          .ShortName = x.Kürzel,
+                          .SortID = x.SortId
+                   }
     End Function
 
     ''' <summary>
