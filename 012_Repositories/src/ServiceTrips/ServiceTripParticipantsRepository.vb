@@ -281,21 +281,19 @@ Namespace ServiceTrips
 
             ' Also an inner join, so participants whose employment is missing from the employee
             ' query are not returned.
-            Dim result = context.DienstfahrtTeilnehmerSet.
-                          Join(employees,
-                               Function(x) x.BeschäftigungUID,
-                               Function(emp) emp.BeschäftigungUID,
-                               Function(x, emp) New ServiceTripParticipant With {
-                                   .EmploymentUID = x.BeschäftigungUID,
-                                   .EmploymentName = emp.Rufname,
-                                   .EmploymentIcon = emp.Icon,
-                                   .Note = x.Notiz,
-                                   .ParticipantUID = x.TeilnehmerUID,
-                                   .State = CType(x.Status, DienstfahrtTeilnehmerStatus),
-                                   .TripUID = x.FahrtUID
-                               })
-
-            Return result
+            Return context.DienstfahrtTeilnehmerSet.
+                    Join(employees,
+                         Function(x) x.BeschäftigungUID,
+                         Function(emp) emp.BeschäftigungUID,
+                         Function(x, emp) New ServiceTripParticipant With {
+                             .EmploymentUID = x.BeschäftigungUID,
+                             .EmploymentName = emp.Rufname,
+                             .EmploymentIcon = emp.Icon,
+                             .Note = x.Notiz,
+                             .ParticipantUID = x.TeilnehmerUID,
+                             .State = CType(x.Status, DienstfahrtTeilnehmerStatus),
+                             .TripUID = x.FahrtUID
+                         })
 
         End Function
 
