@@ -94,29 +94,27 @@ Namespace Settlements
                 ' Changed batches are excluded so that their in-memory copies replace them, and
                 ' deleted ones are excluded so that they disappear before saving.
                 Dim excludedBatchIds = _changedBatches.Select(Function(x) x.Id).Union(_deletedBatches)
-                Dim dbBatches = (From batch In context.AbrechnungsläufeSet.Where(query)
-                                 Join company In context.FST_FirmenSet On batch.FirmaUID Equals company.FirmaUID
-                                 Select New Batch With
-                                        {
-                                            .CompanyId = batch.FirmaUID,
-                                            .CompanyClientNumber = company.Mandantennummer,
-                                            .CompanyName = company.Bezeichnung,
-                                            .CompanyTaxConsultantNumber = company.Steuernummer,
-                                            .CreatedAt = batch.ErstelltAm,
-                                            .CreatorId = batch.ErstellerUID,
-                                            .CreatorShortname = batch.ADR_Beschäftigungen.ADR.Rufname,
-                                            .Description = batch.Beschreibung,
-                                            .Id = batch.AbrechnungslaufUID,
-                                            .IntervalEnd = batch.Bis,
-                                            .IntervalStart = batch.Von,
-                                            .Name = batch.Bezeichnung,
-                                            .State = CType(batch.Status, AbrechnungslaufStatuswerte),
-                                            .TypeId = batch.TypUID,
-                                            .ExportMonth = batch.Exportmonat,
-                                            .ExportYear = batch.Exportjahr
-                                            }).Where(Function(b) Not excludedBatchIds.Contains(b.Id)).ToList()
-
-                Return dbBatches
+                Return (From batch In context.AbrechnungsläufeSet.Where(query)
+                        Join company In context.FST_FirmenSet On batch.FirmaUID Equals company.FirmaUID
+                        Select New Batch With
+                               {
+                                   .CompanyId = batch.FirmaUID,
+                                   .CompanyClientNumber = company.Mandantennummer,
+                                   .CompanyName = company.Bezeichnung,
+                                   .CompanyTaxConsultantNumber = company.Steuernummer,
+                                   .CreatedAt = batch.ErstelltAm,
+                                   .CreatorId = batch.ErstellerUID,
+                                   .CreatorShortname = batch.ADR_Beschäftigungen.ADR.Rufname,
+                                   .Description = batch.Beschreibung,
+                                   .Id = batch.AbrechnungslaufUID,
+                                   .IntervalEnd = batch.Bis,
+                                   .IntervalStart = batch.Von,
+                                   .Name = batch.Bezeichnung,
+                                   .State = CType(batch.Status, AbrechnungslaufStatuswerte),
+                                   .TypeId = batch.TypUID,
+                                   .ExportMonth = batch.Exportmonat,
+                                   .ExportYear = batch.Exportjahr
+                                   }).Where(Function(b) Not excludedBatchIds.Contains(b.Id)).ToList()
             End Using
 
         End Function
