@@ -190,7 +190,7 @@ Namespace Settlements
 
             ' The selection is lazy and runs when AddRange enumerates it.
             Dim assignments As IEnumerable(Of FST_Abrechnungsmodelle_Standardzuweisungen) = Me._newAssignments.Select(Function(assignment)
-                                                                                                                          Dim dbAssignment As New FST_Abrechnungsmodelle_Standardzuweisungen With
+                                                                                                                          Return New FST_Abrechnungsmodelle_Standardzuweisungen With
                                                                                                                                 {
                                                                                                                                     .AbteilungUID = assignment.DepartmentUID,
                                                                                                                                     .BetriebUID = assignment.BusinessUID,
@@ -201,7 +201,6 @@ Namespace Settlements
                                                                                                                                     .ModellUID = assignment.ModelUID,
                                                                                                                                     .ZuweisungUID = assignment.AssignmentUID
                                                                                                                                 }
-                                                                                                                          Return dbAssignment
                                                                                                                       End Function)
 
             context.FST_Abrechnungsmodelle_StandardzuweisungenSet.AddRange(assignments)
