@@ -434,7 +434,7 @@ Namespace Settlements
         ''' </summary>
         Private Function CreateDbModel(model As SettlementModel) As DataModelAbrechnungsmodell
 
-            Dim result As New DataModelAbrechnungsmodell() With { _
+            Return New DataModelAbrechnungsmodell() With { _
                             .AbhängigkeitenPrio = model.DependencyPrio, _
                             .AbrechnungsmodellId = model.SettlementModelID, _
                             .AbrechnungsmodellUID = model.SettlementModelUID, _
@@ -490,8 +490,6 @@ Namespace Settlements
                             .WerteUmkehren = model.NegateValues, _
                             .ZuschlagsgruppeUID = model.SurchargeGroupId _
                             }
-
-            Return result
 
         End Function
 
