@@ -35,19 +35,18 @@ Namespace Solrotro
                 Dim businessId = employment.StammbetriebUID, departmentId = employment.StammabteilungUID
                 Dim firstDay = intervalStart.Date, lastDay = intervalEnd.Date.AddDays(1)
 
-                Dim days = (From day In context.FST_SondertageSet
-                            Where day.Aktiv AndAlso Not day.Storno AndAlso day.Datum >= firstDay AndAlso day.Datum < lastDay AndAlso
-                                  context.FST_SondertageZuordnungenSet.Any(Function(a) a.SondertagUID = day.SondertagUID AndAlso
-                                                                               a.BetriebUID = businessId AndAlso a.AbteilungUID = departmentId)
-                            From category In context.FST_SondertageKategorienSet.Where(Function(c) c.SondertageKategorieUID = day.SondertageKategorieUID).DefaultIfEmpty()
-                            From group In context.FST_SondertageGruppenSet.Where(Function(g) g.SondertageGruppeUID = day.SondertageGruppeUID).DefaultIfEmpty()
-                            Order By day.Priorität Descending, day.Datum
-                            Select New SpecialDay With {
-                                .Id = day.SondertagUID, .Name = day.Bezeichnung, .Day = day.Datum, .Priority = day.Priorität,
-                                .CategoryUID = day.SondertageKategorieUID, .CategoryName = category.Bezeichnung,
-                                .GroupUID = day.SondertageGruppeUID, .GroupName = group.Bezeichnung,
-                                .IsActive = day.Aktiv, .Color = day.Farbe, .Note = day.Bemerkung}).ToList()
-                Return days
+                Return (From day In context.FST_SondertageSet
+                        Where day.Aktiv AndAlso Not day.Storno AndAlso day.Datum >= firstDay AndAlso day.Datum < lastDay AndAlso
+                              context.FST_SondertageZuordnungenSet.Any(Function(a) a.SondertagUID = day.SondertagUID AndAlso
+                                                                           a.BetriebUID = businessId AndAlso a.AbteilungUID = departmentId)
+                        From category In context.FST_SondertageKategorienSet.Where(Function(c) c.SondertageKategorieUID = day.SondertageKategorieUID).DefaultIfEmpty()
+                        From group In context.FST_SondertageGruppenSet.Where(Function(g) g.SondertageGruppeUID = day.SondertageGruppeUID).DefaultIfEmpty()
+                        Order By day.Priorität Descending, day.Datum
+                        Select New SpecialDay With {
+                            .Id = day.SondertagUID, .Name = day.Bezeichnung, .Day = day.Datum, .Priority = day.Priorität,
+                            .CategoryUID = day.SondertageKategorieUID, .CategoryName = category.Bezeichnung,
+                            .GroupUID = day.SondertageGruppeUID, .GroupName = group.Bezeichnung,
+                            .IsActive = day.Aktiv, .Color = day.Farbe, .Note = day.Bemerkung}).ToList()
             End Using
         End Function
 
