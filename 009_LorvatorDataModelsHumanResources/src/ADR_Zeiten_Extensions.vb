@@ -11,13 +11,13 @@ Public Module ADR_Zeiten_Extensions
     <System.Runtime.CompilerServices.Extension()>
     Public Function WithoutCorrections(ByVal dbSet As DbSet(Of ADR_Zeiten)) As IQueryable(Of ADR_Zeiten)
         Return (From s In dbSet
-            Where Not (s.Einsatztyp = 21 Or s.Einsatztyp = 22))
+            Where Not (s.Einsatztyp = HumanResourcesEnums.ADREinsatztyp.AdministrativeBuchung Or s.Einsatztyp = HumanResourcesEnums.ADREinsatztyp.UrlaubsAbgeltungBuchung))
     End Function
 
     <System.Runtime.CompilerServices.Extension()>
     Public Function WithoutCorrections(ByVal dbSet As DbQuery(Of ADR_Zeiten)) As IQueryable(Of ADR_Zeiten)
         Return (From s In dbSet
-            Where Not (s.Einsatztyp = 21 Or s.Einsatztyp = 22))
+            Where Not (s.Einsatztyp = HumanResourcesEnums.ADREinsatztyp.AdministrativeBuchung Or s.Einsatztyp = HumanResourcesEnums.ADREinsatztyp.UrlaubsAbgeltungBuchung))
     End Function
 
     ''' <summary>
@@ -30,7 +30,7 @@ Public Module ADR_Zeiten_Extensions
             Return dbSet
         Else
             Return (From s In dbSet
-            Where Not (s.Einsatztyp = 21 Or s.Einsatztyp = 22))
+            Where Not (s.Einsatztyp = HumanResourcesEnums.ADREinsatztyp.AdministrativeBuchung Or s.Einsatztyp = HumanResourcesEnums.ADREinsatztyp.UrlaubsAbgeltungBuchung))
         End If
     End Function
 
