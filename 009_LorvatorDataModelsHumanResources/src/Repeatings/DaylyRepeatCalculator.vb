@@ -35,16 +35,16 @@ Public Class DaylyRepeatCalculator : Implements IRepeatDateCalculator
     End Function
 
     Public Function GetDates(startDate As Date, endDate As Date) As List(Of Date) Implements IRepeatDateCalculator.GetDates
-        Dim count As New List(Of Date)
+        Dim dates As New List(Of Date)
         Dim date_ As Date = startDate
 
         ' Both bounds are inclusive; an endDate before startDate gives an empty list.
         While date_ <= endDate
-            If _weekdays(CInt(date_.DayOfWeek)) Then count.Add(date_)
+            If _weekdays(CInt(date_.DayOfWeek)) Then dates.Add(date_)
             date_ = date_.AddDays(If(_interval > 1, _interval, 1))
         End While
 
-        Return count
+        Return dates
     End Function
 End Class
 End Namespace

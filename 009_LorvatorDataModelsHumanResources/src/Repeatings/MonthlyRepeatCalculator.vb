@@ -39,7 +39,7 @@ Public Class MonthlyRepeatCalculator : Implements IRepeatDateCalculator
     End Function
 
     Public Function GetDates(startDate As Date, endDate As Date) As List(Of Date) Implements IRepeatDateCalculator.GetDates
-        Dim count As New List(Of Date)
+        Dim dates As New List(Of Date)
         ' Starts on day 1 so week blocks count from the month's start; dates before startDate are
         ' skipped below.
         Dim monthDate As New Date(startDate.Year, startDate.Month, 1)
@@ -49,7 +49,7 @@ Public Class MonthlyRepeatCalculator : Implements IRepeatDateCalculator
             ' Days 1 to 7 are block 0, 8 to 14 block 1, 29 to 31 block 4; so 2 with Monday picks
             ' the second Monday.
             If date_ >= startDate AndAlso _weekdays(CInt(date_.DayOfWeek)) AndAlso Math.Floor((date_.Day - 1) / 7) = _dayOfMonth - 1 Then
-                count.Add(date_)
+                dates.Add(date_)
             End If
 
             date_ = date_.AddDays(1)
@@ -62,7 +62,7 @@ Public Class MonthlyRepeatCalculator : Implements IRepeatDateCalculator
             End If
         End While
 
-        Return count
+        Return dates
     End Function
 End Class
 End Namespace

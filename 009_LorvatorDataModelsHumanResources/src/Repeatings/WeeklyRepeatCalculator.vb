@@ -33,14 +33,14 @@ Public Class WeeklyRepeatCalculator : Implements IRepeatDateCalculator
     End Function
 
     Public Function GetDates(startDate As Date, endDate As Date) As List(Of Date) Implements IRepeatDateCalculator.GetDates
-        Dim count As New List(Of Date)
+        Dim dates As New List(Of Date)
         Dim x As Date = startDate
         ' (DayOfWeek + 6) Mod 7 counts days since Monday: Wednesday 3 gives 2, Sunday 0 gives 6,
         ' so weekDate is that week's Monday.
         Dim weekDate As Date = startDate.AddDays(-((CInt(startDate.DayOfWeek) + 6) Mod 7))
 
         While x <= endDate
-            If _weekdays(CInt(x.DayOfWeek)) Then count.Add(x)
+            If _weekdays(CInt(x.DayOfWeek)) Then dates.Add(x)
 
             x = x.AddDays(1)
 
@@ -52,7 +52,7 @@ Public Class WeeklyRepeatCalculator : Implements IRepeatDateCalculator
             End If
         End While
 
-        Return count
+        Return dates
     End Function
 End Class
 End Namespace
