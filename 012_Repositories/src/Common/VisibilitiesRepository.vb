@@ -151,14 +151,14 @@ Public Class VisibilitiesRepository
     Private Sub SaveNew(context As Lorvator.DataModels.HumanResources.Entities)
         ' The model's VisibilityUID becomes the key, so later reads and deletes can refer to the
         ' same row.
-        Dim newVisibleasbleiten = _new.Select(Function(vis) New Lorvator.DataModels.HumanResources.Sichtbarkeiten() With {
+        Dim newVisibilities = _new.Select(Function(vis) New Lorvator.DataModels.HumanResources.Sichtbarkeiten() With {
             .AbteilungUID = vis.DepartmentUID,
             .BetriebUID = vis.FactoryUID,
             .LinkTyp = vis.LinkType,
             .LinkUID = vis.ObjectUID,
             .SichtbarkeitUID = vis.VisibilityUID
         })
-        context.SichtbarkeitenSet.AddRange(newVisibleasbleiten)
+        context.SichtbarkeitenSet.AddRange(newVisibilities)
     End Sub
 End Class
 End Namespace
