@@ -174,10 +174,10 @@ Namespace Plans
       ' Avoids an event query when no plan references an event.
       If links.EventIds.Count = 0 Then Exit Sub
 
-      Dim eventBexcription = (From x In context.EventsSet Where links.EventIds.Contains(x.EventUID) Select New With {x.EventUID, x.Bezeichnung}).ToDictionary(Function(x) x.EventUID, Function(x) x.Bezeichnung)
+      Dim eventNames = (From x In context.EventsSet Where links.EventIds.Contains(x.EventUID) Select New With {x.EventUID, x.Bezeichnung}).ToDictionary(Function(x) x.EventUID, Function(x) x.Bezeichnung)
       For Each tpl In links.PlansWithEvents
         ' Every EventId must have a row in EventsSet, or the indexer throws KeyNotFoundException.
-        tpl.EventName = eventBexcription(tpl.EventId.Value)
+        tpl.EventName = eventNames(tpl.EventId.Value)
       Next
     End Sub
 
