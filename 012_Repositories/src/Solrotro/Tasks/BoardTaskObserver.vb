@@ -53,13 +53,13 @@ Public Class BoardTaskObserver
     ''' Used to setup the Table Dependency Framework
     ''' </summary>
     Private Sub InitializeDependency()
-        Dim de As String
+        Dim connectionString As String
         Using ctx As Entities = _contextFactory()
-            de = ctx.Database.Connection.ConnectionString
+            connectionString = ctx.Database.Connection.ConnectionString
         End Using
         ' This watches table Tasks in schema task, using the same database as the contexts from
         ' the factory.
-        _dependency = New SqlTableDependency(Of BoardTask)(de, "Tasks", "task", GetMapper())
+        _dependency = New SqlTableDependency(Of BoardTask)(connectionString, "Tasks", "task", GetMapper())
         AddHandler _dependency.OnChanged, AddressOf HandleDependencyOnChanged
         AddHandler _dependency.OnError, AddressOf HandleDependencyOnError
         ' These are the notification wait timeout and the watchdog timeout, both in seconds.
