@@ -262,43 +262,43 @@ Namespace WorktimesStamping
             Dim changedWorktimes = (From x In context.ADR_ZeitenSet
                                    Where changedIds.Contains(x.ZeitUID)).ToDictionary(Function(x) x.ZeitUID, Function(x) x)
 
-            Dim currentStimes As ADR_Zeiten = Nothing
+            Dim currentWorktime As ADR_Zeiten = Nothing
 
-            For Each startTime In _changedTimes
+            For Each changedTime In _changedTimes
 
-                If changedWorktimes.TryGetValue(startTime.TimeUID, currentStimes) Then
+                If changedWorktimes.TryGetValue(changedTime.TimeUID, currentWorktime) Then
 
-                    With startTime
-                        currentStimes.ArbeitsplatzUID = .WorkplaceUID
-                        currentStimes.BeschäftigungUID = .EmploymentUID
-                        currentStimes.Buchungsdatum = .Day
-                        currentStimes.Geändert = .ChangedAt
-                        currentStimes.GeändertVonUID = .ChangedByUID
+                    With changedTime
+                        currentWorktime.ArbeitsplatzUID = .WorkplaceUID
+                        currentWorktime.BeschäftigungUID = .EmploymentUID
+                        currentWorktime.Buchungsdatum = .Day
+                        currentWorktime.Geändert = .ChangedAt
+                        currentWorktime.GeändertVonUID = .ChangedByUID
                         ' Geht and Offen are both derived from WorkEnd, so they are always
                         ' opposite.
-                        currentStimes.Geht = .WorkEnd.HasValue
-                        currentStimes.GerundetBis = .WorkEnd
+                        currentWorktime.Geht = .WorkEnd.HasValue
+                        currentWorktime.GerundetBis = .WorkEnd
                         ' Hours from start to end, rounded to two decimals, for example 08:00 to
                         ' 16:45 gives 8.75; an open time with no end stores 0.
-                        currentStimes.GerundetStd = If(.WorkEnd.HasValue, Math.Round(.WorkEnd.Value.Subtract(.WorkStart).TotalHours, 2), 0)
-                        currentStimes.GerundetVon = .WorkStart
-                        currentStimes.MitarbeiterAktion = CInt(.EmploymentState)
-                        currentStimes.Notiz = .Note
-                        currentStimes.Offen = Not .WorkEnd.HasValue
-                        currentStimes.ParentUID = .ParentUID
-                        currentStimes.Pausendauer = .Break
+                        currentWorktime.GerundetStd = If(.WorkEnd.HasValue, Math.Round(.WorkEnd.Value.Subtract(.WorkStart).TotalHours, 2), 0)
+                        currentWorktime.GerundetVon = .WorkStart
+                        currentWorktime.MitarbeiterAktion = CInt(.EmploymentState)
+                        currentWorktime.Notiz = .Note
+                        currentWorktime.Offen = Not .WorkEnd.HasValue
+                        currentWorktime.ParentUID = .ParentUID
+                        currentWorktime.Pausendauer = .Break
                         ' Compare before Status is overwritten below, so the status user and date
                         ' move only when the state actually differs; keep this check ahead of that
                         ' assignment.
-                        If currentStimes.Status <> .State Then
-                            currentStimes.StatusBenutzerUID = .ChangedByUID
-                            currentStimes.StatusDate = .ChangedAt
+                        If currentWorktime.Status <> .State Then
+                            currentWorktime.StatusBenutzerUID = .ChangedByUID
+                            currentWorktime.StatusDate = .ChangedAt
                         End If
-                        currentStimes.Status = CInt(.State)
-                        currentStimes.Storno = .IsDeleted
-                        currentStimes.TätigkeitUID = .ActivityUID
-                        currentStimes.VeranstaltungUID = .EventUID
-                        currentStimes.Pause = .IsBreak
+                        currentWorktime.Status = CInt(.State)
+                        currentWorktime.Storno = .IsDeleted
+                        currentWorktime.TätigkeitUID = .ActivityUID
+                        currentWorktime.VeranstaltungUID = .EventUID
+                        currentWorktime.Pause = .IsBreak
 
                     End With
 
