@@ -177,8 +177,7 @@ Namespace Common
         context.Database.Connection.Open()
         ' Pending categories are not merged here, and ids marked as changed are excluded by the
         ' shared query.
-        Dim qry = GetCategories(context).Where(Function(s) ids.Contains(s.CategoryUID))
-        Return qry.ToList()
+        Return GetCategories(context).Where(Function(s) ids.Contains(s.CategoryUID)).ToList()
       End Using
     End Function
 
