@@ -69,9 +69,7 @@ Public Class LicenseKeysRepository
 
 
         Using context As Entities = _contextFactory.Invoke
-            Dim query = GetKeys(context)
-
-            Return query.FirstOrDefault(Function(x) x.LicenseKeyUID = id)
+            Return GetKeys(context).FirstOrDefault(Function(x) x.LicenseKeyUID = id)
         End Using
     End Function
 
