@@ -71,10 +71,8 @@ Public Class TaskContextsRepository
     Public Function GetCurrentContexts(Optional getDeleted As Boolean = False) As IList(Of TaskContext) Implements ITaskContextsRepository.GetCurrentContexts
         Using context = _contextFactory()
             ' With getDeleted set, the filter passes every row, cancelled ones included.
-            Dim Expression = GetContexts(context).
-                Where(Function(x As TaskContext) If(Not getDeleted, Not x.IsDeleted, True))
-
-            Return Expression.ToList()
+            Return GetContexts(context).
+                Where(Function(x As TaskContext) If(Not getDeleted, Not x.IsDeleted, True)).ToList()
         End Using
     End Function
 
