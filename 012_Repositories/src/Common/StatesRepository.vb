@@ -295,9 +295,9 @@ Namespace Common
                     ' HotkeyModifiers is a bit set: 1 is Control, 2 is Alt, 4 is Shift. It is
                     ' stored both as the integer and as three booleans. For example, 5 gives
                     ' Control and Shift set and Alt clear.
-                    state.Alt = (item.HotkeyModifiers And 2) = 2
+                    state.Alt = (item.HotkeyModifiers And HumanResourcesEnums.StatusHotkeyModifiers.Alt) = HumanResourcesEnums.StatusHotkeyModifiers.Alt
                     state.Bezeichnung = item.Name
-                    state.Control = (item.HotkeyModifiers And 1) = 1
+                    state.Control = (item.HotkeyModifiers And HumanResourcesEnums.StatusHotkeyModifiers.Control) = HumanResourcesEnums.StatusHotkeyModifiers.Control
                     state.Farbe = item.Color
                     state.Hinweis = item.Note
                     state.HotkeyCode = item.Hotkey
@@ -305,7 +305,7 @@ Namespace Common
                     state.InternerWert = item.InternalValue
                     state.IstStandard = item.IsSetAsDefault
                     state.Kürzel = item.ShortName
-                    state.Shift = (item.HotkeyModifiers And 4) = 4
+                    state.Shift = (item.HotkeyModifiers And HumanResourcesEnums.StatusHotkeyModifiers.Shift) = HumanResourcesEnums.StatusHotkeyModifiers.Shift
                     state.SortId = item.SortId
                     state.SymbolUID = item.SymbolUID
 
@@ -339,9 +339,9 @@ Namespace Common
             Dim newStates =
                 From state In _newStates
                 Select New Lorvator.DataModels.HumanResources.Statuswerte With {
-                    .Alt = (state.HotkeyModifiers And 2) = 2,
+                    .Alt = (state.HotkeyModifiers And HumanResourcesEnums.StatusHotkeyModifiers.Alt) = HumanResourcesEnums.StatusHotkeyModifiers.Alt,
                     .Bezeichnung = state.Name,
-                    .Control = (state.HotkeyModifiers And 1) = 1,
+                    .Control = (state.HotkeyModifiers And HumanResourcesEnums.StatusHotkeyModifiers.Control) = HumanResourcesEnums.StatusHotkeyModifiers.Control,
                     .Farbe = state.Color,
                     .Hinweis = state.Note,
                     .HotkeyCode = state.Hotkey,
@@ -349,7 +349,7 @@ Namespace Common
                     .InternerWert = state.InternalValue,
                     .IstStandard = state.IsSetAsDefault,
                     .Kürzel = state.ShortName,
-                    .Shift = (state.HotkeyModifiers And 4) = 4,
+                    .Shift = (state.HotkeyModifiers And HumanResourcesEnums.StatusHotkeyModifiers.Shift) = HumanResourcesEnums.StatusHotkeyModifiers.Shift,
                     .SortId = state.SortId,
                     .StatusUID = state.StateUID,
                     .SymbolUID = state.SymbolUID,
