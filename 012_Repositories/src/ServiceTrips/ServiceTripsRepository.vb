@@ -248,7 +248,7 @@ Namespace ServiceTrips
                                         Select s.FahrtUID)
                 ' An empty meetingId list yields an empty result. Only trips the given employment
                 ' takes part in are returned.
-                Return GetServiceTrips(Context).Where(Function(s) s.DisplayInCalendar = 0 AndAlso s.LinkTyp = 0 AndAlso meetingId.Contains(s.LinkUID) AndAlso participatedTrip.Contains(s.TripUID)).ToList
+                Return GetServiceTrips(Context).Where(Function(s) s.DisplayInCalendar = HumanResourcesEnums.DienstfahrtInKalenderAnzeigen.Anzeigen AndAlso s.LinkTyp = HumanResourcesEnums.DienstfahrtLinkTypen.Meeting AndAlso meetingId.Contains(s.LinkUID) AndAlso participatedTrip.Contains(s.TripUID)).ToList
             End Using
         End Function
 
