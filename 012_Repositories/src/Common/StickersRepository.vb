@@ -107,8 +107,7 @@ Namespace Common
                 ' valid.
                 Dim minDate = DateTime.Now.Date
 
-                Dim query = GetStickers(context)
-                Dim stickers = query.Where(Function(sticker) Not deletedOrChagedUIDs.Contains(sticker.StickerUID) _
+                Dim stickers = GetStickers(context).Where(Function(sticker) Not deletedOrChagedUIDs.Contains(sticker.StickerUID) _
                 AndAlso (sticker.ValidFrom Is Nothing OrElse sticker.ValidFrom <= minDate) _
                 AndAlso (sticker.ValidTo Is Nothing OrElse sticker.ValidTo >= minDate)).ToList
                 stickers.AddRange(_changedStickers.Union(_newStickers).Where(Function(sticker) Not _deletedStickers.Contains(sticker.StickerUID) _
