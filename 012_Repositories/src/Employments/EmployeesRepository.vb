@@ -52,8 +52,7 @@ Namespace Employments
       If employee Is Nothing Then employee = _newEmployees.FirstOrDefault(Function(x) x.EmployeeUID = id)
       If employee Is Nothing AndAlso Not _deletedEmployees.Contains(id) Then
         Using context = _contextFactory.Invoke()
-          Dim query = GetEmployees(context)
-          employee = query.FirstOrDefault(Function(x) x.EmployeeUID = id)
+          employee = GetEmployees(context).FirstOrDefault(Function(x) x.EmployeeUID = id)
         End Using
       End If
       Return employee
