@@ -115,8 +115,7 @@ Namespace MeetingManagement
 				FirstOrDefault()
 			If result Is Nothing AndAlso Not _deletedTops.Contains(id) Then
 				Using context = _contextFactory()
-					Dim query = GetTops(context)
-					result = query.FirstOrDefault(Function(x) x.TopUID = id)
+					result = GetTops(context).FirstOrDefault(Function(x) x.TopUID = id)
 				End Using
 			End If
 			Return result
