@@ -52,9 +52,7 @@ Public Class MeetingLinksRepository
 
         Using context = _contextFactory.Invoke()
 
-            Dim query = GetLinks(context)
-
-            Dim result = query.Where(Function(x) Not _deletedLinks.Contains(x.TaskMeetingUID) AndAlso x.TaskUID = taskUID).ToList()
+            Dim result = GetLinks(context).Where(Function(x) Not _deletedLinks.Contains(x.TaskMeetingUID) AndAlso x.TaskUID = taskUID).ToList()
 
             ' The pending links for this task are the same objects held in _newLinks, so filling
             ' in meeting data below changes them in place.
