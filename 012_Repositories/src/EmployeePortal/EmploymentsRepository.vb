@@ -76,7 +76,7 @@ Namespace EmployeePortal
     Private Function GetEmployments(context As Entities) As IQueryable(Of Employment)
       Return From dbEmployment In context.ADR_BeschäftigungenSet
              Let employee = dbEmployment.ADR
-             Let webLogins = dbEmployment.ADR_LoginCodes.Where(Function(l) l.Gültigkeitsbereich = 2)
+             Let webLogins = dbEmployment.ADR_LoginCodes.Where(Function(l) l.Gültigkeitsbereich = HumanResourcesEnums.LoginCodeGültigkeitsbereiche.Webseite)
              Select New Employment With {
                .EmploymentUID = dbEmployment.BeschäftigungUID,
                .Birthday = employee.GebDat,
@@ -157,7 +157,7 @@ Namespace EmployeePortal
                                  }).ToList()
       ' The web logins load on their own: MySql.Data.Entity can't translate a FirstOrDefault
       ' inside the projection.
-      Dim webLogins = context.ADR_LoginCodesSet.Where(Function(l) changedEmploymentIds.Contains(l.BeschäftigungUID) AndAlso l.Gültigkeitsbereich = 2).ToList()
+      Dim webLogins = context.ADR_LoginCodesSet.Where(Function(l) changedEmploymentIds.Contains(l.BeschäftigungUID) AndAlso l.Gültigkeitsbereich = HumanResourcesEnums.LoginCodeGültigkeitsbereiche.Webseite).ToList()
 
       For Each changedEmployment In _changedEmployments
         Dim dbEmployment = dbEmployments.FirstOrDefault(
