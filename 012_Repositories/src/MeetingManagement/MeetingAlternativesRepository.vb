@@ -128,9 +128,9 @@ Public Class MeetingAlternativesRepository
 				.Note = x.Notiz,
 				.EndDate = x.Endzeit,
 				.State = CType(x.Status, TerminAlternativenStatus),
-				.VotingsMaybe = (From y In x.TerminVotings Where y.Voting = 0).Count,
-				.VotingsNotOk = (From y In x.TerminVotings Where y.Voting = 2).Count,
-				.VotingsOk = (From y In x.TerminVotings Where y.Voting = 1).Count
+				.VotingsMaybe = (From y In x.TerminVotings Where y.Voting = TerminAlternativeVoting.Vielleicht).Count,
+				.VotingsNotOk = (From y In x.TerminVotings Where y.Voting = TerminAlternativeVoting.NichtOk).Count,
+				.VotingsOk = (From y In x.TerminVotings Where y.Voting = TerminAlternativeVoting.Ok).Count
 				}
 
 	End Function
