@@ -144,7 +144,7 @@ Namespace Notifications
                 teamUids.Add(employmentUID)
                 teamUids.AddRange(db.ADR_TeamZuordnungenSet.Where(Function(s) s.BeschäftigungUID = employmentUID).Select(Function(s) s.TeamUID).Distinct.ToList)
 
-                Return db.EmpfängerSet.Where(Function(x) x.LinkType = 0 AndAlso teamUids.Contains(x.EmpfängerUID)).Select(Function(x) x.LinkUID).ToList
+                Return db.EmpfängerSet.Where(Function(x) x.LinkType = HumanResourcesEnums.EmpfängerLinkTypen.Feed AndAlso teamUids.Contains(x.EmpfängerUID)).Select(Function(x) x.LinkUID).ToList
             End Using
         End Function
 
