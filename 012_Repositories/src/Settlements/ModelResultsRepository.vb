@@ -262,7 +262,7 @@ Namespace Settlements
             Dim bookingResults = (From source In context.AbrechnungsquellenSet
                                   Join booking In context.BuchungenSet
                                       On source.QuellUID Equals booking.BuchungUID
-                                  Where resultIds.Contains(source.AbrechnungUID) AndAlso source.QuellenTyp = 3
+                                  Where resultIds.Contains(source.AbrechnungUID) AndAlso source.QuellenTyp = AbrechnungsmodellDatenquellen.Buchungen
                                   Order By booking.Buchungsdatum, booking.BelegNr
                                   Select source.AbrechnungUID, result = New BookingResult With {
                                       .BookingId = booking.BuchungUID,
@@ -285,7 +285,7 @@ Namespace Settlements
             Dim compensationResults = (From source In context.AbrechnungsquellenSet
                                        Join compensation In context.ADR_ZeitkontoAusgleicheSet
                                        On source.QuellUID Equals compensation.AusgleichUID
-                                       Where resultIds.Contains(source.AbrechnungUID) AndAlso source.QuellenTyp = 4
+                                       Where resultIds.Contains(source.AbrechnungUID) AndAlso source.QuellenTyp = AbrechnungsmodellDatenquellen.Ausgleiche
                                        Select source.AbrechnungUID, result = New CompensationResult With {
                                            .CompensationId = compensation.AusgleichUID,
                                            .CompensationValue = compensation.Stunden,
