@@ -168,8 +168,8 @@ Namespace DCS
         ''' </summary>
         Private Function InstantiateRepository(repositoryType As Type) As Object
             Try
-                Dim attributes = CType( repositoryType.GetCustomAttributes(GetType(RepositoryComponent), True)?.FirstOrDefault,RepositoryComponent)
-                Dim neededParams = attributes?.NeededParameters
+                Dim attribute = CType( repositoryType.GetCustomAttributes(GetType(RepositoryComponent), True)?.FirstOrDefault,RepositoryComponent)
+                Dim neededParams = attribute?.NeededParameters
                 ' A marked class has the attribute, so neededParams is normally set. When it is
                 ' empty, the parameterless constructor is used.
                 Return Activator.CreateInstance(repositoryType, GetRepositoryArguments(neededParams))
