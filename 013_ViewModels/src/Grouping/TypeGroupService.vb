@@ -11,11 +11,11 @@ Namespace Grouping
             ClearGroupings(items)
 
             For Each item As Models.Grouping.ITypeGroupable In items
-                CType(item, Models.Grouping.IGroupable).Groupable_Id = item.Groupable_TypeId
-                CType(item, Models.Grouping.IGroupable).Groupable_Name = item.Groupable_TypeName
-                CType(item, Models.Grouping.IGroupable).Groupable_Sort = item.Groupable_TypeSort
-                CType(item, Models.Grouping.IGroupable).Groupable_Color = item.Groupable_TypeColor
-                CType(item, Models.Grouping.IGroupable).Groupable_Icon = item.Groupable_TypeIcon
+                item.Groupable_Id = item.Groupable_TypeId
+                item.Groupable_Name = item.Groupable_TypeName
+                item.Groupable_Sort = item.Groupable_TypeSort
+                item.Groupable_Color = item.Groupable_TypeColor
+                item.Groupable_Icon = item.Groupable_TypeIcon
             Next
         End Sub
 
