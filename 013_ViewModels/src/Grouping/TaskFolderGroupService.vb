@@ -23,11 +23,11 @@ Namespace Grouping
             For Each item As Models.Grouping.ITaskFolderGroupable In items
                 ' When the not-null folder id is Guid.Empty, the plain folder id is used instead,
                 ' so the item is grouped under whichever folder id is set.
-                CType(item, Models.Grouping.IGroupable).Groupable_Id = If(item.Groupable_TaskFolderNotNullId = Guid.Empty, item.Groupable_TaskFolderId, item.Groupable_TaskFolderNotNullId)
-                CType(item, Models.Grouping.IGroupable).Groupable_Name = item.Groupable_TaskFolderName
-                CType(item, Models.Grouping.IGroupable).Groupable_Sort = item.Groupable_TaskFolderSort
-                CType(item, Models.Grouping.IGroupable).Groupable_Color = item.Groupable_TaskFolderColor
-                CType(item, Models.Grouping.IGroupable).Groupable_Icon = item.Groupable_TaskFolderIcon
+                item.Groupable_Id = If(item.Groupable_TaskFolderNotNullId = Guid.Empty, item.Groupable_TaskFolderId, item.Groupable_TaskFolderNotNullId)
+                item.Groupable_Name = item.Groupable_TaskFolderName
+                item.Groupable_Sort = item.Groupable_TaskFolderSort
+                item.Groupable_Color = item.Groupable_TaskFolderColor
+                item.Groupable_Icon = item.Groupable_TaskFolderIcon
             Next
         End Sub
 
@@ -38,7 +38,7 @@ Namespace Grouping
         Public Function GetGroupings(items As IEnumerable(Of Models.Grouping.ITaskFolderGroupable)) As IEnumerable(Of Models.Grouping.IGroupable) Implements IGroupService(Of Models.Grouping.ITaskFolderGroupable).GetGroupings
             ' An unset id becomes its default value instead of being dropped, and Distinct asks
             ' the adapter for each folder only once.
-            Dim ids = items.Select(Function(s) CType(s, Models.Grouping.IGroupable).Groupable_Id.GetValueOrDefault).Distinct
+            Dim ids = items.Select(Function(s) s.Groupable_Id.GetValueOrDefault).Distinct
 
             Return _dataAdapter.GetFoldersWithParents(ids)
         End Function
