@@ -95,7 +95,7 @@ Namespace EventManagement
 			' `TargetDay` is possible. The same holds when there is no current event.
 			If firstDay > lastDay Then Return
 
-			Dim targetDays As New List(Of Selectable(Of Date))(CInt((lastDay - firstDay).Days) + 1)
+			Dim targetDays As New List(Of Selectable(Of Date))((lastDay - firstDay).Days + 1)
 			Dim day As Date = firstDay
 
 			While day <= lastDay
