@@ -23,8 +23,8 @@ Namespace Infoboard.Queries
 
         Public Function AsExpression() As Expression(Of Func(Of Absence, Boolean)) Implements IQuery(Of Absence).AsExpression
 
-            ' Both range ends are inclusive; states 1 and -1 are always left out.
-            Return Function(x) _employmentUIDs.Contains(x.EmploymentUID) AndAlso x.Day >= _startDay AndAlso x.Day <= _endDay AndAlso x.State <> 1 AndAlso x.State <> -1
+            ' Both range ends are inclusive; declined and cancelled absences are always left out.
+            Return Function(x) _employmentUIDs.Contains(x.EmploymentUID) AndAlso x.Day >= _startDay AndAlso x.Day <= _endDay AndAlso x.State <> HumanResourcesEnums.FehlzeitenStatus.Abgelehnt AndAlso x.State <> HumanResourcesEnums.FehlzeitenStatus.Storniert
 
         End Function
 
