@@ -3,7 +3,7 @@ Namespace Exports
 
         ''' <summary>
         ''' The absences that start between StartDate and EndDate (both days included), deleted
-        ''' ones (Status -1) left out, ordered by day and employment. Days are the reason's
+        ''' ones (Storniert) left out, ordered by day and employment. Days are the reason's
         ''' Fehltag; hours run from the start to the end time.
         ''' </summary>
         Private Function GetExportAbsences() As List(Of Absences.Absence)
@@ -13,7 +13,7 @@ Namespace Exports
                 Dim rows = (From absence In context.ADR_FehlzeitenSet
                             Join reason In context.FST_FehlgründeSet On absence.FehlgrundUID Equals reason.FehlgrundUID
                             Join employment In context.ADR_BeschäftigungenSet On absence.BeschäftigungUID Equals employment.BeschäftigungUID
-                            Where absence.StartDatum >= firstDay AndAlso absence.StartDatum <= lastDay AndAlso absence.Status <> -1
+                            Where absence.StartDatum >= firstDay AndAlso absence.StartDatum <= lastDay AndAlso absence.Status <> HumanResourcesEnums.FehlzeitenStatus.Storniert
                             Order By absence.StartDatum, employment.BeschäftigungId
                             Select absence.StartDatum, absence.StartZeit, absence.EndeDatum, absence.EndeZeit,
                                    employment.BeschäftigungId, reason.Kürzel, reason.Fehltag).ToList()
