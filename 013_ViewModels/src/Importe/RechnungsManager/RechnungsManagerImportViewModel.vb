@@ -439,7 +439,7 @@ Partial Public Class RechnungsManagerImportViewModel
     Private Function PerformImportContractStates(repository As IRechnungsManagerRepository) As Dictionary(Of Integer, Guid)
         ' A total of 0 reports the start of the step before the source list has been counted.
         RaiseEvent UpdateProgress("Importiere Vertrags-Statuswerte...", 0, 0)
-        ' Existing type-25 states are grouped by SortId so that duplicate SortIds do not make
+        ' Existing contract states are grouped by SortId so that duplicate SortIds do not make
         ' ToDictionary throw. The first StatusUID of each group is used. Each step opens its own
         ' context and disposes it, so saved steps are not rolled back by later ones.
         Using context = _contextFactory.Invoke()
@@ -448,7 +448,7 @@ Partial Public Class RechnungsManagerImportViewModel
 
             ' Vorhandene Statuswerte ermitteln
             Dim stateDictionary As Dictionary(Of Integer, Guid) = (From x In context.StatuswerteSet
-                                                                   Where x.Typ = 25
+                                                                   Where x.Typ = HumanResourcesEnums.StatuswerteTypen.Vertrag
                                                                    Select x.SortId, x.StatusUID
                                                                    Group By SortId Into Group).ToDictionary(Function(x) x.SortId, Function(x) x.Group.First.StatusUID)
 
@@ -491,7 +491,7 @@ Partial Public Class RechnungsManagerImportViewModel
         newState.Kürzel = GetCuttedString(state.Name?.Trim(), 2)
         ' This must match the Typ filter of the lookup query. Otherwise imported states would not
         ' be found again and would be added twice.
-        newState.Typ = 25
+        newState.Typ = HumanResourcesEnums.StatuswerteTypen.Vertrag
         ' SortId keeps the old Id. The lookup in PerformImportContractStates matches on it, so a
         ' second run skips states that were already imported.
         newState.SortId = state.Id
