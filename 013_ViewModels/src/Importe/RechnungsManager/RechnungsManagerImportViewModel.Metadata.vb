@@ -21,10 +21,10 @@ Namespace Importe.RechnungsManager
         Private Async Function GetBookingStates() As Task(Of IEnumerable(Of State))
             Using ctx = _contextFactory.Invoke()
                 ' ToListAsync runs the query before Using disposes the context, so no deferred
-                ' query outlives it. Only Typ 40 rows without Storno are kept; Icon stays Nothing
-                ' when SymbolUID is unset.
+                ' query outlives it. Only cashbook booking states without Storno are kept; Icon
+                ' stays Nothing when SymbolUID is unset.
                 Return Await ctx.StatuswerteSet _
-                                .Where(Function(x) x.Typ = 40 AndAlso
+                                .Where(Function(x) x.Typ = HumanResourcesEnums.StatuswerteTypen.KassenbuchBuchung AndAlso
                                                    Not x.Storno) _
                                 .Select(Function(x) New With {x, .icon = If(x.SymbolUID Is Nothing, Nothing, x.Symbole.SymbolKlein)}) _
                                 .Select(Function(x) _
