@@ -104,9 +104,9 @@ Namespace Importe.RechnungsManager
                                Select x.Bezeichnung, x.KundenherkunftUID
                                Group By Bezeichnung Into Group) _
                                .ToDictionary(Function(x) x.Bezeichnung, Function(y) y.Group.First().KundenherkunftUID)
-                ' Only status values of type 21 are loaded. CreateMissingStates checks the two
+                ' Only customer status values are loaded. CreateMissingStates checks the two
                 ' fixed UIDs against this set.
-                Dim states = context.StatuswerteSet.Where(Function(x) x.Typ = 21) _
+                Dim states = context.StatuswerteSet.Where(Function(x) x.Typ = StatuswerteTypen.Kunde) _
                                                     .Select(Function(x) x.StatusUID) _
                                                     .ToList()
                 result = New CustomerMetadata() With {
@@ -127,9 +127,9 @@ Namespace Importe.RechnungsManager
                 context.StatuswerteSet.Add(New Statuswerte() With {
                                            .Bezeichnung = "Aktuell",
                                            .Farbe = New Random().Next(Integer.MinValue, Integer.MaxValue),
-                                           .InternerWert = 20,
+                                           .InternerWert = KundenStatusInternals.Aktuell,
                                            .SortId = 1,
-                                           .Typ = 21,
+                                           .Typ = StatuswerteTypen.Kunde,
                                            .StatusUID = UID_STATE_CURRENT})
             End If
 
@@ -137,9 +137,9 @@ Namespace Importe.RechnungsManager
                 context.StatuswerteSet.Add(New Statuswerte() With {
                                            .Bezeichnung = "Nicht aktuell",
                                            .Farbe = New Random().Next(Integer.MinValue, Integer.MaxValue),
-                                           .InternerWert = 30,
+                                           .InternerWert = KundenStatusInternals.NichtAktuell,
                                            .SortId = 2,
-                                           .Typ = 21,
+                                           .Typ = StatuswerteTypen.Kunde,
                                            .StatusUID = UID_STATE_OLD})
             End If
         End Sub
