@@ -29,7 +29,7 @@ Namespace Importe.RechnungsManager
                 .Farbe = rnd.Next(Int32.MinValue, Int32.MaxValue),
                 .KontoNr = accountId,
                 .Sichtbarkeitslevel = HumanResourcesEnums.Sichtbarkeitslevel.Jeder,
-                .StandardTyp = 0
+                .StandardTyp = BuchungsTypen.Einnahme
             }
         End Function
 
