@@ -234,12 +234,12 @@ Namespace Assignments
             ' The Guid.Empty placeholder workplace is always kept. For each level, a Guid.Empty
             ' selection disables that check, and a workplace with Guid.Empty at that level matches
             ' any selection.
-            Dim filteredDepartments = _allWorkplaces.Where(Function(wp)
-                                                               Return wp.WorkplaceUID = Guid.Empty OrElse
-                                                                       (Not filterBusinessByUID OrElse wp.BusinessUID = Guid.Empty OrElse wp.BusinessUID = _selectedBusiness.BusinessUID) AndAlso
-                                                                       (Not filterDepartmentByUID OrElse wp.DepartmentUID = Guid.Empty OrElse wp.DepartmentUID = _selectedDepartment.DepartmentUID)
-                                                           End Function).ToList()
-            Me.Workplaces = filteredDepartments
+            Dim filteredWorkplaces = _allWorkplaces.Where(Function(wp)
+                                                              Return wp.WorkplaceUID = Guid.Empty OrElse
+                                                                      (Not filterBusinessByUID OrElse wp.BusinessUID = Guid.Empty OrElse wp.BusinessUID = _selectedBusiness.BusinessUID) AndAlso
+                                                                      (Not filterDepartmentByUID OrElse wp.DepartmentUID = Guid.Empty OrElse wp.DepartmentUID = _selectedDepartment.DepartmentUID)
+                                                          End Function).ToList()
+            Me.Workplaces = filteredWorkplaces
         End Sub
 
 #End Region
