@@ -182,12 +182,12 @@ Namespace Importe.RechnungsManager
             Using re = _contextFactory()
                 re.SetAsReadOnly()
 
-                Dim ensAsList = (From x In re.SeriennummernSet
-                                 Select x.Seriennummer).ToList()
+                Dim serialNumbers = (From x In re.SeriennummernSet
+                                     Select x.Seriennummer).ToList()
 
                 ' Set lookup keeps the per-entry check constant-time. The comparison is
                 ' case-sensitive.
-                Return New HashSet(Of String)(ensAsList)
+                Return New HashSet(Of String)(serialNumbers)
             End Using
         End Function
 
