@@ -133,15 +133,12 @@ Partial Public Class RechnungsManagerImportViewModel
 
             ' Duplicate contract numbers collapse to the first row, so the dictionary build cannot
             ' fail on a repeated key. Grouping runs in memory after AsEnumerable.
-            Dim results As Dictionary(Of Integer, ContractData) =
-                    context.VerträgeSet _
+            Return context.VerträgeSet _
                     .Select(Function(x) New With {x.VertragNr, x.VertragUID, x.KundeUID}) _
                     .AsEnumerable() _
                     .GroupBy(Function(x) x.VertragNr, Function(VertragNr, items) New With {VertragNr, .Group = items}) _
                     .ToDictionary(Function(x) x.VertragNr,
                                   Function(x) New ContractData With {.ContractUID = x.Group.First.VertragUID, .CustomerUID = x.Group.First.KundeUID})
-
-            Return results
 
         End Using
 
@@ -339,14 +336,11 @@ Partial Public Class RechnungsManagerImportViewModel
 
             ' Duplicate account numbers collapse to the first row, so ToDictionary does not fail
             ' on a repeated key.
-            Dim accounts As Dictionary(Of Integer, Guid) =
-                context.KontenSet _
+            Return context.KontenSet _
                 .Select(Function(x) New With {x.KontoNr, x.BuchungskontoUID}) _
                 .GroupBy(Function(x) x.KontoNr, Function(KontoNr, items) New With {KontoNr, .Group = items}) _
                 .ToDictionary(Function(x) x.KontoNr,
                               Function(x) x.Group.First.BuchungskontoUID)
-
-            Return accounts
 
         End Using
 
