@@ -133,13 +133,13 @@ Namespace CustomerManagement
                 Function(meeting) meeting.Title).ToList()
             Dim reservations = _repository.RoomReservations.GetCustomerContactReservations(contactId).OrderBy(
                 Function(room) room.RoomName).ToList()
-            Dim articles = _repository.Projects.GetCustomerContactProjects(contactId).OrderBy(
+            Dim projects = _repository.Projects.GetCustomerContactProjects(contactId).OrderBy(
                 Function(part) part.Name).ToList()
             Dim loadedTasks = _repository.Tasks.GetCustomerContactTasks(contactId).OrderBy(
                 Function(taskItem) taskItem.Name).ToList()
             Return New Tuple(Of IEnumerable(Of ListEvent), IEnumerable(Of ListMeeting), IEnumerable(Of RoomReservation), _
                                 IEnumerable(Of CustomerProject), IEnumerable(Of TaskData))(loadedEvents, loadedMeetings, reservations, _
-                                articles, loadedTasks)
+                                projects, loadedTasks)
         End Function
 
 #End Region
