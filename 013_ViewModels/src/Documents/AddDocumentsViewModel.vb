@@ -331,8 +331,8 @@ Namespace Documents
 
         Public Property DocumentVisibility As Sichtbarkeitslevel
             Get
-                ' With no selection, Nothing converts to the enum's zero value.
-                Return If(_selectedDocument?.Visibility, CType(0, Sichtbarkeitslevel))
+                ' With no selection, the visibility reads as Jeder.
+                Return If(_selectedDocument?.Visibility, Sichtbarkeitslevel.Jeder)
             End Get
             Set(value As Sichtbarkeitslevel)
                 If IsDocumentSelected AndAlso Not Equals(_selectedDocument.Visibility, value) Then
