@@ -319,7 +319,7 @@ Partial Public Class SearchEventViewModel
                                   If IncludePreparing AndAlso s.PreparationStart IsNot Nothing Then
                                       Return CDate(s.PreparationStart)
                                   Else
-                                      Return CDate(s.StartTime)
+                                      Return s.StartTime
                                   End If
                               End Function).ThenBy(Function(s) s.IdPrefix) _
                                            .ThenBy(Function(s) s.Id) _
