@@ -331,10 +331,7 @@ Namespace EventManagement
 
 			Dim category As Category = Nothing
 			If _currentEvent.CategoryUID.HasValue Then
-				' Throws an invalid cast if the repository does not also implement
-				' `IBookingsUnitOfWork`. `InitializeAsync` catches that and reports a metadata
-				' error.
-				category = DirectCast(_repository, IBookingsUnitOfWork).Categories.GetCategory(_currentEvent.CategoryUID.Value)
+				category = _repository.Categories.GetCategory(_currentEvent.CategoryUID.Value)
 			End If
 
 			Dim group As [Group] = Nothing
