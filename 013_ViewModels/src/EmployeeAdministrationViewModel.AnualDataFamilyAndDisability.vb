@@ -637,7 +637,7 @@ Partial Public Class EmployeeAdministrationViewModel : Inherits ViewModelBase
 
     Public Property FamilyMemberNotificationLevel As FamilienBenachrichtigungslevel
         Get
-            Return If(_familyMember?.NotificationLevel, CType(Nothing, FamilienBenachrichtigungslevel))
+            Return If(_familyMember?.NotificationLevel, FamilienBenachrichtigungslevel.Keine)
         End Get
         Set(value As FamilienBenachrichtigungslevel)
             If Not _familyMember Is Nothing AndAlso _familyMember.NotificationLevel <> value Then
