@@ -190,7 +190,7 @@ Public Class PropertyRepository
     ''' <returns>A list of all property.</returns>
     Private Function GetProperties(context As Entities) As IQueryable(Of [Property])
         Return From p In context.FST_PropertiesSet
-           Join c In context.FST_PropertyGruppenSet On p.PropertyGruppeUID Equals c.PropertyGruppeUID
+           Join c In context.FST_PropertyKategorienSet On p.PropertyKategorieUID Equals c.PropertyKategorieUID
            Join g In context.FST_PropertyGruppenSet On p.PropertyGruppeUID Equals g.PropertyGruppeUID
            Select New Models.Common.Property With {
                     .PropertyUID = p.PropertyUID,

@@ -510,5 +510,20 @@ Namespace RepositoriesTests
                 Write(Data.Entity.EntityState.Deleted, {project})
             End Try
         End Sub
+
+        <Fact>
+        Public Sub APropertyIsReadWithTheNamesOfItsCategoryAndGroup()
+            Dim category As New FST_PropertyKategorien With {.PropertyKategorieUID = Guid.NewGuid(), .Bezeichnung = "Sprachen"}
+            Dim group As New FST_PropertyGruppen With {.PropertyGruppeUID = Guid.NewGuid(), .Bezeichnung = "Fremdsprachen"}
+            Dim english As New FST_Properties With {.PropertyUID = Guid.NewGuid(), .Typ = PropertyTyp.Kompetenz, .Bezeichnung = "Englisch", .PropertyKategorieUID = category.PropertyKategorieUID, .PropertyGruppeUID = group.PropertyGruppeUID}
+            Store(category, group, english)
+            Try
+                Dim found = New PropertyRepository(ContextFactory).GetProperty(english.PropertyUID)
+                Assert.Equal("Sprachen", found.PropertyCategory)
+                Assert.Equal("Fremdsprachen", found.PropertyGroup)
+            Finally
+                Write(Data.Entity.EntityState.Deleted, {english, category, group})
+            End Try
+        End Sub
     End Class
 End Namespace
