@@ -241,5 +241,19 @@ Namespace DataTests
                 RemoveRows(Function(c) c.TasksSet, Function(x) x.TaskUID = root.FeedUID OrElse x.TaskUID = answer.FeedUID)
             End Try
         End Sub
+
+        <Fact>
+        Public Sub TaskBoardMovesATaskIntoAStateColumnWithThatStatesSortId()
+            Dim state As New Statuswerte With {.StatusUID = Guid.NewGuid(), .Bezeichnung = "Fertig", .Kürzel = "FE", .SortId = 5, .InternerWert = AufgabenStatusInternals.Fertig}
+            Store(state)
+            Try
+                Dim task As New Models.Solrotro.Tasks.BoardTask With {.TaskUID = Guid.NewGuid(), .Name = "Kasse"}
+                Call New Solrotro.Tasks.TaskBoardRepository(Contexts.ContextFactory).ChangeGroup(task, Models.TaskManagement.TaskGroupings.State, state.StatusUID)
+                Assert.Equal("Fertig", task.GroupName)
+                Assert.Equal(5, task.GroupSortId)
+            Finally
+                RemoveRows(Function(c) c.StatuswerteSet, Function(x) x.StatusUID = state.StatusUID)
+            End Try
+        End Sub
     End Class
 End Namespace

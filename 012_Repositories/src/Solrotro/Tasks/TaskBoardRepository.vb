@@ -349,7 +349,7 @@ Partial Public Class TaskBoardRepository
         task.StateColor = template.StateColor
         task.StateIcon = template.StateIcon
         task.StateName = template.StateName
-        task.StateSortId = template.StateType
+        task.StateSortId = template.StateSortId
         task.StateType = template.StateType
         task.StateUID = template.StateUID
         SetStateGrouping(task)
