@@ -239,10 +239,10 @@ Namespace Plans
             Dim employments = SetPlanStates(eventId, fromStates, toState, departments)
 
             ' Create messages
-            CreateStateMessages(employments, messageTitle, messageText)
+            CreateStateMessages(employments, messageTitle, messageText).GetAwaiter().GetResult()
 
-            ' If notifications are being sent, saving does not wait for them, because
-            ' CreateStateMessages returns at its first unfinished await.
+            ' Saving waits for the notifications. A failed send goes to the caller's handler, and
+            ' nothing is saved.
             If _saveToDatabase Then
                 _repository.SaveChanges()
             End If
@@ -320,7 +320,7 @@ Namespace Plans
         ''' Notifications go out only when the title or text is not blank, SendPushMessages is on
         ''' and a push service exists.
         ''' </summary>
-        Private Async Sub CreateStateMessages(employmentIds As IEnumerable(Of Guid), messageTitle As String, messageText As String)
+        Private Async Function CreateStateMessages(employmentIds As IEnumerable(Of Guid), messageTitle As String, messageText As String) As Task
 
             ' Send Push notifications only if necessary.
 
@@ -337,7 +337,7 @@ Namespace Plans
 
                 Await _pushNotificationService?.SendNotificationsAsync(pushMessages)
             End If
-        End Sub
+        End Function
 
         Public Async Function InitializeAsync() As Task
             Try
