@@ -232,14 +232,14 @@ Namespace TreeLists
 
         Property IsFavorite As Boolean
             Get
-                If Me.Template = TreeListVorlage.Ist_Vorlage Then Return True
+                If Me.Favorite = TreeListItemFavorit.sehrHäufigesItem Then Return True
                 Return False
             End Get
             Set(value As Boolean)
                 If value = True Then
-                    Me.Template = TreeListVorlage.Ist_Vorlage
+                    Me.Favorite = TreeListItemFavorit.sehrHäufigesItem
                 Else
-                    Me.Template = TreeListVorlage.Ist_keine_Vorlage
+                    Me.Favorite = TreeListItemFavorit.keinFavorit
                 End If
             End Set
         End Property

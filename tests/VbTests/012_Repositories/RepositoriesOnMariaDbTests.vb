@@ -255,7 +255,7 @@ Namespace RepositoriesTests
             Dim unit As New TreeLists.TreeListUnitOfWork(ContextFactory)
             Dim list As New Models.TreeLists.TreeList With {.TreeListUID = Guid.NewGuid(), .Titel = "Einkauf", .ShortName = "EK", .EditorUID = editorId}
             unit.Lists.Add(list)
-            unit.Items.Add(New Models.TreeLists.TreeListItem With {.ItemUID = Guid.NewGuid(), .TreeListUID = list.TreeListUID, .Titel = "Papier", .CountPlan = 3})
+            unit.Items.Add(New Models.TreeLists.TreeListItem With {.ItemUID = Guid.NewGuid(), .TreeListUID = list.TreeListUID, .Titel = "Papier", .CountPlan = 3, .IsFavorite = True})
             unit.SaveChanges()
 
             Dim again As New TreeLists.TreeListUnitOfWork(ContextFactory)
@@ -264,6 +264,8 @@ Namespace RepositoriesTests
             Dim item = again.Items.GetListItems(list.TreeListUID).Single()
             Assert.Equal("Papier", item.Titel)
             Assert.Equal(3, item.CountPlan)
+            Assert.True(item.IsFavorite)
+            Assert.Equal(HumanResourcesEnums.TreeListVorlage.keineVorlage, item.Template)
 
             again.Lists.Delete(found)
             again.SaveChanges()
