@@ -174,7 +174,7 @@ Public Class PlansValidator
 
         If intervalStart.HasValue AndAlso intervalEnd.HasValue = False Then
             'interval period only has lower bound
-            Return If(intervalStart <= If(timeStart IsNot Nothing, timeStart, timeEnd), OverlappingTypes.StartTime, OverlappingTypes.None)
+            Return If(intervalStart <= If(timeStart IsNot Nothing, timeStart, timeEnd), OverlappingTypes.StartTime, If(timeEnd Is Nothing OrElse intervalStart < timeEnd, OverlappingTypes.EndTime, OverlappingTypes.None))
         ElseIf intervalStart.HasValue = False AndAlso intervalEnd.HasValue Then
             'interval period only has upper bound
             Return If(If(timeStart IsNot Nothing, timeStart, timeEnd) < intervalEnd, OverlappingTypes.EndTime, OverlappingTypes.None)

@@ -138,5 +138,20 @@ Namespace ViewModelsHR
             Assert.Equal(ContractViolationTypes.None, result.ContractViolations(april.PlanId))
         End Function
 
+        <Fact>
+        Public Sub GetPlanValidationProblems_ReportsAPlanThatRunsIntoALaterPlanWithoutEnd()
+            Dim anna = Guid.NewGuid
+            Dim bert = Guid.NewGuid
+            Dim annaOpen As New Plan With {.PlanId = Guid.NewGuid, .EmploymentId = anna, .Day = #2024-03-04#, .From = #2024-03-04 10:00#}
+            Dim annaAround = NewPlan(anna, #2024-03-04 08:00#, #2024-03-04 12:00#)
+            Dim bertLate As New Plan With {.PlanId = Guid.NewGuid, .EmploymentId = bert, .Day = #2024-03-04#, .From = #2024-03-04 10:00#}
+            Dim bertEarly As New Plan With {.PlanId = Guid.NewGuid, .EmploymentId = bert, .Day = #2024-03-04#, .From = #2024-03-04 06:00#}
+
+            Dim result = NewValidator(New StoredData).GetPlanValidationProblems({annaOpen, annaAround, bertLate, bertEarly})
+
+            Assert.True(result.Overlappings(annaAround.PlanId).IsEndOverlapping)
+            Assert.True(result.Overlappings(bertEarly.PlanId).IsEndOverlapping)
+        End Sub
+
     End Class
 End Namespace
