@@ -92,5 +92,11 @@ Namespace ModelsTests
             Assert.False(Models.Validation.Employments.IsEmploymentOk(1, Nothing, Nothing, Nothing, Nothing, day))
         End Sub
 
+        <Fact>
+        Public Sub EndLimitCountsAPlanThatEndsAfterMidnight()
+            Dim night = NewPlan(#2024-03-04 18:00#, #2024-03-05 00:30#, 6.5, 0)
+            Assert.True(New PlanEndedAfterComponent(New TimeSpan(20, 0, 0)).AppliesToPlan(night, Nothing, Nothing))
+        End Sub
+
     End Class
 End Namespace
