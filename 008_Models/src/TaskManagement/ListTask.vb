@@ -1058,9 +1058,7 @@ Namespace TaskManagement
         ''' <summary>
         ''' Copies the effective values of task, read through its base if it has one, into this
         ''' instance through the setters. If this instance has a base, every changed value is
-        ''' written through to that base too. ParentDeleted, Marker, ShowInMyDay, VisibilityState,
-        ''' ChapterName, GoalName, ChapterId and GoalId are not in the list and keep this instance's
-        ''' current values.
+        ''' written through to that base too.
         ''' </summary>
         Public Sub CopyFrom(task As ListTask)
             With task
@@ -1114,6 +1112,14 @@ Namespace TaskManagement
                 RepeatUID = .RepeatUID
                 StoryId = .StoryId
                 RoadmapId = .RoadmapId
+                ParentDeleted = .ParentDeleted
+                Marker = .Marker
+                ShowInMyDay = .ShowInMyDay
+                VisibilityState = .VisibilityState
+                ChapterName = .ChapterName
+                GoalName = .GoalName
+                ChapterId = .ChapterId
+                GoalId = .GoalId
                 ' Copied through Points rather than Stars. A source Stars value that names no
                 ' TaskPoints member arrives here as P1's value, not as the original number.
                 Points = .Points

@@ -143,5 +143,21 @@ Namespace ModelsTests
             End Try
         End Sub
 
+        <Fact>
+        Public Sub ClonedTaskHoldsItsMarkerVisibilityAndRoadmapPlace()
+            Dim task As New ListTask With {.Name = "Plakate", .Marker = TaskMarkierungen.RoteFahne, .ShowInMyDay = TaskInMyDayAnzeigen.Anzeigen,
+                .VisibilityState = TaskAnzeigeStatus.Ausgeblendet, .ParentDeleted = True,
+                .ChapterId = Guid.NewGuid(), .ChapterName = "Kapitel", .GoalId = Guid.NewGuid(), .GoalName = "Ziel"}
+
+            Dim copy = DirectCast(task.Clone(), ListTask)
+
+            Assert.Equal(TaskMarkierungen.RoteFahne, copy.Marker)
+            Assert.Equal(TaskInMyDayAnzeigen.Anzeigen, copy.ShowInMyDay)
+            Assert.Equal(TaskAnzeigeStatus.Ausgeblendet, copy.VisibilityState)
+            Assert.True(copy.ParentDeleted)
+            Assert.Equal({"Plakate", "Kapitel", "Ziel"}, {copy.Name, copy.ChapterName, copy.GoalName})
+            Assert.Equal({task.ChapterId, task.GoalId}, {copy.ChapterId, copy.GoalId})
+        End Sub
+
     End Class
 End Namespace
