@@ -10,32 +10,48 @@ Namespace Events
 <DataContract()>
 Public Class [Event]
 #Region "Properties"
+    <DataMember()>
     Public Property EventUID As Guid
+    <DataMember()>
     Public Property ParentUID As Guid?
     ''' <summary>
     ''' First Event in a lineage
     ''' </summary>
+    <DataMember()>
     Public Property RootUID As Guid?
 
+    <DataMember()>
     Public Property AmountChildren As Integer
+    <DataMember()>
     Public Property BusinessId As Guid 'Der Bearbeiter (Mandant), dem diese Veranstaltung zugeordnet ist
+    <DataMember()>
     Public Property Color As Integer
 
+    <DataMember()>
     Public Property CostsBudget As Decimal
 
+    <DataMember()>
     Public Property EventEnd As Date
+    <DataMember()>
     Public Property EventEndTime As TimeSpan
+    <DataMember()>
     Public Property EventStart As Date
+    <DataMember()>
     Public Property EventStartTime As TimeSpan
 
     ''' <summary>
     ''' Stored separately; nothing here derives it from EventStart and EventEnd.
     ''' </summary>
+    <DataMember()>
     Public Property HasMultipleDays As Boolean
+    <DataMember()>
     Public Property HoursBudget As Decimal
 
+    <DataMember()>
     Public Property Id As Integer
+    <DataMember()>
     Public Property IdPrefix As String
+    <DataMember()>
     Public Property IdSuffix As String
     ''' <summary>
     ''' A Nothing prefix or suffix formats as empty, e.g. Nothing, 42, "B" gives "-42-B".
@@ -45,45 +61,69 @@ Public Class [Event]
             Return String.Format("{0}-{1}-{2}", IdPrefix, Id, IdSuffix)
         End Get
     End Property
+    <DataMember()>
     Public Property IsTemplate As Boolean
+    <DataMember()>
     Public Property MaximumNumberOfPersons As Integer
+    <DataMember()>
     Public Property MinimumNumberOfPersons As Integer
+    <DataMember()>
     Public Property Name As String
 
 
 
+    <DataMember()>
     Public Property Note As String
+    <DataMember()>
     Public Property PreparationStart As Date?
+    <DataMember()>
     Public Property PreparationEnd As Date?
 
+    <DataMember()>
     Public Property Shortname As String
+    <DataMember()>
     Public Property VisibleInPortal As Boolean
+    <DataMember()>
     Public Property VisibleInPortalFrom As Date
+    <DataMember()>
     Public Property Visibility As EventVisibilities
+    <DataMember()>
     Public Property WishesUntil As Date
 
+    <DataMember()>
     Public Property CategoryUID As Guid?
+    <DataMember()>
     Public Property CategoryName As String
 
 
+    <DataMember()>
     Public Property ContactUID As Guid?
+    <DataMember()>
     Public Property ContactName As String
 
 
+    <DataMember()>
     Public Property CustomerUID As Guid?
+    <DataMember()>
     Public Property CustomerName As String
 
+    <DataMember()>
     Public Property CustomerAddressUID As Guid?
     ''' <summary>
     ''' Name of a CustomerAddress
     ''' </summary>
+    <DataMember()>
     Public Property CustomerAddressName As String
 
+    <DataMember()>
     Public Property GroupUID As Guid?
+    <DataMember()>
     Public Property GroupName As String
 
 
+    <DataMember()>
     Public Property StateUID As Guid?
+    <DataMember()>
     Public Property StateIcon As Byte()
 
 #End Region

@@ -159,5 +159,19 @@ Namespace ModelsTests
             Assert.Equal({task.ChapterId, task.GoalId}, {copy.ChapterId, copy.GoalId})
         End Sub
 
+        <Fact>
+        Public Sub EventCrossesTheDataContractSerializerWithItsValues()
+            Dim sent As New Models.Events.[Event] With {.EventUID = Guid.NewGuid(), .Name = "Sommerfest", .EventStart = #2024-07-06#, .EventStartTime = New TimeSpan(18, 0, 0)}
+            Dim serializer As New Runtime.Serialization.DataContractSerializer(GetType(Models.Events.[Event]))
+            Using stream As New MemoryStream()
+                serializer.WriteObject(stream, sent)
+                stream.Position = 0
+                Dim received = DirectCast(serializer.ReadObject(stream), Models.Events.[Event])
+                Assert.Equal(sent.EventUID, received.EventUID)
+                Assert.Equal("Sommerfest", received.Name)
+                Assert.Equal(#2024-07-06 18:00#, received.StartTime)
+            End Using
+        End Sub
+
     End Class
 End Namespace
