@@ -145,7 +145,7 @@ Namespace MeetingManagement
             If _selectedTop Is Nothing Then Exit Function
             Try
                 ' Protocols linked to the item are removed before the item itself is deleted.
-                Me.ProtocolsViewModel.RemoveAllProtocols(ProtokollLinkTypen.Failed, _selectedTop.TopUID)
+                Me.ProtocolsViewModel.RemoveAllProtocols(ProtokollLinkTypen.Top, _selectedTop.TopUID)
                 Dim deletedTops As List(Of MeetingTop) = Await Task.Factory.StartNew(Function() DeleteTop(_selectedTop))
                 ' Every item DeleteTop returns is dropped from the local list, not only the
                 ' selected one.

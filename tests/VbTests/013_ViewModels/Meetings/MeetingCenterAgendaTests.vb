@@ -15,7 +15,11 @@ Public Class MeetingCenterAgendaTests
             Answer("GetNewUniqueId", Function(a) Guid.NewGuid()).
             Answer("Add", Function(a) Record(added, a)).Answer("Delete", Function(a) Record(deleted, a)).Answer("MarkAsChanged", Function(a) Record(changed, a))
         Dim meetings = New InterfaceFake(Of IMeetingsRepository)().Answer("GetMeeting", Function(a) meeting)
-        Dim repository = New InterfaceFake(Of IMeetingsUnitOfWork)().Answer("get_Tops", Function(a) tops.Instance).Answer("get_Meetings", Function(a) meetings.Instance)
+        Dim firstsProtocol As New Models.Common.Protocol With {.ProtocolUID = Guid.NewGuid()}, deletedProtocols As New List(Of Models.Common.Protocol)
+        Dim protocols = New InterfaceFake(Of Models.Common.IProtocolsRepository)().
+            Answer("GetProtocols", Function(a) If(a.Length = 2 AndAlso a(0).Equals(ProtokollLinkTypen.Top) AndAlso a(1).Equals(first.TopUID), {firstsProtocol}, {})).
+            Answer("Delete", Function(a) Record(deletedProtocols, a))
+        Dim repository = New InterfaceFake(Of IMeetingsUnitOfWork)().Answer("get_Tops", Function(a) tops.Instance).Answer("get_Meetings", Function(a) meetings.Instance).Answer("get_Protocols", Function(a) protocols.Instance)
         Dim user = Guid.NewGuid()
         Dim environment = New InterfaceFake(Of ViewModels.Services.IEnvironmentInfoProvider)().Answer("GetUserEmploymentId", Function(a) user)
         Dim services = New InterfaceFake(Of ViewModels.Services.IServicesFactory)().Answer("GetEnvironmentProvider", Function(a) environment.Instance)
@@ -43,12 +47,13 @@ Public Class MeetingCenterAgendaTests
         viewModel.SelectedTop = first
         Await viewModel.DeleteSelectedTopAsync()
         Assert.Equal({first, sub1}, deleted)
+        Assert.Equal({firstsProtocol}, deletedProtocols)
         Assert.Equal({second}, viewModel.Tops)
         Assert.Same(second, viewModel.SelectedTop)
     End Function
 
-    Private Shared Function Record(list As List(Of MeetingTop), args As Object()) As Object
-        list.Add(DirectCast(args(0), MeetingTop))
+    Private Shared Function Record(Of T)(list As List(Of T), args As Object()) As Object
+        list.Add(DirectCast(args(0), T))
         Return Nothing
     End Function
 
