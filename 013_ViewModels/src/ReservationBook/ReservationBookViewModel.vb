@@ -201,8 +201,9 @@ Namespace ReservationBook
         Public Sub RemoveSelectedReservation()
             If Not IsReservationSelected Then Return
             _repository.ReservationBook.Delete(_selectedReservation)
-            ' Removes the reservation from the visible collection only; _allReservations is
-            ' replaced on the next load.
+            ' Removes the reservation from the full list too, so a later filter change does not
+            ' show it again.
+            _allReservations.Remove(_selectedReservation)
             _reservations.Remove(_selectedReservation)
             SelectedReservation = _reservations.FirstOrDefault()
             OnSaveChanges()

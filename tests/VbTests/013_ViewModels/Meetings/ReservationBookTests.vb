@@ -29,6 +29,11 @@ Public Class ReservationBookTests
 
         viewModel.Rooms.Single(Function(r) r.SelectableObject Is office).IsSelected = False
         Assert.Equal({inHall, beamer}, viewModel.Reservations)
+
+        viewModel.SelectedReservation = beamer
+        viewModel.RemoveSelectedReservation()
+        viewModel.Rooms.Single(Function(r) r.SelectableObject Is office).IsSelected = True
+        Assert.Equal({inHall, inOffice}, viewModel.Reservations)
     End Function
 
     <Fact>
