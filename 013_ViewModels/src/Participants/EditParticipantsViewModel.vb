@@ -210,7 +210,7 @@ Namespace Participants
 		Private _selectEmploymentCommand As ISelectEmploymentCommand
 		Public ReadOnly Property CanAddEmploymentParticipant As Boolean
 			Get
-				Return _selectEmploymentCommand IsNot Nothing
+				Return _selectEmploymentCommand IsNot Nothing AndAlso ObjectSet
 			End Get
 		End Property
 
@@ -220,9 +220,8 @@ Namespace Participants
 				' The TypeIds of the current participants are passed to the selection.
 				Dim employment = _selectEmploymentCommand.GetEmployment(_participants.Select(Function(s) s.TypeId), True, Nothing, Nothing)
 				If employment IsNot Nothing Then
-					' _objectTyp and _objectId must already be set by LoadParticipantsAsync; if
-					' they are empty, .Value throws InvalidOperationException. New participants
-					' start with role Spectator.
+					' CanAddEmploymentParticipant holds only once LoadParticipantsAsync has set
+					' _objectTyp and _objectId. New participants start with role Spectator.
 					participant = New Models.Participants.Participant With {.Id = System.Guid.NewGuid, .ObjectId = _objectId.Value, .ObjectTyp = _objectTyp.Value, .Role = ParticipantRole.Spectator, .Type = ParticipantType.Employment, .TypeColor = employment.EmployeeColor, .TypeId = employment.EmploymentUID, .TypeName = employment.EmployeeName}
 					' The participant goes to the repository before the visible list; selecting it
 					' comes last, after the save.
@@ -242,7 +241,7 @@ Namespace Participants
 		Private _selectTeamCommand As ISelectTeamCommand
 		Public ReadOnly Property CanAddTeamParticipant As Boolean
 			Get
-				Return _selectTeamCommand IsNot Nothing
+				Return _selectTeamCommand IsNot Nothing AndAlso ObjectSet
 			End Get
 		End Property
 

@@ -57,5 +57,16 @@ Namespace DataTests
 
             Assert.Empty(editor.Tasks)
         End Sub
+
+        <Fact>
+        Public Sub AnEmploymentIsOfferedAsParticipantOnlyOnceAStoryIsOpened()
+            Dim commands As New ViewModels.CommandComponentSystem(New InterfaceFake(Of ViewModels.Employees.Command.ISelectEmploymentCommandComponent)().Instance)
+            Dim editor As New ViewModels.TaskManagement.UserStories.EditUserStoryViewModel(New Kernel(Contexts).Get(Of IUserStoryDataComponentSystem)(), Nothing, commands)
+            Assert.False(editor.Participants.CanAddEmploymentParticipant)
+
+            editor.OpenUserStory(New UserStory With {.Id = Guid.NewGuid(), .Name = "Kasse"}).Wait()
+
+            Assert.True(editor.Participants.CanAddEmploymentParticipant)
+        End Sub
     End Class
 End Namespace
