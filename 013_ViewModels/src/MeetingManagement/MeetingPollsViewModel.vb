@@ -323,6 +323,7 @@ Public Class MeetingPollsViewModel
         For Each vote In theVotes
             _repository.PollVotes.Delete(vote)
         Next
+        _polls.Remove(_selectedPoll)
         HasChanges = True
         OnSaveChanges()
         SelectedPoll = _polls?.FirstOrDefault()
@@ -356,6 +357,8 @@ Public Class MeetingPollsViewModel
         For Each vote In theVotes
             _repository.PollVotes.Delete(vote)
         Next
+        _allOptions?.Remove(_selectedOption)
+        _pollOptions.Remove(_selectedOption)
         HasChanges = True
         OnSaveChanges()
         SelectedOption = _pollOptions?.FirstOrDefault()

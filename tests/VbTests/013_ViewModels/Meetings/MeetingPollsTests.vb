@@ -28,6 +28,11 @@ Public Class MeetingPollsTests
         viewModel.CreateNewOption()
         Assert.Equal(6, viewModel.SelectedOption.SortId)
         Assert.Empty(viewModel.Votes)
+
+        viewModel.DeleteSelectedOption()
+        Assert.Equal({no, yes}, viewModel.PollOptions)
+        viewModel.DeleteSelectedPoll()
+        Assert.Empty(viewModel.Polls)
     End Sub
 
 End Class
