@@ -16,7 +16,7 @@ Partial Public Class RechnungsManagerImportViewModel
             Dim userSichtbarkeit As Integer
             ' With no joined row, FirstOrDefaultAsync yields 0, so only accounts at level 0 or
             ' below pass.
-            userSichtbarkeit = Await Dbx.FST_BenutzerSet.Join(Dbx.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID, Function(y) y.BeschäftigungUID,
+            userSichtbarkeit = Await Dbx.FST_BenutzerSet.Where(Function(x) x.BeschäftigungUID = _userEmploymentUID).Join(Dbx.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID, Function(y) y.BeschäftigungUID,
                                                               Function(x, y) y.Sichtbarkeitsberechtigung).FirstOrDefaultAsync
 
             ' AndAlso binds tighter than OrElse, so accounts with an empty BetriebUID are listed
