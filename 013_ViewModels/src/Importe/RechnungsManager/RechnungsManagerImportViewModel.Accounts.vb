@@ -29,7 +29,7 @@ Partial Public Class RechnungsManagerImportViewModel
         Using Dbx = _contextFactory.Invoke()
             Dbx.Database.Connection.Open()
             Dim userSichtbarkeit As Integer
-            userSichtbarkeit = Await Dbx.FST_BenutzerSet.Join(Dbx.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID, Function(y) y.BeschäftigungUID,
+            userSichtbarkeit = Await Dbx.FST_BenutzerSet.Where(Function(x) x.BeschäftigungUID = _userEmploymentUID).Join(Dbx.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID, Function(y) y.BeschäftigungUID,
                                                               Function(x, y) y.Sichtbarkeitsberechtigung).FirstOrDefaultAsync
 
             Return Await Dbx.KontenSet.Where(Function(x) x.Aktiv AndAlso x.Sichtbarkeitslevel <= userSichtbarkeit).Select(Function(y) New NameValuePair(Of Guid)() With {.Color = y.Farbe, .Name = y.Bezeichnung, .Value = y.BuchungskontoUID}).ToListAsync

@@ -84,15 +84,18 @@ Namespace ViewModelsImporte
             Dim manager As New Lorvator.DataModels.HumanResources.ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = Guid.NewGuid(), .Sichtbarkeitsberechtigung = 2}
             Dim users = {clerk, manager}.Select(Function(x) New Lorvator.DataModels.HumanResources.FST_Benutzer With {.BenutzerUID = Guid.NewGuid(), .BeschäftigungUID = x.BeschäftigungUID}).ToArray()
             Dim safe As New Lorvator.DataModels.HumanResources.Geldkonten With {.GeldkontoUID = Guid.NewGuid(), .BetriebUID = business, .Bezeichnung = "Tresor", .Sichtbarkeitslevel = 2}
-            Store(clerk, manager, users(0), users(1), safe)
+            Dim reserve As New Lorvator.DataModels.HumanResources.Konten With {.BuchungskontoUID = Guid.NewGuid(), .Aktiv = True, .Bezeichnung = "Rücklagen", .Sichtbarkeitslevel = 2}
+            Store(clerk, manager, users(0), users(1), safe, reserve)
             Try
                 For Each employment In {clerk, manager}
                     Dim viewModel As New RechnungsManagerImportViewModel(Contexts.ContextFactory, {business}, employment.BeschäftigungUID, New Rethrowing(), Function(file) Nothing, Nothing, Nothing)
                     Await viewModel.LoadDataAsync()
                     Assert.Equal(employment Is manager, viewModel.MoneyAccounts.Any(Function(x) x.Value = safe.GeldkontoUID))
+                    Assert.Equal(employment Is manager, viewModel.Accounts.Any(Function(x) x.Value = reserve.BuchungskontoUID))
                 Next
             Finally
                 RemoveRows(Function(c) c.GeldkontenSet, Function(x) x.GeldkontoUID = safe.GeldkontoUID)
+                RemoveRows(Function(c) c.KontenSet, Function(x) x.BuchungskontoUID = reserve.BuchungskontoUID)
                 Dim ids = users.Select(Function(x) x.BenutzerUID).ToList()
                 RemoveRows(Function(c) c.FST_BenutzerSet, Function(x) ids.Contains(x.BenutzerUID))
                 RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) x.BeschäftigungUID = clerk.BeschäftigungUID OrElse x.BeschäftigungUID = manager.BeschäftigungUID)
