@@ -66,7 +66,7 @@ Namespace Mails.Detail
                     OnPropertyChanged(NameOf(IsMailSelected))
                     OnPropertyChanged(NameOf(Titel))
                     OnPropertyChanged(NameOf(Note))
-                    OnPropertyChanged(NameOf(Visibilities))
+                    OnPropertyChanged(NameOf(Visibility))
                     OnPropertyChanged(NameOf(State))
                     OnPropertyChanged(NameOf(CategoryGroupName))
                     OnPropertyChanged(NameOf(LinkTyp))
