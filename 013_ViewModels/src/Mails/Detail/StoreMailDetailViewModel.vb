@@ -197,7 +197,7 @@ Namespace Mails.Detail
         Private Function GetLinkName(linkTyp As HumanResourcesEnums.MailLinkTypen, linkId As Guid) As String
             ' With no name command available, this returns Nothing for every link type, including
             ' None.
-            Dim getObjectName As IGetObjectNameCommand = _commands.GetGetObjectNameCommand()
+            Dim getObjectName As IGetObjectNameCommand = _commands?.GetGetObjectNameCommand()
             If getObjectName Is Nothing Then Return Nothing
             Select Case linkTyp
                 ' None needs no lookup and shows the localized "none" text.
@@ -238,15 +238,15 @@ Namespace Mails.Detail
                 If Not IsMailSelected Then Return False
                 Select Case _mail.LinkTyp
                     Case HumanResourcesEnums.MailLinkTypen.Customer
-                        Return _commands.GetSelectCustomerCommand() IsNot Nothing
+                        Return _commands?.GetSelectCustomerCommand() IsNot Nothing
                     Case HumanResourcesEnums.MailLinkTypen.Contact
-                        Return _commands.GetSelectCustomerContactCommand() IsNot Nothing
+                        Return _commands?.GetSelectCustomerContactCommand() IsNot Nothing
                     Case HumanResourcesEnums.MailLinkTypen.Employee
-                        Return _commands.GetSelectEmploymentCommand() IsNot Nothing
+                        Return _commands?.GetSelectEmploymentCommand() IsNot Nothing
                     Case HumanResourcesEnums.MailLinkTypen.CustomerProject
-                        Return _commands.GetSelectCustomerProjectCommand() IsNot Nothing
+                        Return _commands?.GetSelectCustomerProjectCommand() IsNot Nothing
                     Case HumanResourcesEnums.MailLinkTypen.Meeting
-                        Return _commands.GetSelectMeetingCommand() IsNot Nothing
+                        Return _commands?.GetSelectMeetingCommand() IsNot Nothing
                 End Select
                 Return False
             End Get

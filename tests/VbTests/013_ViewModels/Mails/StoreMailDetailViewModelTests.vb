@@ -4,12 +4,28 @@ Namespace ViewModelsMails
         <Xunit.Fact>
         Public Async Function ASelectedMailAnnouncesItsVisibility() As Task
             Dim mail As New Models.Mails.Mail With {.Id = Guid.NewGuid(), .Visibility = HumanResourcesEnums.Sichtbarkeitslevel.Manager}
-            Dim mails = New InterfaceFake(Of Models.Mails.IMailsRepository)().Answer("GetMail", Function(a) mail)
-            Dim viewModel As New ViewModels.Mails.Detail.StoreMailDetailViewModel(New InterfaceFake(Of Models.Mails.IMailsUnitOfWork)().Answer("get_Mails", Function(a) mails.Instance).Instance, Nothing, New InterfaceFake(Of ViewModels.Mails.IMailsCommandsFactory)().Instance)
+            Dim viewModel = NewViewModel(mail, New InterfaceFake(Of ViewModels.Mails.IMailsCommandsFactory)().Instance)
             Dim announced As New List(Of String)
             AddHandler viewModel.PropertyChanged, Sub(sender, e) announced.Add(e.PropertyName)
             Await viewModel.TrySetMailAsync(mail)
             Xunit.Assert.Contains(NameOf(viewModel.Visibility), announced)
+        End Function
+
+        <Xunit.Fact>
+        Public Async Function AMailLinkedToACustomerIsShownWithoutACommandsFactory() As Task
+            Dim mail As New Models.Mails.Mail With {.Id = Guid.NewGuid(), .LinkTyp = HumanResourcesEnums.MailLinkTypen.Customer, .LinkId = Guid.NewGuid()}
+            Dim viewModel = NewViewModel(mail, Nothing)
+            Dim announced As New List(Of String)
+            AddHandler viewModel.PropertyChanged, Sub(sender, e) announced.Add(e.PropertyName)
+            Await viewModel.TrySetMailAsync(mail)
+            Await DataTests.MariaDb.WaitFor(Function() announced.Contains(NameOf(viewModel.IsLinkNotOk)))
+            Xunit.Assert.True(viewModel.IsLinkNotOk)
+            Xunit.Assert.False(viewModel.CanSetLink)
+        End Function
+
+        Private Shared Function NewViewModel(mail As Models.Mails.Mail, commands As ViewModels.Mails.IMailsCommandsFactory) As ViewModels.Mails.Detail.StoreMailDetailViewModel
+            Dim mails = New InterfaceFake(Of Models.Mails.IMailsRepository)().Answer("GetMail", Function(a) mail)
+            Return New ViewModels.Mails.Detail.StoreMailDetailViewModel(New InterfaceFake(Of Models.Mails.IMailsUnitOfWork)().Answer("get_Mails", Function(a) mails.Instance).Instance, Nothing, commands)
         End Function
     End Class
 End Namespace
