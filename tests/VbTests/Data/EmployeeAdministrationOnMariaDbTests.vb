@@ -232,5 +232,17 @@ Namespace DataTests
                     Assert.Equal({28.0}, New Host().Open(_employment.BeschäftigungUID).EmploymentAnualDatas.Select(Function(y) y.AnualHolidays))
                 End Sub, stored)
         End Sub
+
+        <Fact>
+        Public Sub TheEmploymentColourMarksAChangeOnlyWhenItDiffers()
+            WithStored(
+                Sub()
+                    Dim viewModel = New Host().Open(_employment.BeschäftigungUID)
+                    viewModel.EmploymentColor = viewModel.EmploymentColor
+                    Assert.False(viewModel.HasChanges)
+                    viewModel.EmploymentColor = Drawing.Color.Teal.ToArgb()
+                    Assert.True(viewModel.HasChanges)
+                End Sub)
+        End Sub
     End Class
 End Namespace
