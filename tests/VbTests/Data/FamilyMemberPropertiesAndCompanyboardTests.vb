@@ -77,7 +77,10 @@ Namespace DataTests
 
                 viewModel = New Host().Open(employment.BeschäftigungUID)
                 Assert.Empty(Host.ValuesOf(viewModel, "Mia"))
+                Dim announced As New List(Of String)
+                AddHandler viewModel.PropertyChanged, Sub(sender, e) announced.Add(e.PropertyName)
                 Assert.Equal({"Pollen"}, Host.ValuesOf(viewModel, "Tom"))
+                Assert.Contains(NameOf(viewModel.CanDeleteFamilyMemberProperty), announced)
             Finally
                 RemoveRows(Function(c) c.ADR_FamilienmitgliedPropertiesSet, Function(p) p.PropertyUID = allergy.PropertyUID)
                 Using context = Contexts.ContextFactory.Invoke()
