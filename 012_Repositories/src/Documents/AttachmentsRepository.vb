@@ -79,9 +79,9 @@ Partial Public Class AttachmentsRepository
             ' ToList runs the query while the context is still open. The in-memory part below
             ' stays lazy and reads the pending sets only when the result is enumerated.
             unchanged = GetAttachments(entities).Where(Function(x) Not excludedIds.Contains(
-                x.Id) AndAlso CInt(x.LinkType) = linkType AndAlso x.LinkUID = linkUID).ToList()
+                x.Id) AndAlso CInt(x.LinkType) = linkType AndAlso x.LinkUID = linkUID AndAlso CInt(x.Visibility) <= visibilityLevel).ToList()
             added = _changedAttachments.Union(_newAttachments).Where(Function(x) _
-                x.LinkType = linkType AndAlso x.LinkUID = linkUID AndAlso Not _deletedAttachments.Contains(x.Id))
+                x.LinkType = linkType AndAlso x.LinkUID = linkUID AndAlso x.Visibility <= visibilityLevel AndAlso Not _deletedAttachments.Contains(x.Id))
         End Using
         Return unchanged.Union(added)
     End Function

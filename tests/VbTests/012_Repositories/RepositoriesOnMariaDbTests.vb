@@ -527,5 +527,20 @@ Namespace RepositoriesTests
                 Write(Data.Entity.EntityState.Deleted, {english, category, group})
             End Try
         End Sub
+
+        <Fact>
+        Public Sub AttachmentsAboveTheRequestedVisibilityAreLeftOut()
+            Dim linkId = Guid.NewGuid()
+            Dim stored As New Anhänge With {.AnhangUID = Guid.NewGuid(), .LinkTyp = AnhangLinkTypen.KundeProjekt, .LinkUID = linkId, .Titel = "Gehälter", .SichtbarkeitsLevel = Sichtbarkeitslevel.Manager, .ErstelltAm = #2031-03-03#}
+            Store(stored)
+            Try
+                Dim attachments As New Documents.AttachmentsRepository(ContextFactory)
+                attachments.Add(New Models.Documents.Document With {.Id = Guid.NewGuid(), .LinkType = AnhangLinkTypen.KundeProjekt, .LinkUID = linkId, .Name = "Prämien", .Visibility = Sichtbarkeitslevel.Manager})
+                Assert.Empty(attachments.GetAttachments(AnhangLinkTypen.KundeProjekt, linkId, Sichtbarkeitslevel.Leiter))
+                Assert.Equal(2, attachments.GetAttachments(AnhangLinkTypen.KundeProjekt, linkId, Sichtbarkeitslevel.Manager).Count())
+            Finally
+                Write(Data.Entity.EntityState.Deleted, {stored})
+            End Try
+        End Sub
     End Class
 End Namespace
