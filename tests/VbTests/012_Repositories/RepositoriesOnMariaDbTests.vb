@@ -542,5 +542,23 @@ Namespace RepositoriesTests
                 Write(Data.Entity.EntityState.Deleted, {stored})
             End Try
         End Sub
+
+        <Fact>
+        Public Sub APlanSearchGivesEachApplicabilityItsBusinessDepartmentWorkplaceAndActivity()
+            Dim workplace As New FST_Arbeitsplätze With {.ArbeitsplatzUID = Guid.NewGuid(), .Bezeichnung = "Bar", .BetriebUID = Guid.NewGuid(), .AbteilungUID = Guid.NewGuid()}
+            Dim plan As New Pläne With {.PlanUID = Guid.NewGuid(), .Buchungsdatum = #2031-06-02#, .ArbeitsplatzUID = workplace.ArbeitsplatzUID}
+            Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = Guid.NewGuid(), .StammbetriebUID = Guid.NewGuid(), .Status = 2}
+            Dim applicability As New ADR_Einsetzbarkeiten With {.EinsetzbarkeitUID = Guid.NewGuid(), .BeschäftigungUID = employment.BeschäftigungUID, .BetriebUID = workplace.BetriebUID,
+                                                                .AbteilungUID = workplace.AbteilungUID, .ArbeitsplatzUID = workplace.ArbeitsplatzUID, .TätigkeitUID = Guid.NewGuid(), .Mo = True}
+            Dim rows As Object() = {workplace, plan, employment, New ADR With {.MitarbeiterUID = employment.MitarbeiterUID, .Name = "Ried", .Vorname = "Jana", .Rufname = "Jana"}, applicability}
+            Store(rows)
+            Try
+                Dim found = New Employees.Search.SearchEmploymentRepository(ContextFactory).SearchByPlan(plan.PlanUID).Single()
+                Dim info = found.WeekDayInfos(DayOfWeek.Monday).Applicabilities.Single()
+                Assert.Equal({workplace.BetriebUID, workplace.AbteilungUID, workplace.ArbeitsplatzUID, applicability.TätigkeitUID}, {info.BusinessId, info.DepartmentId, info.WorkplaceId, info.ActivityId})
+            Finally
+                Write(Data.Entity.EntityState.Deleted, rows)
+            End Try
+        End Sub
     End Class
 End Namespace

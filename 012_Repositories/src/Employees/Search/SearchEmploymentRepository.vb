@@ -365,6 +365,7 @@ Namespace Employees.Search
 				Select(Function(einsetzbarkeit) New Applicabilitiy With {
 					  .ApplicabilitiyId = einsetzbarkeit.EinsetzbarkeitUID,
 					  .EmploymentId = einsetzbarkeit.BeschäftigungUID,
+					  .BusinessId = einsetzbarkeit.BetriebUID, .DepartmentId = einsetzbarkeit.AbteilungUID, .WorkplaceId = einsetzbarkeit.ArbeitsplatzUID, .ActivityId = einsetzbarkeit.TätigkeitUID,
 					  .MondayPossibility = New ApplicabilityTimePossibility() With {.Day = DayOfWeek.Monday, .From = einsetzbarkeit.MoVon, .Possible = einsetzbarkeit.Mo, .Until = einsetzbarkeit.MoBis},
 					  .TuesdayPossibility = New ApplicabilityTimePossibility() With {.Day = DayOfWeek.Tuesday, .From = einsetzbarkeit.DiVon, .Possible = einsetzbarkeit.Di, .Until = einsetzbarkeit.DiBis},
 					  .WednesdayPossibility = New ApplicabilityTimePossibility() With {.Day = DayOfWeek.Wednesday, .From = einsetzbarkeit.MiVon, .Possible = einsetzbarkeit.Mi, .Until = einsetzbarkeit.MiBis},
