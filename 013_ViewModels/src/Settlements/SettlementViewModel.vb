@@ -131,7 +131,7 @@ Namespace Settlements
 
             ' The state list is built once here from the enum, so BatchStates never changes
             ' afterwards.
-            _settlementStates = NameValuePair(Of AbrechnungslaufStatuswerte).CreateList(Function(x) enumNamesConverter.GetName(x), Function(x) CInt(x.Value))
+            _settlementStates = NameValuePair(Of AbrechnungslaufStatuswerte).CreateList(Function(x) enumNamesConverter?.GetName(x), Function(x) CInt(x.Value))
         End Sub
 
 #Region "Companies"

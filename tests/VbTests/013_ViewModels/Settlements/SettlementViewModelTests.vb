@@ -38,6 +38,12 @@ Namespace ViewModelsSettlements
             Assert.True(vm.CanSaveChanges)
         End Function
 
+        <Fact>
+        Public Sub WithoutAnEnumNamesService_TheBatchStatesAreStillListed()
+            Dim vm As New SettlementViewModel(New SettlementData(), Guid.NewGuid, {})
+            Assert.Equal([Enum].GetValues(GetType(AbrechnungslaufStatuswerte)).Length, vm.BatchStates.Count)
+        End Sub
+
         Private Shared Async Function WaitFor(condition As Func(Of Boolean)) As Task
             For i = 1 To 200
                 If condition() Then Return
