@@ -63,14 +63,11 @@ Namespace CustomerManagement
             Dim result = _newContacts.Where(Function(x) ids.Contains(x.ContactUID))
 
             If result Is Nothing Then result = _changedContacts.Where(Function(x) ids.Contains(x.ContactUID))
-            ' The database is queried only when no pending new contact matches. Otherwise just the
-            ' new matches are returned, and this lazy result reflects the pending set when it is
-            ' enumerated.
-            If result Is Nothing OrElse result.Count = 0 Then
-                Using context = _contextFactory.Invoke()
-                    result = GetContacts(context).Where(Function(x) ids.Contains(x.ContactUID)).ToList
-                End Using
-            End If
+            ' The stored contacts are added to the pending new matches; a new contact has no row
+            ' yet, so none is listed twice.
+            Using context = _contextFactory.Invoke()
+                result = result.Concat(GetContacts(context).Where(Function(x) ids.Contains(x.ContactUID))).ToList
+            End Using
 
             Return result
         End Function
@@ -81,7 +78,7 @@ Namespace CustomerManagement
             If result Is Nothing Then result = _changedContacts.Where(Function(x) ids.Contains(x.ContactUID))
             ' Same rule as the overload without a context, but it uses the caller's context, which
             ' stays open after the call.
-            If result Is Nothing OrElse result.Count = 0 Then result = GetContacts(context).Where(Function(x) ids.Contains(x.ContactUID)).ToList
+            result = result.Concat(GetContacts(context).Where(Function(x) ids.Contains(x.ContactUID))).ToList
 
             Return result
         End Function

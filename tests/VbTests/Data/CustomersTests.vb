@@ -70,6 +70,22 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub ContactsByIdHoldAPendingNewContactAndAStoredOne()
+            Dim customerId = Guid.NewGuid()
+            Dim contacts As New ContactsRepository(Contexts.ContextFactory)
+            Dim stored As New Contact With {.ContactUID = Guid.NewGuid(), .CustomerUID = customerId, .Firstname = "Eva", .Lastname = "Sommer", .SortId = 1}
+            contacts.Add(stored)
+            contacts.SaveChanges()
+            Try
+                Dim pending As New Contact With {.ContactUID = Guid.NewGuid(), .CustomerUID = customerId, .Firstname = "Paul", .Lastname = "Sommer", .SortId = 2}
+                contacts.Add(pending)
+                Assert.Equal({"Eva", "Paul"}, contacts.GetContacts({stored.ContactUID, pending.ContactUID}).Select(Function(c) c.Firstname).OrderBy(Function(n) n))
+            Finally
+                RemoveRows(Function(c) c.AnsprechpartnerSet, Function(x) x.KundeUID = customerId)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub ContactWaysOfAContactShowTheirState()
             Dim state As New Statuswerte With {.StatusUID = Guid.NewGuid(), .Bezeichnung = "Bevorzugt", .Kürzel = "BV", .Farbe = 65280}
             Store(state)
