@@ -43,10 +43,10 @@ Public Class PostsRepository
       ' context instead of one per query.
       context.Database.Connection.Open()
       SaveChanges(context)
-      ' The pending entities are already attached to the context at this point, so clearing the
-      ' sets does not remove them from this save.
-      ClearChanges()
       context.SaveChanges()
+      ' Cleared only after the database accepted the save, so a failed save keeps the pending
+      ' work for another attempt.
+      ClearChanges()
     End Using
   End Sub
 

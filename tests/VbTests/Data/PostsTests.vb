@@ -45,5 +45,24 @@ Namespace DataTests
                 RemoveRows(Function(c) c.ADRSet, Function(x) x.MitarbeiterUID = employee.MitarbeiterUID OrElse x.MitarbeiterUID = linked.MitarbeiterUID)
             End Try
         End Sub
+
+        <Fact>
+        Public Sub APostWhoseSaveFailedIsSavedByTheNextSave()
+            Dim id = Guid.NewGuid()
+            Store(New Posts With {.PostUID = id, .ErstelltZeitpunkt = Date.Now})
+            Try
+                Dim posts As New Repositories.Posts.PostsRepository(Contexts.ContextFactory)
+                posts.Add(New Post With {.Id = id, .RootId = Guid.NewGuid(), .CreatorId = Guid.NewGuid(), .Text = "Raum 3 ist frei"})
+                Assert.ThrowsAny(Of Exception)(Sub() posts.SaveChanges())
+                RemoveRows(Function(c) c.PostsSet, Function(x) x.PostUID = id)
+
+                posts.SaveChanges()
+                Using context = Contexts.ContextFactory.Invoke()
+                    Assert.Equal("Raum 3 ist frei", context.PostsSet.Find(id)?.Text)
+                End Using
+            Finally
+                RemoveRows(Function(c) c.PostsSet, Function(x) x.PostUID = id)
+            End Try
+        End Sub
     End Class
 End Namespace
