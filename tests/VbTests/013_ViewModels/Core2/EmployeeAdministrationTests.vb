@@ -123,6 +123,14 @@ Namespace Core2
             Assert.Equal("Berlin", vm.AddressTown)
         End Sub
 
+        <Fact>
+        Public Sub SetEmploymentUIDAsync_ReportsALoadThatThrowsAndKeepsTheShownEmployment()
+            ' No employment repository, so the load throws as it does when the store is unreachable.
+            Dim vm = Create(New Store)
+            Assert.False(vm.SetEmploymentUIDAsync(Guid.NewGuid()).Result)
+            Assert.Equal(Guid.Empty, vm.EmploymentUID)
+        End Sub
+
     End Class
 
 End Namespace
