@@ -926,9 +926,9 @@ Partial Public Class EmployeeAdministrationViewModel
         If anualData Is Nothing Then
             isEdit = False
             ' A new entry starts with 8 hours per holiday, a monthly calculation base and zero
-            ' residual, expired, compensated, previously taken and flat values. It is linked to
-            ' the current employment by EmploymentUID before the dialog sees it.
-            anualData = New AnualData With {.EmploymentUID = EmploymentUID, .ResidualHolidays = 0.0, .ExpiredHolidays = 0.0, .HoursPerHoliday = 8.0, .HolidayCompensation = 0.0, .HolidayCalculationBase = UrlaubsberechnungsbasisEnum.Monate, .FullMonthFromDays = ContactVisibilityLevel, .TakenHolidaysPreviousEmployment = 0, .FlatHours = 0.0}
+            ' residual, expired, compensated, full-month day, previously taken and flat values. It
+            ' is linked to the current employment by EmploymentUID before the dialog sees it.
+            anualData = New AnualData With {.EmploymentUID = EmploymentUID, .ResidualHolidays = 0.0, .ExpiredHolidays = 0.0, .HoursPerHoliday = 8.0, .HolidayCompensation = 0.0, .HolidayCalculationBase = UrlaubsberechnungsbasisEnum.Monate, .FullMonthFromDays = 0, .TakenHolidaysPreviousEmployment = 0, .FlatHours = 0.0}
         Else
             ' When editing, the entry's own year is taken out so that only the other entries'
             ' years are passed. List.Remove drops only the first match, so if two entries share

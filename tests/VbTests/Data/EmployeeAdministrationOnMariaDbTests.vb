@@ -211,8 +211,14 @@ Namespace DataTests
                             shown = DirectCast(args(4), Models.EmployeesAdministration.Employment.AnualData)
                             Return False
                         End Function).Instance}
-                    host.Open(_employment.BeschäftigungUID).AddEditAnualData(Nothing)
+                    Dim viewModel = host.Open(_employment.BeschäftigungUID)
+                    viewModel.AddEditAnualData(Nothing)
                     Assert.Equal(_employment.BeschäftigungUID, shown.EmploymentUID)
+                    ' A contact added and selected later leaves the new entry's full-month days alone.
+                    viewModel.AddContact()
+                    viewModel.ContactVisibilityLevel = Sichtbarkeitslevel.Manager
+                    viewModel.AddEditAnualData(Nothing)
+                    Assert.Equal(0, shown.FullMonthFromDays)
                 End Sub)
         End Sub
 
