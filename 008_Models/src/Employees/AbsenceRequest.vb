@@ -27,7 +27,7 @@ Namespace Employees
     ''' <summary>
     ''' welch Zeitkontofaktor 
     ''' </summary>
-    Public Property AbsenceReasonTimeAccountFactor As Integer
+    Public Property AbsenceReasonTimeAccountFactor As Double
     ''' <summary>
     ''' Notiz
     ''' </summary>

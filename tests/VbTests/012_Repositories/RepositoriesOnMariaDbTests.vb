@@ -184,11 +184,11 @@ Namespace RepositoriesTests
             Store(employee, employment, reason)
 
             Dim absences As New Employees.AbsencesRepository(ContextFactory)
-            absences.Request(New Models.Employees.AbsenceRequest With {.EmploymentId = employment.BeschäftigungUID, .AbsenceReasonId = reason.FehlgrundUID, .From = #2031-03-03#, .Until = #2031-03-09#, .Note = "Sommer"})
+            absences.Request(New Models.Employees.AbsenceRequest With {.EmploymentId = employment.BeschäftigungUID, .AbsenceReasonId = reason.FehlgrundUID, .From = #2031-03-03#, .Until = #2031-03-09#, .Note = "Sommer", .AbsenceReasonTimeAccountFactor = 0.5})
 
             Dim days = absences.GetAbsences({employment.BeschäftigungUID}, #2031-03-01#, #2031-03-31#).OrderBy(Function(a) a.Day).ToList()
             Assert.Equal({3, 4, 5, 6, 7}, days.Select(Function(a) a.Day.Day).ToArray())
-            Assert.All(days, Sub(a) Assert.Equal("Urlaub", a.ReasonName))
+            Assert.All(days, Sub(a) Assert.Equal(("Urlaub", 0.5), (a.ReasonName, a.ReasonTimeAccountsFactor)))
             Assert.Equal("Tim", days(0).EmploymentName)
             Assert.Single(days.Select(Function(a) a.GroupUID).Distinct())
         End Sub
