@@ -431,10 +431,10 @@ Public Class WorktimeGridViewModel
             Return _correctionRequest?.State
         End Get
         Set(value As ZeitenStatusEinsatz?)
-            ' Unlike the other setters, Nothing gets through this check whenever a state is
-            ' stored, and it is then written as Bestätigt.
-            If HasCorrectionRequest AndAlso Not Equals(_correctionRequest?.State, value) Then
-                _correctionRequest.State = If(value, ZeitenStatusEinsatz.Bestätigt)
+            ' A Nothing value is skipped the same way as in State, because the comparison yields
+            ' Nothing and the branch is not taken.
+            If HasCorrectionRequest AndAlso _correctionRequest.State <> value Then
+                _correctionRequest.State = value.Value
                 OnCorrectionChanged()
             End If
         End Set
