@@ -7,8 +7,8 @@ Imports ViewModels.Stampings
 Namespace Stampingmodels
 ''' <summary>
 ''' Resolves the clock-in time from the stamped start according to the model's from-rounding mode.
-''' The planned-start mode changes model.FromRoundingMode on the caller's instance, so later calls
-''' with the same model round without looking at the plan.
+''' The planned-start mode leaves model.FromRoundingMode as it is, so one model serves many
+''' worktimes.
 ''' </summary>
 Public Class StampmodelsCalculator
     Public Function GetRoundedFromTime(ByVal model As Stampingmodel, ByVal worktime As Worktime) As Date
@@ -18,20 +18,18 @@ Public Class StampmodelsCalculator
             Case EVonZeitenRunden.MitAbrundung
                 Return RoundTime(worktime.StampedStart, model.FromRoundingIntervall.GetValueOrDefault, model.FromRoundingOff.GetValueOrDefault)
             ' A stamp earlier than the planned start snaps to the planned start. Otherwise the
-            ' method switches the mode to plain rounding and recurses once.
+            ' stamp is rounded as in plain rounding.
             Case EVonZeitenRunden.MitAbrundungOrPlanbeginn
                 If Not worktime.PlanStart = Date.MinValue Then
                     If worktime.StampedStart < worktime.PlanStart Then
                         Return If(worktime.PlanStart, Date.MinValue)
                     Else
-                        model.FromRoundingMode = EVonZeitenRunden.MitAbrundung
-                        Return GetRoundedFromTime(model, worktime)
+                        Return RoundTime(worktime.StampedStart, model.FromRoundingIntervall.GetValueOrDefault, model.FromRoundingOff.GetValueOrDefault)
                     End If
                 Else
-                    model.FromRoundingMode = EVonZeitenRunden.MitAbrundung
                     ' The worktime passed in gets its plan start overwritten with Date.MinValue.
                     worktime.PlanStart = Date.MinValue
-                    Return GetRoundedFromTime(model, worktime)
+                    Return RoundTime(worktime.StampedStart, model.FromRoundingIntervall.GetValueOrDefault, model.FromRoundingOff.GetValueOrDefault)
                 End If
             Case Else
                 Return worktime.StampedStart
@@ -59,7 +57,7 @@ Public Class StampmodelsCalculator
 
     ''' <summary>
     ''' Returns Nothing when there is no worktime or no stamped end. Like the from-time method, the
-    ''' planned-end mode rewrites model.UntilRoundingMode on the caller's instance.
+    ''' planned-end mode leaves model.UntilRoundingMode as it is.
     ''' </summary>
     Public Function GetRoundedUntilTime(ByVal model As Stampingmodel, ByVal worktime As Worktime) As Date?
 
@@ -78,13 +76,11 @@ Public Class StampmodelsCalculator
                     If worktime.StampedEnd > worktime.PlanEnd Then
                         Return worktime.PlanEnd
                     Else
-                        model.UntilRoundingMode = EBisZeitenRunden.MitAufrundung
-                        Return GetRoundedUntilTime(model, worktime)
+                        Return RoundTime(worktime.StampedEnd.Value, model.UntilRoundingIntervall.GetValueOrDefault, model.UntilRoundingOff.GetValueOrDefault)
                     End If
                 Else
-                    model.UntilRoundingMode = EBisZeitenRunden.MitAufrundung
                     worktime.PlanEnd = Date.MinValue
-                    Return GetRoundedUntilTime(model, worktime)
+                    Return RoundTime(worktime.StampedEnd.Value, model.UntilRoundingIntervall.GetValueOrDefault, model.UntilRoundingOff.GetValueOrDefault)
                 End If
             Case Else
                 Return worktime.StampedEnd
