@@ -136,7 +136,7 @@ Namespace Mails.Detail
 
         Public ReadOnly Property CategoryGroupName As String
             Get
-                Dim sizes = ServicesFactory.GetLocalizationService()
+                Dim sizes = ServicesFactory?.GetLocalizationService()
                 Return String.Format("{0} / {1}",
                     If(_mail Is Nothing OrElse Not _mail.CategoryId.HasValue, sizes?.NoCategoryLongName, _mail.CategoryName),
                     If(_mail Is Nothing OrElse Not _mail.GroupId.HasValue, sizes?.NoGroupLongName, _mail.GroupName))

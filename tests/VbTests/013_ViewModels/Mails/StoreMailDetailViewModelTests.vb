@@ -23,6 +23,14 @@ Namespace ViewModelsMails
             Xunit.Assert.False(viewModel.CanSetLink)
         End Function
 
+        <Xunit.Fact>
+        Public Async Function AMailShowsItsCategoryAndGroupWithoutServices() As Task
+            Dim mail As New Models.Mails.Mail With {.Id = Guid.NewGuid(), .CategoryId = Guid.NewGuid(), .CategoryName = "Angebot", .GroupId = Guid.NewGuid(), .GroupName = "Vertrieb"}
+            Dim viewModel = NewViewModel(mail, Nothing)
+            Await viewModel.TrySetMailAsync(mail)
+            Xunit.Assert.Equal("Angebot / Vertrieb", viewModel.CategoryGroupName)
+        End Function
+
         Private Shared Function NewViewModel(mail As Models.Mails.Mail, commands As ViewModels.Mails.IMailsCommandsFactory) As ViewModels.Mails.Detail.StoreMailDetailViewModel
             Dim mails = New InterfaceFake(Of Models.Mails.IMailsRepository)().Answer("GetMail", Function(a) mail)
             Return New ViewModels.Mails.Detail.StoreMailDetailViewModel(New InterfaceFake(Of Models.Mails.IMailsUnitOfWork)().Answer("get_Mails", Function(a) mails.Instance).Instance, Nothing, commands)
