@@ -284,12 +284,14 @@ Namespace Employments.Multiselect
             Try
                 IsBusy = True
 
-                ' Unsubscribe while _employments still holds the old list; RemoveHandlers walks
-                ' _employments, so doing this after the swap would leave the old items subscribed.
-                RemoveHandlers()
                 ' GetEmployments runs on a separate task; the await brings the result back before
                 ' the property is set.
-                Employments = Await Task.Factory.StartNew(Function() GetEmployments())
+                Dim loaded = Await Task.Factory.StartNew(Function() GetEmployments())
+                ' Unsubscribe after the await, while _employments still holds the old list;
+                ' RemoveHandlers walks _employments, so doing this after the swap would leave the old
+                ' items subscribed, and before the await an overlapping load's list.
+                RemoveHandlers()
+                Employments = loaded
                 AddHandlers()
 
             Catch ex As Exception

@@ -59,6 +59,12 @@ Namespace ViewModelsEmployments
                 Await WaitFor(Function() viewModel.HasSelectedEmployment)
                 Assert.Equal({employments(2), employments(0)}, viewModel.Employments.Select(Function(e) e.EmploymentUID))
                 Assert.Equal({employments(2), employments(0)}, viewModel.GetSelectedEmploymentIds())
+
+                ' Two reloads that overlap leave the last list listened to.
+                Await Task.WhenAll(viewModel.LoadDataAsync(), viewModel.LoadDataAsync())
+                viewModel.SetAllEmploymentsSelectedState(True)
+                viewModel.SetAllEmploymentsSelectedState(False)
+                Assert.False(viewModel.HasSelectedEmployment)
             Finally
                 RemoveRows(Function(c) c.ADR_TeamZuordnungenSet, Function(x) x.TeamUID = team)
                 RemoveRows(Function(c) c.ADR_BeschäftigungenSet, Function(x) employments.Contains(x.BeschäftigungUID))
