@@ -1012,7 +1012,7 @@ Namespace MeetingManagement
 				End If
 				IsBusy = True
 				' Two objects are built. The ForeignParticipant goes to the repository, while a
-				' separate Participant only feeds the visible list.
+				' separate Participant under the same id only feeds the visible list.
 				Dim externalParticipant As Lorvator.DataModels.HumanResources.TerminFremdteilnehmer = _createExternalMeetingParticipantCommand.CreateParticipant()
 				If externalParticipant IsNot Nothing Then
 					Dim newForeignParticipant As ForeignParticipant = New ForeignParticipant() With {
@@ -1034,7 +1034,7 @@ Namespace MeetingManagement
 					Dim newParticipant = New Participant() With {
 					.Function = externalParticipant.Funktion,
 					.MeetingUID = _meeting.MeetingUID,
-					.ParticipantUID = externalParticipant.FremdteilnehmerUID,
+					.ParticipantUID = newForeignParticipant.ParticipantUID,
 					.State = CType(externalParticipant.Status, TerminTeilnahmeStatus),
 					.Type = ParticipantType.Fremdeteilnehmer,
 					.TypeItemName = externalParticipant.Nachname

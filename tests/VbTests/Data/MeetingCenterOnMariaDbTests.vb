@@ -60,5 +60,19 @@ Namespace DataTests
             Dim loaded = alternatives.Alternatives.Single()
             Assert.Equal((2, 1, 0), (loaded.VotingsOk, loaded.VotingsNotOk, loaded.VotingsMaybe))
         End Sub
+
+        <Fact>
+        Public Async Function AnExternalParticipantRemovedFromASavedNewMeetingIsDeleted() As Task
+            Dim guest = New InterfaceFake(Of ViewModels.MeetingManagement.Commands.ICreateExternalMeetingParticipantCommand)().Answer("CreateParticipant", Function(a) New TerminFremdteilnehmer With {.Nachname = "Gast"})
+            Dim viewModel As New CreateMeetingViewModel(New MeetingUnitOfWork(Contexts.ContextFactory), User, ExceptionHandler:=New MariaDb.Rethrowing(), CreateExternalParticipantCommand:=guest.Instance)
+            Await viewModel.InitializeAsync()
+            viewModel.AddExternalParticipant()
+            Await viewModel.SaveAsync()
+            viewModel.RemoveSelectedParticipant()
+            Await viewModel.SaveAsync()
+            Using context = Contexts.ContextFactory.Invoke()
+                Assert.Empty(context.TerminFremdteilnehmerSet.Where(Function(x) x.TerminUID = viewModel.Meeting.MeetingUID).ToList())
+            End Using
+        End Function
     End Class
 End Namespace
