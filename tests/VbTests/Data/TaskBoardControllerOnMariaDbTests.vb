@@ -32,7 +32,7 @@ Namespace DataTests
                 Answer("GetExceptionHandler", Function(a) handler).Answer("GetDispatcher", Function(a) Nothing).Instance
         End Function
 
-        Private Function NewBoard() As TaskBoardControllerViewModel
+        Private Function NewBoard(Optional withServices As Boolean = True) As TaskBoardControllerViewModel
             Dim services = Me.Services()
             Dim work As New Repositories.Solrotro.SolrotroUnitOfWork(Contexts.ContextFactory, Nothing)
             Dim json = New InterfaceFake(Of ViewModels.Common.IJSONConvertCommand)().
@@ -61,7 +61,7 @@ Namespace DataTests
                 Answer("GetStoredMailsListViewModel", Function(a) New ViewModels.Mails.List.StoredMailsListViewModel(mails)).
                 Answer("GetMailDetailViewModel", Function(a) New ViewModels.Mails.Detail.MailDetailViewModel(mails, factory.Instance, DirectCast(a(0), ViewModels.Mails.Messages.ISelectedMailChangedMessanger))).
                 Answer("GetStoreMailDetailViewModel", Function(a) New ViewModels.Mails.Detail.StoreMailDetailViewModel(mails))
-            Return New TaskBoardControllerViewModel(_user, factory.Instance, services)
+            Return New TaskBoardControllerViewModel(_user, factory.Instance, If(withServices, services, Nothing))
         End Function
 
         <Fact>
@@ -122,6 +122,11 @@ Namespace DataTests
                 RemoveRows(Function(c) c.ADRSet, Function(x) x.MitarbeiterUID = person.MitarbeiterUID)
             End Try
         End Function
+
+        <Fact>
+        Public Sub BoardIsMadeWithoutTheOptionalServicesFactory()
+            Assert.NotNull(NewBoard(withServices:=False).TaskBoardViewModel)
+        End Sub
 
     End Class
 End Namespace

@@ -33,7 +33,7 @@ Namespace Solrotro.Tasks
             _services = serices
 
             ' Must run before InitializeTabViewModels, which dereferences _taskBoardViewModel.
-            InitializeTaskBoardViewModel(serices.GetDispatcher)
+            InitializeTaskBoardViewModel(serices?.GetDispatcher)
             InitializeSmartViewsViewModel()
             InitializeTabViewModels(viewModelsFactory)
 
