@@ -159,9 +159,9 @@ Namespace Solrotro.Tasks
                 Return
             End If
 
-            ' Only buckets whose LinkUID is assigned to the selected set are kept, in the order of
+            ' Only buckets whose BucketUID is assigned to the selected set are kept, in the order of
             ' _allBuckets.
-            Buckets = _allBuckets.Where(Function(b) bucketTasks.Contains(b.LinkUID)).ToList()
+            Buckets = _allBuckets.Where(Function(b) bucketTasks.Contains(b.BucketUID)).ToList()
         End Sub
 
         Public ReadOnly Property NewTaskData As NewTaskData
@@ -545,7 +545,7 @@ Namespace Solrotro.Tasks
         Private Function StateContainedInCurrentBucketSet(state As Guid) As Boolean
             Dim bucketSetTasks As New HashSet(Of Guid)
             If _selectedBucketSet IsNot Nothing AndAlso _bucketAssignments.TryGetValue(_selectedBucketSet.BucketSetUID, bucketSetTasks) Then
-                Return _allBuckets.Where(Function(s) bucketSetTasks.Contains(s.LinkUID)).Select(Function(s) s.LinkUID).Contains(state)
+                Return _allBuckets.Where(Function(s) bucketSetTasks.Contains(s.BucketUID)).Select(Function(s) s.LinkUID).Contains(state)
             End If
             Return False
         End Function
