@@ -1125,6 +1125,7 @@ Namespace Solrotro
             _documents.ClearChanges()
             _pin.ClearChanges()
             _simpleList.ClearChanges()
+            _settings.ClearChanges()
             _taskHistoryEntries.ClearChanges()
             _sprints.ClearChanges()
             _sprintParticipants.ClearChanges()

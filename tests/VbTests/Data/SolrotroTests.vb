@@ -56,6 +56,22 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub UnitOfWorkSavesASettingAndLaterItsChange()
+            Dim setting As New Models.Common.Setting With {.SettingUID = Guid.NewGuid(), .LinkUID = Guid.NewGuid(), .LinkTyp = EinstellungenLinkTypen.Benutzer, .Typ = CType(2, Einstellungstypen), .Value = "1"}
+            Dim work As New SolrotroUnitOfWork(Contexts.ContextFactory, Nothing)
+            Try
+                work.SettingsUnitOfWork.Add(setting)
+                work.SaveChanges()
+                setting.Value = "2"
+                work.SettingsUnitOfWork.MarkAsChanged(setting)
+                work.SaveChanges()
+                Assert.Equal("2", New Repositories.Common.SettingsRepository(Contexts.ContextFactory).GetSetting(EinstellungenLinkTypen.Benutzer, setting.LinkUID, setting.Typ).Value)
+            Finally
+                RemoveRows(Function(c) c.EinstellungenSet, Function(x) x.LinkUID = setting.LinkUID)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub APostponedPostIsNoLongerNotifiedAsNew()
             Dim employmentId = Guid.NewGuid()
             Dim post As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Dienstplan", .Art = TaskArten.Feed, .ErstellerUID = Guid.NewGuid(), .ErstelltAm = Date.Now}
