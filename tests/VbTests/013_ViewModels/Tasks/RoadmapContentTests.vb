@@ -90,4 +90,22 @@ Public Class RoadmapContentTests
         Assert.Equal({result}, viewModel.Results)
     End Function
 
+    <Fact>
+    Public Async Function ChapterEditor_ReportsASaveThatFails() As Task
+        Dim reported As Boolean
+        Dim handler = New InterfaceFake(Of ViewModels.Services.IExceptionHandler)().Answer("HandleException", Function(args) As Object
+                                                                                                                reported = True
+                                                                                                                Return Nothing
+                                                                                                            End Function).Instance
+        Dim services = New InterfaceFake(Of ViewModels.Services.IServicesFactory)().Answer("GetExceptionHandler", Function(args) handler).Instance
+        Dim dataComponents = New InterfaceFake(Of IChaptersDataComponentSystem)().Answer("SaveChanges", Function(args) As Object
+                                                                                                          Throw New InvalidOperationException("Verbindung verloren")
+                                                                                                      End Function).Instance
+        Dim editor As New ViewModels.Roadmaps.Chapters.Edit.EditChapterViewModel(dataComponents, services)
+
+        Await editor.SaveAsync()
+
+        Assert.True(reported)
+    End Function
+
 End Class

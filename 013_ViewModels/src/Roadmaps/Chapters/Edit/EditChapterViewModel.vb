@@ -939,12 +939,11 @@ Namespace Roadmaps.Chapters.Edit
                 ' database write happens.
                 Await Task.Factory.StartNew(Sub() _dataComponents.SaveChanges())
                 ' HasChanges is cleared only after SaveChanges succeeds. On an exception it stays
-                ' True and nothing is reported.
+                ' True and the error is reported.
                 HasChanges = False
 
             Catch ex As Exception
-                ' ignore.
-                ' no user interaction here. We might be in the closing procedure.
+                HandleException(ex, Function(s) s.ErrorSavingData)
 
             Finally
                 BusyOperations -= 1
