@@ -89,7 +89,7 @@ Inherits ViewModelBase
         Set(ByVal value As String)
             If _selectedContext IsNot Nothing AndAlso Not String.Equals(_selectedContext.Name, value) Then
                 _selectedContext.Name = value
-                OnPropertyChanged(NameOf(ContextName))
+                OnContextChanged()
 
                 ' Keeps the parent-choice entry with the same ContextUID showing the new name, so
                 ' the parent picker matches the edited context.
@@ -105,7 +105,7 @@ Inherits ViewModelBase
         Set(ByVal value As String)
             If _selectedContext IsNot Nothing AndAlso Not String.Equals(_selectedContext.Shortname, value) Then
                 _selectedContext.Shortname = value
-                OnPropertyChanged(NameOf(ContextShortName))
+                OnContextChanged()
             End If
         End Set
     End Property
@@ -119,7 +119,7 @@ Inherits ViewModelBase
         Set(ByVal value As Integer)
             If _selectedContext IsNot Nothing AndAlso _selectedContext.SortId <> value Then
                 _selectedContext.SortId = value
-                OnPropertyChanged(NameOf(ContextSortId))
+                OnContextChanged()
             End If
         End Set
     End Property
@@ -132,7 +132,7 @@ Inherits ViewModelBase
         Set(ByVal value As Integer)
             If _selectedContext IsNot Nothing AndAlso _selectedContext.Color <> value Then
                 _selectedContext.Color = value
-                OnPropertyChanged(NameOf(ContextColor))
+                OnContextChanged()
             End If
         End Set
     End Property
@@ -144,7 +144,7 @@ Inherits ViewModelBase
         Set(ByVal value As String)
             If _selectedContext IsNot Nothing AndAlso Not String.Equals(_selectedContext.Note, value) Then
                 _selectedContext.Note = value
-                OnPropertyChanged(NameOf(ContextNote))
+                OnContextChanged()
             End If
         End Set
     End Property
@@ -156,7 +156,7 @@ Inherits ViewModelBase
         Set(ByVal value As Guid)
             If _selectedContext IsNot Nothing AndAlso IsDifferent(value, _selectedContext.ParentUID) AndAlso _selectedContext.ParentUID <> value Then
                 _selectedContext.ParentUID = value
-                OnPropertyChanged(NameOf(ContextParent))
+                OnContextChanged()
             End If
         End Set
     End Property
@@ -168,7 +168,7 @@ Inherits ViewModelBase
         Set(ByVal value As Guid)
             If _selectedContext IsNot Nothing AndAlso IsDifferent(_selectedContext.SymbolUID, value) Then
                 _selectedContext.SymbolUID = GetNullableGuid(value)
-                OnPropertyChanged(NameOf(ContextSymbolUID))
+                OnContextChanged()
             End If
         End Set
     End Property

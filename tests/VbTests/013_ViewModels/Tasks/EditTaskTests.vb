@@ -36,4 +36,22 @@ Public Class EditTaskTests
         End Using
     End Sub
 
+    <Fact>
+    Public Async Function EditingAStoredContext_MarksItChangedForTheSave() As Threading.Tasks.Task
+        Dim stored As New TaskContext With {.ContextUID = Guid.NewGuid(), .Name = "Lager", .Color = 3}
+        Dim changed As New List(Of TaskContext)
+        Dim contexts = New InterfaceFake(Of ITaskContextsRepository)().
+            Answer("GetCurrentContexts", Function(args) New List(Of TaskContext) From {stored}).
+            Answer("MarkAsChanged", Function(args) As Object
+                                        changed.Add(DirectCast(args(0), TaskContext))
+                                        Return Nothing
+                                    End Function).Instance
+        Dim viewModel As New EditTaskContextsViewModel(New InterfaceFake(Of ITaskUnitOfWork)().Answer("get_TaskContext", Function(args) contexts).Instance, Nothing, Nothing, Nothing)
+        Await viewModel.LoadDataAsync()
+        viewModel.SelectedContext = viewModel.Contexts.Single()
+        viewModel.ContextName = "Werkstatt"
+        Assert.True(viewModel.HasChanges)
+        Assert.Equal({stored}, changed)
+    End Function
+
 End Class
