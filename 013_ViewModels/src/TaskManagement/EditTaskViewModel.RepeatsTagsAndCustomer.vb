@@ -89,6 +89,7 @@ Namespace TaskManagement
 				' new RepeatUID be copied onto the task.
 				CreateRepeat()
 				_task.RepeatUID = _repeat.RepeatUID
+				_repository.Tasks.MarkAsChanged(_task)
 
 			End If
 

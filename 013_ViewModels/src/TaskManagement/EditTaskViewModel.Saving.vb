@@ -20,6 +20,7 @@ Partial Public Class EditTaskViewModel
                 'Evtl. ist das Repeat jetzt gar nicht mehr notwendig, z.B wenn Wochenendy gar nicht mehr sein muss. Klar, dass dann ALLE Instanzen dieses Repeats entfernt werden. Aber entfernt werden können.
                 Await RemoveRepeatAsync(_task.RepeatUID.Value)
                 _task.RepeatUID = Nothing
+                _repository.Tasks.MarkAsChanged(_task)
             ElseIf _repeat IsNot Nothing Then
                 Await CreateOrChangeRepeats()
 
@@ -79,10 +80,11 @@ Partial Public Class EditTaskViewModel
                 Case EntityState.Added, EntityState.Detached
                 Case Else
                     ' This counts stored rows, not pending changes. The repeat row is deleted only
-                    ' when exactly one task still refers to it; otherwise it stays for the other
+                    ' when exactly one task still refers to it; otherwise it is detached, since
+                    ' removing it from Local below would mark it deleted, and stays for the other
                     ' tasks.
                     Dim otherTasksWithRepeatCount = Await _context.TasksSet.CountAsync(Function(x) x.RepeatUID IsNot Nothing AndAlso x.RepeatUID.Value = repeatUID)
-                    If otherTasksWithRepeatCount = 1 Then _context.RepeatsSet.Remove(repeat)
+                    If otherTasksWithRepeatCount = 1 Then _context.RepeatsSet.Remove(repeat) Else _context.Entry(repeat).State = EntityState.Detached
             End Select
             _context.RepeatsSet.Local.Remove(repeat)
         End If

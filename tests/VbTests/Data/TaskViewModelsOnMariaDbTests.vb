@@ -106,6 +106,45 @@ Namespace DataTests
         End Function
 
         <Fact>
+        Public Async Function RepeatTurnedOffAndOnAgainIsStoredOnTheTaskAndASharedRepeatStaysForTheOtherTask() As Task
+            Dim user = Guid.NewGuid()
+            Dim repeat As New Repeats With {.RepeatUID = Guid.NewGuid(), .IntervalTyp = RepeatIntervallTypen.Wochen, .Intervall = 1, .Start = #2031-03-03#, .Ende = #2031-06-30#}
+            Dim task As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Müll rausbringen", .Art = TaskArten.Task, .BearbeiterUID = user, .ErstelltAm = Date.Now, .RepeatUID = repeat.RepeatUID}
+            Dim other As New Tasks With {.TaskUID = Guid.NewGuid(), .Titel = "Altpapier", .Art = TaskArten.Task, .BearbeiterUID = user, .ErstelltAm = Date.Now, .RepeatUID = repeat.RepeatUID}
+            Store(repeat, task, other)
+            Dim newRepeat As Guid
+            Try
+                Using editor = NewEditor(user)
+                    Await editor.LoadTaskAsync(task.TaskUID)
+                    Await Settled(editor)
+                    editor.HasRepeat = False
+                    Await editor.SaveAsync()
+                End Using
+                Dim work As New TaskUnitOfWork(Contexts.ContextFactory)
+                Assert.Null(work.Tasks.GetTask(task.TaskUID).RepeatUID)
+                Assert.Equal(repeat.RepeatUID, work.Tasks.GetTask(other.TaskUID).RepeatUID)
+                Using context = Contexts.ContextFactory.Invoke()
+                    Assert.NotNull(context.RepeatsSet.Find(repeat.RepeatUID))
+                End Using
+
+                Using editor = NewEditor(user)
+                    Await editor.LoadTaskAsync(task.TaskUID)
+                    Await Settled(editor)
+                    editor.HasRepeat = True
+                    newRepeat = editor.Repeat.RepeatUID
+                    Await editor.SaveAsync()
+                End Using
+                Assert.Equal(newRepeat, New TaskUnitOfWork(Contexts.ContextFactory).Tasks.GetTask(task.TaskUID).RepeatUID)
+                Assert.Empty(_errors)
+            Finally
+                RemoveRows(Function(c) c.HistorieneinträgeSet, Function(x) x.LinkUID = task.TaskUID)
+                RemoveRows(Function(c) c.LesevermerkeSet, Function(x) x.LinkUID = task.TaskUID OrElse x.LinkUID = other.TaskUID)
+                RemoveRows(Function(c) c.TasksSet, Function(x) x.TaskUID = task.TaskUID OrElse x.TaskUID = other.TaskUID)
+                RemoveRows(Function(c) c.RepeatsSet, Function(x) x.RepeatUID = repeat.RepeatUID OrElse x.RepeatUID = newRepeat)
+            End Try
+        End Function
+
+        <Fact>
         Public Async Function CustomerProjectListsItsMembersTasksOfEveryTypeAndPriority() As Task
             Dim employment As New ADR_Beschäftigungen With {.BeschäftigungUID = Guid.NewGuid(), .MitarbeiterUID = Guid.NewGuid()}
             Dim project As New Kundenprojekte With {.KundenprojektUID = Guid.NewGuid(), .Bezeichnung = "Kassensystem"}
