@@ -37,6 +37,21 @@ Public Class EditTaskTests
     End Sub
 
     <Fact>
+    Public Sub TurningRepeatsOn_AnnouncesTheNewRepeatsDates()
+        Dim contextFactory As Func(Of Entities) = Function() New Entities(DataModelsHumanResources.EntitiesTests.ConnectionString())
+        Using viewModel As New EditTaskViewModel(contextFactory, New InterfaceFake(Of ITaskUnitOfWork)().Instance, Nothing, Nothing, Guid.NewGuid(), 0, Nothing, Nothing, Nothing,
+                                                 Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            viewModel.Task = New TaskData() With {.TaskUID = Guid.NewGuid()}
+            Dim announced As New List(Of String)
+            AddHandler viewModel.PropertyChanged, Sub(sender, e) announced.Add(e.PropertyName)
+            viewModel.HasRepeat = True
+            Assert.Contains(NameOf(viewModel.RepeatStart), announced)
+            Assert.Contains(NameOf(viewModel.RepeatEnd), announced)
+            Assert.Equal(Date.Today.AddDays(1), viewModel.RepeatEnd)
+        End Using
+    End Sub
+
+    <Fact>
     Public Async Function EditingAStoredContext_MarksItChangedForTheSave() As Threading.Tasks.Task
         Dim stored As New TaskContext With {.ContextUID = Guid.NewGuid(), .Name = "Lager", .Color = 3}
         Dim changed As New List(Of TaskContext)
