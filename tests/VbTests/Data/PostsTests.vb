@@ -54,6 +54,9 @@ Namespace DataTests
                 Dim posts As New Repositories.Posts.PostsRepository(Contexts.ContextFactory)
                 posts.Add(New Post With {.Id = id, .RootId = Guid.NewGuid(), .CreatorId = Guid.NewGuid(), .Text = "Raum 3 ist frei"})
                 Assert.ThrowsAny(Of Exception)(Sub() posts.SaveChanges())
+                ' Under Mono the MySQL driver may pool the failed save's connection still marked as
+                ' inside its transaction; a fresh pool keeps that out of the next saves.
+                MySql.Data.MySqlClient.MySqlConnection.ClearAllPools()
                 RemoveRows(Function(c) c.PostsSet, Function(x) x.PostUID = id)
 
                 posts.SaveChanges()
