@@ -5,8 +5,8 @@ Namespace ViewModelsMails
         Public Async Function ASelectedMailAnnouncesItsVisibility() As Task
             Dim mail As New Models.Mails.Mail With {.Id = Guid.NewGuid(), .Visibility = HumanResourcesEnums.Sichtbarkeitslevel.Manager}
             Dim viewModel = NewViewModel(mail, New InterfaceFake(Of ViewModels.Mails.IMailsCommandsFactory)().Instance)
-            Dim announced As New List(Of String)
-            AddHandler viewModel.PropertyChanged, Sub(sender, e) announced.Add(e.PropertyName)
+            Dim announced As New System.Collections.Concurrent.ConcurrentQueue(Of String)
+            AddHandler viewModel.PropertyChanged, Sub(sender, e) announced.Enqueue(e.PropertyName)
             Await viewModel.TrySetMailAsync(mail)
             Xunit.Assert.Contains(NameOf(viewModel.Visibility), announced)
         End Function
@@ -15,8 +15,8 @@ Namespace ViewModelsMails
         Public Async Function AMailLinkedToACustomerIsShownWithoutACommandsFactory() As Task
             Dim mail As New Models.Mails.Mail With {.Id = Guid.NewGuid(), .LinkTyp = HumanResourcesEnums.MailLinkTypen.Customer, .LinkId = Guid.NewGuid()}
             Dim viewModel = NewViewModel(mail, Nothing)
-            Dim announced As New List(Of String)
-            AddHandler viewModel.PropertyChanged, Sub(sender, e) announced.Add(e.PropertyName)
+            Dim announced As New System.Collections.Concurrent.ConcurrentQueue(Of String)
+            AddHandler viewModel.PropertyChanged, Sub(sender, e) announced.Enqueue(e.PropertyName)
             Await viewModel.TrySetMailAsync(mail)
             Await DataTests.MariaDb.WaitFor(Function() announced.Contains(NameOf(viewModel.IsLinkNotOk)))
             Xunit.Assert.True(viewModel.IsLinkNotOk)
