@@ -294,8 +294,10 @@ Namespace Mails.Detail
         Public Sub SetCategoryGroup()
             If Not CanSetCategoryGroup Then Return
 
-            ' Only categories and groups of the mail type are offered.
+            ' Only categories and groups of the mail type are offered. A cancelled selection
+            ' leaves the mail as it was.
             Dim categoryGroup = _commands?.GetSelectCategoryGroupCommand()?.GetCategoryAndGroup(HumanResourcesEnums.KategorieTypen.Mail, HumanResourcesEnums.GruppeTypen.Mail, False, False)
+            If categoryGroup Is Nothing Then Return
             _mail.CategoryId = categoryGroup.Item1.CategoryUID
             _mail.CategoryName = categoryGroup.Item1.Name
             _mail.GroupId = categoryGroup.Item2.GroupUID

@@ -31,6 +31,15 @@ Namespace ViewModelsMails
             Xunit.Assert.Equal("Angebot / Vertrieb", viewModel.CategoryGroupName)
         End Function
 
+        <Xunit.Fact>
+        Public Async Function ACancelledCategoryAndGroupSelectionLeavesTheMail() As Task
+            Dim mail As New Models.Mails.Mail With {.Id = Guid.NewGuid(), .CategoryId = Guid.NewGuid(), .CategoryName = "Angebot"}
+            Dim viewModel = NewViewModel(mail, New InterfaceFake(Of ViewModels.Mails.IMailsCommandsFactory)().Instance)
+            Await viewModel.TrySetMailAsync(mail)
+            viewModel.SetCategoryGroup()
+            Xunit.Assert.Equal("Angebot", mail.CategoryName)
+        End Function
+
         Private Shared Function NewViewModel(mail As Models.Mails.Mail, commands As ViewModels.Mails.IMailsCommandsFactory) As ViewModels.Mails.Detail.StoreMailDetailViewModel
             Dim mails = New InterfaceFake(Of Models.Mails.IMailsRepository)().Answer("GetMail", Function(a) mail)
             Return New ViewModels.Mails.Detail.StoreMailDetailViewModel(New InterfaceFake(Of Models.Mails.IMailsUnitOfWork)().Answer("get_Mails", Function(a) mails.Instance).Instance, Nothing, commands)
