@@ -775,7 +775,7 @@ Public Class SolroTroSprintsViewModel
 #Region "Category"
 
     Public Sub SelectCategoryGroup()
-        If _selectCategoryGroupCommand IsNot Nothing Then
+        If IsSprintSelected AndAlso _selectCategoryGroupCommand IsNot Nothing Then
             Dim categoryGroup = _selectCategoryGroupCommand.GetCategoryAndGroup(KategorieTypen.Sprint, GruppeTypen.Sprint, False, False)
 
             If categoryGroup IsNot Nothing Then

@@ -44,6 +44,14 @@ Namespace DataTests
         End Sub
 
         <Fact>
+        Public Sub ACategoryPickedWithNoSprintSelectedIsIgnored()
+            Dim picker = New InterfaceFake(Of ViewModels.Common.Commands.ISelectCategoryGroupCommand)().Answer("GetCategoryAndGroup", Function(a) Tuple.Create(New Models.Common.Category(), New Models.Common.Group()))
+            Dim page As New SolroTroSprintsViewModel(New SolrotroUnitOfWork(Contexts.ContextFactory, Nothing), Guid.NewGuid(), enumNamesService:=New GermanEnumNamesService(), selectCategoryGroupCommand:=picker.Instance)
+            page.SelectCategoryGroup()
+            Assert.False(page.HasChanges)
+        End Sub
+
+        <Fact>
         Public Sub SprintsPageShowsTheAbsencesOfEveryStateAsOneRange()
             Dim member = StoreEmployment("Ben")
             Dim reason As New FST_Fehlgründe With {.FehlgrundUID = Guid.NewGuid(), .Bezeichnung = "Urlaub", .Kürzel = "U", .Fehltag = 1}
