@@ -46,8 +46,23 @@ Namespace DataTests
             Assert.Null(stored.SettlementDate)
         End Function
 
+        <Fact>
+        Public Async Function AProjectPickedForTheSelectedEntryIsSavedThroughTheUnitOfWork() As Task
+            Dim project As New FST_Projekte With {.ProjektUID = Guid.NewGuid(), .Bezeichnung = "Netzwerk"}
+            Store(project)
+            Dim picker = New InterfaceFake(Of ViewModels.TaskManagement.ISelectProjectCommand)().Answer("SelectProject", Function(a) New Models.TaskManagement.TaskFolder With {.ProjectUID = project.ProjektUID, .Name = "Netzwerk"})
+            Dim manager = Await InitializedManager(Guid.NewGuid(), Nothing, picker.Instance)
+            manager.SelectedSupportEntry = manager.SupportEntrys.Single()
+
+            manager.SelectSupportEntryProject()
+            Assert.True(manager.HasChanges)
+            _work.SaveChanges()
+            Dim stored = New SupportEntryUnitOfWork(Contexts.ContextFactory, New GermanEnumNamesService()).SupportEntrys.GetSupportEntry(manager.SelectedSupportEntry.TaskUID)
+            Assert.Equal(project.ProjektUID, stored.ProjectUID)
+        End Function
+
         ''' <summary>The manager of a user whose business and department hold one support entry.</summary>
-        Private Async Function InitializedManager(businessId As Guid, editRtfCommand As IEditRtfTextCommand) As Task(Of SupportManagerViewModel)
+        Private Async Function InitializedManager(businessId As Guid, editRtfCommand As IEditRtfTextCommand, Optional selectProjectCommand As ViewModels.TaskManagement.ISelectProjectCommand = Nothing) As Task(Of SupportManagerViewModel)
             ' The manager also opens a context by the program's connection name.
             If ConfigurationManager.ConnectionStrings("Entities") Is Nothing Then
                 ConfigurationManager.ConnectionStrings.Add(New ConnectionStringSettings("Entities", DataModelsHumanResources.EntitiesTests.ConnectionString(), "System.Data.EntityClient"))
@@ -63,7 +78,7 @@ Namespace DataTests
             Dim enumNames As New GermanEnumNamesService()
             _work = New SupportEntryUnitOfWork(Contexts.ContextFactory, enumNames)
             Dim manager As New SupportManagerViewModel(Contexts.ContextFactory, New Rethrowing(), enumNames, _work,
-                Nothing, Nothing, Nothing, Nothing, editRtfCommand, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                Nothing, selectProjectCommand, Nothing, Nothing, editRtfCommand, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
                 employment.BeschäftigungUID, HumanResourcesEnums.Sichtbarkeitslevel.Jeder, {businessId}, {departmentId})
 
             Await manager.InitializeAsync()
