@@ -272,13 +272,12 @@ Namespace ReservationBook
         End Function
 
         Private Async Sub TryLoadReservationDataAsync(reservation As Reservation)
-            If reservation Is Nothing Then
+            ' The edit view model edits room reservations only: for any other it is cleared, so it
+            ' no longer holds the previously loaded room reservation.
+            If reservation Is Nothing OrElse reservation.Typ <> ReservationTyp.Room Then
                 _editReservationViewModel.SelectedReservation = Nothing
                 Return
             End If
-            ' For non-room reservations the edit view model keeps its previously loaded
-            ' reservation; only Nothing clears it.
-            If reservation.Typ <> ReservationTyp.Room Then Return
             Await TryLoadRoomReservationAsync(reservation.Id)
 
         End Sub

@@ -16,7 +16,8 @@ Public Class ReservationBookTests
         Dim book = New InterfaceFake(Of IReservationBookRepository)().Answer("GetReservations", Function(a) New List(Of Reservation) From {inHall, inOffice, beamer})
         Dim roomList = New InterfaceFake(Of IRoomsRepository)().Answer("GetBusinessRooms", Function(a) New List(Of Room) From {office, hall})
         Dim repository = New InterfaceFake(Of IReservationBookUnitOfWork)().Answer("get_ReservationBook", Function(a) book.Instance).Answer("get_RoomsList", Function(a) roomList.Instance)
-        Dim rooms = New InterfaceFake(Of IRoomsUnitOfWork)()
+        Dim rooms = New InterfaceFake(Of IRoomsUnitOfWork)().Answer("get_RoomReservations", Function(a) New InterfaceFake(Of IRoomReservationsRepository)().
+            Answer("GetReservation", Function(b) New RoomReservation With {.Id = DirectCast(b(0), Guid), .RoomId = hall.Id}).Instance)
         Dim factory = New InterfaceFake(Of IReservationBookViewModelsFactory)().
             Answer("GetEditReservationViewModel", Function(a) New ViewModels.Rooms.EditReservationViewModel(rooms.Instance, Nothing, Nothing)).
             Answer("GetTaskListViewModel", Function(a) New TaskListViewModel(rooms.Instance, Nothing, Nothing, Nothing)).
@@ -30,7 +31,11 @@ Public Class ReservationBookTests
         viewModel.Rooms.Single(Function(r) r.SelectableObject Is office).IsSelected = False
         Assert.Equal({inHall, beamer}, viewModel.Reservations)
 
+        ' An edit made while the device reservation is selected leaves it as it is.
+        Await DataTests.WaitFor(Function() viewModel.EditReservationViewModel.IsReservationSelected)
         viewModel.SelectedReservation = beamer
+        viewModel.EditReservationViewModel.OnReservationPropertiesChanged()
+        Assert.Null(beamer.RoomId)
         viewModel.RemoveSelectedReservation()
         viewModel.Rooms.Single(Function(r) r.SelectableObject Is office).IsSelected = True
         Assert.Equal({inHall, inOffice}, viewModel.Reservations)
