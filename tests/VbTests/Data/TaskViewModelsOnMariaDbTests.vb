@@ -214,7 +214,7 @@ Namespace DataTests
         End Function
 
         <Fact>
-        Public Async Function TaskBoardShowsTheTasksInCaptionedStateColumnsAndASelectedTasksDetail() As Task
+        Public Async Function TaskBoardShowsTheTasksInCaptionedStateColumnsAndStoresTheSelectedTasksNewPriority() As Task
             Dim services As New SignedIn()
             Dim folder As New FST_Projekte With {.ProjektUID = Guid.NewGuid(), .Bezeichnung = "Werkstatt"}
             Dim state As New Statuswerte With {.StatusUID = Guid.NewGuid(), .Bezeichnung = "In Arbeit", .Typ = StatuswerteTypen.Task}
@@ -233,6 +233,9 @@ Namespace DataTests
                 board.SelectedTask = shown
                 Await WaitFor(Function() board.DetailTask IsNot Nothing)
                 Assert.Equal("Reifen wechseln", board.DetailTask.Name)
+                board.ChangePrioritiy(TaskPrioritäten.SehrHoch)
+                work.SaveChanges()
+                Assert.Equal(TaskPrioritäten.SehrHoch, New TaskUnitOfWork(Contexts.ContextFactory).Tasks.GetTask(task.TaskUID).Priority)
             Finally
                 RemoveRows(Function(c) c.TasksSet, Function(x) x.TaskUID = task.TaskUID)
                 RemoveRows(Function(c) c.StatuswerteSet, Function(x) x.StatusUID = state.StatusUID)

@@ -581,9 +581,10 @@ Namespace Solrotro.Tasks
 
         Public Sub ChangePrioritiy(newPriority As HumanResourcesEnums.TaskPrioritäten)
             If IsTaskSelected Then
-                ' The priority is set on the board task, while the detail entity is what gets
-                ' marked changed.
+                ' The priority is set on the board task and on the detail entity, which is what
+                ' the repository marks as changed and saves.
                 _selectedTask.Priority = newPriority
+                Me._detailTask.Priority = newPriority
                 _repository.Tasks.MarkAsChanged(_detailTask)
                 OnSaveChanges()
                 OnUpdateTasks(False)
