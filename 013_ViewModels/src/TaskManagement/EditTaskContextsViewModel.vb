@@ -221,12 +221,13 @@ Inherits ViewModelBase
 
             ' Will set selected context to Nothing
             _contexts.Remove(lastContextSelected)
+            _parentContexts.Remove(_parentContexts.FirstOrDefault(Function(x) x.Value = lastContextSelected.ContextUID))
 
             ' In this case we set the selection again
             If Equals(_selectedContext, lastContextSelected) Then
                 ' Falls back to the first remaining context, or Nothing when the list is now
-                ' empty; the field is set directly, so no change notification is raised here.
-                _selectedContext = _contexts.FirstOrDefault
+                ' empty; the setter announces the new selection to the editors.
+                Me.SelectedContext = _contexts.FirstOrDefault
             End If
         End If
     End Sub

@@ -69,4 +69,20 @@ Public Class EditTaskTests
         Assert.Equal({stored}, changed)
     End Function
 
+    <Fact>
+    Public Async Function DeletingAContext_DropsItsParentChoiceAndAnnouncesTheNextContext() As Threading.Tasks.Task
+        Dim first As New TaskContext With {.ContextUID = Guid.NewGuid(), .Name = "Lager", .SortId = 1}
+        Dim second As New TaskContext With {.ContextUID = Guid.NewGuid(), .Name = "Werkstatt", .SortId = 2}
+        Dim contexts = New InterfaceFake(Of ITaskContextsRepository)().Answer("GetCurrentContexts", Function(args) New List(Of TaskContext) From {first, second}).Instance
+        Dim viewModel As New EditTaskContextsViewModel(New InterfaceFake(Of ITaskUnitOfWork)().Answer("get_TaskContext", Function(args) contexts).Instance, Nothing, Nothing, Nothing)
+        Await viewModel.LoadDataAsync()
+        viewModel.SelectedContext = first
+        Dim announced As New List(Of String)
+        AddHandler viewModel.PropertyChanged, Sub(sender, e) announced.Add(e.PropertyName)
+        viewModel.DeleteContext()
+        Assert.Equal({"Keiner", "Werkstatt"}, viewModel.ParentContexts.Select(Function(x) x.Name))
+        Assert.Equal("Werkstatt", viewModel.ContextName)
+        Assert.Contains(NameOf(viewModel.ContextName), announced)
+    End Function
+
 End Class
