@@ -32,7 +32,7 @@ Namespace DataTests
                 Answer("GetExceptionHandler", Function(a) handler).Answer("GetDispatcher", Function(a) Nothing).Instance
         End Function
 
-        Private Function NewBoard(Optional withServices As Boolean = True) As TaskBoardControllerViewModel
+        Private Function NewBoard(Optional withServices As Boolean = True, Optional options As SolrotroUserOptions = Nothing) As TaskBoardControllerViewModel
             Dim services = Me.Services()
             Dim work As New Repositories.Solrotro.SolrotroUnitOfWork(Contexts.ContextFactory, Nothing)
             Dim json = New InterfaceFake(Of ViewModels.Common.IJSONConvertCommand)().
@@ -45,6 +45,7 @@ Namespace DataTests
                 Answer("GetPostsConversationViewModel", Function(a) New ViewModels.Posts.PostConversationViewModel(New Repositories.Posts.PostsRepository(Contexts.ContextFactory))).
                 Answer("GetTaskSummariesViewModel", Function(a) New ViewModels.TaskManagement.Summaries.TaskSummariesViewModel(work.TaskSummaries, DirectCast(a(0), Func(Of Models.Common.DateSpan)), services)).
                 Answer("GetSelectSmartViewsViewModel", Function(a) New SelectSmartViewViewModel(work.ViewsRepository, _user, {Guid.Empty}, {Guid.Empty}, jsonCommand:=json)).
+                Answer("GetSolrotroSprintsViewModel", Function(a) New SolroTroSprintsViewModel(work, _user)).
                 Answer("GetSolrotroCustomerProjectsViewModel", Function(a) New SolrotroCustomerProjectsViewModel(work, _user, services)).
                 Answer("GetSolrotroTeamsViewModel", Function(a) New SolroTroTeamsViewModel(work, _user, services, factory.Instance)).
                 Answer("GetEditTeamViewModel", Function(a) New ViewModels.Organization.Teams.EditTeamViewModel(work, services)).
@@ -61,7 +62,7 @@ Namespace DataTests
                 Answer("GetStoredMailsListViewModel", Function(a) New ViewModels.Mails.List.StoredMailsListViewModel(mails)).
                 Answer("GetMailDetailViewModel", Function(a) New ViewModels.Mails.Detail.MailDetailViewModel(mails, factory.Instance, DirectCast(a(0), ViewModels.Mails.Messages.ISelectedMailChangedMessanger))).
                 Answer("GetStoreMailDetailViewModel", Function(a) New ViewModels.Mails.Detail.StoreMailDetailViewModel(mails))
-            Return New TaskBoardControllerViewModel(_user, factory.Instance, If(withServices, services, Nothing))
+            Return New TaskBoardControllerViewModel(_user, factory.Instance, If(withServices, services, Nothing), options)
         End Function
 
         <Fact>
@@ -127,6 +128,36 @@ Namespace DataTests
         Public Sub BoardIsMadeWithoutTheOptionalServicesFactory()
             Assert.NotNull(NewBoard(withServices:=False).TaskBoardViewModel)
         End Sub
+
+        <Fact>
+        Public Sub OptionsAreSavedWithoutUserOptionsAndIntoAMissingSection()
+            Dim saves = 0
+            Dim listener = New InterfaceFake(Of ViewModels.IAutoSaveListener)().Answer("SaveChanges", Function(a) As Object
+                                                                                                     saves += 1
+                                                                                                     Return Nothing
+                                                                                                 End Function).Instance
+            Dim board = NewBoard()
+            board.AddListener(listener)
+            board.SaveCurrentOptions()
+            Dim options As New SolrotroUserOptions With {.Project = Nothing}
+            Dim other = NewBoard(options:=options)
+            other.AddListener(listener)
+            other.SaveCurrentOptions()
+            Assert.NotNull(options.Project)
+            Assert.Equal(2, saves)
+        End Sub
+
+        <Fact>
+        Public Async Function SmartViewChangeReloadsTasksAfterAFailedReloadOfAnEmptySprintList() As Task
+            Dim board = NewBoard()
+            Await board.InitializeAsync(TaskSelectionListContents.Sprint)
+            Await Assert.ThrowsAsync(Of NullReferenceException)(AddressOf board.ReloadAll)
+            Dim view As New SmartView With {.ViewUID = Guid.NewGuid(), .TaskSelection = TaskSelectionListContents.Sprint, .TaskGrouping = TaskGroupings.State}
+            board.SmartViewsViewModel.SmartView = view
+            Await WaitFor(Function() board.TaskBoardViewModel.Tasks.SmartView Is view)
+            Assert.Same(view, board.TaskBoardViewModel.Tasks.SmartView)
+            Assert.Empty(_errors)
+        End Function
 
     End Class
 End Namespace

@@ -29,7 +29,7 @@ Namespace Solrotro.Tasks
             _departments = If(serices?.GetFilterResolver()?.GetDepartments(), {Guid.Empty})
 
             _viewModelsFactory = viewModelsFactory
-            _userOptions = userOptions
+            _userOptions = If(userOptions, New SolrotroUserOptions)
             _services = serices
 
             ' Must run before InitializeTabViewModels, which dereferences _taskBoardViewModel.
@@ -442,23 +442,27 @@ Namespace Solrotro.Tasks
 
         Public Sub SaveCurrentOptions()
 
-            ' Only the active mode's defaults are overwritten. If no smart view is selected,
-            ' Nothing is stored, which clears that default. OnSaveChanges then hands the options
-            ' to the auto-save base.
+            ' Only the active mode's defaults are overwritten, in a new section where the mode has
+            ' none. If no smart view is selected, Nothing is stored, which clears that default.
+            ' OnSaveChanges then hands the options to the auto-save base.
             Select Case _filterListMode
                 Case TaskSelectionListContents.CustomerProject
+                    _userOptions.Project = If(_userOptions.Project, New SolrotroUserOptions.ProjectOptions)
                     _userOptions.Project.DefaultBucket = _taskBoardViewModel?.SelectedBucketSetId
                     _userOptions.Project.DefaultSmartView = _smartViewsViewModel.SmartView?.ViewUID
 
                 Case TaskSelectionListContents.Sprint
+                    _userOptions.Sprint = If(_userOptions.Sprint, New SolrotroUserOptions.SprintOptions)
                     _userOptions.Sprint.DefaultBucket = _taskBoardViewModel?.SelectedBucketSetId
                     _userOptions.Sprint.DefaultSmartView = _smartViewsViewModel.SmartView?.ViewUID
 
                 Case TaskSelectionListContents.Teams
+                    _userOptions.Teams = If(_userOptions.Teams, New SolrotroUserOptions.TeamOptions)
                     _userOptions.Teams.DefaultBucket = _taskBoardViewModel?.SelectedBucketSetId
                     _userOptions.Teams.DefaultSmartView = _smartViewsViewModel.SmartView?.ViewUID
 
                 Case TaskSelectionListContents.Employment
+                    _userOptions.Employment = If(_userOptions.Employment, New SolrotroUserOptions.EmploymentOptions)
                     _userOptions.Employment.DefaultBucket = _taskBoardViewModel?.SelectedBucketSetId
                     _userOptions.Employment.DefaultSmartView = _smartViewsViewModel.SmartView?.ViewUID
             End Select
@@ -995,27 +999,31 @@ Namespace Solrotro.Tasks
 
         Public Async Function ReloadAll() As Task
             ' Event-driven reloads are suppressed while the lists reload, so tasks are reloaded
-            ' once at the end. The flag is cleared again before every return shown.
+            ' once at the end. The flag is cleared again before every return, and by Finally when
+            ' a list reload fails.
             _disableReloadFromEvents = True
-            Select Case _filterListMode
-                Case TaskSelectionListContents.CustomerProject
-                    ' If the active mode was never initialized, the method returns without
-                    ' reloading tasks.
-                    If _customerProjectsInitialized Then
-                        Await _customerProjectsViewModel?.LoadProjectsAsync
-                    Else
-                        _disableReloadFromEvents = False
-                        Exit Function
-                    End If
-                Case TaskSelectionListContents.Sprint
-                    If _sprintsInitialized Then
-                        Await _sprintViewModel?.ReloadSprintsAsync
-                    Else
-                        _disableReloadFromEvents = False
-                        Exit Function
-                    End If
-            End Select
-            _disableReloadFromEvents = False
+            Try
+                Select Case _filterListMode
+                    Case TaskSelectionListContents.CustomerProject
+                        ' If the active mode was never initialized, the method returns without
+                        ' reloading tasks.
+                        If _customerProjectsInitialized Then
+                            Await _customerProjectsViewModel?.LoadProjectsAsync
+                        Else
+                            _disableReloadFromEvents = False
+                            Exit Function
+                        End If
+                    Case TaskSelectionListContents.Sprint
+                        If _sprintsInitialized Then
+                            Await _sprintViewModel?.ReloadSprintsAsync
+                        Else
+                            _disableReloadFromEvents = False
+                            Exit Function
+                        End If
+                End Select
+            Finally
+                _disableReloadFromEvents = False
+            End Try
             ' Teams and Employment skip the list reload but still reload tasks.
             Await ReloadTasks(SmartViewsViewModel.SmartView, False)
         End Function
