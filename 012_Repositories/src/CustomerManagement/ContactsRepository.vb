@@ -62,11 +62,12 @@ Namespace CustomerManagement
         Public Function GetContacts(ids As IEnumerable(Of Guid)) As IEnumerable(Of Contact)
             Dim result = _newContacts.Where(Function(x) ids.Contains(x.ContactUID))
 
-            If result Is Nothing Then result = _changedContacts.Where(Function(x) ids.Contains(x.ContactUID))
-            ' The stored contacts are added to the pending new matches; a new contact has no row
-            ' yet, so none is listed twice.
+            result = result.Union(_changedContacts.Where(Function(x) ids.Contains(x.ContactUID)))
+            ' The stored contacts are added to the pending new and changed matches; a new contact
+            ' has no row yet, a changed one stands in for its row, and a deleted one is left out.
+            Dim deletedOrChangedIds = _changedContacts.Select(Function(x) x.ContactUID).Union(_deletedContacts)
             Using context = _contextFactory.Invoke()
-                result = result.Concat(GetContacts(context).Where(Function(x) ids.Contains(x.ContactUID))).ToList
+                result = result.Concat(GetContacts(context).Where(Function(x) ids.Contains(x.ContactUID) AndAlso Not deletedOrChangedIds.Contains(x.ContactUID))).ToList
             End Using
 
             Return result
@@ -75,10 +76,11 @@ Namespace CustomerManagement
         Public Function GetContacts(context As Entities, ids As IEnumerable(Of Guid)) As IEnumerable(Of Contact)
             Dim result = _newContacts.Where(Function(x) ids.Contains(x.ContactUID))
 
-            If result Is Nothing Then result = _changedContacts.Where(Function(x) ids.Contains(x.ContactUID))
+            result = result.Union(_changedContacts.Where(Function(x) ids.Contains(x.ContactUID)))
             ' Same rule as the overload without a context, but it uses the caller's context, which
             ' stays open after the call.
-            result = result.Concat(GetContacts(context).Where(Function(x) ids.Contains(x.ContactUID))).ToList
+            Dim deletedOrChangedIds = _changedContacts.Select(Function(x) x.ContactUID).Union(_deletedContacts)
+            result = result.Concat(GetContacts(context).Where(Function(x) ids.Contains(x.ContactUID) AndAlso Not deletedOrChangedIds.Contains(x.ContactUID))).ToList
 
             Return result
         End Function

@@ -70,7 +70,7 @@ Namespace DataTests
         End Sub
 
         <Fact>
-        Public Sub ContactsByIdHoldAPendingNewContactAndAStoredOne()
+        Public Sub ContactsByIdHoldAPendingNewContactAndAStoredOneWithItsPendingChangeOrDeletion()
             Dim customerId = Guid.NewGuid()
             Dim contacts As New ContactsRepository(Contexts.ContextFactory)
             Dim stored As New Contact With {.ContactUID = Guid.NewGuid(), .CustomerUID = customerId, .Firstname = "Eva", .Lastname = "Sommer", .SortId = 1}
@@ -80,6 +80,14 @@ Namespace DataTests
                 Dim pending As New Contact With {.ContactUID = Guid.NewGuid(), .CustomerUID = customerId, .Firstname = "Paul", .Lastname = "Sommer", .SortId = 2}
                 contacts.Add(pending)
                 Assert.Equal({"Eva", "Paul"}, contacts.GetContacts({stored.ContactUID, pending.ContactUID}).Select(Function(c) c.Firstname).OrderBy(Function(n) n))
+                stored.Firstname = "Eva-Maria"
+                contacts.MarkAsChanged(stored)
+                Assert.Equal({"Eva-Maria", "Paul"}, contacts.GetContacts({stored.ContactUID, pending.ContactUID}).Select(Function(c) c.Firstname).OrderBy(Function(n) n))
+                Using context = Contexts.ContextFactory.Invoke()
+                    Assert.Equal({"Eva-Maria", "Paul"}, contacts.GetContacts(context, {stored.ContactUID, pending.ContactUID}).Select(Function(c) c.Firstname).OrderBy(Function(n) n))
+                End Using
+                contacts.Delete(stored)
+                Assert.Equal({"Paul"}, contacts.GetContacts({stored.ContactUID, pending.ContactUID}).Select(Function(c) c.Firstname))
             Finally
                 RemoveRows(Function(c) c.AnsprechpartnerSet, Function(x) x.KundeUID = customerId)
             End Try
