@@ -28,16 +28,16 @@ Namespace CustomerManagement
 
         Public Sub Delete(article As ContractArticle) Implements IContractArticlesRepository.Delete
             If article IsNot Nothing Then
-                ' An article still pending as new is dropped from the insert set. An already
-                ' stored article is soft-deleted through IsDeleted, which is saved as Storno.
+                ' An article still pending as new is dropped from the insert and change sets, so
+                ' it is forgotten. An already stored article is soft-deleted through IsDeleted,
+                ' which is saved as Storno, and tracked as changed.
                 If _newArticles.Contains(article) Then
                     _newArticles.Remove(article)
+                    _changedArticles.Remove(article)
                 Else
                     article.IsDeleted = True
+                    _changedArticles.Add(article)
                 End If
-                ' Either way it is tracked as changed. On save, an id with no stored row is
-                ' skipped.
-                _changedArticles.Add(article)
             End If
         End Sub
 

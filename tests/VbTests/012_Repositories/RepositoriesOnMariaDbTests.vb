@@ -364,6 +364,13 @@ Namespace RepositoriesTests
                 Assert.Equal({"Wartung"}, ofDay(New Models.CustomerManagement.ContractArticlesFilter With {.ForDay = #2031-06-01#}))
                 Assert.Equal({"Altvertrag", "Wartung"}, ofDay(New Models.CustomerManagement.ContractArticlesFilter With {.ForDay = #2031-06-01#, .GetOld = True}))
 
+                ' An article added and deleted before a save is forgotten.
+                Dim draft As New Models.CustomerManagement.ContractArticle With {.ArticleUID = Guid.NewGuid(), .Name = "Entwurf", .ValidFrom = #2031-01-01#}
+                again.Add(draft)
+                again.Delete(draft)
+                Assert.Null(again.GetArticle(draft.ArticleUID))
+                Assert.DoesNotContain(again.GetArticles(New Models.CustomerManagement.ContractArticlesFilter With {.ForDay = #2031-06-01#}), Function(a) a.ArticleUID = draft.ArticleUID)
+
                 ' A stored article is cancelled, not removed.
                 again.Delete(again.GetArticles(New Models.CustomerManagement.ContractArticlesFilter With {.ForDay = #2031-06-01#}).Single(Function(a) a.ArticleUID = current.ArticleUID))
                 again.SaveChanges()
