@@ -23,126 +23,125 @@ Public NotInheritable Class SpecialFolders
         ''' </summary>
         Public Shared Function AppDataPath() As String
             ' Every method in this class opens the key again on each call, so a changed registry
-            ' value is picked up on the next call. The second argument of GetValue is the default
-            ' value. A missing value therefore returns the Boolean False, and the method returns
-            ' the text "False" instead of throwing. A missing key makes OpenSubKey return Nothing,
-            ' and the call then throws NullReferenceException. If a value is stored as
-            ' REG_EXPAND_SZ, GetValue returns it with environment variables already expanded.
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("AppData", False).ToString
+            ' value is picked up on the next call. A missing value gives Nothing, not a path. A
+            ' missing key makes OpenSubKey return Nothing, and the call then throws
+            ' NullReferenceException. If a value is stored as REG_EXPAND_SZ, GetValue returns it
+            ' with environment variables already expanded.
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("AppData")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad der Cookies ab.
         ''' </summary>
         Public Shared Function CookiesPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Cookies", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Cookies")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Desktop-Pfad ab.
         ''' </summary>
         Public Shared Function DesktopPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Desktop", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Desktop")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad der Favoriten ab.
         ''' </summary>
         Public Shared Function FavoritesPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Favorites", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Favorites")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Nethood-Pfad ab.
         ''' </summary>
         Public Shared Function NetHoodPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("NetHood", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("NetHood")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad der Eigenen Dateien ab.
         ''' </summary>
         Public Shared Function PersonalPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Personal", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Personal")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Druckumgebungspfad ab.
         ''' </summary>
         Public Shared Function PrintHoodPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("PrintHood", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("PrintHood")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad der zuletzt verwendeten Dokumente ab.
         ''' </summary>
         Public Shared Function RecentPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Recent", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Recent")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad des Senden-an-Ordners ab.
         ''' </summary>
         Public Shared Function SendToPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("SendTo", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("SendTo")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Startmenü-Pfad ab.
         ''' </summary>
         Public Shared Function StartMenuPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Start Menu", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Start Menu")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad der Schablonen ab.
         ''' </summary>
         Public Shared Function TemplatesPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Templates", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Templates")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad für den Programme-Ordner.
         ''' </summary>
         Public Shared Function ProgramsPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Programs", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Programs")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Autostartpfad ab.
         ''' </summary>
         Public Shared Function StartupPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Startup", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Startup")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad der lokalen Einstellungen ab.
         ''' </summary>
         Public Shared Function LocalSettingsPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Local Settings", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Local Settings")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad für lokale Anwendungsdaten (nicht Roaminganwendung) ab.
         ''' </summary>
         Public Shared Function LocalAppDataPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Local AppData", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Local AppData")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Cache-Pfad ab.
         ''' </summary>
         Public Shared Function CachePath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Cache", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Cache")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Verlaufspfad ab.
         ''' </summary>
         Public Shared Function HistoryPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("History", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("History")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad des Eigene-Bilder-Ordners ab.
         ''' </summary>
         Public Shared Function MyPicturesPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("My Pictures", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("My Pictures")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad des Schriftartenordners ab.
         ''' </summary>
         Public Shared Function FontsPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Fonts", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Fonts")?.ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad des Eigene-Musik-Ordners ab.
         ''' </summary>
         Public Shared Function MyMusicPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("My Music", False).ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("My Music")?.ToString
         End Function
     End Class
     ''' <summary>
@@ -153,7 +152,7 @@ Public NotInheritable Class SpecialFolders
         ''' Ruft den Pfad für Anwendungsdaten (Roaminganwendung) ab.
         ''' </summary>
         Public Shared Function AppDataPath() As String
-            ' Unlike LocalUserFolders, these calls pass no default to GetValue. A missing value
+            ' Unlike LocalUserFolders, a missing value is not handed on as Nothing here: GetValue
             ' returns Nothing, and ToString throws NullReferenceException. A missing key under
             ' HKEY_USERS fails the same way. Callers need to be ready for an exception here rather
             ' than a fallback text.
@@ -286,8 +285,8 @@ Public NotInheritable Class SpecialFolders
             ' This class uses two sources. Most methods go through Environment.GetFolderPath,
             ' which returns an empty string when the folder does not exist. CommonFavoritesPath,
             ' CommonProgramsPath and PersonalPath read HKEY_LOCAL_MACHINE instead and throw
-            ' NullReferenceException when the key or value is missing. A caller of this class has
-            ' to handle both an empty result and an exception.
+            ' NullReferenceException when the key is missing, the first two also when the value
+            ' is. A caller of this class has to handle both an empty result and an exception.
             Return System.Environment.GetFolderPath(Environment.SpecialFolder.CommonAdminTools)
         End Function
         ''' <summary>
@@ -364,9 +363,9 @@ Public NotInheritable Class SpecialFolders
         ''' Ruft den "Eigene Dateien"- Pfad ab.
         ''' </summary>
         Public Shared Function PersonalPath() As String
-            ' Reads "Personal" below HKEY_LOCAL_MACHINE. The result does not depend on the current
-            ' user and need not match LocalUserFolders.PersonalPath.
-            Return Registry.LocalMachine.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Personal").ToString
+            ' Reads "Personal" below HKEY_LOCAL_MACHINE, which Windows normally does not keep
+            ' there; without it the current user's documents folder is returned.
+            Return Registry.LocalMachine.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Personal", Environment.GetFolderPath(Environment.SpecialFolder.Personal)).ToString
         End Function
     End Class
     ''' <summary>
