@@ -23,11 +23,13 @@ Public NotInheritable Class SpecialFolders
         ''' </summary>
         Public Shared Function AppDataPath() As String
             ' Every method in this class opens the key again on each call, so a changed registry
-            ' value is picked up on the next call. A missing value gives Nothing, not a path. A
+            ' value is picked up on the next call. A missing value gives Nothing, not a path; here,
+            ' where the error log is kept, it gives the current user's application data folder.
+            ' LocalAppDataPath, which the licence refresh reads, still gives the text "False". A
             ' missing key makes OpenSubKey return Nothing, and the call then throws
             ' NullReferenceException. If a value is stored as REG_EXPAND_SZ, GetValue returns it
             ' with environment variables already expanded.
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("AppData")?.ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("AppData", Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)).ToString
         End Function
         ''' <summary>
         ''' Ruft den Pfad der Cookies ab.
@@ -111,7 +113,7 @@ Public NotInheritable Class SpecialFolders
         ''' Ruft den Pfad für lokale Anwendungsdaten (nicht Roaminganwendung) ab.
         ''' </summary>
         Public Shared Function LocalAppDataPath() As String
-            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Local AppData")?.ToString
+            Return Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", False).GetValue("Local AppData", False).ToString
         End Function
         ''' <summary>
         ''' Ruft den Cache-Pfad ab.
