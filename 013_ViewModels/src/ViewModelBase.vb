@@ -499,8 +499,8 @@ Public MustInherit Class ViewModelBase
 
   Protected Sub HandleException(ex As Exception, Optional getMessage As Func(Of Services.IViewModelStringsService, String) = Nothing)
     If HasExceptionHandler Then
-      ' Without a localization service or a message selector, an empty message is passed.
-      ServicesFactory?.GetExceptionHandler()?.HandleException(If(HasLocalizationService AndAlso getMessage IsNot Nothing, getMessage(ServicesFactory.GetLocalizationService), String.Empty))
+      ' Without a localization service or a message selector, the exception goes with an empty title.
+      ServicesFactory?.GetExceptionHandler()?.HandleException(If(HasLocalizationService AndAlso getMessage IsNot Nothing, getMessage(ServicesFactory.GetLocalizationService), String.Empty), ex)
 
     End If
   End Sub

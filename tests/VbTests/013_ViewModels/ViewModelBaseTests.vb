@@ -32,6 +32,11 @@ Public Class ViewModelBaseTests
             HasChanges = True
             OnSaveChanges()
         End Sub
+
+        Public Sub Fail(services As ViewModels.Services.IServicesFactory, failure As Exception)
+            SetServices(services)
+            HandleException(failure)
+        End Sub
     End Class
 
     Private Class SaveCounter
@@ -81,6 +86,20 @@ Public Class ViewModelBaseTests
         vm.Child.Edit()
         vm.Edit()
         Assert.Equal(2, view.Saves)
+    End Sub
+
+    <Fact>
+    Public Sub ViewModelBase_HandsTheCaughtExceptionToTheHandler()
+        Dim handled As Object = Nothing
+        Dim handler = New InterfaceFake(Of ViewModels.Services.IExceptionHandler)().Answer("HandleException", Function(args) As Object
+                                                                                                                handled = args.OfType(Of Exception)().FirstOrDefault()
+                                                                                                                Return Nothing
+                                                                                                            End Function).Instance
+        Dim services = New InterfaceFake(Of ViewModels.Services.IServicesFactory)().Answer("GetExceptionHandler", Function(args) handler).Instance
+        Dim failure As New InvalidOperationException("Verbindung verloren")
+        Dim vm As New ListViewModel()
+        vm.Fail(services, failure)
+        Assert.Same(failure, handled)
     End Sub
 
     <Fact>
