@@ -90,6 +90,7 @@ Namespace Solrotro.Me
                     OnPropertyChanged(NameOf(Nickname))
                     OnPropertyChanged(NameOf(DateOfBirth))
                     OnPropertyChanged(NameOf(Gender))
+                    OnPropertyChanged(NameOf(Salutation))
                     UpdateActions()
                 End If
             End Set
@@ -621,43 +622,43 @@ Namespace Solrotro.Me
 
         Public ReadOnly Property VacationRestPreviousYear As Double
             Get
-                Return _currentYearVacationSummary?.RestPreviousYear
+                Return If(_currentYearVacationSummary?.RestPreviousYear, 0)
             End Get
         End Property
 
         Public ReadOnly Property VacationExpired As Double
             Get
-                Return _currentYearVacationSummary?.Expired
+                Return If(_currentYearVacationSummary?.Expired, 0)
             End Get
         End Property
 
         Public ReadOnly Property VacationDays As Double
             Get
-                Return _currentYearVacationSummary?.Days
+                Return If(_currentYearVacationSummary?.Days, 0)
             End Get
         End Property
 
         Public ReadOnly Property VacationTakenDays As Double
             Get
-                Return _currentYearVacationSummary?.TakenDays
+                Return If(_currentYearVacationSummary?.TakenDays, 0)
             End Get
         End Property
 
         Public ReadOnly Property VacationDiseaseDays As Double
             Get
-                Return _currentYearVacationSummary?.DiseaseDays
+                Return If(_currentYearVacationSummary?.DiseaseDays, 0)
             End Get
         End Property
 
         Public ReadOnly Property VacationEntitledDays As Double
             Get
-                Return _currentYearVacationSummary?.EntitledDays
+                Return If(_currentYearVacationSummary?.EntitledDays, 0)
             End Get
         End Property
 
         Public ReadOnly Property VacationRest As Double
             Get
-                Return _currentYearVacationSummary?.Rest
+                Return If(_currentYearVacationSummary?.Rest, 0)
             End Get
         End Property
 
@@ -909,11 +910,11 @@ Namespace Solrotro.Me
         ''' </summary>
         Public Async Function InitializeAsync() As Task
             Try
-                _services?.GetLoadingNotificationService.StartLoading(Me, _services?.GetLocalizationService()?.ReportProgressLoadingMyData)
+                _services?.GetLoadingNotificationService?.StartLoading(Me, _services?.GetLocalizationService()?.ReportProgressLoadingMyData)
                 Await LoadEmploymentData()
                 Await LoadEmploymentVacationSummarys()
             Finally
-                _services?.GetLoadingNotificationService.EndLoading(Me)
+                _services?.GetLoadingNotificationService?.EndLoading(Me)
             End Try
         End Function
 
