@@ -28,7 +28,7 @@ Namespace Common
 
         ''' <summary>
         ''' Only the repository is required. The handler, localization and JSON services may be
-        ''' Nothing.
+        ''' Nothing; without a JSON service the settings are serialized with Newtonsoft.Json.
         ''' </summary>
         Public Sub New(ByVal repository As ISettingsRepository, ByVal userUID As System.Guid?, Optional ByVal exceptionHandler As Services.IExceptionHandler = Nothing, Optional ByVal localizationService As Services.IViewModelStringsService = Nothing, Optional ByVal jsonCommand As IJSONConvertCommand = Nothing)
 
@@ -42,7 +42,7 @@ Namespace Common
             Me._userUID = userUID
             Me._exceptionHandler = exceptionHandler
             Me._localizationService = localizationService
-            Me._jsonCommand = jsonCommand
+            Me._jsonCommand = If(jsonCommand, New DefaultJsonCommand())
 
 
         End Sub
@@ -352,6 +352,19 @@ Namespace Common
             End Try
 
         End Function
+
+        Private Class DefaultJsonCommand
+            Implements IJSONConvertCommand
+
+            Public Function Serialize(ByVal data As Object) As String Implements IJSONConvertCommand.Serialize
+                Return Newtonsoft.Json.JsonConvert.SerializeObject(data)
+            End Function
+
+            Public Function Deserialize(Of T)(ByVal json As String) As T Implements IJSONConvertCommand.Deserialize
+                Return Newtonsoft.Json.JsonConvert.DeserializeObject(Of T)(json)
+            End Function
+
+        End Class
 
     End Class
 
