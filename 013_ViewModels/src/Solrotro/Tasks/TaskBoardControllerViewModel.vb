@@ -999,8 +999,8 @@ Namespace Solrotro.Tasks
 
         Public Async Function ReloadAll() As Task
             ' Event-driven reloads are suppressed while the lists reload, so tasks are reloaded
-            ' once at the end. The flag is cleared again before every return, and by Finally when
-            ' a list reload fails.
+            ' once at the end. Finally clears the flag again on every way out, a failed list
+            ' reload included.
             _disableReloadFromEvents = True
             Try
                 Select Case _filterListMode
@@ -1010,14 +1010,12 @@ Namespace Solrotro.Tasks
                         If _customerProjectsInitialized Then
                             Await _customerProjectsViewModel?.LoadProjectsAsync
                         Else
-                            _disableReloadFromEvents = False
                             Exit Function
                         End If
                     Case TaskSelectionListContents.Sprint
                         If _sprintsInitialized Then
                             Await _sprintViewModel?.ReloadSprintsAsync
                         Else
-                            _disableReloadFromEvents = False
                             Exit Function
                         End If
                 End Select
