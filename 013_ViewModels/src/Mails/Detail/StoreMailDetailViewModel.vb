@@ -328,18 +328,23 @@ Namespace Mails.Detail
         End Sub
 
         ''' <summary>
-        ''' Async Sub runs fire-and-forget. The name lookup runs on a worker task, and the two
-        ''' notices are raised only after _linkName has been assigned.
+        ''' Async Sub runs fire-and-forget. The name lookup runs on a worker task for the mail and
+        ''' link shown when it starts. Its name is taken only while they are still shown, so an
+        ''' older lookup that ends last keeps no stale name, and the two notices are raised only
+        ''' after _linkName has been assigned.
         ''' </summary>
         Private Async Sub TryLoadLinkName()
-            _linkName = Await Task.Factory.StartNew(Function()
-                                                        If Not IsMailSelected Then Return Nothing
-                                                        Dim name As String = GetLinkName(_mail.LinkTyp, _mail.LinkId)
+            Dim mail = _mail, linkTyp = Me.LinkTyp, linkId = Me.LinkId
+            Dim found = Await Task.Factory.StartNew(Function()
+                                                        If mail Is Nothing Then Return Nothing
+                                                        Dim name As String = GetLinkName(linkTyp, linkId)
                                                         ' Blank or whitespace names count as unresolved.
                                                         ' LinkName then shows the "not selected" text, and
                                                         ' IsLinkNotOk becomes True.
                                                         Return If(String.IsNullOrWhiteSpace(name), Nothing, name)
                                                     End Function)
+            If mail IsNot _mail OrElse linkTyp <> Me.LinkTyp OrElse linkId <> Me.LinkId Then Return
+            _linkName = found
             OnPropertyChanged(NameOf(LinkName))
             OnPropertyChanged(NameOf(IsLinkNotOk))
         End Sub

@@ -24,6 +24,30 @@ Namespace ViewModelsMails
         End Function
 
         <Xunit.Fact>
+        Public Async Function AnOlderLinkNameLookupFinishingLastLeavesTheNewLinksName() As Task
+            Dim oldLink = Guid.NewGuid(), newLink = Guid.NewGuid()
+            Dim mail As New Models.Mails.Mail With {.Id = Guid.NewGuid(), .LinkTyp = HumanResourcesEnums.MailLinkTypen.Customer, .LinkId = oldLink}
+            Dim started As New System.Threading.ManualResetEventSlim(), release As New System.Threading.ManualResetEventSlim()
+            ' The first lookup, for the old link, is held until the lookup for the new link is shown.
+            Dim names = New InterfaceFake(Of ViewModels.Common.Commands.IGetObjectNameCommand)().Answer("GetCustomerName",
+                Function(a)
+                    If Not oldLink.Equals(a(0)) Then Return "Neu"
+                    started.Set()
+                    release.Wait(5000)
+                    Return "Alt"
+                End Function)
+            Dim commands = New InterfaceFake(Of ViewModels.Mails.IMailsCommandsFactory)().Answer("GetGetObjectNameCommand", Function(a) names.Instance)
+            Dim viewModel = NewViewModel(mail, commands.Instance)
+            Await viewModel.TrySetMailAsync(mail)
+            started.Wait(5000)
+            viewModel.LinkId = newLink
+            Await DataTests.MariaDb.WaitFor(Function() viewModel.LinkName = "Neu")
+            release.Set()
+            Await DataTests.MariaDb.WaitFor(Function() viewModel.LinkName <> "Neu")
+            Xunit.Assert.Equal("Neu", viewModel.LinkName)
+        End Function
+
+        <Xunit.Fact>
         Public Async Function AMailShowsItsCategoryAndGroupWithoutServices() As Task
             Dim mail As New Models.Mails.Mail With {.Id = Guid.NewGuid(), .CategoryId = Guid.NewGuid(), .CategoryName = "Angebot", .GroupId = Guid.NewGuid(), .GroupName = "Vertrieb"}
             Dim viewModel = NewViewModel(mail, Nothing)
