@@ -1053,6 +1053,19 @@ Public Class SpreadTools
         End If
     End Function
 
+    Public Shared Function GetValue(cell As Cell, ByRef value As Guid?, Optional defaultValue As Guid? = Nothing) As Boolean
+        value = defaultValue
+        If cell?.Value Is Nothing Then
+            Return False
+        Else
+            ' Parses the Text as the Guid overload does. Same reason as for the Date? overload:
+            ' the nullable needs a value before it is passed to TryParse.
+            value = Guid.Empty
+            GetValue = Guid.TryParse(cell.Text, value)
+            If Not GetValue Then value = defaultValue
+        End If
+    End Function
+
     Public Shared Function ReadValue(Sheet As SheetView, intCol As Integer, intRow As Integer,
         dblDefault As Double) As Double
         GetValue(Sheet, intCol, intRow, ReadValue, dblDefault)

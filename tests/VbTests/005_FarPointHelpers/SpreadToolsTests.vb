@@ -35,6 +35,16 @@ Public Class SpreadToolsTests
     End Sub
 
     <Fact>
+    Public Sub ANullableGuidWithANullDefaultIsReadFromTheCell()
+        Dim spread As FpSpread = Nothing
+        Dim sheet = NewSheet(1, 1, spread)
+        Dim id = Guid.NewGuid()
+        sheet.Cells(0, 0).Value = id
+
+        Assert.Equal(id, SpreadTools.ReadValue(sheet, 0, 0, CType(Nothing, Guid?)))
+    End Sub
+
+    <Fact>
     Public Sub AddSummenInsertsASubtotalPerGroupAndOneGrandTotal()
         Dim spread As FpSpread = Nothing
         Dim sheet = NewSheet(6, 3, spread)
