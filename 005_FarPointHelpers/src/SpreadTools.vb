@@ -1225,6 +1225,7 @@ Public Class SpreadTools
         ' A default left at Nothing (Date.MinValue) becomes today's date, so MinValue can't be
         ' passed as a real default here.
         If dtDefault = Nothing Then dtDefault = Date.Now.Date
+        dtValue = dtDefault
         If Sheet Is Nothing OrElse intCol >= Sheet.ColumnCount Or intCol < 0 OrElse intRow >= Sheet.RowCount Or intRow < 0 Then
             Return False
         Else

@@ -45,6 +45,14 @@ Public Class SpreadToolsTests
     End Sub
 
     <Fact>
+    Public Sub ADateOutsideTheSheetReadsAsTheDefault()
+        Dim spread As FpSpread = Nothing
+        Dim sheet = NewSheet(1, 1, spread)
+
+        Assert.Equal(New Date(2020, 5, 4), SpreadTools.ReadValue(sheet, 3, 0, New Date(2020, 5, 4)))
+    End Sub
+
+    <Fact>
     Public Sub AddSummenInsertsASubtotalPerGroupAndOneGrandTotal()
         Dim spread As FpSpread = Nothing
         Dim sheet = NewSheet(6, 3, spread)
