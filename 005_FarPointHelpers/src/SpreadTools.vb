@@ -856,7 +856,9 @@ Public Class SpreadTools
                         dtValue = Nothing
                 End Select
             End If
-            Cell.Value = dtValue
+            ' With suppression, Nothing (Date.MinValue) left by the cases above stands for an
+            ' empty cell.
+            Cell.Value = If(blnSuppressNull AndAlso dtValue = Nothing, Nothing, CObj(dtValue))
         Catch ex As Exception
             Cell.Value = Nothing
         End Try

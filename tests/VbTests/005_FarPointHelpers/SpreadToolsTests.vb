@@ -53,6 +53,16 @@ Public Class SpreadToolsTests
     End Sub
 
     <Fact>
+    Public Sub ASuppressedMinimumDateLeavesTheCellEmpty()
+        Dim spread As FpSpread = Nothing
+        Dim sheet = NewSheet(1, 1, spread)
+
+        SpreadTools.SetValue(sheet.Cells(0, 0), Date.MinValue)
+
+        Assert.Null(sheet.Cells(0, 0).Value)
+    End Sub
+
+    <Fact>
     Public Sub AddSummenInsertsASubtotalPerGroupAndOneGrandTotal()
         Dim spread As FpSpread = Nothing
         Dim sheet = NewSheet(6, 3, spread)
