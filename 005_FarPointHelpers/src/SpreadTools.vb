@@ -73,14 +73,14 @@ Public Class SpreadTools
 #End Region
 
     ''' <summary>
-    ''' Turns a 1-based column number into letters: 1 gives "A", 26 gives "Z", 27 gives "AA" and 52
-    ''' gives "AZ". 0 gives an empty string.
+    ''' Turns a 1-based column number into letters: 1 gives "A", 26 gives "Z", 27 gives "AA", 52
+    ''' gives "AZ", 53 gives "BA" and so on up to 702, "ZZ". 0 gives an empty string.
     ''' </summary>
     Public Shared Function ConvertToLetter(ColumnIndex As Integer) As String
         Dim iAlpha As Integer
         Dim iRemainder As Integer
         Dim strFinally As String
-        iAlpha = Int(ColumnIndex / 27)
+        iAlpha = (ColumnIndex - 1) \ 26
         iRemainder = (ColumnIndex - (iAlpha * 26))
         strFinally = String.Empty
         If (iAlpha > 0) Then

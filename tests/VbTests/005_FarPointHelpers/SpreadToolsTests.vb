@@ -63,6 +63,11 @@ Public Class SpreadToolsTests
     End Sub
 
     <Fact>
+    Public Sub ConvertToLetterNamesColumnsPastAZ()
+        Assert.Equal("BA", SpreadTools.ConvertToLetter(53))
+    End Sub
+
+    <Fact>
     Public Sub AddSummenInsertsASubtotalPerGroupAndOneGrandTotal()
         Dim spread As FpSpread = Nothing
         Dim sheet = NewSheet(6, 3, spread)
