@@ -1590,9 +1590,9 @@ Public Class SpreadTools
         Dim dblValue As Double = 0
         Dim dblZwischenspeicher As Double = 0
         For iZeile = 1 To Sheet.Rows.Count - 4
-            ' This is a text comparison, not a numeric one; empty text sorts below "0" and counts
-            ' as zero. Text that passes is converted to Double with the current culture.
-            If Sheet.Cells(iZeile, intCol).Text > "0" Then
+            ' Text that is no number, such as empty text, counts as zero. A number, negative ones
+            ' too, is converted to Double with the current culture.
+            If IsNumeric(Sheet.Cells(iZeile, intCol).Text) Then
                 dblZwischenspeicher = Sheet.Cells(iZeile, intCol).Text
             Else
                 dblZwischenspeicher = 0
@@ -1610,7 +1610,7 @@ Public Class SpreadTools
         Dim dblValue As Double = 0
         Dim dblZwischenspeicher As Double = 0
         For iZeile = 0 To Sheet.Rows.Count - intBis
-            If Sheet.Cells(iZeile, intCol).Text > "0" Then
+            If IsNumeric(Sheet.Cells(iZeile, intCol).Text) Then
                 dblZwischenspeicher = Sheet.Cells(iZeile, intCol).Text
             Else
                 dblZwischenspeicher = 0
@@ -1627,7 +1627,7 @@ Public Class SpreadTools
         Dim dblValue As Double = 0
         Dim dblZwischenspeicher As Double = 0
         For iZeile = intVon To Sheet.Rows.Count - intBis
-            If Sheet.Cells(iZeile, intCol).Text > "0" Then
+            If IsNumeric(Sheet.Cells(iZeile, intCol).Text) Then
                 dblZwischenspeicher = Sheet.Cells(iZeile, intCol).Text
             Else
                 dblZwischenspeicher = 0

@@ -68,6 +68,18 @@ Public Class SpreadToolsTests
     End Sub
 
     <Fact>
+    Public Sub ColumnSumsCountNegativeNumbers()
+        Dim spread As FpSpread = Nothing
+        Dim sheet = NewSheet(6, 1, spread)
+        sheet.Cells(1, 0).Value = 10.0
+        sheet.Cells(2, 0).Value = -4.0
+
+        Assert.Equal(6.0, SpreadTools.MakeColSum(sheet, 0))
+        Assert.Equal(6.0, SpreadTools.MakeColSumNull(sheet, 0))
+        Assert.Equal(6.0, SpreadTools.MakeColSumSpez(sheet, 0, 3, 1))
+    End Sub
+
+    <Fact>
     Public Sub AddSummenInsertsASubtotalPerGroupAndOneGrandTotal()
         Dim spread As FpSpread = Nothing
         Dim sheet = NewSheet(6, 3, spread)
