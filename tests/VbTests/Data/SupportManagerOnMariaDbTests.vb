@@ -61,8 +61,23 @@ Namespace DataTests
             Assert.Equal(project.ProjektUID, stored.ProjectUID)
         End Function
 
+        <Fact>
+        Public Async Function AnotherCustomerClearsTheOldContactsPhoneOnTheEntryAndItsFollowUp() As Task
+            Dim customer As New Models.CustomerManagement.Customer With {.CustomerUID = Guid.NewGuid(), .Name = "Bäckerei Ost"}
+            Dim picker = New InterfaceFake(Of ViewModels.CustomerManagement.ISelectCustomerCommand)().Answer("SelectCustomer", Function(a) customer)
+            Dim manager = Await InitializedManager(Guid.NewGuid(), Nothing, selectCustomerCommand:=picker.Instance)
+            manager.SelectedSupportEntry = manager.SupportEntrys.Single()
+            manager.SelectedSupportEntry.CustomerContactPartnerPhone = "0711 4711"
+
+            manager.SelectSupportEntryCustomer()
+            Assert.Equal(String.Empty, manager.SelectedSupportEntryCustomerContactPhone)
+            manager.AddNewSequelSupportEntry()
+            Assert.Equal(customer.CustomerUID, manager.SupportEntrys.Last().CustomerUID)
+            Assert.Null(manager.SupportEntrys.Last().CustomerContactPartnerPhone)
+        End Function
+
         ''' <summary>The manager of a user whose business and department hold one support entry.</summary>
-        Private Async Function InitializedManager(businessId As Guid, editRtfCommand As IEditRtfTextCommand, Optional selectProjectCommand As ViewModels.TaskManagement.ISelectProjectCommand = Nothing) As Task(Of SupportManagerViewModel)
+        Private Async Function InitializedManager(businessId As Guid, editRtfCommand As IEditRtfTextCommand, Optional selectProjectCommand As ViewModels.TaskManagement.ISelectProjectCommand = Nothing, Optional selectCustomerCommand As ViewModels.CustomerManagement.ISelectCustomerCommand = Nothing) As Task(Of SupportManagerViewModel)
             ' The manager also opens a context by the program's connection name.
             If ConfigurationManager.ConnectionStrings("Entities") Is Nothing Then
                 ConfigurationManager.ConnectionStrings.Add(New ConnectionStringSettings("Entities", DataModelsHumanResources.EntitiesTests.ConnectionString(), "System.Data.EntityClient"))
@@ -78,7 +93,7 @@ Namespace DataTests
             Dim enumNames As New GermanEnumNamesService()
             _work = New SupportEntryUnitOfWork(Contexts.ContextFactory, enumNames)
             Dim manager As New SupportManagerViewModel(Contexts.ContextFactory, New Rethrowing(), enumNames, _work,
-                Nothing, selectProjectCommand, Nothing, Nothing, editRtfCommand, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                Nothing, selectProjectCommand, selectCustomerCommand, Nothing, editRtfCommand, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, New InterfaceFake(Of ViewModels.Tasks.IGenerateTaskTicketCommand)().Instance,
                 employment.BeschäftigungUID, HumanResourcesEnums.Sichtbarkeitslevel.Jeder, {businessId}, {departmentId})
 
             Await manager.InitializeAsync()
