@@ -724,6 +724,10 @@ Namespace Support
                 OnPropertyChanged("SelectedSupportEntryCustomerName")
                 OnPropertyChanged("IsSupportEntryCustomerSet")
                 OnPropertyChanged("SelectedSupportEntryCustomerPartnerName")
+                OnPropertyChanged("SelectedSupportEntryCustomerContactPhone")
+                OnPropertyChanged("SelectedSupportEntryCustomerContactEmail")
+                OnPropertyChanged("IsSelectedSupportEntryCustomerContactEmailValid")
+                OnPropertyChanged("SelectedSupportEntryCustomerContactEmailValidateColor")
             Catch ex As Exception
                 _exceptionHandler.HandleException("Fehler beim auswählen des Kunden", ex, "SelectSupportEntryCustomer")
             Finally

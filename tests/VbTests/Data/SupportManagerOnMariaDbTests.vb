@@ -68,9 +68,12 @@ Namespace DataTests
             Dim manager = Await InitializedManager(Guid.NewGuid(), Nothing, selectCustomerCommand:=picker.Instance)
             manager.SelectedSupportEntry = manager.SupportEntrys.Single()
             manager.SelectedSupportEntry.CustomerContactPartnerPhone = "0711 4711"
+            Dim announced As New List(Of String)
+            AddHandler manager.PropertyChanged, Sub(s, e) announced.Add(e.PropertyName)
 
             manager.SelectSupportEntryCustomer()
             Assert.Equal(String.Empty, manager.SelectedSupportEntryCustomerContactPhone)
+            Assert.Contains("SelectedSupportEntryCustomerContactPhone", announced)
             manager.AddNewSequelSupportEntry()
             Assert.Equal(customer.CustomerUID, manager.SupportEntrys.Last().CustomerUID)
             Assert.Null(manager.SupportEntrys.Last().CustomerContactPartnerPhone)
