@@ -857,9 +857,12 @@ Namespace Solrotro.Tasks
         End Function
 
         Private Async Function LoadLinkedBookings(id As Guid) As Task
-            If Not _bookingMetaDataLoaded.Contains(_filterListMode) Then
+            ' The mode is read before the load, so a mode switch while it runs doesn't mark the new
+            ' mode's bookings view model as loaded.
+            Dim mode = _filterListMode
+            If Not _bookingMetaDataLoaded.Contains(mode) Then
                 Await BookingsViewModel.LoadMetadataAsync
-                _bookingMetaDataLoaded.Add(_filterListMode)
+                _bookingMetaDataLoaded.Add(mode)
             End If
 
             ' Bookings are loaded only in CustomerProject and Teams modes. Other modes load
