@@ -1056,16 +1056,10 @@ Public Class SpreadTools
     End Function
 
     Public Shared Function GetValue(cell As Cell, ByRef value As Guid?, Optional defaultValue As Guid? = Nothing) As Boolean
-        value = defaultValue
-        If cell?.Value Is Nothing Then
-            Return False
-        Else
-            ' Parses the Text as the Guid overload does. Same reason as for the Date? overload:
-            ' the nullable needs a value before it is passed to TryParse.
-            value = Guid.Empty
-            GetValue = Guid.TryParse(cell.Text, value)
-            If Not GetValue Then value = defaultValue
-        End If
+        ' Reads through the Guid overload, which parses the Text; a failed read keeps the default.
+        Dim guidValue As Guid
+        GetValue = GetValue(cell, guidValue, Guid.Empty)
+        value = If(GetValue, guidValue, defaultValue)
     End Function
 
     Public Shared Function ReadValue(Sheet As SheetView, intCol As Integer, intRow As Integer,
